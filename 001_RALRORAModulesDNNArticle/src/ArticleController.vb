@@ -1,0 +1,6 @@
+Imports System.Web
+
+Public Class ArticleController
+
+
+End Class

@@ -1,0 +1,55 @@
+''' <summary>
+''' One user's rating of one article. ItemID is what update and delete pass on, while add sends only
+''' ArticleID, UserID and Rating.
+''' </summary>
+Public Class ArticleUserRatingInfo
+
+#Region " Private Members "
+    Private _ArticleID As Integer
+    Private _ItemID As Integer
+    Private _Userid As Integer
+    Private _Rating As Integer
+
+#End Region
+
+#Region " Public Properties "
+
+    Public Property ArticleID() As Integer
+        Get
+            Return _ArticleID
+        End Get
+        Set(ByVal Value As Integer)
+            _ArticleID = Value
+        End Set
+    End Property
+
+    Public Property ItemID() As Integer
+        Get
+            Return _ItemID
+        End Get
+
+        Set(ByVal value As Integer)
+            _ItemID = value
+        End Set
+    End Property
+
+    Public Property UserID() As Integer
+        Get
+            Return _Userid
+        End Get
+        Set(ByVal Value As Integer)
+            _Userid = Value
+        End Set
+    End Property
+
+    Public Property Rating() As Integer
+        Get
+            Return _Rating
+        End Get
+        Set(ByVal Value As Integer)
+            _Rating = Value
+        End Set
+    End Property
+
+#End Region
+End Class

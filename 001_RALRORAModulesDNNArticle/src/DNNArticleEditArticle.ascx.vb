@@ -1,0 +1,4 @@
+Partial Public MustInherit Class DNNArticleEditArticle
+    Inherits DotNetNuke.Entities.Modules.PortalModuleBase
+
+End Class

@@ -1,0 +1,7 @@
+Option Strict On
+Option Explicit On
+
+Namespace Flash
+Partial Public Class FlashUploadPage
+End Class
+End Namespace

@@ -1,0 +1,21 @@
+#Region " Api "
+
+Namespace Presentation
+    
+''' <summary>
+''' Single album only; all other capabilities are the base defaults.
+''' </summary>
+Public Class RandomPosition
+    Inherits PresentationProvider
+
+    Public Overrides ReadOnly Property SupportMultipleAlbums() As MultipleAlbumsSupport
+        Get
+            Return MultipleAlbumsSupport.Single
+        End Get
+    End Property
+
+End Class
+
+End Namespace
+
+#End Region

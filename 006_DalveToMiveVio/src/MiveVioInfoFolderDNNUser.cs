@@ -1,0 +1,173 @@
+namespace DalveTo.MiveVio
+{
+	/// <summary>
+	/// One user's rights on one folder, as a set of flags. Folder-level rights (View, Add, Edit,
+	/// Delete, Track, Moderate, ChangeSecurity) are held apart from the document-level rights
+	/// AddDoc, EditDoc and TrackDoc. Every flag defaults to false, so a new instance grants
+	/// nothing.
+	/// </summary>
+	public class MiveVioInfoFolderDNNUser
+	{
+		private int _FolderId;
+		private int _DNNUserId;
+		private string _DNNUserName;
+		private bool _View;
+		private bool _Add;
+		private bool _Edit;
+		private bool _Delete;
+		private bool _Track;
+		private bool _Moderate;
+		private bool _ChangeSecurity;
+		private bool _AddDoc;
+		private bool _EditDoc;
+		private bool _TrackDoc;
+
+		public MiveVioInfoFolderDNNUser()
+		{
+		}
+
+		public int FolderId
+		{
+			get
+			{
+				return _FolderId;
+			}
+			set
+			{
+				_FolderId = value;
+			}
+		}
+		public int DNNUserId
+		{
+			get
+			{
+				return _DNNUserId;
+			}
+			set
+			{
+				_DNNUserId = value;
+			}
+		}
+		public string DNNUserName
+		{
+			get
+			{
+				return _DNNUserName;
+			}
+			set
+			{
+				_DNNUserName = value;
+			}
+		}
+		public bool View
+		{
+			get
+			{
+				return _View;
+			}
+			set
+			{
+				_View = value;
+			}
+		}
+		public bool Add
+		{
+			get
+			{
+				return _Add;
+			}
+			set
+			{
+				_Add = value;
+			}
+		}
+		public bool Edit
+		{
+			get
+			{
+				return _Edit;
+			}
+			set
+			{
+				_Edit = value;
+			}
+		}
+		public bool Delete
+		{
+			get
+			{
+				return _Delete;
+			}
+			set
+			{
+				_Delete = value;
+			}
+		}
+		public bool Track
+		{
+			get
+			{
+				return _Track;
+			}
+			set
+			{
+				_Track = value;
+			}
+		}
+		public bool Moderate
+		{
+			get
+			{
+				return _Moderate;
+			}
+			set
+			{
+				_Moderate = value;
+			}
+		}
+		public bool ChangeSecurity
+		{
+			get
+			{
+				return _ChangeSecurity;
+			}
+			set
+			{
+				_ChangeSecurity = value;
+			}
+		}
+		public bool AddDoc
+		{
+			get
+			{
+				return _AddDoc;
+			}
+			set
+			{
+				_AddDoc = value;
+			}
+		}
+		public bool EditDoc
+		{
+			get
+			{
+				return _EditDoc;
+			}
+			set
+			{
+				_EditDoc = value;
+			}
+		}
+		public bool TrackDoc
+		{
+			get
+			{
+				return _TrackDoc;
+			}
+			set
+			{
+				_TrackDoc = value;
+			}
+		}
+	}
+}
