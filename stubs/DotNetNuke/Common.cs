@@ -1,0 +1,213 @@
+// Stand-in for DNN's common helpers (DotNetNuke.Common, DotNetNuke.Common.Utilities).
+using System;
+using System.Collections;
+using System.Data;
+using System.Reflection;
+using System.Text.RegularExpressions;
+using System.Web;
+using System.Web.UI.WebControls;
+
+namespace DotNetNuke.Common
+{
+    [Microsoft.VisualBasic.CompilerServices.StandardModule]
+    public static class Globals
+    {
+        public enum PerformanceSettings { NoCaching = 0, LightCaching = 1, ModerateCaching = 3, HeavyCaching = 6 }
+
+        public static PerformanceSettings PerformanceSetting { get { return PerformanceSettings.NoCaching; } }
+
+        /// <summary>The application's virtual path without a trailing slash ("" at the root).</summary>
+        public static string ApplicationPath
+        {
+            get { string p = HttpRuntime.AppDomainAppVirtualPath ?? "/"; return p == "/" ? "" : p; }
+        }
+
+        public static string ApplicationMapPath { get { return HttpRuntime.AppDomainAppPath.TrimEnd('/', '\\'); } }
+
+        public static string HostPath { get { return ApplicationPath + "/Portals/_default/"; } }
+
+        public static string NavigateURL()
+        {
+            DotNetNuke.Entities.Portals.PortalSettings ps = DotNetNuke.Entities.Portals.PortalController.GetCurrentPortalSettings();
+            return NavigateURL(ps.ActiveTab.TabID);
+        }
+
+        public static string NavigateURL(int tabID)
+        {
+            return NavigateURL(tabID, "");
+        }
+
+        public static string NavigateURL(string controlKey)
+        {
+            DotNetNuke.Entities.Portals.PortalSettings ps = DotNetNuke.Entities.Portals.PortalController.GetCurrentPortalSettings();
+            return NavigateURL(ps.ActiveTab.TabID, controlKey);
+        }
+
+        public static string NavigateURL(int tabID, string controlKey, params string[] additionalParameters)
+        {
+            string url = ApplicationPath + "/Default.aspx?tabid=" + tabID;
+            if (!string.IsNullOrEmpty(controlKey)) url += "&ctl=" + controlKey;
+            foreach (string p in additionalParameters ?? new string[0])
+                if (!string.IsNullOrEmpty(p)) url += "&" + p;
+            return url;
+        }
+
+        public static string CreateValidID(string inputValue)
+        {
+            string id = Regex.Replace(inputValue ?? "", "[^A-Za-z0-9_]", "_");
+            return id.Length > 0 && char.IsDigit(id[0]) ? "_" + id : id;
+        }
+
+        public static string ResolveUrl(string url)
+        {
+            return url.StartsWith("~") ? ApplicationPath + url.Substring(1) : url;
+        }
+    }
+}
+
+namespace DotNetNuke.Common.Utilities
+{
+    public class Null
+    {
+        public static int NullInteger { get { return -1; } }
+        public static short NullShort { get { return -1; } }
+        public static double NullDouble { get { return double.MinValue; } }
+        public static decimal NullDecimal { get { return decimal.MinValue; } }
+        public static DateTime NullDate { get { return DateTime.MinValue; } }
+        public static string NullString { get { return ""; } }
+        public static bool NullBoolean { get { return false; } }
+        public static Guid NullGuid { get { return Guid.Empty; } }
+
+        public static bool IsNull(object value)
+        {
+            if (value == null || value == DBNull.Value) return true;
+            if (value is int) return (int)value == NullInteger;
+            if (value is short) return (short)value == NullShort;
+            if (value is DateTime) return ((DateTime)value).Date == NullDate.Date;
+            if (value is string) return (string)value == NullString;
+            if (value is double) return (double)value == NullDouble;
+            if (value is decimal) return (decimal)value == NullDecimal;
+            if (value is Guid) return (Guid)value == NullGuid;
+            if (value is IntPtr) return (IntPtr)value == IntPtr.Zero;
+            return false;
+        }
+
+        public static object SetNull(Type type)
+        {
+            if (type == typeof(int)) return NullInteger;
+            if (type == typeof(short)) return NullShort;
+            if (type == typeof(DateTime)) return NullDate;
+            if (type == typeof(string)) return NullString;
+            if (type == typeof(bool)) return NullBoolean;
+            if (type == typeof(double)) return NullDouble;
+            if (type == typeof(decimal)) return NullDecimal;
+            if (type == typeof(Guid)) return NullGuid;
+            return type.IsValueType ? Activator.CreateInstance(type) : null;
+        }
+
+        public static object GetNull(object field, object dbNull)
+        {
+            return IsNull(field) ? dbNull : field;
+        }
+    }
+
+    /// <summary>Fills objects from a data reader: each column goes to the property of the same name.</summary>
+    public class CBO
+    {
+        public static object FillObject(IDataReader dr, Type objType)
+        {
+            try { return dr.Read() ? CreateObject(dr, objType) : null; }
+            finally { dr.Close(); }
+        }
+
+        public static ArrayList FillCollection(IDataReader dr, Type objType)
+        {
+            ArrayList list = new ArrayList();
+            try { while (dr.Read()) list.Add(CreateObject(dr, objType)); }
+            finally { dr.Close(); }
+            return list;
+        }
+
+        public static System.Collections.Generic.List<T> FillCollection<T>(IDataReader dr)
+        {
+            System.Collections.Generic.List<T> list = new System.Collections.Generic.List<T>();
+            foreach (object o in FillCollection(dr, typeof(T))) list.Add((T)o);
+            return list;
+        }
+
+        public static T FillObject<T>(IDataReader dr)
+        {
+            return (T)FillObject(dr, typeof(T));
+        }
+
+        private static object CreateObject(IDataReader dr, Type objType)
+        {
+            object obj = Activator.CreateInstance(objType);
+            foreach (PropertyInfo p in objType.GetProperties(BindingFlags.Public | BindingFlags.Instance))
+            {
+                if (!p.CanWrite || p.GetIndexParameters().Length > 0) continue;
+                int i;
+                try { i = dr.GetOrdinal(p.Name); } catch (IndexOutOfRangeException) { continue; } catch (ArgumentException) { continue; }
+                object value = dr.GetValue(i);
+                p.SetValue(obj, ConvertValue(value, p.PropertyType), null);
+            }
+            return obj;
+        }
+
+        public static object ConvertValue(object value, Type type)
+        {
+            Type target = Nullable.GetUnderlyingType(type) ?? type;
+            if (value == null || value == DBNull.Value) return Nullable.GetUnderlyingType(type) != null ? null : Null.SetNull(type);
+            if (target.IsInstanceOfType(value)) return value;
+            if (target.IsEnum) return Enum.ToObject(target, Convert.ToInt32(value));
+            if (target == typeof(Guid)) return new Guid(value.ToString());
+            if (target == typeof(bool) && value is string) return ((string)value) == "1" || bool.Parse((string)value);
+            return Convert.ChangeType(value, target);
+        }
+    }
+
+    public class HtmlUtils
+    {
+        /// <summary>Removes tags and entities; with removePunctuation also punctuation.</summary>
+        public static string Clean(string html, bool removePunctuation)
+        {
+            if (string.IsNullOrEmpty(html)) return "";
+            string text = Regex.Replace(html, "<[^>]*>", " ");
+            text = HttpUtility.HtmlDecode(text);
+            if (removePunctuation) text = Regex.Replace(text, @"[^\w\s]", " ");
+            return Regex.Replace(text, @"\s+", " ").Trim();
+        }
+
+        public static string Shorten(string txt, int length, string suffix)
+        {
+            if (txt == null || txt.Length <= length) return txt;
+            return txt.Substring(0, length) + suffix;
+        }
+
+        public static string StripTags(string html, bool retainSpace)
+        {
+            return Regex.Replace(html ?? "", "<[^>]*>", retainSpace ? " " : "");
+        }
+    }
+
+    public class Calendar
+    {
+        /// <summary>A javascript: link that asks for a date and writes it into the field.</summary>
+        public static string InvokePopupCal(TextBox field)
+        {
+            return "javascript:(function(){var f=document.getElementById('" + field.ClientID + "');var d=prompt('Date','" + DateTime.Today.ToShortDateString() + "');if(d!=null)f.value=d;})();";
+        }
+    }
+
+    public class DataCache
+    {
+        public static object GetCache(string cacheKey) { return HttpRuntime.Cache[cacheKey]; }
+
+        public static void SetCache(string cacheKey, object objObject)
+        {
+            if (objObject == null) HttpRuntime.Cache.Remove(cacheKey); else HttpRuntime.Cache.Insert(cacheKey, objObject);
+        }
+
+        public static void RemoveCache(string cacheKey) { HttpRuntime.Cache.Remove(cacheKey); }
+    }
+}

@@ -1,0 +1,406 @@
+// Stand-in for DNN's portals, pages (tabs), users and roles, kept in the host's MariaDB tables.
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.Data;
+using System.Web;
+using DotNetNuke.Data;
+using DotNetNuke.Entities.Modules;
+using DotNetNuke.Entities.Tabs;
+using DotNetNuke.Entities.Users;
+
+namespace DotNetNuke.Entities.Portals
+{
+    public class PortalAliasInfo
+    {
+        public int PortalAliasID { get; set; }
+        public int PortalID { get; set; }
+        public string HTTPAlias { get; set; }
+    }
+
+    public class PortalInfo
+    {
+        public int PortalID { get; set; }
+        public string PortalName { get; set; }
+        public Guid GUID { get; set; }
+        public int AdministratorId { get; set; }
+        public int AdministratorRoleId { get; set; }
+        public string AdministratorRoleName { get; set; }
+        public int RegisteredRoleId { get; set; }
+        public string HomeDirectory { get; set; }
+        public string HomeDirectoryMapPath { get { return System.IO.Path.Combine(DotNetNuke.Common.Globals.ApplicationMapPath, HomeDirectory.Replace('\\', '/')) + "/"; } }
+    }
+
+    public class PortalSettings
+    {
+        public const string Version5 = "05.06.03";
+        private Hashtable hostSettings;
+
+        public int PortalId { get; set; }
+        public string PortalName { get; set; }
+        public Guid GUID { get; set; }
+        public string HomeDirectory { get; set; }
+        public string HomeDirectoryMapPath { get; set; }
+        public int AdministratorId { get; set; }
+        public int AdministratorRoleId { get; set; }
+        public string AdministratorRoleName { get; set; }
+        public int RegisteredRoleId { get; set; }
+        public int HomeTabId { get; set; }
+        public TabInfo ActiveTab { get; set; }
+        public PortalAliasInfo PortalAlias { get; set; }
+        public string DefaultLanguage { get { return "en-US"; } }
+        public string Version { get { return Version5; } }
+        public string Email { get { return "admin@localhost"; } }
+        public UserInfo UserInfo { get { return UserController.GetCurrentUserInfo(); } }
+        public int UserId { get { return UserInfo.UserID; } }
+
+        public Hashtable HostSettings
+        {
+            get
+            {
+                if (hostSettings == null)
+                {
+                    hostSettings = new Hashtable();
+                    foreach (DataRow r in Db.Table("SELECT SettingName, SettingValue FROM {q}HostSettings").Rows)
+                        hostSettings[r["SettingName"].ToString()] = r["SettingValue"].ToString();
+                }
+                return hostSettings;
+            }
+        }
+
+        public PortalSettings() { }
+
+        /// <summary>The settings of the alias's portal with the given page active (its home page for -1).</summary>
+        public PortalSettings(int tabId, PortalAliasInfo portalAlias)
+        {
+            PortalInfo portal = new PortalController().GetPortal(portalAlias.PortalID) ?? new PortalController().GetPortal(0);
+            PortalId = portal.PortalID;
+            PortalName = portal.PortalName;
+            GUID = portal.GUID;
+            HomeDirectory = DotNetNuke.Common.Globals.ApplicationPath + "/" + portal.HomeDirectory + "/";
+            HomeDirectoryMapPath = portal.HomeDirectoryMapPath;
+            AdministratorId = portal.AdministratorId;
+            AdministratorRoleId = portal.AdministratorRoleId;
+            AdministratorRoleName = portal.AdministratorRoleName;
+            RegisteredRoleId = portal.RegisteredRoleId;
+            if (string.IsNullOrEmpty(portalAlias.HTTPAlias))
+                portalAlias.HTTPAlias = HttpContext.Current != null ? HttpContext.Current.Request.Url.Authority : "localhost";
+            PortalAlias = portalAlias;
+            TabController tc = new TabController();
+            HomeTabId = tc.GetHomeTabId(PortalId);
+            ActiveTab = tc.GetTab(tabId, PortalId, false) ?? tc.GetTab(HomeTabId, PortalId, false);
+            if (ActiveTab != null) ActiveTab.Modules = new ModuleController().GetPortalTabModules(PortalId, ActiveTab.TabID);
+        }
+    }
+
+    public class PortalController
+    {
+        /// <summary>The settings of this request, made once per request from the tabid in the address.</summary>
+        public static PortalSettings GetCurrentPortalSettings()
+        {
+            HttpContext ctx = HttpContext.Current;
+            PortalSettings ps = ctx == null ? null : (PortalSettings)ctx.Items["PortalSettings"];
+            if (ps == null)
+            {
+                int tabId;
+                if (ctx == null || !int.TryParse(ctx.Request.QueryString["tabid"], out tabId)) tabId = -1;
+                ps = new PortalSettings(tabId, new PortalAliasInfo { PortalID = 0 });
+                if (ctx != null) ctx.Items["PortalSettings"] = ps;
+            }
+            return ps;
+        }
+
+        public PortalInfo GetPortal(int portalId)
+        {
+            foreach (PortalInfo p in GetPortals()) if (p.PortalID == portalId) return p;
+            return null;
+        }
+
+        public ArrayList GetPortals()
+        {
+            return DotNetNuke.Common.Utilities.CBO.FillCollection(Db.Reader(
+                "SELECT p.*, r.RoleName AS AdministratorRoleName FROM {q}Portals p LEFT JOIN {q}Roles r ON r.RoleID = p.AdministratorRoleId ORDER BY p.PortalID"), typeof(PortalInfo));
+        }
+    }
+}
+
+namespace DotNetNuke.Entities.Tabs
+{
+    public class TabInfo
+    {
+        public int TabID { get; set; }
+        public int PortalID { get; set; }
+        public string TabName { get; set; }
+        public string Title { get; set; }
+        public int TabOrder { get; set; }
+        public bool IsVisible { get; set; }
+        public bool IsDeleted { get; set; }
+        public string SkinSrc { get; set; }
+        public string ContainerSrc { get; set; }
+        public string SkinPath { get { return DotNetNuke.Common.Globals.ApplicationPath + "/Portals/_default/Skins/Default/"; } }
+        public string ContainerPath { get { return DotNetNuke.Common.Globals.ApplicationPath + "/Portals/_default/Containers/Default/"; } }
+        /// <summary>The page's modules; the page renders those whose IsDeleted is still false.</summary>
+        public ArrayList Modules { get; set; }
+    }
+
+    public class TabController
+    {
+        private static List<TabInfo> Load(int portalId)
+        {
+            return DotNetNuke.Common.Utilities.CBO.FillCollection<TabInfo>(Db.Reader("SELECT * FROM {q}Tabs WHERE PortalID = ? ORDER BY TabOrder, TabID", portalId));
+        }
+
+        public int GetHomeTabId(int portalId)
+        {
+            object id = Db.Scalar("SELECT MIN(TabID) FROM {q}Tabs WHERE PortalID = ? AND IsDeleted = 0", portalId);
+            return id == null ? -1 : Convert.ToInt32(id);
+        }
+
+        public TabInfo GetTab(int tabId, int portalId, bool ignoreCache)
+        {
+            return Load(portalId).Find(t => t.TabID == tabId);
+        }
+
+        public TabInfo GetTab(int tabId)
+        {
+            return DotNetNuke.Common.Utilities.CBO.FillObject<TabInfo>(Db.Reader("SELECT * FROM {q}Tabs WHERE TabID = ?", tabId));
+        }
+
+        public Dictionary<int, TabInfo> GetTabsByPortal(int portalId)
+        {
+            Dictionary<int, TabInfo> tabs = new Dictionary<int, TabInfo>();
+            foreach (TabInfo t in Load(portalId)) tabs[t.TabID] = t;
+            return tabs;
+        }
+
+        public ArrayList GetTabs(int portalId)
+        {
+            return new ArrayList(Load(portalId));
+        }
+
+        public static List<TabInfo> GetPortalTabs(int portalId, int excludeTabId, bool includeNoneSpecified, string noneSpecifiedText, bool includeHidden, bool includeDeleted, bool includeURL, bool checkViewPermission, bool checkEditPermission)
+        {
+            List<TabInfo> list = new List<TabInfo>();
+            if (includeNoneSpecified) list.Add(new TabInfo { TabID = -1, TabName = noneSpecifiedText, PortalID = portalId });
+            foreach (TabInfo t in Load(portalId))
+            {
+                if (t.TabID == excludeTabId || (!includeHidden && !t.IsVisible) || (!includeDeleted && t.IsDeleted)) continue;
+                list.Add(t);
+            }
+            return list;
+        }
+
+        public int AddTab(TabInfo tab)
+        {
+            return Db.Insert("INSERT INTO {q}Tabs (PortalID, TabName, TabOrder, IsVisible, IsDeleted) VALUES (?, ?, ?, 1, 0)", tab.PortalID, tab.TabName, tab.TabOrder);
+        }
+    }
+}
+
+namespace DotNetNuke.Entities.Users
+{
+    public class UserProfile
+    {
+        public string FirstName { get; set; }
+        public string LastName { get; set; }
+        public string FullName { get { return (FirstName + " " + LastName).Trim(); } }
+        public string PreferredLocale { get; set; }
+        public string GetPropertyValue(string name)
+        {
+            System.Reflection.PropertyInfo p = GetType().GetProperty(name);
+            return p == null ? "" : Convert.ToString(p.GetValue(this, null));
+        }
+    }
+
+    public class UserMembership
+    {
+        public string Password { get; set; }
+        public bool Approved { get; set; }
+    }
+
+    public class UserInfo
+    {
+        private UserProfile profile;
+        private string[] roles;
+
+        public UserInfo() { UserID = -1; PortalID = 0; Username = ""; }
+
+        public int UserID { get; set; }
+        public int PortalID { get; set; }
+        public string Username { get; set; }
+        public string FirstName { get; set; }
+        public string LastName { get; set; }
+        public string DisplayName { get; set; }
+        public string Email { get; set; }
+        public string Password { get; set; }
+        public bool IsSuperUser { get; set; }
+        public UserMembership Membership { get { return new UserMembership { Password = Password, Approved = true }; } }
+        public string FullName { get { return (FirstName + " " + LastName).Trim(); } }
+
+        public UserProfile Profile
+        {
+            get { return profile ?? (profile = new UserProfile { FirstName = FirstName, LastName = LastName }); }
+            set { profile = value; }
+        }
+
+        /// <summary>The names of the user's roles on the portal.</summary>
+        public string[] Roles
+        {
+            get { return roles ?? (roles = UserID < 0 ? new string[0] : new DotNetNuke.Security.Roles.RoleController().GetRolesByUser(UserID, PortalID)); }
+            set { roles = value; }
+        }
+
+        public bool IsInRole(string role)
+        {
+            if (IsSuperUser) return true;
+            if (role == "All Users") return true;
+            if (role == "Unauthenticated Users") return UserID < 0;
+            return Array.Exists(Roles, r => string.Equals(r, role, StringComparison.OrdinalIgnoreCase));
+        }
+    }
+
+    public class UserController
+    {
+        private const string Columns = "UserID, PortalID, Username, FirstName, LastName, DisplayName, Email, Password, IsSuperUser";
+
+        /// <summary>The signed-in user of this request, or an anonymous user with UserID -1.</summary>
+        public static UserInfo GetCurrentUserInfo()
+        {
+            HttpContext ctx = HttpContext.Current;
+            if (ctx == null) return new UserInfo();
+            UserInfo user = (UserInfo)ctx.Items["UserInfo"];
+            if (user == null)
+            {
+                if (ctx.Request.IsAuthenticated) user = GetUserByName(0, ctx.User.Identity.Name);
+                user = user ?? new UserInfo();
+                ctx.Items["UserInfo"] = user;
+            }
+            return user;
+        }
+
+        public static UserInfo GetUserByName(int portalId, string userName)
+        {
+            return DotNetNuke.Common.Utilities.CBO.FillObject<UserInfo>(Db.Reader("SELECT " + Columns + " FROM {q}Users WHERE Username = ?", userName));
+        }
+
+        public static UserInfo GetUserByName(int portalId, string userName, bool isHydrated)
+        {
+            return GetUserByName(portalId, userName);
+        }
+
+        public static UserInfo GetUser(int portalId, int userId, bool isHydrated)
+        {
+            return DotNetNuke.Common.Utilities.CBO.FillObject<UserInfo>(Db.Reader("SELECT " + Columns + " FROM {q}Users WHERE UserID = ?", userId));
+        }
+
+        public UserInfo GetUser(int portalId, int userId)
+        {
+            return GetUser(portalId, userId, false);
+        }
+
+        /// <summary>One page (0-based) of the portal's users and the total number of users.</summary>
+        public static ArrayList GetUsers(int portalId, bool isHydrated, int pageIndex, int pageSize, ref int totalRecords)
+        {
+            return GetUsersByUserName(portalId, isHydrated, "%", pageIndex, pageSize, ref totalRecords);
+        }
+
+        public static ArrayList GetUsers(int portalId)
+        {
+            int total = 0;
+            return GetUsers(portalId, false, 0, int.MaxValue, ref total);
+        }
+
+        public static ArrayList GetUsersByUserName(int portalId, bool isHydrated, string userNameToMatch, int pageIndex, int pageSize, ref int totalRecords)
+        {
+            totalRecords = Convert.ToInt32(Db.Scalar("SELECT COUNT(*) FROM {q}Users WHERE Username LIKE ?", userNameToMatch));
+            if (pageSize < 0) pageSize = int.MaxValue;
+            return DotNetNuke.Common.Utilities.CBO.FillCollection(Db.Reader("SELECT " + Columns + " FROM {q}Users WHERE Username LIKE ? ORDER BY Username LIMIT ? OFFSET ?",
+                userNameToMatch, pageSize, (long)pageIndex * pageSize), typeof(UserInfo));
+        }
+
+        public static bool ValidateUser(string userName, string password)
+        {
+            UserInfo user = GetUserByName(0, userName);
+            return user != null && user.Password == password;
+        }
+    }
+}
+
+namespace DotNetNuke.Security.Roles
+{
+    public class RoleInfo
+    {
+        public int RoleID { get; set; }
+        public int PortalID { get; set; }
+        public string RoleName { get; set; }
+        public string Description { get; set; }
+    }
+
+    public class UserRoleInfo : RoleInfo
+    {
+        public int UserID { get; set; }
+    }
+
+    public class RoleController
+    {
+        public ArrayList GetPortalRoles(int portalId)
+        {
+            return DotNetNuke.Common.Utilities.CBO.FillCollection(Db.Reader("SELECT * FROM {q}Roles WHERE PortalID = ? ORDER BY RoleName", portalId), typeof(RoleInfo));
+        }
+
+        public ArrayList GetUserRoles(int portalId, int userId, bool includePrivate)
+        {
+            return DotNetNuke.Common.Utilities.CBO.FillCollection(Db.Reader(
+                "SELECT r.*, ur.UserID FROM {q}Roles r JOIN {q}UserRoles ur ON ur.RoleID = r.RoleID WHERE r.PortalID = ? AND ur.UserID = ?", portalId, userId), typeof(UserRoleInfo));
+        }
+
+        public string[] GetRolesByUser(int userId, int portalId)
+        {
+            List<string> names = new List<string>();
+            foreach (RoleInfo r in GetUserRoles(portalId, userId, true)) names.Add(r.RoleName);
+            return names.ToArray();
+        }
+
+        public RoleInfo GetRoleByName(int portalId, string roleName)
+        {
+            return DotNetNuke.Common.Utilities.CBO.FillObject<RoleInfo>(Db.Reader("SELECT * FROM {q}Roles WHERE PortalID = ? AND RoleName = ?", portalId, roleName));
+        }
+
+        public RoleInfo GetRole(int roleId, int portalId)
+        {
+            return DotNetNuke.Common.Utilities.CBO.FillObject<RoleInfo>(Db.Reader("SELECT * FROM {q}Roles WHERE RoleID = ?", roleId));
+        }
+
+        public void AddUserRole(int portalId, int userId, int roleId, DateTime expiryDate)
+        {
+            Db.Execute("INSERT IGNORE INTO {q}UserRoles (UserID, RoleID) VALUES (?, ?)", userId, roleId);
+        }
+    }
+}
+
+namespace DotNetNuke.Security
+{
+    public enum SecurityAccessLevel { ControlPanel = -3, SkinObject = -2, Anonymous = -1, View = 0, Edit = 1, Admin = 2, Host = 3, ViewPermissions = 4 }
+
+    public class PortalSecurity
+    {
+        /// <summary>True when the current user holds one of the roles in a ";role;role;" list.</summary>
+        public static bool IsInRoles(string roles)
+        {
+            UserInfo user = UserController.GetCurrentUserInfo();
+            foreach (string role in (roles ?? "").Split(';'))
+                if (role != "" && user.IsInRole(role)) return true;
+            return user.IsSuperUser;
+        }
+
+        public static bool IsInRole(string role)
+        {
+            return UserController.GetCurrentUserInfo().IsInRole(role);
+        }
+
+        public string InputFilter(string userInput, int filterType)
+        {
+            return userInput;
+        }
+    }
+}

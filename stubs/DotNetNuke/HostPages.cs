@@ -1,0 +1,288 @@
+// Stand-in for DNN's host pages: Default.aspx shows a page's modules or one module control by its
+// key, and the module settings page; Login.aspx signs a seeded user in; Host.aspx (hosts only)
+// runs a scheduled task, indexes search and exports or imports a module's content.
+using System;
+using System.Collections;
+using System.Data;
+using System.Text;
+using System.Web;
+using System.Web.Compilation;
+using System.Web.Security;
+using System.Web.UI;
+using System.Web.UI.HtmlControls;
+using System.Web.UI.WebControls;
+using DotNetNuke.Data;
+using DotNetNuke.Entities.Modules;
+using DotNetNuke.Entities.Portals;
+using DotNetNuke.Entities.Tabs;
+using DotNetNuke.Entities.Users;
+using DotNetNuke.Security;
+using DotNetNuke.Services.Scheduling;
+using DotNetNuke.Services.Search;
+using DotNetNuke.UI.Skins;
+
+namespace DotNetNuke.Framework
+{
+    public class DefaultPage : Page
+    {
+        protected HtmlGenericControl ContentPane;
+        protected PlaceHolder MessagePane;
+        protected Literal Menu;
+        private ModuleSettingsBase settingsControl;
+        private TextBox settingsTitle;
+        private ModuleInfo settingsModule;
+
+        protected override void OnInit(EventArgs e)
+        {
+            base.OnInit(e);
+            PortalSettings ps = PortalController.GetCurrentPortalSettings();
+            UserInfo user = UserController.GetCurrentUserInfo();
+            Title = ps.ActiveTab.TabName;
+            Menu.Text = BuildMenu(ps, user);
+            string ctl = Request.QueryString["ctl"];
+            if (string.IsNullOrEmpty(ctl))
+            {
+                foreach (ModuleInfo module in ps.ActiveTab.Modules)
+                    if (!module.IsDeleted && ModuleController.CanView(module, user)) new Pane(ContentPane).InjectModule(module);
+            }
+            else if (ctl == "Module") ShowSettings(ps, user);
+            else ShowControl(ps, user, ctl);
+        }
+
+        protected override void OnPreRender(EventArgs e)
+        {
+            ClientScript.GetPostBackEventReference(this, "");
+            base.OnPreRender(e);
+        }
+
+        private static string BuildMenu(PortalSettings ps, UserInfo user)
+        {
+            StringBuilder menu = new StringBuilder("<ul class=\"dnnMenu\">");
+            foreach (TabInfo tab in TabController.GetPortalTabs(ps.PortalId, -1, false, "", false, false, false, true, false))
+                menu.Append("<li><a href=\"" + DotNetNuke.Common.Globals.NavigateURL(tab.TabID) + "\">" + HttpUtility.HtmlEncode(tab.TabName) + "</a></li>");
+            menu.Append("</ul><div class=\"dnnUser\">");
+            if (user.UserID < 0) menu.Append("<a href=\"" + DotNetNuke.Common.Globals.ApplicationPath + "/Login.aspx?ReturnUrl=" + HttpUtility.UrlEncode(HttpContext.Current.Request.RawUrl) + "\">Login</a>");
+            else menu.Append(HttpUtility.HtmlEncode(user.Username) + " <a href=\"" + DotNetNuke.Common.Globals.ApplicationPath + "/Login.aspx?logoff=true\">Logout</a>");
+            if (user.IsSuperUser) menu.Append(" <a href=\"" + DotNetNuke.Common.Globals.ApplicationPath + "/Host.aspx\">Host</a>");
+            return menu.Append("</div>").ToString();
+        }
+
+        private static bool Allowed(ModuleControlInfo control, ModuleInfo module, UserInfo user)
+        {
+            switch (control.ControlType)
+            {
+                case SecurityAccessLevel.Host: return user.IsSuperUser;
+                case SecurityAccessLevel.Admin: return user.IsSuperUser || user.IsInRole("Administrators");
+                case SecurityAccessLevel.Edit: return ModuleController.CanEdit(module, user);
+                case SecurityAccessLevel.Anonymous: return true;
+                default: return ModuleController.CanView(module, user);
+            }
+        }
+
+        private void Deny(UserInfo user)
+        {
+            if (user.UserID < 0) Response.Redirect(DotNetNuke.Common.Globals.ApplicationPath + "/Login.aspx?ReturnUrl=" + HttpUtility.UrlEncode(Request.RawUrl), true);
+            Response.StatusCode = 403;
+            ContentPane.Controls.Add(new LiteralControl("<div class=\"NormalRed\">Access denied.</div>"));
+        }
+
+        /// <summary>One control of a module, by its key (ctl) and the module id (mid).</summary>
+        private void ShowControl(PortalSettings ps, UserInfo user, string key)
+        {
+            int mid;
+            ModuleInfo module = int.TryParse(Request.QueryString["mid"] ?? Request.QueryString["moduleid"], out mid) ? new ModuleController().GetModule(mid, ps.ActiveTab.TabID) : null;
+            ModuleControlInfo control = module == null ? null : ModuleControlInfo.GetModuleControlByControlKey(key, module.ModuleDefID);
+            if (control == null)
+            {
+                Response.StatusCode = 404;
+                ContentPane.Controls.Add(new LiteralControl("<div class=\"NormalRed\">No such module control.</div>"));
+                return;
+            }
+            if (!Allowed(control, module, user)) { Deny(user); return; }
+            foreach (ModuleInfo m in ps.ActiveTab.Modules) if (m.ModuleID == module.ModuleID) module = m;
+            module.ModuleControl = control;
+            new Pane(ContentPane).InjectModule(module, control);
+        }
+
+        /// <summary>The module settings page: its title and the module's own Settings control.</summary>
+        private void ShowSettings(PortalSettings ps, UserInfo user)
+        {
+            int mid;
+            settingsModule = int.TryParse(Request.QueryString["ModuleId"], out mid) ? new ModuleController().GetModule(mid, ps.ActiveTab.TabID) : null;
+            if (settingsModule == null || !ModuleController.CanEdit(settingsModule, user)) { Deny(user); return; }
+            ContentPane.Controls.Add(new LiteralControl("<h2>Module Settings</h2><label>Title</label> "));
+            settingsTitle = new TextBox { ID = "ModuleTitle" };
+            ContentPane.Controls.Add(settingsTitle);
+            if (!IsPostBack) settingsTitle.Text = settingsModule.ModuleTitle;
+            ModuleControlInfo control = ModuleControlInfo.GetModuleControlByControlKey("Settings", settingsModule.ModuleDefID);
+            if (control != null)
+            {
+                settingsControl = (ModuleSettingsBase)LoadControl("~/" + control.ControlSrc.TrimStart('~', '/'));
+                settingsControl.ID = "ModuleSettings";
+                settingsControl.ModuleConfiguration = settingsModule;
+                ContentPane.Controls.Add(settingsControl);
+            }
+            LinkButton update = new LinkButton { ID = "cmdUpdate", Text = "Update" };
+            update.Click += UpdateSettings;
+            ContentPane.Controls.Add(update);
+            ContentPane.Controls.Add(new LiteralControl(" <a href=\"" + DotNetNuke.Common.Globals.NavigateURL(ps.ActiveTab.TabID) + "\">Cancel</a>"));
+        }
+
+        protected override void OnLoad(EventArgs e)
+        {
+            base.OnLoad(e);
+            if (settingsControl != null) settingsControl.LoadSettings();
+        }
+
+        private void UpdateSettings(object sender, EventArgs e)
+        {
+            settingsModule.ModuleTitle = settingsTitle.Text;
+            new ModuleController().UpdateModule(settingsModule);
+            if (settingsControl != null) settingsControl.UpdateSettings();
+            Response.Redirect(DotNetNuke.Common.Globals.NavigateURL(settingsModule.TabID), true);
+        }
+    }
+
+    public class LoginPage : Page
+    {
+        protected TextBox txtUsername;
+        protected TextBox txtPassword;
+        protected Label lblMessage;
+
+        protected void Page_Load(object sender, EventArgs e)
+        {
+            if (Request.QueryString["logoff"] != null)
+            {
+                FormsAuthentication.SignOut();
+                Response.Redirect(DotNetNuke.Common.Globals.ApplicationPath + "/Default.aspx", true);
+            }
+        }
+
+        protected void cmdLogin_Click(object sender, EventArgs e)
+        {
+            if (!UserController.ValidateUser(txtUsername.Text.Trim(), txtPassword.Text))
+            {
+                lblMessage.Text = "Login failed.";
+                return;
+            }
+            FormsAuthentication.SetAuthCookie(txtUsername.Text.Trim(), false);
+            string back = Request.QueryString["ReturnUrl"];
+            Response.Redirect(string.IsNullOrEmpty(back) || !back.StartsWith("/") ? DotNetNuke.Common.Globals.ApplicationPath + "/Default.aspx" : back, true);
+        }
+    }
+
+    public class HostPage : Page
+    {
+        protected Repeater rptSchedule;
+        protected Literal litHistory;
+        protected GridView grdSearch;
+        protected DropDownList ddlModules;
+        protected TextBox txtContent;
+        protected Label lblMessage;
+
+        protected override void OnInit(EventArgs e)
+        {
+            base.OnInit(e);
+            if (!UserController.GetCurrentUserInfo().IsSuperUser)
+                Response.Redirect(DotNetNuke.Common.Globals.ApplicationPath + "/Login.aspx?ReturnUrl=" + HttpUtility.UrlEncode(Request.RawUrl), true);
+        }
+
+        protected void Page_Load(object sender, EventArgs e)
+        {
+            if (IsPostBack) return;
+            rptSchedule.DataSource = Db.Table("SELECT ScheduleID, TypeFullName, FriendlyName FROM {q}Schedule ORDER BY ScheduleID");
+            rptSchedule.DataBind();
+            BindSearch();
+            foreach (ModuleInfo m in new ModuleController().GetAllTabsModules(0, false))
+                if (Portable(m) != null) ddlModules.Items.Add(new ListItem(m.ModuleTitle + " (" + m.ModuleID + ")", m.ModuleID.ToString()));
+        }
+
+        private void BindSearch()
+        {
+            grdSearch.DataSource = Db.Table("SELECT ModuleId, Title, Description, Author, PubDate, SearchKey, Guid FROM {q}SearchItem ORDER BY ModuleId, SearchItemID");
+            grdSearch.DataBind();
+        }
+
+        private static object Controller(ModuleInfo module)
+        {
+            string type = module.DesktopModule.BusinessControllerClass;
+            return string.IsNullOrEmpty(type) ? null : Activator.CreateInstance(BuildManager.GetType(type, true, true));
+        }
+
+        private static IPortable Portable(ModuleInfo module)
+        {
+            try { return Controller(module) as IPortable; } catch (Exception) { return null; }
+        }
+
+        /// <summary>Runs one scheduled task now and keeps its history.</summary>
+        protected void rptSchedule_ItemCommand(object source, RepeaterCommandEventArgs e)
+        {
+            int scheduleId = int.Parse((string)e.CommandArgument);
+            ScheduleItem item = DotNetNuke.Common.Utilities.CBO.FillObject<ScheduleItem>(Db.Reader("SELECT * FROM {q}Schedule WHERE ScheduleID = ?", scheduleId));
+            ScheduleHistoryItem history = RunTask(item);
+            litHistory.Text = "<div class=\"scheduleHistory\"><strong>" + HttpUtility.HtmlEncode(item.TypeFullName) + "</strong> Succeeded: " + history.Succeeded +
+                "<div>" + history.LogNotes + "</div></div>";
+        }
+
+        public static ScheduleHistoryItem RunTask(ScheduleItem item)
+        {
+            ScheduleHistoryItem history = new ScheduleHistoryItem(item) { StartDate = DateTime.Now };
+            try
+            {
+                Type type = BuildManager.GetType(item.TypeFullName.Split(',')[0].Trim(), true, true);
+                SchedulerClient client = type.GetConstructor(new[] { typeof(ScheduleHistoryItem) }) != null
+                    ? (SchedulerClient)Activator.CreateInstance(type, history)
+                    : (SchedulerClient)Activator.CreateInstance(type);
+                client.ScheduleHistoryItem = history;
+                client.DoWork();
+            }
+            catch (Exception ex)
+            {
+                history.Succeeded = false;
+                history.AddLogNote("Error: " + HttpUtility.HtmlEncode(ex.Message));
+                DotNetNuke.Services.Exceptions.Exceptions.LogException(ex);
+            }
+            history.EndDate = DateTime.Now;
+            Db.Execute("INSERT INTO {q}ScheduleHistory (ScheduleID, StartDate, EndDate, Succeeded, LogNotes) VALUES (?, ?, ?, ?, ?)",
+                item.ScheduleID, history.StartDate, history.EndDate, history.Succeeded, history.LogNotes);
+            return history;
+        }
+
+        /// <summary>Asks every searchable module for its items and stores them in the search index.</summary>
+        protected void cmdIndex_Click(object sender, EventArgs e)
+        {
+            IndexSearch(0);
+            BindSearch();
+        }
+
+        public static void IndexSearch(int portalId)
+        {
+            foreach (ModuleInfo module in new ModuleController().GetAllTabsModules(portalId, false))
+            {
+                ISearchable searchable;
+                try { searchable = Controller(module) as ISearchable; } catch (Exception ex) { DotNetNuke.Services.Exceptions.Exceptions.LogException(ex); continue; }
+                if (searchable == null) continue;
+                SearchItemInfoCollection items = searchable.GetSearchItems(module);
+                if (items == null) continue;
+                DataProvider.Instance().DeleteSearchItems(module.ModuleID);
+                foreach (SearchItemInfo item in items)
+                    Db.Execute("INSERT INTO {q}SearchItem (ModuleId, Title, Description, Author, PubDate, SearchKey, Guid, ImageFileId, Content) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?)",
+                        item.ModuleId, item.Title, item.Description, item.Author, item.PubDate, item.SearchKey, item.GUID, item.ImageFileId, item.Content);
+            }
+        }
+
+        protected void cmdExport_Click(object sender, EventArgs e)
+        {
+            ModuleInfo module = new ModuleController().GetModule(int.Parse(ddlModules.SelectedValue), -1);
+            txtContent.Text = Portable(module).ExportModule(module.ModuleID);
+            lblMessage.Text = "Exported.";
+        }
+
+        protected void cmdImport_Click(object sender, EventArgs e)
+        {
+            ModuleInfo module = new ModuleController().GetModule(int.Parse(ddlModules.SelectedValue), -1);
+            Portable(module).ImportModule(module.ModuleID, txtContent.Text, module.DesktopModule.Version, UserController.GetCurrentUserInfo().UserID);
+            lblMessage.Text = "Imported.";
+        }
+    }
+}

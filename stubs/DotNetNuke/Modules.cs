@@ -1,0 +1,433 @@
+// Stand-in for DNN's modules: definitions, controls, instances on pages, settings, permissions,
+// actions and the interfaces the host calls on a module's business controller.
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.Data;
+using System.IO;
+using System.Web;
+using System.Web.UI;
+using DotNetNuke.Common.Utilities;
+using DotNetNuke.Data;
+using DotNetNuke.Entities.Modules.Actions;
+using DotNetNuke.Entities.Portals;
+using DotNetNuke.Entities.Users;
+using DotNetNuke.Security;
+using DotNetNuke.Services.Search;
+
+namespace DotNetNuke.Entities.Modules
+{
+    public interface IActionable { ModuleActionCollection ModuleActions { get; } }
+
+    public interface ISearchable { SearchItemInfoCollection GetSearchItems(ModuleInfo modInfo); }
+
+    public interface IPortable
+    {
+        string ExportModule(int moduleID);
+        void ImportModule(int moduleID, string content, string version, int userID);
+    }
+
+    public interface IUpgradeable { string UpgradeModule(string version); }
+
+    public class DesktopModuleInfo
+    {
+        public int DesktopModuleID { get; set; }
+        public string ModuleName { get; set; }
+        public string FolderName { get; set; }
+        public string FriendlyName { get; set; }
+        public string Description { get; set; }
+        public string Version { get; set; }
+        public string BusinessControllerClass { get; set; }
+    }
+
+    public class ModuleControlInfo
+    {
+        public int ModuleControlID { get; set; }
+        public int ModuleDefID { get; set; }
+        public string ControlKey { get; set; }
+        public string ControlTitle { get; set; }
+        public string ControlSrc { get; set; }
+        public SecurityAccessLevel ControlType { get; set; }
+        public string IconFile { get; set; }
+        public string HelpURL { get; set; }
+        public bool SupportsPartialRendering { get; set; }
+
+        /// <summary>The control of a definition with the given key ("" or null for the view).</summary>
+        public static ModuleControlInfo GetModuleControlByControlKey(string controlKey, int moduleDefId)
+        {
+            return CBO.FillObject<ModuleControlInfo>(Db.Reader(
+                "SELECT * FROM {q}ModuleControls WHERE ModuleDefID = ? AND IFNULL(ControlKey, '') = ?", moduleDefId, controlKey ?? ""));
+        }
+    }
+
+    public class ModuleInfo
+    {
+        private ModuleControlInfo moduleControl;
+        private DesktopModuleInfo desktopModule;
+
+        public ModuleInfo()
+        {
+            ModuleID = -1; TabID = -1; TabModuleID = -1; PortalID = 0;
+            StartDate = Null.NullDate; EndDate = Null.NullDate;
+            PaneName = "ContentPane"; ContainerSrc = "";
+        }
+
+        public int ModuleID { get; set; }
+        public int TabID { get; set; }
+        public int TabModuleID { get; set; }
+        public int PortalID { get; set; }
+        public int ModuleDefID { get; set; }
+        public int DesktopModuleID { get; set; }
+        public string ModuleTitle { get; set; }
+        public string PaneName { get; set; }
+        public int ModuleOrder { get; set; }
+        public bool IsDeleted { get; set; }
+        public bool AllTabs { get; set; }
+        public DateTime StartDate { get; set; }
+        public DateTime EndDate { get; set; }
+        public string ContainerSrc { get; set; }
+        public string ContainerPath { get; set; }
+        public string FriendlyName { get; set; }
+        public int ModuleControlId { get; set; }
+
+        /// <summary>The control shown (the definition's view control unless another is chosen).</summary>
+        public ModuleControlInfo ModuleControl
+        {
+            get { return moduleControl ?? (moduleControl = ModuleControlInfo.GetModuleControlByControlKey("", ModuleDefID) ?? new ModuleControlInfo()); }
+            set { moduleControl = value; }
+        }
+
+        public DesktopModuleInfo DesktopModule
+        {
+            get { return desktopModule ?? (desktopModule = CBO.FillObject<DesktopModuleInfo>(Db.Reader("SELECT * FROM {q}DesktopModules WHERE DesktopModuleID = ?", DesktopModuleID)) ?? new DesktopModuleInfo()); }
+            set { desktopModule = value; }
+        }
+
+        public string BusinessControllerClass { get { return DesktopModule.BusinessControllerClass; } }
+
+        public ModuleInfo Clone()
+        {
+            return (ModuleInfo)MemberwiseClone();
+        }
+    }
+
+    public class ModuleController
+    {
+        private const string Select =
+            "SELECT tm.TabModuleID, tm.TabID, m.ModuleID, m.PortalID, m.ModuleDefID, md.DesktopModuleID, tm.ModuleTitle, tm.PaneName, tm.ModuleOrder, " +
+            "(tm.IsDeleted OR m.IsDeleted) AS IsDeleted, m.AllTabs, IFNULL(tm.ContainerSrc, '') AS ContainerSrc, md.FriendlyName " +
+            "FROM {q}TabModules tm JOIN {q}Modules m ON m.ModuleID = tm.ModuleID JOIN {q}ModuleDefinitions md ON md.ModuleDefID = m.ModuleDefID ";
+
+        public ModuleInfo GetModule(int moduleId, int tabId)
+        {
+            ModuleInfo m = CBO.FillObject<ModuleInfo>(Db.Reader(Select + "WHERE m.ModuleID = ? AND tm.TabID = ?", moduleId, tabId));
+            return m ?? (tabId == -1 ? CBO.FillObject<ModuleInfo>(Db.Reader(Select + "WHERE m.ModuleID = ? ORDER BY tm.TabModuleID", moduleId)) : null);
+        }
+
+        public ModuleInfo GetModule(int moduleId, int tabId, bool ignoreCache)
+        {
+            return GetModule(moduleId, tabId);
+        }
+
+        /// <summary>The page's modules in pane order (deleted ones included, marked IsDeleted).</summary>
+        public ArrayList GetPortalTabModules(int portalId, int tabId)
+        {
+            return CBO.FillCollection(Db.Reader(Select + "WHERE tm.TabID = ? ORDER BY tm.PaneName, tm.ModuleOrder, tm.TabModuleID", tabId), typeof(ModuleInfo));
+        }
+
+        public Dictionary<int, ModuleInfo> GetTabModules(int tabId)
+        {
+            Dictionary<int, ModuleInfo> mods = new Dictionary<int, ModuleInfo>();
+            foreach (ModuleInfo m in GetPortalTabModules(0, tabId)) mods[m.ModuleID] = m;
+            return mods;
+        }
+
+        /// <summary>Every module instance on the portal's pages; allTabs false leaves out deleted ones.</summary>
+        public ArrayList GetAllTabsModules(int portalId, bool allTabs)
+        {
+            return CBO.FillCollection(Db.Reader(Select + "WHERE m.PortalID = ? AND (? OR NOT (tm.IsDeleted OR m.IsDeleted)) ORDER BY tm.TabID, tm.ModuleOrder", portalId, allTabs), typeof(ModuleInfo));
+        }
+
+        public ArrayList GetModulesByDefinition(int portalId, string friendlyName)
+        {
+            return CBO.FillCollection(Db.Reader(Select + "WHERE m.PortalID = ? AND md.FriendlyName = ? AND NOT (tm.IsDeleted OR m.IsDeleted) ORDER BY tm.TabModuleID", portalId, friendlyName), typeof(ModuleInfo));
+        }
+
+        public ModuleInfo GetModuleByDefinition(int portalId, string friendlyName)
+        {
+            ArrayList mods = GetModulesByDefinition(portalId, friendlyName);
+            return mods.Count > 0 ? (ModuleInfo)mods[0] : null;
+        }
+
+        /// <summary>Moves a module into a pane at an order; -1 puts it last.</summary>
+        public void UpdateModuleOrder(int tabId, int moduleId, int moduleOrder, string paneName)
+        {
+            if (moduleOrder == -1)
+                moduleOrder = Convert.ToInt32(Db.Scalar("SELECT IFNULL(MAX(ModuleOrder), 0) + 2 FROM {q}TabModules WHERE TabID = ? AND PaneName = ?", tabId, paneName));
+            Db.Execute("UPDATE {q}TabModules SET ModuleOrder = ?, PaneName = ? WHERE TabID = ? AND ModuleID = ?", moduleOrder, paneName, tabId, moduleId);
+        }
+
+        public int AddModule(ModuleInfo module)
+        {
+            if (module.ModuleID < 0)
+                module.ModuleID = Db.Insert("INSERT INTO {q}Modules (ModuleDefID, PortalID, AllTabs, IsDeleted) VALUES (?, ?, 0, 0)", module.ModuleDefID, module.PortalID);
+            module.TabModuleID = Db.Insert("INSERT INTO {q}TabModules (TabID, ModuleID, ModuleTitle, PaneName, ModuleOrder, ContainerSrc, IsDeleted) VALUES (?, ?, ?, ?, ?, ?, 0)",
+                module.TabID, module.ModuleID, module.ModuleTitle, module.PaneName, module.ModuleOrder, module.ContainerSrc);
+            return module.ModuleID;
+        }
+
+        public void UpdateModule(ModuleInfo module)
+        {
+            Db.Execute("UPDATE {q}TabModules SET ModuleTitle = ? WHERE TabModuleID = ?", module.ModuleTitle, module.TabModuleID);
+        }
+
+        public void DeleteTabModule(int tabId, int moduleId)
+        {
+            Db.Execute("UPDATE {q}TabModules SET IsDeleted = 1 WHERE TabID = ? AND ModuleID = ?", tabId, moduleId);
+        }
+
+        public Hashtable GetModuleSettings(int moduleId)
+        {
+            Hashtable settings = new Hashtable();
+            foreach (DataRow r in Db.Table("SELECT SettingName, SettingValue FROM {q}ModuleSettings WHERE ModuleID = ?", moduleId).Rows)
+                settings[r["SettingName"].ToString()] = r["SettingValue"].ToString();
+            return settings;
+        }
+
+        public Hashtable GetTabModuleSettings(int tabModuleId)
+        {
+            Hashtable settings = new Hashtable();
+            foreach (DataRow r in Db.Table("SELECT SettingName, SettingValue FROM {q}TabModuleSettings WHERE TabModuleID = ?", tabModuleId).Rows)
+                settings[r["SettingName"].ToString()] = r["SettingValue"].ToString();
+            return settings;
+        }
+
+        public void UpdateModuleSetting(int moduleId, string settingName, string settingValue)
+        {
+            Db.Execute("REPLACE INTO {q}ModuleSettings (ModuleID, SettingName, SettingValue) VALUES (?, ?, ?)", moduleId, settingName, settingValue);
+        }
+
+        public void UpdateTabModuleSetting(int tabModuleId, string settingName, string settingValue)
+        {
+            Db.Execute("REPLACE INTO {q}TabModuleSettings (TabModuleID, SettingName, SettingValue) VALUES (?, ?, ?)", tabModuleId, settingName, settingValue);
+        }
+
+        public void DeleteModuleSetting(int moduleId, string settingName)
+        {
+            Db.Execute("DELETE FROM {q}ModuleSettings WHERE ModuleID = ? AND SettingName = ?", moduleId, settingName);
+        }
+
+        /// <summary>Whether the user may edit the module: host, administrators, or a role given EDIT on it.</summary>
+        public static bool CanEdit(ModuleInfo module, UserInfo user)
+        {
+            if (user.IsSuperUser || user.IsInRole("Administrators")) return true;
+            if (user.UserID < 0 || module == null) return false;
+            return Convert.ToInt32(Db.Scalar("SELECT COUNT(*) FROM {q}ModulePermission p JOIN {q}UserRoles ur ON ur.RoleID = p.RoleID WHERE p.ModuleID = ? AND p.PermissionKey = 'EDIT' AND ur.UserID = ?",
+                module.ModuleID, user.UserID)) > 0;
+        }
+
+        /// <summary>Whether the user may see the module: open to all unless VIEW roles are set on it.</summary>
+        public static bool CanView(ModuleInfo module, UserInfo user)
+        {
+            if (CanEdit(module, user)) return true;
+            DataTable roles = Db.Table("SELECT p.RoleID FROM {q}ModulePermission p WHERE p.ModuleID = ? AND p.PermissionKey = 'VIEW'", module.ModuleID);
+            if (roles.Rows.Count == 0) return true;
+            foreach (DataRow r in roles.Rows)
+            {
+                int roleId = Convert.ToInt32(r[0]);
+                if (roleId == -1 && user.UserID < 0) return true;
+                if (roleId == -2) return true;
+            }
+            return Convert.ToInt32(Db.Scalar("SELECT COUNT(*) FROM {q}ModulePermission p JOIN {q}UserRoles ur ON ur.RoleID = p.RoleID WHERE p.ModuleID = ? AND p.PermissionKey = 'VIEW' AND ur.UserID = ?",
+                module.ModuleID, user.UserID)) > 0;
+        }
+    }
+
+    /// <summary>Base of every module control: its module, page, portal and user.</summary>
+    public class PortalModuleBase : UserControl
+    {
+        private ModuleInfo moduleConfiguration;
+        private string localResourceFile;
+        private int nextActionId = -1;
+        private Hashtable settings;
+
+        public ModuleInfo ModuleConfiguration
+        {
+            get { return moduleConfiguration; }
+            set { moduleConfiguration = value; }
+        }
+
+        public int ModuleId
+        {
+            get { return moduleConfiguration == null ? -1 : moduleConfiguration.ModuleID; }
+            set { if (moduleConfiguration == null) moduleConfiguration = new ModuleInfo(); moduleConfiguration.ModuleID = value; }
+        }
+
+        public int TabId
+        {
+            get { return moduleConfiguration == null ? PortalSettings.ActiveTab.TabID : moduleConfiguration.TabID; }
+            set { if (moduleConfiguration == null) moduleConfiguration = new ModuleInfo(); moduleConfiguration.TabID = value; }
+        }
+
+        public int TabModuleId
+        {
+            get { return moduleConfiguration == null ? -1 : moduleConfiguration.TabModuleID; }
+            set { if (moduleConfiguration == null) moduleConfiguration = new ModuleInfo(); moduleConfiguration.TabModuleID = value; }
+        }
+
+        public int PortalId { get { return PortalSettings.PortalId; } }
+        public PortalSettings PortalSettings { get { return PortalController.GetCurrentPortalSettings(); } }
+        public PortalAliasInfo PortalAlias { get { return PortalSettings.PortalAlias; } }
+        public UserInfo UserInfo { get { return UserController.GetCurrentUserInfo(); } }
+        public int UserId { get { return UserInfo.UserID; } }
+        public string ModulePath { get { return TemplateSourceDirectory + "/"; } }
+        public string ControlPath { get { return TemplateSourceDirectory + "/"; } }
+        public string HelpURL { get; set; }
+        public string ControlName { get { return Path.GetFileName(AppRelativeVirtualPath ?? ""); } }
+        public bool IsEditable { get { return ModuleController.CanEdit(moduleConfiguration, UserInfo); } }
+        public bool IsHostMenu { get { return false; } }
+
+        /// <summary>The control's own resource file: App_LocalResources/&lt;control file name&gt; beside it.</summary>
+        public string LocalResourceFile
+        {
+            get { return localResourceFile ?? (TemplateSourceDirectory + "/App_LocalResources/" + ControlName); }
+            set { localResourceFile = value; }
+        }
+
+        public Hashtable Settings
+        {
+            get
+            {
+                if (settings == null)
+                {
+                    ModuleController mc = new ModuleController();
+                    settings = mc.GetModuleSettings(ModuleId);
+                    foreach (DictionaryEntry e in mc.GetTabModuleSettings(TabModuleId)) settings[e.Key] = e.Value;
+                }
+                return settings;
+            }
+        }
+
+        public int GetNextActionID()
+        {
+            nextActionId++;
+            return nextActionId;
+        }
+
+        public string EditUrl() { return EditUrl("", "", "Edit"); }
+        public string EditUrl(string controlKey) { return EditUrl("", "", controlKey); }
+        public string EditUrl(string keyName, string keyValue) { return EditUrl(keyName, keyValue, "Edit"); }
+        public string EditUrl(string keyName, string keyValue, string controlKey) { return EditUrl(keyName, keyValue, controlKey, new string[0]); }
+
+        public string EditUrl(string keyName, string keyValue, string controlKey, params string[] additionalParameters)
+        {
+            List<string> p = new List<string> { "mid=" + ModuleId };
+            if (!string.IsNullOrEmpty(keyName) && !string.IsNullOrEmpty(keyValue)) p.Add(keyName + "=" + keyValue);
+            p.AddRange(additionalParameters);
+            return DotNetNuke.Common.Globals.NavigateURL(TabId, string.IsNullOrEmpty(controlKey) ? "Edit" : controlKey, p.ToArray());
+        }
+    }
+
+    public class ModuleSettingsBase : PortalModuleBase
+    {
+        private Hashtable moduleSettings;
+        private Hashtable tabModuleSettings;
+
+        public Hashtable ModuleSettings
+        {
+            get { return moduleSettings ?? (moduleSettings = new ModuleController().GetModuleSettings(ModuleId)); }
+        }
+
+        public Hashtable TabModuleSettings
+        {
+            get { return tabModuleSettings ?? (tabModuleSettings = new ModuleController().GetTabModuleSettings(TabModuleId)); }
+        }
+
+        public virtual void LoadSettings() { }
+        public virtual void UpdateSettings() { }
+    }
+}
+
+namespace DotNetNuke.Entities.Modules.Definitions
+{
+    public class ModuleDefinitionInfo
+    {
+        public int ModuleDefID { get; set; }
+        public int DesktopModuleID { get; set; }
+        public string FriendlyName { get; set; }
+    }
+
+    public class ModuleDefinitionController
+    {
+        public ModuleDefinitionInfo GetModuleDefinition(int moduleDefId)
+        {
+            return CBO.FillObject<ModuleDefinitionInfo>(Db.Reader("SELECT * FROM {q}ModuleDefinitions WHERE ModuleDefID = ?", moduleDefId));
+        }
+
+        public ModuleDefinitionInfo GetModuleDefinitionByName(int desktopModuleId, string friendlyName)
+        {
+            return CBO.FillObject<ModuleDefinitionInfo>(Db.Reader("SELECT * FROM {q}ModuleDefinitions WHERE DesktopModuleID = ? AND FriendlyName = ?", desktopModuleId, friendlyName));
+        }
+    }
+}
+
+namespace DotNetNuke.Entities.Modules.Actions
+{
+    public class ModuleActionType
+    {
+        public const string AddContent = "AddContent.Action";
+        public const string EditContent = "EditContent.Action";
+        public const string ContentOptions = "ContentOptions.Action";
+        public const string OnlineHelp = "OnlineHelp.Action";
+        public const string ModuleHelp = "ModuleHelp.Action";
+        public const string ModuleSettings = "ModuleSettings.Action";
+        public const string ExportModule = "ExportModule.Action";
+        public const string ImportModule = "ImportModule.Action";
+        public const string SyndicateModule = "SyndicateModule.Action";
+        public const string PrintModule = "PrintModule.Action";
+        public const string DeleteModule = "DeleteModule.Action";
+    }
+
+    public class ModuleAction
+    {
+        public ModuleAction(int id, string title, string cmdName, string cmdArg, string icon, string url, bool useActionEvent, SecurityAccessLevel secure, bool visible, bool newWindow)
+        {
+            ID = id; Title = title; CommandName = cmdName; CommandArgument = cmdArg; Icon = icon; Url = url;
+            UseActionEvent = useActionEvent; Secure = secure; Visible = visible; NewWindow = newWindow;
+            Actions = new ModuleActionCollection();
+        }
+
+        public int ID { get; set; }
+        public string Title { get; set; }
+        public string CommandName { get; set; }
+        public string CommandArgument { get; set; }
+        public string Icon { get; set; }
+        public string Url { get; set; }
+        public bool UseActionEvent { get; set; }
+        public SecurityAccessLevel Secure { get; set; }
+        public bool Visible { get; set; }
+        public bool NewWindow { get; set; }
+        public ModuleActionCollection Actions { get; set; }
+    }
+
+    public class ModuleActionCollection : CollectionBase
+    {
+        public ModuleAction this[int index] { get { return (ModuleAction)List[index]; } }
+
+        public ModuleAction Add(ModuleAction action)
+        {
+            List.Add(action);
+            return action;
+        }
+
+        public ModuleAction Add(int id, string title, string cmdName, string cmdArg, string icon, string url, bool useActionEvent, SecurityAccessLevel secure, bool visible, bool newWindow)
+        {
+            return Add(new ModuleAction(id, title, cmdName, cmdArg, icon, url, useActionEvent, secure, visible, newWindow));
+        }
+
+        public ModuleAction Add(int id, string title, string cmdName, string cmdArg, string icon, string url, string clientScript, bool useActionEvent, SecurityAccessLevel secure, bool visible, bool newWindow)
+        {
+            return Add(new ModuleAction(id, title, cmdName, cmdArg, icon, url, useActionEvent, secure, visible, newWindow));
+        }
+    }
+}

@@ -1,0 +1,313 @@
+// Stand-in for DNN's services: localization from .resx files, exception logging, token replacement,
+// the scheduler's client base and search items.
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.Globalization;
+using System.IO;
+using System.Reflection;
+using System.Text.RegularExpressions;
+using System.Web;
+using System.Web.Hosting;
+using System.Web.UI;
+using System.Web.UI.WebControls;
+using System.Xml;
+using DotNetNuke.Data;
+using DotNetNuke.Entities.Modules;
+using DotNetNuke.Entities.Portals;
+using DotNetNuke.Entities.Users;
+
+namespace DotNetNuke.Services.Localization
+{
+    public enum CultureDropDownTypes { DisplayName, EnglishName, Lcid, Name, NativeName, TwoLetterIsoCode, ThreeLetterIsoCode }
+
+    public class Localization
+    {
+        public const string LocalResourceDirectory = "App_LocalResources";
+        public const string SharedResourceFile = "~/App_GlobalResources/SharedResources.resx";
+
+        /// <summary>The languages enabled on the site (en-US is the portal's default).</summary>
+        public static readonly string[] EnabledLocales = { "en-US", "de-DE" };
+
+        public static string CurrentCulture { get { return System.Threading.Thread.CurrentThread.CurrentCulture.Name; } }
+
+        public static string GetString(string key)
+        {
+            return GetString(key, SharedResourceFile);
+        }
+
+        /// <summary>A key's value from a .resx file (".Text" is added to a key without a dot); "" when it has none.</summary>
+        public static string GetString(string key, string resourceFile)
+        {
+            if (string.IsNullOrEmpty(key)) return "";
+            if (key.IndexOf('.') < 0) key += ".Text";
+            string value = Lookup(key, resourceFile);
+            if (value == null && resourceFile != SharedResourceFile) value = Lookup(key, SharedResourceFile);
+            return value ?? "";
+        }
+
+        public static string GetString(string key, string resourceFile, string language)
+        {
+            return GetString(key, resourceFile);
+        }
+
+        private static string Lookup(string key, string resourceFile)
+        {
+            if (string.IsNullOrEmpty(resourceFile)) return null;
+            string file = resourceFile.EndsWith(".resx", StringComparison.OrdinalIgnoreCase) ? resourceFile : resourceFile + ".resx";
+            string culture = CurrentCulture;
+            if (culture != "en-US")
+            {
+                string localized = Lookup(key, file.Substring(0, file.Length - 5) + "." + culture + ".resx", true);
+                if (localized != null) return localized;
+            }
+            return Lookup(key, file, true);
+        }
+
+        private static string Lookup(string key, string file, bool exact)
+        {
+            Hashtable values = Load(file);
+            return values == null ? null : (string)values[key];
+        }
+
+        private static Hashtable Load(string file)
+        {
+            string cacheKey = "resx:" + file.ToLowerInvariant();
+            object cached = HttpRuntime.Cache[cacheKey];
+            if (cached != null) return cached as Hashtable;
+            string path = file.StartsWith("~") || file.StartsWith("/") ? HostingEnvironment.MapPath(file.StartsWith("/") && DotNetNuke.Common.Globals.ApplicationPath != "" && !file.StartsWith(DotNetNuke.Common.Globals.ApplicationPath) ? "~" + file : file) : file;
+            Hashtable values = null;
+            if (path != null && File.Exists(path))
+            {
+                values = new Hashtable(StringComparer.OrdinalIgnoreCase);
+                XmlDocument doc = new XmlDocument();
+                doc.Load(path);
+                foreach (XmlElement data in doc.SelectNodes("/root/data"))
+                {
+                    XmlNode v = data.SelectSingleNode("value");
+                    values[data.GetAttribute("name")] = v == null ? "" : v.InnerText;
+                }
+            }
+            HttpRuntime.Cache.Insert(cacheKey, (object)values ?? "none");
+            return values;
+        }
+
+        public static void LocalizeDataGrid(ref DataGrid grid, string resourceFile)
+        {
+            foreach (DataGridColumn column in grid.Columns)
+            {
+                if (string.IsNullOrEmpty(column.HeaderText)) continue;
+                string text = GetString(column.HeaderText + ".Header", resourceFile);
+                if (text != "") column.HeaderText = text;
+            }
+        }
+
+        public static void LoadCultureDropDownList(DropDownList list, CultureDropDownTypes displayType, string selectedValue)
+        {
+            list.Items.Clear();
+            foreach (string name in EnabledLocales)
+            {
+                CultureInfo c = new CultureInfo(name);
+                string text = displayType == CultureDropDownTypes.EnglishName ? c.EnglishName : displayType == CultureDropDownTypes.NativeName ? c.NativeName : displayType == CultureDropDownTypes.Name ? c.Name : c.DisplayName;
+                list.Items.Add(new ListItem(text, name));
+            }
+            ListItem selected = list.Items.FindByValue(selectedValue);
+            if (selected != null) selected.Selected = true;
+        }
+    }
+}
+
+namespace DotNetNuke.Services.Exceptions
+{
+    [Microsoft.VisualBasic.CompilerServices.StandardModule]
+    public static class Exceptions
+    {
+        /// <summary>Writes the exception to the event log table and to standard error.</summary>
+        public static void LogException(Exception exc)
+        {
+            Console.Error.WriteLine(exc);
+            try { Db.Execute("INSERT INTO {q}EventLog (LogTypeKey, LogCreateDate, LogProperties) VALUES ('GENERAL_EXCEPTION', NOW(), ?)", exc.ToString()); }
+            catch (Exception) { }
+        }
+
+        public static void ProcessModuleLoadException(Control ctrl, Exception exc)
+        {
+            ProcessModuleLoadException(ctrl, exc, true);
+        }
+
+        public static void ProcessModuleLoadException(Control ctrl, Exception exc, bool displayErrorMessage)
+        {
+            if (exc is System.Threading.ThreadAbortException) return;
+            LogException(exc);
+            if (displayErrorMessage && ctrl != null)
+                ctrl.Controls.Add(new LiteralControl("<div class=\"NormalRed\">A critical error has occurred. " + HttpUtility.HtmlEncode(exc.Message) + "</div>"));
+        }
+
+        public static void ProcessModuleLoadException(PortalModuleBase ctrl, Exception exc)
+        {
+            ProcessModuleLoadException((Control)ctrl, exc, true);
+        }
+
+        public static void ProcessModuleLoadException(string friendlyMessage, Control ctrl, Exception exc)
+        {
+            ProcessModuleLoadException(ctrl, exc, true);
+        }
+
+        public static void ProcessPageLoadException(Exception exc)
+        {
+            LogException(exc);
+            throw new HttpException(500, exc.Message, exc);
+        }
+    }
+}
+
+namespace DotNetNuke.Services.Tokens
+{
+    public enum Scope { NoSettings = 0, Configuration = 1, DefaultSettings = 2, SystemMessages = 3, Debug = 4 }
+
+    /// <summary>Replaces [Object:Property] tokens with the values of the portal, page, module, user and date.</summary>
+    public class TokenReplace
+    {
+        private readonly Dictionary<string, object> sources = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
+
+        public TokenReplace() : this(Scope.DefaultSettings, CultureInfo.CurrentCulture.Name, PortalController.GetCurrentPortalSettings(), UserController.GetCurrentUserInfo(), -1) { }
+
+        public TokenReplace(Scope accessLevel, string language, PortalSettings portalSettings, UserInfo user, int moduleId)
+        {
+            sources["Portal"] = portalSettings;
+            sources["Tab"] = portalSettings == null ? null : portalSettings.ActiveTab;
+            sources["User"] = user;
+            sources["Profile"] = user == null ? null : user.Profile;
+            sources["Culture"] = new CultureInfo(string.IsNullOrEmpty(language) ? "en-US" : language);
+            if (moduleId > -1 && portalSettings != null && portalSettings.ActiveTab != null)
+                sources["Module"] = new ModuleController().GetModule(moduleId, portalSettings.ActiveTab.TabID) ?? new ModuleInfo { ModuleID = moduleId };
+        }
+
+        public string ReplaceEnvironmentTokens(string sourceText)
+        {
+            if (string.IsNullOrEmpty(sourceText)) return sourceText;
+            return Regex.Replace(sourceText, @"\[(\w+):(\w+)(?:\|([^\]]*))?\]", m =>
+            {
+                string obj = m.Groups[1].Value, prop = m.Groups[2].Value, format = m.Groups[3].Value;
+                object value;
+                if (obj.Equals("DateTime", StringComparison.OrdinalIgnoreCase) && prop.Equals("Now", StringComparison.OrdinalIgnoreCase)) value = DateTime.Now;
+                else
+                {
+                    object source;
+                    if (!sources.TryGetValue(obj, out source) || source == null) return m.Value;
+                    PropertyInfo p = source.GetType().GetProperty(prop, BindingFlags.Public | BindingFlags.Instance | BindingFlags.IgnoreCase);
+                    if (p == null || p.GetIndexParameters().Length > 0) return m.Value;
+                    value = p.GetValue(source, null);
+                }
+                IFormattable f = value as IFormattable;
+                return f != null && format != "" ? f.ToString(format, CultureInfo.CurrentCulture) : Convert.ToString(value, CultureInfo.CurrentCulture);
+            });
+        }
+
+        public string ReplaceEnvironmentTokens(string sourceText, ModuleInfo module)
+        {
+            return ReplaceEnvironmentTokens(sourceText);
+        }
+    }
+}
+
+namespace DotNetNuke.Services.Scheduling
+{
+    public class ScheduleItem
+    {
+        public int ScheduleID { get; set; }
+        public string TypeFullName { get; set; }
+        public string FriendlyName { get; set; }
+        public bool Enabled { get; set; }
+    }
+
+    public class ScheduleHistoryItem : ScheduleItem
+    {
+        private readonly System.Text.StringBuilder notes = new System.Text.StringBuilder();
+
+        public ScheduleHistoryItem() { }
+
+        public ScheduleHistoryItem(ScheduleItem item)
+        {
+            ScheduleID = item.ScheduleID; TypeFullName = item.TypeFullName; FriendlyName = item.FriendlyName; Enabled = item.Enabled;
+        }
+
+        public int ScheduleHistoryID { get; set; }
+        public bool Succeeded { get; set; }
+        public DateTime StartDate { get; set; }
+        public DateTime EndDate { get; set; }
+        public string LogNotes { get { return notes.ToString(); } set { notes.Length = 0; notes.Append(value); } }
+
+        public void AddLogNote(string notes)
+        {
+            this.notes.Append(notes);
+        }
+    }
+
+    /// <summary>Base of a scheduled task; the host creates it with its history item and calls DoWork.</summary>
+    public abstract class SchedulerClient
+    {
+        protected SchedulerClient() { ScheduleHistoryItem = new ScheduleHistoryItem(); }
+
+        public ScheduleHistoryItem ScheduleHistoryItem { get; set; }
+        public string SchedulerEventGUID { get; set; }
+        public string ProcessMethod { get; set; }
+        public string Status { get; set; }
+        public int ThreadID { get { return System.Threading.Thread.CurrentThread.ManagedThreadId; } }
+
+        public abstract void DoWork();
+
+        public void Started() { Status = "Started"; }
+        public void Progressing() { Status = "Progressing"; }
+        public void Completed() { Status = "Completed"; }
+
+        public void Errored(ref Exception objException)
+        {
+            Status = "Errored";
+            ScheduleHistoryItem.Succeeded = false;
+            ScheduleHistoryItem.AddLogNote(objException.Message);
+            DotNetNuke.Services.Exceptions.Exceptions.LogException(objException);
+        }
+    }
+}
+
+namespace DotNetNuke.Services.Search
+{
+    public class SearchItemInfo
+    {
+        public SearchItemInfo() { }
+
+        public SearchItemInfo(string title, string description, int author, DateTime pubDate, int moduleID, string searchKey, string content)
+            : this(title, description, author, pubDate, moduleID, searchKey, content, "", -1) { }
+
+        public SearchItemInfo(string title, string description, int author, DateTime pubDate, int moduleID, string searchKey, string content, string guid)
+            : this(title, description, author, pubDate, moduleID, searchKey, content, guid, -1) { }
+
+        public SearchItemInfo(string title, string description, int author, DateTime pubDate, int moduleID, string searchKey, string content, int image)
+            : this(title, description, author, pubDate, moduleID, searchKey, content, "", image) { }
+
+        public SearchItemInfo(string title, string description, int author, DateTime pubDate, int moduleID, string searchKey, string content, string guid, int image)
+        {
+            Title = title; Description = description; Author = author; PubDate = pubDate; ModuleId = moduleID;
+            SearchKey = searchKey; Content = content; GUID = guid; ImageFileId = image;
+        }
+
+        public int SearchItemId { get; set; }
+        public string Title { get; set; }
+        public string Description { get; set; }
+        public int Author { get; set; }
+        public DateTime PubDate { get; set; }
+        public int ModuleId { get; set; }
+        public string SearchKey { get; set; }
+        public string Content { get; set; }
+        public string GUID { get; set; }
+        public int ImageFileId { get; set; }
+    }
+
+    public class SearchItemInfoCollection : CollectionBase
+    {
+        public SearchItemInfo this[int index] { get { return (SearchItemInfo)List[index]; } }
+        public int Add(SearchItemInfo item) { return List.Add(item); }
+        public void AddRange(SearchItemInfoCollection items) { foreach (SearchItemInfo i in items) Add(i); }
+    }
+}

@@ -1,0 +1,283 @@
+// Stand-in for DNN's skinning and user controls: panes that load a module into its container,
+// containers with their action menu, module and page messages, the label and text editor
+// controls, and the jQuery registration.
+using System;
+using System.IO;
+using System.Text;
+using System.Web;
+using System.Web.UI;
+using System.Web.UI.HtmlControls;
+using System.Web.UI.WebControls;
+using DotNetNuke.Entities.Modules;
+using DotNetNuke.Entities.Modules.Actions;
+using DotNetNuke.Entities.Portals;
+using DotNetNuke.Entities.Users;
+using DotNetNuke.Security;
+using DotNetNuke.UI.Containers;
+using DotNetNuke.UI.Skins.Controls;
+
+namespace DotNetNuke.UI.Skins.Controls
+{
+    public class ModuleMessage
+    {
+        public enum ModuleMessageType { GreenSuccess, YellowWarning, RedError, BlueInfo }
+    }
+}
+
+namespace DotNetNuke.UI.Skins
+{
+    public class Skin
+    {
+        public static void AddModuleMessage(Control control, string message, ModuleMessage.ModuleMessageType moduleMessageType)
+        {
+            AddModuleMessage(control, "", message, moduleMessageType);
+        }
+
+        public static void AddModuleMessage(PortalModuleBase control, string message, ModuleMessage.ModuleMessageType moduleMessageType)
+        {
+            AddModuleMessage((Control)control, "", message, moduleMessageType);
+        }
+
+        /// <summary>Shows a message above the module, in its container (or at the top of the page).</summary>
+        public static void AddModuleMessage(Control control, string heading, string message, ModuleMessage.ModuleMessageType moduleMessageType)
+        {
+            string html = "<div class=\"dnnModuleMessage " + moduleMessageType + "\">" + (string.IsNullOrEmpty(heading) ? "" : "<strong>" + heading + "</strong> ") + message + "</div>";
+            Control c = control;
+            while (c != null && !(c is Container)) c = c.Parent;
+            if (c != null) ((Container)c).Messages.Controls.Add(new LiteralControl(html));
+            else AddPageMessage(control.Page, heading, message, "");
+        }
+
+        /// <summary>Shows a message at the top of the page.</summary>
+        public static void AddPageMessage(Page page, string heading, string message, string iconSrc)
+        {
+            Control pane = page.FindControl("MessagePane") ?? page.Form;
+            pane.Controls.Add(new LiteralControl("<div class=\"dnnPageMessage\">" + (string.IsNullOrEmpty(heading) ? "" : "<strong>" + heading + "</strong> ") + message + "</div>"));
+        }
+
+        public static void AddPageMessage(Control control, string heading, string message, ModuleMessage.ModuleMessageType moduleMessageType)
+        {
+            AddPageMessage(control.Page, heading, message, "");
+        }
+    }
+
+    public class SkinController
+    {
+        /// <summary>Expands [G] (host skins) and [L] (portal skins) in a skin or container source.</summary>
+        public static string FormatSkinSrc(string skinSrc, PortalSettings portalSettings)
+        {
+            if (string.IsNullOrEmpty(skinSrc)) return skinSrc;
+            return skinSrc.Replace("[G]", DotNetNuke.Common.Globals.HostPath).Replace("[L]", portalSettings.HomeDirectory);
+        }
+
+        public static string FormatSkinPath(string skinSrc)
+        {
+            if (string.IsNullOrEmpty(skinSrc)) return skinSrc;
+            return skinSrc.Substring(0, skinSrc.LastIndexOf('/') + 1);
+        }
+    }
+
+    /// <summary>A pane of the page: modules are injected into it inside their containers.</summary>
+    public class Pane
+    {
+        public const string DefaultContainerSrc = "~/Portals/_default/Containers/Default/Container.ascx";
+
+        public Pane(HtmlContainerControl pane)
+        {
+            PaneControl = pane;
+        }
+
+        public HtmlContainerControl PaneControl { get; private set; }
+
+        public Container InjectModule(ModuleInfo module)
+        {
+            return InjectModule(module, module.ModuleControl);
+        }
+
+        /// <summary>Loads the module's container, then the given control of the module into its ContentPane.</summary>
+        public Container InjectModule(ModuleInfo module, ModuleControlInfo control)
+        {
+            Page page = PaneControl.Page;
+            string src = string.IsNullOrEmpty(module.ContainerSrc) ? DefaultContainerSrc : module.ContainerSrc;
+            Container container;
+            try { container = (Container)page.LoadControl(ToAppRelative(src)); }
+            catch (Exception ex)
+            {
+                DotNetNuke.Services.Exceptions.Exceptions.LogException(ex);
+                container = (Container)page.LoadControl(DefaultContainerSrc);
+            }
+            container.ID = "ctr" + module.ModuleID;
+            container.ModuleConfiguration = module;
+            PaneControl.Controls.Add(container);
+            Control ctrl;
+            try
+            {
+                ctrl = page.LoadControl(ToAppRelative("/" + control.ControlSrc.TrimStart('/', '~')));
+                ctrl.ID = Path.GetFileNameWithoutExtension(control.ControlSrc);
+                PortalModuleBase pmb = ctrl as PortalModuleBase;
+                if (pmb != null) pmb.ModuleConfiguration = module;
+            }
+            catch (Exception ex)
+            {
+                DotNetNuke.Services.Exceptions.Exceptions.LogException(ex);
+                ctrl = new LiteralControl("<div class=\"NormalRed\">Error: " + HttpUtility.HtmlEncode(module.ModuleTitle + " is unavailable. " + ex.Message) + "</div>");
+            }
+            container.ModuleControl = ctrl;
+            container.ContentPane.Controls.Add(ctrl);
+            return container;
+        }
+
+        private static string ToAppRelative(string src)
+        {
+            if (src.StartsWith("~")) return src;
+            string app = DotNetNuke.Common.Globals.ApplicationPath;
+            if (app != "" && src.StartsWith(app, StringComparison.OrdinalIgnoreCase)) src = src.Substring(app.Length);
+            return "~/" + src.TrimStart('/');
+        }
+    }
+}
+
+namespace DotNetNuke.UI.Containers
+{
+    /// <summary>A module's container: its markup holds a ContentPane for the module control.</summary>
+    public class Container : UserControl
+    {
+        public ModuleInfo ModuleConfiguration { get; set; }
+        public Control ModuleControl { get; set; }
+        public PlaceHolder Messages { get; private set; }
+
+        public Control ContentPane
+        {
+            get { return FindControl("ContentPane") ?? this; }
+        }
+
+        protected override void OnInit(EventArgs e)
+        {
+            Messages = new PlaceHolder { ID = "ModuleMessages" };
+            Controls.AddAt(0, Messages);
+            base.OnInit(e);
+        }
+    }
+
+    /// <summary>The action menu of a container: the module's actions the user may use, and its Settings.</summary>
+    public class ActionsMenu : Control
+    {
+        protected override void Render(HtmlTextWriter writer)
+        {
+            Control c = Parent;
+            while (c != null && !(c is Container)) c = c.Parent;
+            Container container = (Container)c;
+            if (container == null || container.ModuleConfiguration == null) return;
+            ModuleInfo module = container.ModuleConfiguration;
+            UserInfo user = UserController.GetCurrentUserInfo();
+            StringBuilder html = new StringBuilder();
+            IActionable actionable = container.ModuleControl as IActionable;
+            if (actionable != null)
+                foreach (ModuleAction action in actionable.ModuleActions) Write(html, action, module, user);
+            if (ModuleController.CanEdit(module, user))
+                html.Append("<a class=\"dnnAction\" href=\"" + HttpUtility.HtmlAttributeEncode(DotNetNuke.Common.Globals.NavigateURL(module.TabID, "Module", "ModuleId=" + module.ModuleID)) + "\">Settings</a> ");
+            if (html.Length > 0) writer.Write("<div class=\"dnnActions\">" + html + "</div>");
+        }
+
+        private static bool Allowed(ModuleAction action, ModuleInfo module, UserInfo user)
+        {
+            if (!action.Visible) return false;
+            switch (action.Secure)
+            {
+                case SecurityAccessLevel.Host: return user.IsSuperUser;
+                case SecurityAccessLevel.Admin: return user.IsSuperUser || user.IsInRole("Administrators");
+                case SecurityAccessLevel.Edit: return ModuleController.CanEdit(module, user);
+                default: return true;
+            }
+        }
+
+        private static void Write(StringBuilder html, ModuleAction action, ModuleInfo module, UserInfo user)
+        {
+            if (!Allowed(action, module, user)) return;
+            if (!string.IsNullOrEmpty(action.Url))
+                html.Append("<a class=\"dnnAction\" href=\"" + HttpUtility.HtmlAttributeEncode(action.Url) + "\"" + (action.NewWindow ? " target=\"_blank\"" : "") + ">" + HttpUtility.HtmlEncode(action.Title) + "</a> ");
+            else
+                html.Append("<span class=\"dnnAction\">" + HttpUtility.HtmlEncode(action.Title) + "</span> ");
+            foreach (ModuleAction child in action.Actions) Write(html, child, module, user);
+        }
+    }
+}
+
+namespace DotNetNuke.UI.UserControls
+{
+    /// <summary>A field label: its text comes from the module's resource file by ResourceKey (or ID).</summary>
+    public class LabelControl : Label
+    {
+        public string ResourceKey { get; set; }
+        public string ControlName { get; set; }
+        public string Suffix { get; set; }
+        public string HelpText { get; set; }
+        public string HelpKey { get; set; }
+
+        protected override void Render(HtmlTextWriter writer)
+        {
+            Control c = Parent;
+            while (c != null && !(c is PortalModuleBase)) c = c.Parent;
+            string file = c == null ? null : ((PortalModuleBase)c).LocalResourceFile;
+            string key = string.IsNullOrEmpty(ResourceKey) ? ID : ResourceKey;
+            string text = DotNetNuke.Services.Localization.Localization.GetString(key, file);
+            if (text != "") Text = text;
+            string help = DotNetNuke.Services.Localization.Localization.GetString(string.IsNullOrEmpty(HelpKey) ? key.Replace(".Text", "") + ".Help" : HelpKey, file);
+            if (help != "") ToolTip = help;
+            if (string.IsNullOrEmpty(Text)) Text = key;
+            Text += Suffix;
+            if (!string.IsNullOrEmpty(ControlName) && NamingContainer != null)
+            {
+                Control target = NamingContainer.FindControl(ControlName);
+                if (target != null) AssociatedControlID = ControlName;
+            }
+            base.Render(writer);
+        }
+    }
+
+    /// <summary>The rich text editor: here a multi-line text box of HTML.</summary>
+    public class TextEditor : TextBox
+    {
+        public TextEditor()
+        {
+            TextMode = TextBoxMode.MultiLine;
+            Rows = 10;
+        }
+
+        public string HtmlEncode(string text) { return HttpUtility.HtmlEncode(text); }
+        public string ChooseMode { get; set; }
+        public string DefaultMode { get; set; }
+        public bool ChooseRender { get; set; }
+    }
+}
+
+namespace DotNetNuke.Framework
+{
+    /// <summary>The host's jQuery registration. The stand-in installs no jQuery of its own, so its version is empty.</summary>
+    public class jQuery
+    {
+        public static string Version { get { return ""; } }
+        public static bool UseHostedScript { get { return false; } }
+        public static bool IsRequested { get { return HttpContext.Current != null && HttpContext.Current.Items["jquery_registered"] != null; } }
+
+        public static void RequestRegistration()
+        {
+            if (HttpContext.Current != null) HttpContext.Current.Items["jquery_registered"] = true;
+        }
+    }
+}
+
+namespace DotNetNuke.UI.Containers
+{
+    /// <summary>The module's title in its container.</summary>
+    public class Title : Control
+    {
+        protected override void Render(HtmlTextWriter writer)
+        {
+            Control c = Parent;
+            while (c != null && !(c is Container)) c = c.Parent;
+            if (c != null && ((Container)c).ModuleConfiguration != null)
+                writer.Write("<h2 class=\"Head\">" + HttpUtility.HtmlEncode(((Container)c).ModuleConfiguration.ModuleTitle) + "</h2>");
+        }
+    }
+}

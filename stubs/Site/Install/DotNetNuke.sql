@@ -1,0 +1,166 @@
+-- The DNN stand-in's own tables (MariaDB), made on every start when missing.
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}Portals (
+  PortalID INT NOT NULL PRIMARY KEY,
+  PortalName NVARCHAR(128) NOT NULL,
+  GUID CHAR(36) NOT NULL,
+  HomeDirectory NVARCHAR(100) NOT NULL,
+  AdministratorId INT NULL,
+  AdministratorRoleId INT NULL,
+  RegisteredRoleId INT NULL
+)
+GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}HostSettings (
+  SettingName NVARCHAR(50) NOT NULL PRIMARY KEY,
+  SettingValue NVARCHAR(256) NULL
+)
+GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}Users (
+  UserID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  PortalID INT NOT NULL DEFAULT 0,
+  Username NVARCHAR(100) NOT NULL UNIQUE,
+  Password NVARCHAR(128) NOT NULL,
+  FirstName NVARCHAR(50) NULL,
+  LastName NVARCHAR(50) NULL,
+  DisplayName NVARCHAR(128) NULL,
+  Email NVARCHAR(256) NULL,
+  IsSuperUser BOOLEAN NOT NULL DEFAULT 0
+)
+GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}Roles (
+  RoleID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  PortalID INT NOT NULL,
+  RoleName NVARCHAR(50) NOT NULL,
+  Description NVARCHAR(1000) NULL
+)
+GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}UserRoles (
+  UserID INT NOT NULL,
+  RoleID INT NOT NULL,
+  PRIMARY KEY (UserID, RoleID)
+)
+GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}Tabs (
+  TabID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  PortalID INT NOT NULL,
+  TabName NVARCHAR(200) NOT NULL,
+  Title NVARCHAR(200) NULL,
+  TabOrder INT NOT NULL DEFAULT 0,
+  IsVisible BOOLEAN NOT NULL DEFAULT 1,
+  IsDeleted BOOLEAN NOT NULL DEFAULT 0,
+  SkinSrc NVARCHAR(200) NULL,
+  ContainerSrc NVARCHAR(200) NULL
+)
+GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}DesktopModules (
+  DesktopModuleID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ModuleName NVARCHAR(128) NOT NULL UNIQUE,
+  FolderName NVARCHAR(128) NULL,
+  FriendlyName NVARCHAR(128) NULL,
+  Description NVARCHAR(2000) NULL,
+  Version NVARCHAR(8) NULL,
+  BusinessControllerClass NVARCHAR(200) NULL
+)
+GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}ModuleDefinitions (
+  ModuleDefID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  DesktopModuleID INT NOT NULL,
+  FriendlyName NVARCHAR(128) NOT NULL
+)
+GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}ModuleControls (
+  ModuleControlID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ModuleDefID INT NULL,
+  ControlKey NVARCHAR(50) NULL,
+  ControlTitle NVARCHAR(50) NULL,
+  ControlSrc NVARCHAR(256) NOT NULL,
+  ControlType INT NOT NULL,
+  IconFile NVARCHAR(100) NULL,
+  HelpURL NVARCHAR(200) NULL,
+  SupportsPartialRendering BOOLEAN NOT NULL DEFAULT 0
+)
+GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}Modules (
+  ModuleID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ModuleDefID INT NOT NULL,
+  PortalID INT NOT NULL,
+  AllTabs BOOLEAN NOT NULL DEFAULT 0,
+  IsDeleted BOOLEAN NOT NULL DEFAULT 0
+)
+GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}TabModules (
+  TabModuleID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  TabID INT NOT NULL,
+  ModuleID INT NOT NULL,
+  ModuleTitle NVARCHAR(256) NULL,
+  PaneName NVARCHAR(50) NOT NULL,
+  ModuleOrder INT NOT NULL,
+  ContainerSrc NVARCHAR(200) NULL,
+  IsDeleted BOOLEAN NOT NULL DEFAULT 0
+)
+GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}ModuleSettings (
+  ModuleID INT NOT NULL,
+  SettingName NVARCHAR(50) NOT NULL,
+  SettingValue NVARCHAR(2000) NULL,
+  PRIMARY KEY (ModuleID, SettingName)
+)
+GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}TabModuleSettings (
+  TabModuleID INT NOT NULL,
+  SettingName NVARCHAR(50) NOT NULL,
+  SettingValue NVARCHAR(2000) NULL,
+  PRIMARY KEY (TabModuleID, SettingName)
+)
+GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}ModulePermission (
+  ModulePermissionID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ModuleID INT NOT NULL,
+  PermissionKey NVARCHAR(20) NOT NULL,
+  RoleID INT NOT NULL
+)
+GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}Schedule (
+  ScheduleID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  TypeFullName NVARCHAR(200) NOT NULL,
+  TimeLapse INT NOT NULL DEFAULT 1,
+  TimeLapseMeasurement NVARCHAR(2) NOT NULL DEFAULT 'd',
+  RetryTimeLapse INT NOT NULL DEFAULT 1,
+  RetryTimeLapseMeasurement NVARCHAR(2) NOT NULL DEFAULT 'd',
+  RetainHistoryNum INT NOT NULL DEFAULT 10,
+  AttachToEvent NVARCHAR(50) NOT NULL DEFAULT '',
+  CatchUpEnabled BOOLEAN NOT NULL DEFAULT 0,
+  Enabled BOOLEAN NOT NULL DEFAULT 1,
+  ObjectDependencies NVARCHAR(300) NOT NULL DEFAULT '',
+  Servers NVARCHAR(150) NULL,
+  FriendlyName NVARCHAR(200) NULL
+)
+GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}ScheduleHistory (
+  ScheduleHistoryID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ScheduleID INT NOT NULL,
+  StartDate DATETIME NOT NULL,
+  EndDate DATETIME NULL,
+  Succeeded BOOLEAN NULL,
+  LogNotes LONGTEXT NULL
+)
+GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}SearchItem (
+  SearchItemID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ModuleId INT NOT NULL,
+  Title NVARCHAR(200) NOT NULL,
+  Description NVARCHAR(2000) NULL,
+  Author INT NULL,
+  PubDate DATETIME NULL,
+  SearchKey NVARCHAR(100) NOT NULL,
+  Guid NVARCHAR(200) NULL,
+  ImageFileId INT NULL,
+  Content LONGTEXT NULL
+)
+GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}EventLog (
+  LogID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  LogTypeKey NVARCHAR(35) NOT NULL,
+  LogCreateDate DATETIME NOT NULL,
+  LogProperties LONGTEXT NULL
+)
+GO
