@@ -1,6 +1,7 @@
 // Stand-in for the web server (Debian's xsp4 crashes on this Mono): a small HTTP server that
-// serves the site through ASP.NET's own hosting API. The host object lives inside the ASP.NET
-// application domain and hands each HttpListener request to HttpRuntime as a worker request.
+// serves the site through ASP.NET's own hosting API. HttpListener takes each request here; the
+// host object inside the ASP.NET application domain runs it as a worker request. When ASP.NET
+// restarts the application (a changed file, too many recompilations), a new host is made.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -11,28 +12,38 @@ using System.Web.Hosting;
 
 namespace DotNetNuke.WebServer
 {
-    public static class Program
+    [Serializable]
+    public class RequestData
     {
-        public static int Main(string[] args)
-        {
-            string root = Path.GetFullPath(args.Length > 0 ? args[0] : ".");
-            int port = args.Length > 1 ? int.Parse(args[1]) : 8080;
-            Host host = (Host)ApplicationHost.CreateApplicationHost(typeof(Host), "/", root);
-            Console.WriteLine("Serving " + root + " at http://127.0.0.1:" + port + "/");
-            host.Run(port);
-            return 0;
-        }
+        public string Verb, RawUrl, RemoteAddress, LocalAddress, ServerName;
+        public int RemotePort, LocalPort;
+        public string[][] Headers;
+        public byte[] Body;
     }
 
-    public class Host : MarshalByRefObject
+    [Serializable]
+    public class ResponseData
     {
-        public override object InitializeLifetimeService() { return null; }
+        public int Status = 200;
+        public string StatusText = "OK";
+        public List<KeyValuePair<string, string>> Headers = new List<KeyValuePair<string, string>>();
+        public byte[] Body = new byte[0];
+    }
 
-        public void Run(int port)
+    public static class Program
+    {
+        private static string root;
+        private static Host host;
+        private static readonly object HostLock = new object();
+
+        public static int Main(string[] args)
         {
+            root = Path.GetFullPath(args.Length > 0 ? args[0] : ".");
+            int port = args.Length > 1 ? int.Parse(args[1]) : 8080;
             HttpListener listener = new HttpListener();
             listener.Prefixes.Add("http://127.0.0.1:" + port + "/");
             listener.Start();
+            Console.WriteLine("Serving " + root + " at http://127.0.0.1:" + port + "/");
             while (true)
             {
                 HttpListenerContext context = listener.GetContext();
@@ -40,13 +51,53 @@ namespace DotNetNuke.WebServer
             }
         }
 
+        private static Host GetHost(Host failed)
+        {
+            lock (HostLock)
+            {
+                if (host == null || host == failed)
+                    host = (Host)ApplicationHost.CreateApplicationHost(typeof(Host), "/", root);
+                return host;
+            }
+        }
+
         private static void Serve(HttpListenerContext context)
         {
             try
             {
-                WorkerRequest wr = new WorkerRequest(context);
-                HttpRuntime.ProcessRequest(wr);
-                wr.Done.WaitOne(TimeSpan.FromMinutes(5));
+                HttpListenerRequest q = context.Request;
+                MemoryStream body = new MemoryStream();
+                if (q.HasEntityBody) q.InputStream.CopyTo(body);
+                List<string[]> headers = new List<string[]>();
+                foreach (string name in q.Headers.AllKeys) headers.Add(new[] { name, q.Headers[name] });
+                RequestData request = new RequestData
+                {
+                    Verb = q.HttpMethod, RawUrl = q.RawUrl, Headers = headers.ToArray(), Body = body.ToArray(),
+                    RemoteAddress = q.RemoteEndPoint.Address.ToString(), RemotePort = q.RemoteEndPoint.Port,
+                    LocalAddress = q.LocalEndPoint.Address.ToString(), LocalPort = q.LocalEndPoint.Port, ServerName = q.Url.Host
+                };
+                ResponseData response = null;
+                Host current = GetHost(null);
+                for (int attempt = 0; response == null && attempt < 3; attempt++)
+                {
+                    try { response = current.Process(request); }
+                    catch (AppDomainUnloadedException) { current = GetHost(current); }
+                    catch (System.Runtime.Remoting.RemotingException) { current = GetHost(current); }
+                }
+                HttpListenerResponse r = context.Response;
+                r.StatusCode = response.Status;
+                r.StatusDescription = response.StatusText ?? "";
+                foreach (KeyValuePair<string, string> h in response.Headers)
+                {
+                    string name = h.Key.ToLowerInvariant();
+                    if (name == "content-length" || name == "transfer-encoding" || name == "connection") continue;
+                    if (name == "content-type") r.ContentType = h.Value;
+                    else if (name == "location") r.RedirectLocation = h.Value;
+                    else r.Headers.Add(h.Key, h.Value);
+                }
+                r.ContentLength64 = response.Body.Length;
+                r.OutputStream.Write(response.Body, 0, response.Body.Length);
+                r.Close();
             }
             catch (Exception ex)
             {
@@ -56,35 +107,40 @@ namespace DotNetNuke.WebServer
         }
     }
 
+    public class Host : MarshalByRefObject
+    {
+        public override object InitializeLifetimeService() { return null; }
+
+        public ResponseData Process(RequestData request)
+        {
+            WorkerRequest wr = new WorkerRequest(request);
+            HttpRuntime.ProcessRequest(wr);
+            wr.Done.WaitOne(TimeSpan.FromMinutes(5));
+            return wr.Response;
+        }
+    }
+
     public class WorkerRequest : SimpleWorkerRequest
     {
-        private readonly HttpListenerContext context;
-        private readonly byte[] body;
+        private readonly RequestData request;
         private readonly string path;
         private readonly string query;
         private readonly MemoryStream output = new MemoryStream();
-        private readonly List<KeyValuePair<string, string>> headers = new List<KeyValuePair<string, string>>();
-        private int status = 200;
-        private string statusText = "OK";
+        public readonly ResponseData Response = new ResponseData();
         public readonly ManualResetEvent Done = new ManualResetEvent(false);
 
-        public WorkerRequest(HttpListenerContext context)
-            : base(PageOf(context.Request.RawUrl), QueryOf(context.Request.RawUrl), TextWriter.Null)
+        public WorkerRequest(RequestData request)
+            : base(HttpUtility.UrlDecode(PathOf(request.RawUrl)).TrimStart('/'), QueryOf(request.RawUrl), TextWriter.Null)
         {
-            this.context = context;
-            string raw = context.Request.RawUrl;
-            int q = raw.IndexOf('?');
-            path = q < 0 ? raw : raw.Substring(0, q);
-            query = q < 0 ? "" : raw.Substring(q + 1);
-            MemoryStream ms = new MemoryStream();
-            if (context.Request.HasEntityBody) context.Request.InputStream.CopyTo(ms);
-            body = ms.ToArray();
+            this.request = request;
+            path = PathOf(request.RawUrl);
+            query = QueryOf(request.RawUrl);
         }
 
-        private static string PageOf(string raw)
+        private static string PathOf(string raw)
         {
             int q = raw.IndexOf('?');
-            return HttpUtility.UrlDecode(q < 0 ? raw : raw.Substring(0, q)).TrimStart('/');
+            return q < 0 ? raw : raw.Substring(0, q);
         }
 
         private static string QueryOf(string raw)
@@ -93,53 +149,55 @@ namespace DotNetNuke.WebServer
             return q < 0 ? "" : raw.Substring(q + 1);
         }
 
-        public override string GetHttpVerbName() { return context.Request.HttpMethod; }
-        public override string GetRawUrl() { return context.Request.RawUrl; }
+        private string Header(string name)
+        {
+            foreach (string[] h in request.Headers)
+                if (string.Equals(h[0], name, StringComparison.OrdinalIgnoreCase)) return h[1];
+            return null;
+        }
+
+        public override string GetHttpVerbName() { return request.Verb; }
+        public override string GetRawUrl() { return request.RawUrl; }
         public override string GetUriPath() { return HttpUtility.UrlDecode(path); }
         public override string GetQueryString() { return query; }
         public override byte[] GetQueryStringRawBytes() { return System.Text.Encoding.UTF8.GetBytes(query); }
         public override string GetHttpVersion() { return "HTTP/1.1"; }
-        public override string GetRemoteAddress() { return context.Request.RemoteEndPoint.Address.ToString(); }
-        public override int GetRemotePort() { return context.Request.RemoteEndPoint.Port; }
-        public override string GetLocalAddress() { return context.Request.LocalEndPoint.Address.ToString(); }
-        public override int GetLocalPort() { return context.Request.LocalEndPoint.Port; }
-        public override string GetServerName() { return context.Request.Url.Host; }
-
-        public override string GetKnownRequestHeader(int index)
-        {
-            return context.Request.Headers[GetKnownRequestHeaderName(index)];
-        }
-
-        public override string GetUnknownRequestHeader(string name) { return context.Request.Headers[name]; }
+        public override string GetRemoteAddress() { return request.RemoteAddress; }
+        public override int GetRemotePort() { return request.RemotePort; }
+        public override string GetLocalAddress() { return request.LocalAddress; }
+        public override int GetLocalPort() { return request.LocalPort; }
+        public override string GetServerName() { return request.ServerName; }
+        public override string GetKnownRequestHeader(int index) { return Header(GetKnownRequestHeaderName(index)); }
+        public override string GetUnknownRequestHeader(string name) { return Header(name); }
 
         public override string[][] GetUnknownRequestHeaders()
         {
             List<string[]> list = new List<string[]>();
-            foreach (string name in context.Request.Headers.AllKeys)
-                if (GetKnownRequestHeaderIndex(name) < 0) list.Add(new string[] { name, context.Request.Headers[name] });
+            foreach (string[] h in request.Headers)
+                if (GetKnownRequestHeaderIndex(h[0]) < 0) list.Add(h);
             return list.ToArray();
         }
 
-        public override byte[] GetPreloadedEntityBody() { return body; }
-        public override int GetPreloadedEntityBodyLength() { return body.Length; }
-        public override int GetTotalEntityBodyLength() { return body.Length; }
+        public override byte[] GetPreloadedEntityBody() { return request.Body; }
+        public override int GetPreloadedEntityBodyLength() { return request.Body.Length; }
+        public override int GetTotalEntityBodyLength() { return request.Body.Length; }
         public override bool IsEntireEntityBodyIsPreloaded() { return true; }
         public override int ReadEntityBody(byte[] buffer, int size) { return 0; }
 
         public override void SendStatus(int statusCode, string statusDescription)
         {
-            status = statusCode;
-            statusText = statusDescription;
+            Response.Status = statusCode;
+            Response.StatusText = statusDescription;
         }
 
         public override void SendKnownResponseHeader(int index, string value)
         {
-            headers.Add(new KeyValuePair<string, string>(GetKnownResponseHeaderName(index), value));
+            Response.Headers.Add(new KeyValuePair<string, string>(GetKnownResponseHeaderName(index), value));
         }
 
         public override void SendUnknownResponseHeader(string name, string value)
         {
-            headers.Add(new KeyValuePair<string, string>(name, value));
+            Response.Headers.Add(new KeyValuePair<string, string>(name, value));
         }
 
         public override void SendResponseFromMemory(byte[] data, int length) { output.Write(data, 0, length); }
@@ -164,26 +222,30 @@ namespace DotNetNuke.WebServer
 
         public override void EndOfRequest()
         {
-            try
+            Response.Body = output.ToArray();
+            Done.Set();
+        }
+    }
+}
+
+namespace DotNetNuke.WebServer
+{
+    /// <summary>
+    /// The site's C# compiler for markup. Mono marks the code of markup parsed at run time
+    /// (TemplateControl.ParseControl) with "#line 0", which its compiler refuses; those marks are dropped.
+    /// </summary>
+    public class CSharpProvider : Microsoft.CSharp.CSharpCodeProvider
+    {
+        public override System.CodeDom.Compiler.CompilerResults CompileAssemblyFromDom(System.CodeDom.Compiler.CompilerParameters options, params System.CodeDom.CodeCompileUnit[] compilationUnits)
+        {
+            string[] sources = new string[compilationUnits.Length];
+            for (int i = 0; i < sources.Length; i++)
             {
-                HttpListenerResponse r = context.Response;
-                r.StatusCode = status;
-                r.StatusDescription = statusText ?? "";
-                foreach (KeyValuePair<string, string> h in headers)
-                {
-                    string name = h.Key.ToLowerInvariant();
-                    if (name == "content-length" || name == "transfer-encoding" || name == "connection") continue;
-                    if (name == "content-type") r.ContentType = h.Value;
-                    else if (name == "location") r.RedirectLocation = h.Value;
-                    else r.Headers.Add(h.Key, h.Value);
-                }
-                byte[] data = output.ToArray();
-                r.ContentLength64 = data.Length;
-                r.OutputStream.Write(data, 0, data.Length);
-                r.Close();
+                StringWriter writer = new StringWriter();
+                GenerateCodeFromCompileUnit(compilationUnits[i], writer, new System.CodeDom.Compiler.CodeGeneratorOptions());
+                sources[i] = System.Text.RegularExpressions.Regex.Replace(writer.ToString(), "^\\s*#line 0 \"\"\\s*$", "", System.Text.RegularExpressions.RegexOptions.Multiline);
             }
-            catch (Exception ex) { Console.Error.WriteLine(ex.Message); }
-            finally { Done.Set(); }
+            return CompileAssemblyFromSource(options, sources);
         }
     }
 }
