@@ -43,8 +43,9 @@ namespace DnnSite.Tests
             if (changes != null) foreach (KeyValuePair<string, string> c in changes) { if (c.Value == null) fields.Remove(c.Key); else fields[c.Key] = c.Value; }
             if (eventTarget != null)
             {
-                if (asButton) fields[eventTarget] = ButtonValue(eventTarget);
-                else { fields["__EVENTTARGET"] = eventTarget; fields["__EVENTARGUMENT"] = ""; }
+                if (!asButton) { fields["__EVENTTARGET"] = eventTarget; fields["__EVENTARGUMENT"] = ""; }
+                else if (Regex.IsMatch(Html, "<input[^>]*type=\"image\"[^>]*name=\"" + Regex.Escape(eventTarget) + "\"")) { fields[eventTarget + ".x"] = "1"; fields[eventTarget + ".y"] = "1"; }
+                else fields[eventTarget] = ButtonValue(eventTarget);
             }
             Match action = Regex.Match(Html, "<form[^>]*action=\"([^\"]*)\"");
             string target = action.Success ? HttpUtility.HtmlDecode(action.Groups[1].Value) : Url;
@@ -79,7 +80,6 @@ namespace DnnSite.Tests
         {
             Match m = Regex.Match(Html, "<input[^>]*name=\"" + Regex.Escape(name) + "\"[^>]*>");
             if (!m.Success) return "";
-            if (m.Value.Contains("type=\"image\"")) return "";
             Match v = Regex.Match(m.Value, "value=\"([^\"]*)\"");
             return v.Success ? HttpUtility.HtmlDecode(v.Groups[1].Value) : "";
         }

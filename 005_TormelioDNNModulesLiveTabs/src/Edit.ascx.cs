@@ -230,11 +230,12 @@ namespace Tormelio.DNN.Modules.LiveTabs
             if (lbTabs.SelectedIndex > 0)
             {
                 LiveTabs livetabs = GetModule();
-                // Moving up: insert a copy of the item one slot above, then remove the original,
-                // which the insert pushed to SelectedIndex + 1. Example: from [A,B,C] with B
-                // selected, Insert(0,B) gives [B,A,B,C]; RemoveAt(2) gives [B,A,C].
-                livetabs.Tabs.Insert(lbTabs.SelectedIndex - 1, livetabs.Tabs[lbTabs.SelectedIndex]);
-                livetabs.Tabs.RemoveAt(lbTabs.SelectedIndex + 1);
+                // Moving up: the tab is taken out and put back in front of the tab listed above
+                // it, which other locales' tabs may stand between. Example: from [A,B,C] with B
+                // selected, Remove(B) gives [A,C]; inserting at A's index gives [B,A,C].
+                Tab tab = livetabs.GetTab(Int32.Parse(lbTabs.SelectedItem.Value));
+                livetabs.Tabs.Remove(tab);
+                livetabs.Tabs.Insert(livetabs.GetTabIndex(Int32.Parse(lbTabs.Items[lbTabs.SelectedIndex - 1].Value)), tab);
 
                 WriteModule(livetabs);
 
@@ -249,11 +250,12 @@ namespace Tormelio.DNN.Modules.LiveTabs
             if (lbTabs.SelectedIndex < lbTabs.Items.Count - 1 && lbTabs.SelectedIndex > -1)
             {
                 LiveTabs livetabs = GetModule();
-                // Moving down: insert one past the next item, at SelectedIndex + 2, then remove
-                // the original, which stays at SelectedIndex. Example: from [A,B,C] with A
-                // selected, Insert(2,A) gives [A,B,A,C]; RemoveAt(0) gives [B,A,C].
-                livetabs.Tabs.Insert(lbTabs.SelectedIndex + 2, livetabs.Tabs[lbTabs.SelectedIndex]);
-                livetabs.Tabs.RemoveAt(lbTabs.SelectedIndex);
+                // Moving down: the tab is taken out and put back just after the tab listed below
+                // it. Example: from [A,B,C] with A selected, Remove(A) gives [B,C]; inserting after
+                // B gives [B,A,C].
+                Tab tab = livetabs.GetTab(Int32.Parse(lbTabs.SelectedItem.Value));
+                livetabs.Tabs.Remove(tab);
+                livetabs.Tabs.Insert(livetabs.GetTabIndex(Int32.Parse(lbTabs.Items[lbTabs.SelectedIndex + 1].Value)) + 1, tab);
 
                 WriteModule(livetabs);
 
@@ -266,14 +268,14 @@ namespace Tormelio.DNN.Modules.LiveTabs
             if (lbModules.SelectedIndex > -1)
             {
                 LiveTabs livetabs = GetModule();
-                // lbTabs.SelectedIndex is applied to the unfiltered livetabs.Tabs from GetModule.
-                // It points to the right tab only when no tabs are hidden by the locale filter.
-                livetabs.Tabs[lbTabs.SelectedIndex].iModules.RemoveAt(lbModules.SelectedIndex);
+                // The tab is found by the id of the selected item, since the list shows only the
+                // tabs of the preview locale.
+                livetabs.GetTab(Int32.Parse(lbTabs.SelectedItem.Value)).iModules.RemoveAt(lbModules.SelectedIndex);
 
                 WriteModule(livetabs);
 
                 // For the first module this passes -1, which clears the selection.
-                BindTabModules(livetabs.Tabs[lbTabs.SelectedIndex], lbModules.SelectedIndex - 1);
+                BindTabModules(livetabs.GetTab(Int32.Parse(lbTabs.SelectedItem.Value)), lbModules.SelectedIndex - 1);
                 BindPageModules();
             }
             SetTabIndex(2);
@@ -288,12 +290,12 @@ namespace Tormelio.DNN.Modules.LiveTabs
                 // The item is duplicated before the original is removed, so the removal index is
                 // the same as the selected index. Swapping these two steps would shift every later
                 // index.
-                livetabs.Tabs[lbTabs.SelectedIndex].iModules.Insert(lbModules.SelectedIndex + 2, livetabs.Tabs[lbTabs.SelectedIndex].iModules[lbModules.SelectedIndex]);
-                livetabs.Tabs[lbTabs.SelectedIndex].iModules.RemoveAt(lbModules.SelectedIndex);
+                livetabs.GetTab(Int32.Parse(lbTabs.SelectedItem.Value)).iModules.Insert(lbModules.SelectedIndex + 2, livetabs.GetTab(Int32.Parse(lbTabs.SelectedItem.Value)).iModules[lbModules.SelectedIndex]);
+                livetabs.GetTab(Int32.Parse(lbTabs.SelectedItem.Value)).iModules.RemoveAt(lbModules.SelectedIndex);
 
                 WriteModule(livetabs);
 
-                BindTabModules(livetabs.Tabs[lbTabs.SelectedIndex], lbModules.SelectedIndex + 1);
+                BindTabModules(livetabs.GetTab(Int32.Parse(lbTabs.SelectedItem.Value)), lbModules.SelectedIndex + 1);
             }
             SetTabIndex(2);
         }
@@ -305,12 +307,12 @@ namespace Tormelio.DNN.Modules.LiveTabs
                 LiveTabs livetabs = GetModule();
                 // The copy lands one slot above, which pushes the original to SelectedIndex + 1,
                 // so that is the slot to remove.
-                livetabs.Tabs[lbTabs.SelectedIndex].iModules.Insert(lbModules.SelectedIndex - 1, livetabs.Tabs[lbTabs.SelectedIndex].iModules[lbModules.SelectedIndex]);
-                livetabs.Tabs[lbTabs.SelectedIndex].iModules.RemoveAt(lbModules.SelectedIndex + 1);
+                livetabs.GetTab(Int32.Parse(lbTabs.SelectedItem.Value)).iModules.Insert(lbModules.SelectedIndex - 1, livetabs.GetTab(Int32.Parse(lbTabs.SelectedItem.Value)).iModules[lbModules.SelectedIndex]);
+                livetabs.GetTab(Int32.Parse(lbTabs.SelectedItem.Value)).iModules.RemoveAt(lbModules.SelectedIndex + 1);
 
                 WriteModule(livetabs);
 
-                BindTabModules(livetabs.Tabs[lbTabs.SelectedIndex], lbModules.SelectedIndex - 1);
+                BindTabModules(livetabs.GetTab(Int32.Parse(lbTabs.SelectedItem.Value)), lbModules.SelectedIndex - 1);
             }
             SetTabIndex(2);
         }
@@ -360,7 +362,7 @@ namespace Tormelio.DNN.Modules.LiveTabs
             {
                 LiveTabs livetabs = GetModule();
 
-                tbTagName.Text = livetabs.Tabs[lbTabs.SelectedIndex].iModules[lbModules.SelectedIndex].TagName;
+                tbTagName.Text = livetabs.GetTab(Int32.Parse(lbTabs.SelectedItem.Value)).iModules[lbModules.SelectedIndex].TagName;
                 SetTabIndex(2);
             }
             else tbTagName.Text = "";

@@ -269,7 +269,7 @@ namespace Tormelio.DNN.Modules.LiveTabs
 			string[] Skins = Directory.GetFiles(ThemePath, "*.css");
 			foreach (string skin in Skins)
 			{
-				ddlSkins.Items.Add(new ListItem(skin.Replace(ThemePath + "\\", "").Replace(".css", ""), skin));
+				ddlSkins.Items.Add(new ListItem(skin.Replace(ThemePath + Path.DirectorySeparatorChar, "").Replace(".css", ""), skin));
 			}
 			// Refreshes the preview image and skin messages for whichever skin is now selected
 			// first.

@@ -199,15 +199,17 @@ namespace Tormelio.DNN.Modules.LiveTabs
         }
 
         /// <summary>
-        /// Two fixed entries always come first, followed by the role ids of the source tab's role
-        /// names; names with no matching role on this portal are dropped.
+        /// All Users comes first when the source tab names no role or names All Users, then the
+        /// administrators' entry, followed by the role ids of the source tab's role names; names with
+        /// no matching role on this portal are dropped.
         /// </summary>
         private ArrayList MapPermissions(Tormelio.DNN.Modules.LiveTabs.CSSTabs.CSSTab CSSTab)
         {
             ArrayList aPermissions = new ArrayList();
             DotNetNuke.Security.Roles.RoleController rc = new DotNetNuke.Security.Roles.RoleController();
 
-            aPermissions.Add("-2");
+            if (CSSTab.Permissions.Count == 0 || CSSTab.Permissions.Contains("All Users"))
+                aPermissions.Add("-2");
             aPermissions.Add("0");
             foreach (String s in CSSTab.Permissions)
             {

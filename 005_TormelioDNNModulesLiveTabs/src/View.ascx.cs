@@ -268,7 +268,7 @@ namespace Tormelio.DNN.Modules.LiveTabs
             //Check if ?LiveTabId={id} was passed. This will automate the opening of a tab
             if (Request.QueryString["LiveTabId"] != null && Request.QueryString["LiveTabId"].StartsWith(this.ModuleId.ToString()))
             {
-                SelectedTabId = int.Parse(Request.QueryString["LiveTabId"].Replace(this.ModuleId.ToString(), ""));
+                SelectedTabId = int.Parse(Request.QueryString["LiveTabId"].Substring(this.ModuleId.ToString().Length));
             }
             else if (Request.Cookies["LiveTabsWrapper" + this.ModuleId.ToString()] != null && livetabs.Persistence)
             {

@@ -45,9 +45,9 @@ namespace Tormelio.DNN.Modules.LiveTabs.Licensing
         {
             Initialize();
 
-            // Only the Expired and Trial states write a status line; any other state leaves
+            // Only the TrialExpired and Trial states write a status line; any other state leaves
             // lStatus as the markup has it.
-            if (Status == Tormelio.DNN.Modules.Licensing.LicenseManager.LicenseStatus.Expired)
+            if (Status == Tormelio.DNN.Modules.Licensing.LicenseManager.LicenseStatus.TrialExpired)
                 lStatus.Text = "<span class=\"SubHead\">Status: Trial Expired - Please activate license to resume functionality.</span>";
             else if (Status == Tormelio.DNN.Modules.Licensing.LicenseManager.LicenseStatus.Trial)
                 lStatus.Text = "<span class=\"SubHead\">Status: Trial - " + lm.TrialDaysRemaining.ToString() + " Days Remaining</span>";

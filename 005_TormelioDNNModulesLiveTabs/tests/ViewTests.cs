@@ -1,0 +1,97 @@
+using System;
+using System.IO;
+using System.Text.RegularExpressions;
+using DnnSite.Tests;
+using Xunit;
+
+namespace Tormelio.DNN.Modules.LiveTabs.Tests
+{
+    public class ViewTests
+    {
+        private static string PageUrl(int[] page, string query = "")
+        {
+            return "/Default.aspx?tabid=" + page[0] + query;
+        }
+
+        [Fact]
+        public void ShowsHtmlTabsWithTokensAndAModuleFromAnotherPage_RoleTabOnlyForMembers()
+        {
+            int[] source = LiveTabsSite.NewModule("Embedded Source");
+            LiveTabs inner = new LiveTabs();
+            inner.Tabs.Add(LiveTabsSite.HtmlTab(0, "Inner", "<p>embedded body</p>"));
+            LiveTabsSite.Store(source[1], inner);
+            int[] page = LiveTabsSite.NewModule("View Test");
+            LiveTabs livetabs = new LiveTabs();
+            Tab welcome = LiveTabsSite.HtmlTab(0, "Welcome", "<p>Hi [User:Username] on [LiveTabs:tabname]</p>");
+            welcome.iModules.Add(new iModule(source[1], source[0], "Embedded Source"));
+            livetabs.Tabs.Add(welcome);
+            livetabs.Tabs.Add(LiveTabsSite.HtmlTab(1, "Members", "<p>members only</p>", "1"));
+            LiveTabsSite.Store(page[1], livetabs);
+
+            SiteClient anonymous = new SiteClient();
+            string html = anonymous.Get(PageUrl(page));
+            Assert.Equal(new[] { "Welcome" }, LiveTabsSite.TabNames(html, page[1]));
+            Assert.Contains("Hi  on Welcome", html);
+            Assert.Contains("embedded body", html);
+            Assert.DoesNotContain("members only", html);
+
+            html = new SiteClient().Login("user", "user").Get(PageUrl(page));
+            Assert.Equal(new[] { "Welcome", "Members" }, LiveTabsSite.TabNames(html, page[1]));
+            Assert.Contains("Hi user on Welcome", html);
+            Assert.Contains("members only", html);
+        }
+
+        [Fact]
+        public void AfterTheTrialDaysShowsTheExpiredMessageInsteadOfTabs()
+        {
+            int[] page = LiveTabsSite.NewModule("Expiry Test");
+            LiveTabs livetabs = new LiveTabs();
+            livetabs.Tabs.Add(LiveTabsSite.HtmlTab(0, "Only", "<p>trial content</p>"));
+            LiveTabsSite.Store(page[1], livetabs);
+            SiteClient client = new SiteClient();
+            Assert.Contains("trial content", client.Get(PageUrl(page)));
+
+            string original = File.ReadAllText(LiveTabsSite.LicenseFile);
+            try
+            {
+                string started = DateTime.Now.AddDays(-15).ToString("yyyy-MM-dd HH:mm:ss");
+                File.WriteAllText(LiveTabsSite.LicenseFile, Regex.Replace(original, "<trialStart>[^<]*</trialStart>", "<trialStart>" + started + "</trialStart>"));
+                string html = client.Get(PageUrl(page));
+                Assert.Contains("Live Tabs Trial Expired!", html);
+                Assert.DoesNotContain("trial content", html);
+                Assert.DoesNotContain("LiveTabsWrapper", html);
+            }
+            finally
+            {
+                File.WriteAllText(LiveTabsSite.LicenseFile, original);
+            }
+        }
+
+        [Fact]
+        public void LocaleTabsFollowTheLanguage_FallbackOnlyWhenNoneMatches()
+        {
+            int[] page = LiveTabsSite.NewModule("Locale Test");
+            LiveTabs livetabs = new LiveTabs();
+            livetabs.Tabs.Add(new Tab(0, "German", "de-DE") { Content = "<p>deutsch</p>" });
+            livetabs.Tabs.Add(new Tab(1, "Fallback", "fall") { Content = "<p>fallback</p>" });
+            LiveTabsSite.Store(page[1], livetabs);
+
+            SiteClient client = new SiteClient();
+            Assert.Equal(new[] { "Fallback" }, LiveTabsSite.TabNames(client.Get(PageUrl(page)), page[1]));
+            Assert.Equal(new[] { "German" }, LiveTabsSite.TabNames(client.Get(PageUrl(page, "&language=de-DE")), page[1]));
+        }
+
+        [Fact]
+        public void LiveTabIdLinkSelectsTheTabWhoseIdRepeatsTheModuleDigits()
+        {
+            int[] page = LiveTabsSite.NewModule("Deep Link Test");
+            LiveTabs livetabs = new LiveTabs();
+            livetabs.Tabs.Add(LiveTabsSite.HtmlTab(0, "First", "<p>one</p>"));
+            livetabs.Tabs.Add(LiveTabsSite.HtmlTab(page[1], "Linked", "<p>two</p>"));
+            LiveTabsSite.Store(page[1], livetabs);
+
+            string html = new SiteClient().Get(PageUrl(page, "&LiveTabId=" + page[1] + page[1]));
+            Assert.Contains("jQuery('#LiveTabsWrapper" + page[1] + "').tabs({selected:1", html);
+        }
+    }
+}
