@@ -159,6 +159,12 @@ namespace DotNetNuke.WebServer
         public override string GetHttpVerbName() { return request.Verb; }
         public override string GetRawUrl() { return request.RawUrl; }
         public override string GetUriPath() { return HttpUtility.UrlDecode(path); }
+        public override string GetFilePath() { return GetUriPath(); }
+        public override string GetPathInfo() { return ""; }
+        public override string GetFilePathTranslated() { return MapPath(GetUriPath()); }
+        public override string GetAppPath() { return "/"; }
+        public override string GetAppPathTranslated() { return HttpRuntime.AppDomainAppPath; }
+        public override string MapPath(string virtualPath) { return Path.Combine(HttpRuntime.AppDomainAppPath, (virtualPath ?? "").TrimStart('/', '~')); }
         public override string GetQueryString() { return query; }
         public override byte[] GetQueryStringRawBytes() { return System.Text.Encoding.UTF8.GetBytes(query); }
         public override string GetHttpVersion() { return "HTTP/1.1"; }
