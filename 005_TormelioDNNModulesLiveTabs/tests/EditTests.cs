@@ -7,7 +7,7 @@ namespace Tormelio.DNN.Modules.LiveTabs.Tests
     public class EditTests
     {
         [Fact]
-        public void AddCopyRenameReorderDeleteAndEmbed_EachShowsInView()
+        public void AddCopyRenameRolesReorderDeleteAndEmbed_EachShowsInView()
         {
             int[] source = LiveTabsSite.NewModule("Edit Source");
             LiveTabs inner = new LiveTabs();
@@ -22,21 +22,27 @@ namespace Tormelio.DNN.Modules.LiveTabs.Tests
             host.Submit(p + "bCreateTab", new Dictionary<string, string> { { p + "tbNewTabName", "Beta" } }, false);
             host.Submit(p + "lbTabs", new Dictionary<string, string> { { p + "lbTabs", "0" } }, false);
             host.Submit(p + "cbShowTextHtml", new Dictionary<string, string> { { p + "cbShowTextHtml", "on" } }, false);
-            host.Submit(p + "bUpdate", new Dictionary<string, string> { { p + "tbTabName", "Alpha Renamed" }, { p + "tbContent", "<p>alpha body</p>" } }, false);
+            host.Submit(p + "bUpdate", new Dictionary<string, string>
+            {
+                { p + "tbTabName", "Alpha Renamed" }, { p + "tbContent", "<p>alpha body</p>" },
+                { p + "cblPermissions$0", null }, { p + "cblPermissions$3", "1" }
+            }, false);
             Assert.Contains("Tab updated...", host.Html);
             host.Submit(p + "ibCopyTab");
             host.Submit(p + "lbTabs", new Dictionary<string, string> { { p + "lbTabs", "1" } }, false);
             host.Submit(p + "ibTabUp");
             host.Submit(p + "ddlPages", new Dictionary<string, string> { { p + "ddlPages", source[0].ToString() } }, false);
             host.Submit(p + "bAddModule", null, false);
-            string view = new SiteClient().Get("/Default.aspx?tabid=" + page[0]);
+            SiteClient member = new SiteClient().Login("user", "user");
+            string view = member.Get("/Default.aspx?tabid=" + page[0]);
             Assert.Equal(new[] { "Beta", "Alpha Renamed", "Alpha Renamed - Copy" }, LiveTabsSite.TabNames(view, page[1]));
             Assert.Contains("alpha body", view);
             Assert.Contains("embedded by edit", view);
+            Assert.Equal(new[] { "Beta" }, LiveTabsSite.TabNames(new SiteClient().Get("/Default.aspx?tabid=" + page[0]), page[1]));
 
             host.Submit(p + "lbTabs", new Dictionary<string, string> { { p + "lbTabs", "2" } }, false);
             host.Submit(p + "ibDeleteTab");
-            view = new SiteClient().Get("/Default.aspx?tabid=" + page[0]);
+            view = member.Get("/Default.aspx?tabid=" + page[0]);
             Assert.Equal(new[] { "Beta", "Alpha Renamed" }, LiveTabsSite.TabNames(view, page[1]));
         }
 
