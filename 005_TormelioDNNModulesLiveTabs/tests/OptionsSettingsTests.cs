@@ -47,8 +47,9 @@ namespace Tormelio.DNN.Modules.LiveTabs.Tests
             SiteClient.Sql("CREATE TABLE IF NOT EXISTS CSSTabs (modID INT NOT NULL, Data LONGTEXT NULL)");
             if (SiteClient.Sql("SELECT COUNT(*) FROM ModuleDefinitions WHERE FriendlyName = 'CSS Tabs'").ToString() == "0")
                 SiteClient.Sql("INSERT INTO DesktopModules (ModuleName, FriendlyName) VALUES ('CSSTabs', 'CSS Tabs'); INSERT INTO ModuleDefinitions (DesktopModuleID, FriendlyName) VALUES (LAST_INSERT_ID(), 'CSS Tabs')");
+            object cssPageId = SiteClient.Sql("INSERT INTO Tabs (PortalID, TabName, TabOrder) VALUES (0, 'Old Tabs', 60); SELECT LAST_INSERT_ID();");
             object cssModuleId = SiteClient.Sql("INSERT INTO Modules (ModuleDefID, PortalID) SELECT ModuleDefID, 0 FROM ModuleDefinitions WHERE FriendlyName = 'CSS Tabs'; SELECT LAST_INSERT_ID();");
-            SiteClient.Sql("INSERT INTO TabModules (TabID, ModuleID, ModuleTitle, PaneName, ModuleOrder) SELECT MIN(TabID), @p0, 'Old Tabs', 'ContentPane', 9 FROM Tabs", cssModuleId);
+            SiteClient.Sql("INSERT INTO TabModules (TabID, ModuleID, ModuleTitle, PaneName, ModuleOrder) VALUES (@p0, @p1, 'Old Tabs', 'ContentPane', 1)", cssPageId, cssModuleId);
             CSSModule css = new CSSModule();
             CSSTab open = new CSSTab { TabName = "Open", ShowTextHtml = true, HTML = "&lt;p&gt;open to all&lt;/p&gt;" };
             CSSTab members = new CSSTab { TabName = "Members", ShowTextHtml = true, HTML = "&lt;p&gt;imported for members&lt;/p&gt;" };

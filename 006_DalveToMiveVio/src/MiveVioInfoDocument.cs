@@ -140,10 +140,8 @@ namespace DalveTo.MiveVio
 				try
 				{
 					string sKb = "";
-					// DocumentSize / 1024 is integer division on a long, so the fraction is lost
-					// before the decimal conversion. For example 1536 bytes gives 1, shown as
-					// "1.00 KB", and anything under 1024 bytes shows "0.00 KB".
-					decimal nKb = (DocumentSize / 1024);
+					// The size is divided as a decimal, so 1536 bytes shows "1.50 KB".
+					decimal nKb = ((decimal)DocumentSize / 1024);
 					// Each step divides by 1024 again and keeps the unit while the value is under
 					// 1024. For example 5,242,880 bytes gives 5120 KB, which becomes "5.00 MB". GB
 					// is the last unit, so larger sizes stay in GB.

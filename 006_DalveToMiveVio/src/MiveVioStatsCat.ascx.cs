@@ -846,12 +846,11 @@ namespace DalveTo.MiveVio
 				{
 					if (dgDocument.CurrentPageIndex > 0)
 					{
-						// Steps back only one page when the current index is past the end. For
-						// example, if records drop from 21 to 20 at 10 per page while on page 2,
-						// the index becomes 1.
+						// An index past the end moves to the last page. For example, if records
+						// drop from 41 to 20 at 10 per page while on page 4, the index becomes 1.
 						if (dgDocument.CurrentPageIndex > LastPage(dgDocument))
 						{
-							dgDocument.CurrentPageIndex = dgDocument.CurrentPageIndex - 1;
+							dgDocument.CurrentPageIndex = LastPage(dgDocument);
 						}
 					}
 

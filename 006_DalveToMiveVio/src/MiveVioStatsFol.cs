@@ -611,8 +611,8 @@ namespace DalveTo.MiveVio {
 					//Reset the index if we are on a lower page as the selected one
 					if (this.dgDocument.CurrentPageIndex > 0) {
 						if (this.dgDocument.CurrentPageIndex > this.LastPage(this.dgDocument)) {
-							//Need to adjust the counter one page down
-							this.dgDocument.CurrentPageIndex = this.dgDocument.CurrentPageIndex - 1;
+							//Need to adjust the counter down to the last page
+							this.dgDocument.CurrentPageIndex = this.LastPage(this.dgDocument);
 						}
 					}
 

@@ -50,11 +50,11 @@ namespace DalveTo.MiveVio
 				// therefore parsed again on every access and still returns -1.
 				if (_iTabID == -1)
 				{
-					if (this.Page.Request.QueryString["xstid"] != null)
+					if (this.Page.Request.QueryString["tabid"] != null)
 					{
 						try
 						{
-							_iTabID = Int32.Parse(this.Page.Request.QueryString["xstid"]);
+							_iTabID = Int32.Parse(this.Page.Request.QueryString["tabid"]);
 						}
 						catch
 						{

@@ -567,7 +567,7 @@ namespace DalveTo.MiveVio
 					int iLastBackSlash = this.BigUploads ? filFileUpload1.FileName.Replace( @"\", "/" ).LastIndexOf( @"/" ) : fiPostedFile.FileName.Replace( @"\", "/" ).LastIndexOf( @"/" );
 					string sFileNameClient = this.BigUploads ? this.filFileUpload1.FileName.Substring( iLastBackSlash + 1, this.filFileUpload1.FileName.Length - iLastBackSlash - 1 ) : fiPostedFile.FileName.Substring( iLastBackSlash + 1, fiPostedFile.FileName.Length - iLastBackSlash - 1 );
 
-					string sFilePath = strFolderPath + sFileNameClient;
+					string sFilePath = strFolderPath + @"\" + XSSecurity.GetFileNameInternal( sFileNameClient );
 
 					XSFileUploaderExecutedEventArgs objMiveVioControlExecutedEventArgs = new XSFileUploaderExecutedEventArgs();
 
@@ -701,7 +701,7 @@ namespace DalveTo.MiveVio
 				string sFileExtensionComma = sFileExtension + ",";
 				int iAllowedExtensionComma = sAllowedExtensions.IndexOf( sFileExtensionComma );
 
-				if( iAllowedExtensionComma >= 0 || ( iAllowedExtensionFirst >= 0 && iAllowedExtensionFirst == ( sAllowedExtensions.Length - sFileExtension.Length ) ) )
+				if( Array.Exists( sAllowedExtensions.Split( ',' ), s => String.Equals( s.Trim().Trim( sCharTrim ), sFileExtension, StringComparison.OrdinalIgnoreCase ) ) )
 				{
 					bIsFileAddAllowed = true;
 				}
@@ -900,7 +900,7 @@ namespace DalveTo.MiveVio
 				string sFileExtensionComma = sFileExtension + ",";
 				int iAllowedExtensionComma = sAllowedExtensions.IndexOf( sFileExtensionComma );
 
-				if( iAllowedExtensionComma >= 0 || ( iAllowedExtensionFirst >= 0 && iAllowedExtensionFirst == ( sAllowedExtensions.Length - sFileExtension.Length ) ) )
+				if( Array.Exists( sAllowedExtensions.Split( ',' ), s => String.Equals( s.Trim().Trim( sCharTrim ), sFileExtension, StringComparison.OrdinalIgnoreCase ) ) )
 				{
 					bIsFileAddAllowed = true;
 				}
@@ -1237,7 +1237,7 @@ namespace DalveTo.MiveVio
 									string sFileExtensionComma = sFileExtension + ",";
 									int iAllowedExtensionComma = sAllowedExtensions.IndexOf( sFileExtensionComma );
 
-									if( iAllowedExtensionComma >= 0 || ( iAllowedExtensionFirst >= 0 && iAllowedExtensionFirst == ( sAllowedExtensions.Length - sFileExtension.Length ) ) )
+									if( Array.Exists( sAllowedExtensions.Split( ',' ), s => String.Equals( s.Trim().Trim( sCharTrim ), sFileExtension, StringComparison.OrdinalIgnoreCase ) ) )
 									{
 										bIsFileAddAllowed = true;
 									}
@@ -1339,7 +1339,7 @@ namespace DalveTo.MiveVio
 		{
 			try
 			{
-				string sBase = System.IO.Path.GetFullPath( sFolderPath ).TrimEnd( '\\', '/' ) + @"\";
+				string sBase = System.IO.Path.GetFullPath( sFolderPath ).TrimEnd( '\\', '/' ) + System.IO.Path.DirectorySeparatorChar;
 				string sFull = System.IO.Path.GetFullPath( sPath );
 				return sFull.StartsWith( sBase, StringComparison.OrdinalIgnoreCase );
 			}

@@ -95,6 +95,9 @@ namespace DalveTo.MiveVio
                 this._UserId = iAdministratorId;
                 this._UserName = "Sync Admin";
                 this._UserFullName = "Sync Admin";
+                this._RootFolderModePortal = true;
+                this._RootFolderPath = string.Empty;
+                this._SecureFiles = false;
 
                 if ((oHashtable["xsdl_RootFolderMode"] != null) && (((string)oHashtable["xsdl_RootFolderMode"]) != ""))
                 {
@@ -395,7 +398,7 @@ namespace DalveTo.MiveVio
                                 if (bFixNameSpaces)
                                 {
                                     string sNewFileName = XSSecurity.GetFileNameInternal(oChild.FullName);
-                                    if (sNewFileName.ToLower() != oChild.FullName)
+                                    if (sNewFileName != oChild.FullName)
                                     {
                                         try
                                         {
@@ -410,7 +413,7 @@ namespace DalveTo.MiveVio
                                 else
                                 {
                                     string sNewFileName = XSSecurity.GetFileNameInternal(oChild.FullName);
-                                    if (sNewFileName.ToLower() != oChild.FullName)
+                                    if (sNewFileName != oChild.FullName)
                                     {
                                         try
                                         {

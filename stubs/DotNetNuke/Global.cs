@@ -8,7 +8,22 @@ namespace DotNetNuke.Common
     {
         protected void Application_Start(object sender, EventArgs e)
         {
+            System.Web.Configuration.HttpCapabilitiesBase.BrowserCapabilitiesProvider = new BrowserCapabilitiesProvider();
             DotNetNuke.Services.Installer.Installer.InstallAll();
+        }
+
+        /// <summary>
+        /// Mono's browser list predates today's browsers and takes them for browsers without cookies;
+        /// ASP.NET's own browser definitions give them cookies, and so does the site.
+        /// </summary>
+        private class BrowserCapabilitiesProvider : System.Web.Configuration.HttpCapabilitiesDefaultProvider
+        {
+            public override HttpBrowserCapabilities GetBrowserCapabilities(HttpRequest request)
+            {
+                HttpBrowserCapabilities capabilities = base.GetBrowserCapabilities(request);
+                capabilities.Capabilities["cookies"] = "true";
+                return capabilities;
+            }
         }
 
         /// <summary>Pages and resources of the site are shown in the language of the "language" parameter.</summary>

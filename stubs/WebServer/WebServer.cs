@@ -38,7 +38,8 @@ namespace DotNetNuke.WebServer
 
         public static int Main(string[] args)
         {
-            root = Path.GetFullPath(args.Length > 0 ? args[0] : ".");
+            // The application's folder ends with a separator, as ASP.NET makes it (AppDomain.BaseDirectory).
+            root = Path.GetFullPath(args.Length > 0 ? args[0] : ".").TrimEnd('/') + "/";
             int port = args.Length > 1 ? int.Parse(args[1]) : 8080;
             HttpListener listener = new HttpListener();
             listener.Prefixes.Add("http://127.0.0.1:" + port + "/");
@@ -70,9 +71,10 @@ namespace DotNetNuke.WebServer
                 if (q.HasEntityBody) q.InputStream.CopyTo(body);
                 List<string[]> headers = new List<string[]>();
                 foreach (string name in q.Headers.AllKeys) headers.Add(new[] { name, q.Headers[name] });
+                // A path starting "//" (a link made of the site address and "/" + a rooted path) is taken as "/".
                 RequestData request = new RequestData
                 {
-                    Verb = q.HttpMethod, RawUrl = q.RawUrl, Headers = headers.ToArray(), Body = body.ToArray(),
+                    Verb = q.HttpMethod, RawUrl = "/" + q.RawUrl.TrimStart('/'), Headers = headers.ToArray(), Body = body.ToArray(),
                     RemoteAddress = q.RemoteEndPoint.Address.ToString(), RemotePort = q.RemoteEndPoint.Port,
                     LocalAddress = q.LocalEndPoint.Address.ToString(), LocalPort = q.LocalEndPoint.Port, ServerName = q.Url.Host
                 };
@@ -114,8 +116,19 @@ namespace DotNetNuke.WebServer
         public ResponseData Process(RequestData request)
         {
             WorkerRequest wr = new WorkerRequest(request);
-            HttpRuntime.ProcessRequest(wr);
-            wr.Done.WaitOne(TimeSpan.FromMinutes(5));
+            try
+            {
+                HttpRuntime.ProcessRequest(wr);
+                wr.Done.WaitOne(TimeSpan.FromMinutes(5));
+            }
+            catch (ThreadAbortException)
+            {
+                Thread.ResetAbort();
+                wr.Done.WaitOne(TimeSpan.FromMinutes(5));
+            }
+            // Response.End in a catch (Exception) of code built by the dotnet compiler leaves the thread's abort
+            // pending on Mono, where it would break the next request the thread serves.
+            if ((Thread.CurrentThread.ThreadState & ThreadState.AbortRequested) != 0) Thread.ResetAbort();
             return wr.Response;
         }
     }
@@ -126,6 +139,7 @@ namespace DotNetNuke.WebServer
         private readonly string path;
         private readonly string query;
         private readonly MemoryStream output = new MemoryStream();
+        private bool closed;
         public readonly ResponseData Response = new ResponseData();
         public readonly ManualResetEvent Done = new ManualResetEvent(false);
 
@@ -206,7 +220,10 @@ namespace DotNetNuke.WebServer
             Response.Headers.Add(new KeyValuePair<string, string>(name, value));
         }
 
-        public override void SendResponseFromMemory(byte[] data, int length) { output.Write(data, 0, length); }
+        public override void SendResponseFromMemory(byte[] data, int length) { if (!closed) output.Write(data, 0, length); }
+
+        /// <summary>Response.Close ends the response: what the page writes after it is not sent (as IIS drops it).</summary>
+        public override void CloseConnection() { closed = true; }
 
         public override void SendResponseFromFile(string filename, long offset, long length)
         {
