@@ -72,7 +72,7 @@ case "$1" in
     build
     db_start "DROP DATABASE IF EXISTS dnn;"
     (serve 8081 > "$ROOT/.site-test.log" 2>&1 &)
-    trap 'pkill -f "bin/WebServer.exe $SITE 8081" || true' EXIT
+    trap 'pkill -f "bin/WebServer.exe $SITE 8081"; mariadb-admin --socket="$DATA/mysqld.sock" -uroot shutdown' EXIT
     export SITE_URL=http://127.0.0.1:8081 SITE_DIR="$SITE" DB_SOCKET="$DATA/mysqld.sock"
     i=0
     until curl -s -o /dev/null "$SITE_URL/Default.aspx"; do i=$((i + 1)); [ $i -lt 120 ] || exit 1; sleep 1; done
