@@ -58,13 +58,13 @@ namespace DotNetNuke.Services.Localization
             string culture = CurrentCulture;
             if (culture != "en-US")
             {
-                string localized = Lookup(key, file.Substring(0, file.Length - 5) + "." + culture + ".resx", true);
+                string localized = LookupFile(key, file.Substring(0, file.Length - 5) + "." + culture + ".resx");
                 if (localized != null) return localized;
             }
-            return Lookup(key, file, true);
+            return LookupFile(key, file);
         }
 
-        private static string Lookup(string key, string file, bool exact)
+        private static string LookupFile(string key, string file)
         {
             Hashtable values = Load(file);
             return values == null ? null : (string)values[key];

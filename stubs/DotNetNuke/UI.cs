@@ -171,34 +171,35 @@ namespace DotNetNuke.UI.Containers
             ModuleInfo module = container.ModuleConfiguration;
             UserInfo user = UserController.GetCurrentUserInfo();
             StringBuilder html = new StringBuilder();
+            bool canEdit = ModuleController.CanEdit(module, user);
             IActionable actionable = container.ModuleControl as IActionable;
             if (actionable != null)
-                foreach (ModuleAction action in actionable.ModuleActions) Write(html, action, module, user);
-            if (ModuleController.CanEdit(module, user))
+                foreach (ModuleAction action in actionable.ModuleActions) Write(html, action, canEdit, user);
+            if (canEdit)
                 html.Append("<a class=\"dnnAction\" href=\"" + HttpUtility.HtmlAttributeEncode(DotNetNuke.Common.Globals.NavigateURL(module.TabID, "Module", "ModuleId=" + module.ModuleID)) + "\">Settings</a> ");
             if (html.Length > 0) writer.Write("<div class=\"dnnActions\">" + html + "</div>");
         }
 
-        private static bool Allowed(ModuleAction action, ModuleInfo module, UserInfo user)
+        private static bool Allowed(ModuleAction action, bool canEdit, UserInfo user)
         {
             if (!action.Visible) return false;
             switch (action.Secure)
             {
                 case SecurityAccessLevel.Host: return user.IsSuperUser;
                 case SecurityAccessLevel.Admin: return user.IsSuperUser || user.IsInRole("Administrators");
-                case SecurityAccessLevel.Edit: return ModuleController.CanEdit(module, user);
+                case SecurityAccessLevel.Edit: return canEdit;
                 default: return true;
             }
         }
 
-        private static void Write(StringBuilder html, ModuleAction action, ModuleInfo module, UserInfo user)
+        private static void Write(StringBuilder html, ModuleAction action, bool canEdit, UserInfo user)
         {
-            if (!Allowed(action, module, user)) return;
+            if (!Allowed(action, canEdit, user)) return;
             if (!string.IsNullOrEmpty(action.Url))
                 html.Append("<a class=\"dnnAction\" href=\"" + HttpUtility.HtmlAttributeEncode(action.Url) + "\"" + (action.NewWindow ? " target=\"_blank\"" : "") + ">" + HttpUtility.HtmlEncode(action.Title) + "</a> ");
             else
                 html.Append("<span class=\"dnnAction\">" + HttpUtility.HtmlEncode(action.Title) + "</span> ");
-            foreach (ModuleAction child in action.Actions) Write(html, child, module, user);
+            foreach (ModuleAction child in action.Actions) Write(html, child, canEdit, user);
         }
     }
 }
