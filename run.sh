@@ -3,11 +3,15 @@
 #   ./run.sh build   installs what is missing, builds everything and lays out the site in .site/
 #   ./run.sh start   builds, starts MariaDB and serves the site at http://127.0.0.1:8080/
 #   ./run.sh test    builds, starts MariaDB and the site on a fresh database, runs every part's tests
+# DB_PORT, PORT and TEST_PORT (3307, 8080, 8081) let two checkouts run side by side.
 set -e
 ROOT=$(cd "$(dirname "$0")" && pwd)
 SITE="$ROOT/.site"
 DATA="$ROOT/.mariadb"
-DB_PORT=3307
+DB_PORT=${DB_PORT:-3307}
+PORT=${PORT:-8080}
+TEST_PORT=${TEST_PORT:-8081}
+export DB_PORT
 export MONO_IOMAP=all
 
 install_deps() {
@@ -25,6 +29,7 @@ build() {
   dotnet build "$ROOT/DNNModules.slnx" -c Release -nologo -v q -clp:ErrorsOnly
   rm -rf "$SITE"
   cp -r "$ROOT/stubs/Site" "$SITE"
+  sed -i "s/Port=3307;/Port=$DB_PORT;/" "$SITE/web.config"
   mkdir -p "$SITE/bin" "$SITE/DesktopModules"
   # Windows finds DesktopModules whatever its case; the parts also write it "desktopmodules"
   ln -s DesktopModules "$SITE/desktopmodules"
@@ -67,13 +72,13 @@ serve() {
 
 case "$1" in
   build) build ;;
-  start) build; db_start ""; serve 8080 ;;
+  start) build; db_start ""; serve $PORT ;;
   test)
     build
     db_start "DROP DATABASE IF EXISTS dnn;"
-    (serve 8081 > "$ROOT/.site-test.log" 2>&1 &)
-    trap 'pkill -f "bin/WebServer.exe $SITE 8081"; mariadb-admin --socket="$DATA/mysqld.sock" -uroot shutdown' EXIT
-    export SITE_URL=http://127.0.0.1:8081 SITE_DIR="$SITE" DB_SOCKET="$DATA/mysqld.sock"
+    (serve $TEST_PORT > "$ROOT/.site-test.log" 2>&1 &)
+    trap 'pkill -f "bin/WebServer.exe $SITE $TEST_PORT"; mariadb-admin --socket="$DATA/mysqld.sock" -uroot shutdown' EXIT
+    export SITE_URL=http://127.0.0.1:$TEST_PORT SITE_DIR="$SITE" DB_SOCKET="$DATA/mysqld.sock"
     i=0
     until curl -s -o /dev/null "$SITE_URL/Default.aspx"; do i=$((i + 1)); [ $i -lt 120 ] || exit 1; sleep 1; done
     runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)

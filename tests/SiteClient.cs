@@ -15,7 +15,7 @@ namespace DnnSite.Tests
     {
         public static readonly string BaseUrl = Environment.GetEnvironmentVariable("SITE_URL") ?? "http://127.0.0.1:8081";
         public static readonly string SiteDir = Environment.GetEnvironmentVariable("SITE_DIR") ?? "";
-        public const string ConnectionString = "Server=127.0.0.1;Port=3307;Database=dnn;User ID=dnn;Password=dnn;Allow User Variables=true";
+        public static readonly string ConnectionString = "Server=127.0.0.1;Port=" + (Environment.GetEnvironmentVariable("DB_PORT") ?? "3307") + ";Database=dnn;User ID=dnn;Password=dnn;Allow User Variables=true";
 
         private readonly CookieContainer cookies = new CookieContainer();
         public string Html { get; private set; }
