@@ -24,13 +24,13 @@ Partial Public MustInherit Class CopyAndPaste
         If GalleryMode = RunMode.PersonalGallery Then
             alInfo = AlbumController.ListByUser(ModuleId, intparentId, UserId)
         Else
-            If GalleryMode = RunMode.Community And UserPermission < Settings.AccessTypes.Admin Then
+            If GalleryMode = RunMode.Community And UserPermission < AccessTypes.Admin Then
                 alInfo = AlbumController.ListByUser(ModuleId, intparentId, UserId)
             Else
-                If UserPermission >= Settings.AccessTypes.Moderator Then
+                If UserPermission >= AccessTypes.Moderator Then
                     alInfo = AlbumController.List(ModuleId, intparentId)
                 Else
-                    If UserPermission >= Settings.AccessTypes.ContentManage Then
+                    If UserPermission >= AccessTypes.ContentManage Then
                         alInfo = AlbumController.ListComposable(ModuleId, UserInfo, intparentId)
                     Else
                         alInfo = New ArrayList

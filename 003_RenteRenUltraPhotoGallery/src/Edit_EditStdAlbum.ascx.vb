@@ -193,7 +193,7 @@ Public MustInherit Class EditStdAlbum
                 If Me.AlbumId <= 0 Then Return 'Nothing to do here
                 Dim album As AlbumInfo = AlbumController.Get(Me.AlbumId)
                 If album Is Nothing Then Return
-                If Me.PreferedPresentation(UserId).ProviderInstance.SupportMultipleAlbums = RenteRen.UltraPhotoGallery.Presentation.MultipleAlbumsSupport.Nested Then
+                If Me.PreferedPresentation(UserId).ProviderInstance.SupportMultipleAlbums = RenteRen.UltraPhotoGallery.MultipleAlbumsSupport.Nested Then
                     BindParentAlbums(0, 0, 0)
                     MakeSelection(lstParentAlbums, album.ParentId.ToString)
                 Else

@@ -6,7 +6,7 @@ Imports RenteRen.UltraPhotoGallery.Presentation
 
 
 Public MustInherit Class FlashGalleryBase
-    Inherits UltraPhotoGallery.DisplayCtlBase
+    Inherits DisplayCtlBase
 
 
     Dim _flashVars As String

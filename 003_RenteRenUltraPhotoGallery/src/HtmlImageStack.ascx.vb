@@ -47,7 +47,7 @@ Public MustInherit Class HtmlImageStack
             Next
 
             ' A value of 0 or less leaves the list uncapped (see the check below).
-            count = Utility.Utility.SafeToInt(Me("HIS_MaxSlides"))
+            count = Utility.SafeToInt(Me("HIS_MaxSlides"))
             ' Only the exact, case-sensitive text "Random" shuffles. Any other value, empty
             ' included, keeps album order.
             Dim ChooseSlides As String = Me("HIS_ChooseSlides")
@@ -134,7 +134,7 @@ Public MustInherit Class HtmlImageStack
             ' for user 42 becomes HIS_PlaySpeed42. The appearance panel uses the same rule, so
             ' both read the same keys.
             If Me.GalleryMode = RunMode.PersonalGallery Then
-                Return Me.ModuleUserSetting(key + UserId.ToString)
+                Return Me.Setting(key + UserId.ToString)
             Else
                 Return Me.Setting(key)
             End If

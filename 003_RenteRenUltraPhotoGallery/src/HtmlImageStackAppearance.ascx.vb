@@ -24,14 +24,14 @@ Public MustInherit Class HtmlImageStackAppearance
     Private Property ModuleUserSetting(ByVal key As String) As String
         Get
             If Me.GalleryMode = RunMode.PersonalGallery Then
-                Return Me.ModuleUserSetting(key + UserId.ToString)
+                Return Me.Setting(key + UserId.ToString)
             Else
                 Return Me.Setting(key)
             End If
         End Get
         Set(value As String)
             If Me.GalleryMode = RunMode.PersonalGallery Then
-                Me.ModuleUserSetting(key + UserId.ToString) = value
+                Me.Setting(key + UserId.ToString) = value
             Else
                 Me.Setting(key) = value
             End If

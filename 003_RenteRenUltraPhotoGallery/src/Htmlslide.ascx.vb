@@ -85,9 +85,9 @@ Public MustInherit Class Htmlslide
     Default Public ReadOnly Property ModuleUserSetting(ByVal key As String) As String
         Get
             If GalleryMode = RenteRen.UltraPhotoGallery.RunMode.PersonalGallery Then
-                Return Me(key & UserId.ToString)
+                Return UPGSetting(key & UserId.ToString)
             Else
-                Return Me(key)
+                Return UPGSetting(key)
             End If
         End Get
 

@@ -16,16 +16,16 @@ Public MustInherit Class HtmlslideAppearance
 	Private Property ModuleUserSetting(ByVal key As String) As String
 		Get
 			If GalleryMode = RunMode.PersonalGallery Then
-				Return ModuleUserSetting(key & UserId.ToString)
+				Return MyBase.ModuleUserSetting(key & UserId.ToString)
 			Else
-				Return ModuleUserSetting(key)
+				Return MyBase.ModuleUserSetting(key)
 			End If
 		End Get
 		Set(ByVal Value As String)
 			If GalleryMode = RunMode.PersonalGallery Then
-				ModuleUserSetting(key & UserId.ToString) = Value
+				MyBase.ModuleUserSetting(key & UserId.ToString) = Value
 			Else
-				ModuleUserSetting(key) = Value
+				MyBase.ModuleUserSetting(key) = Value
 			End If
 		End Set
 	End Property

@@ -232,7 +232,7 @@ Partial Public MustInherit Class Manage
                 Dim strCurrSelection As String = ""
 
                 Try
-                    strCurrSelection = Request.Cookies("MyPhotosSelection").Value
+                    strCurrSelection = Request.Cookies("ManageSelection").Value
                 Catch ex As Exception
                     ' an exception will be thrown and handled if the cookie does not exist.
                 End Try

@@ -23,7 +23,7 @@ Public MustInherit Class TagGroupedGrid
     Default Public Overloads ReadOnly Property ModuleUserSetting(ByVal key As String) As String
         Get
             If GalleryMode = RunMode.PersonalGallery Then
-                Return Me(key & UserId.ToString)
+                Return MyBase.ModuleUserSetting(key & UserId.ToString)
             Else
                 Return MyBase.ModuleUserSetting(key)
             End If

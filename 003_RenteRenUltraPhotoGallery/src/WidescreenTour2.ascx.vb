@@ -105,8 +105,8 @@ Public MustInherit Class WidescreenTour2
 
     Default Public Overloads ReadOnly Property ModuleUserSetting(ByVal key As String) As String
         Get
-            If GalleryMode = RunMode.PersonalGallery Then Return Me($"{key}{UserId.ToString()}")
-            Return Me(key)
+            If GalleryMode = RunMode.PersonalGallery Then Return UPGSetting($"{key}{UserId.ToString()}")
+            Return UPGSetting(key)
         End Get
     End Property
 

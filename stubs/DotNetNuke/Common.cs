@@ -26,6 +26,12 @@ namespace DotNetNuke.Common
 
         public static string HostPath { get { return ApplicationPath + "/Portals/_default/"; } }
 
+        /// <summary>The host settings, read from the host's table.</summary>
+        public static Hashtable HostSettings
+        {
+            get { return DotNetNuke.Entities.Host.HostSettingsController.GetHostSettings(); }
+        }
+
         public static string NavigateURL()
         {
             DotNetNuke.Entities.Portals.PortalSettings ps = DotNetNuke.Entities.Portals.PortalController.GetCurrentPortalSettings();
@@ -209,5 +215,52 @@ namespace DotNetNuke.Common.Utilities
         }
 
         public static void RemoveCache(string cacheKey) { HttpRuntime.Cache.Remove(cacheKey); }
+    }
+
+    /// <summary>Folders and files of a portal on disk, with their records in the host's tables.</summary>
+    public class FileSystemUtils
+    {
+        private static string Physical(string path) { return path.Replace('\\', '/'); }
+
+        /// <summary>Creates a folder under a parent folder (physical paths) and records it for the portal.</summary>
+        public static void AddFolder(DotNetNuke.Entities.Portals.PortalSettings portalSettings, string parentFolder, string newFolder)
+        {
+            string path = System.IO.Path.Combine(Physical(parentFolder), newFolder);
+            System.IO.Directory.CreateDirectory(path);
+            new DotNetNuke.Services.FileSystem.FolderController().AddFolder(portalSettings.PortalId, FolderPath(portalSettings.HomeDirectoryMapPath, path));
+        }
+
+        /// <summary>The portal-relative path of a folder ("" for the home folder, else ending in "/").</summary>
+        public static string FolderPath(string homeDirectoryMapPath, string physicalPath)
+        {
+            string home = Physical(homeDirectoryMapPath).TrimEnd('/') + "/";
+            string path = Physical(physicalPath).TrimEnd('/') + "/";
+            return path.StartsWith(home, StringComparison.OrdinalIgnoreCase) ? path.Substring(home.Length) : path;
+        }
+
+        /// <summary>Saves a posted file into a folder (a physical path); "" when it is saved, else why not.</summary>
+        public static string UploadFile(string rootPath, HttpPostedFile objHtmlInputFile, bool unzip)
+        {
+            try
+            {
+                string folder = Physical(rootPath);
+                System.IO.Directory.CreateDirectory(folder);
+                string fileName = System.IO.Path.GetFileName(objHtmlInputFile.FileName.Replace('\\', '/'));
+                string path = System.IO.Path.Combine(folder, fileName);
+                objHtmlInputFile.SaveAs(path);
+                DotNetNuke.Entities.Portals.PortalSettings ps = DotNetNuke.Entities.Portals.PortalController.GetCurrentPortalSettings();
+                new DotNetNuke.Services.FileSystem.FileController().AddFile(ps.PortalId, fileName, FolderPath(ps.HomeDirectoryMapPath, folder), objHtmlInputFile.ContentLength, objHtmlInputFile.ContentType);
+                return "";
+            }
+            catch (Exception ex)
+            {
+                return ex.Message;
+            }
+        }
+
+        public static string ReadFile(string filePath)
+        {
+            return System.IO.File.ReadAllText(Physical(filePath));
+        }
     }
 }

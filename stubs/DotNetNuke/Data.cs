@@ -138,6 +138,21 @@ namespace DotNetNuke.Data
 
         public static DataProvider Instance() { return instance; }
 
+        /// <summary>Runs SQL with DNN's tokens replaced.</summary>
+        public virtual IDataReader ExecuteSQL(string sql)
+        {
+            sql = sql.Replace("{databaseOwner}", DotNetNuke.Common.Utilities.Config.GetDataBaseOwner()).Replace("{objectQualifier}", DotNetNuke.Common.Utilities.Config.GetObjectQualifer());
+            return Db.Reader(sql);
+        }
+
+        /// <summary>The portal's instances of a module definition, as ModuleInfo rows.</summary>
+        public virtual IDataReader GetModuleByDefinition(int portalId, string friendlyName)
+        {
+            return Db.Reader("SELECT tm.TabModuleID, tm.TabID, m.ModuleID, m.PortalID, m.ModuleDefID, md.DesktopModuleID, tm.ModuleTitle, tm.PaneName, tm.ModuleOrder, (tm.IsDeleted OR m.IsDeleted) AS IsDeleted " +
+                "FROM {q}TabModules tm JOIN {q}Modules m ON m.ModuleID = tm.ModuleID JOIN {q}ModuleDefinitions md ON md.ModuleDefID = m.ModuleDefID WHERE m.PortalID = ? AND md.FriendlyName = ? ORDER BY tm.TabModuleID",
+                portalId, friendlyName);
+        }
+
         public virtual void DeleteSearchItems(int moduleId)
         {
             Db.Execute("DELETE FROM {q}SearchItem WHERE ModuleId = ?", moduleId);

@@ -45,6 +45,8 @@ namespace DotNetNuke.Entities.Portals
         public int AdministratorRoleId { get; set; }
         public string AdministratorRoleName { get; set; }
         public int RegisteredRoleId { get; set; }
+        public string RegisteredRoleName { get { return "Registered Users"; } }
+        public string LogoFile { get { return ""; } }
         public int HomeTabId { get; set; }
         public TabInfo ActiveTab { get; set; }
         public PortalAliasInfo PortalAlias { get; set; }
@@ -137,6 +139,8 @@ namespace DotNetNuke.Entities.Tabs
         public bool IsDeleted { get; set; }
         public string SkinSrc { get; set; }
         public string ContainerSrc { get; set; }
+        /// <summary>The roles that administer the page: the portal's administrators.</summary>
+        public string AdministratorRoles { get { return "Administrators;"; } }
         public string SkinPath { get { return DotNetNuke.Common.Globals.ApplicationPath + "/Portals/_default/Skins/Default/"; } }
         public string ContainerPath { get { return DotNetNuke.Common.Globals.ApplicationPath + "/Portals/_default/Containers/Default/"; } }
         /// <summary>The page's modules; the page renders those whose IsDeleted is still false.</summary>
@@ -216,6 +220,7 @@ namespace DotNetNuke.Entities.Users
     {
         public string Password { get; set; }
         public bool Approved { get; set; }
+        public string Email { get; set; }
     }
 
     public class UserInfo
@@ -234,7 +239,7 @@ namespace DotNetNuke.Entities.Users
         public string Email { get; set; }
         public string Password { get; set; }
         public bool IsSuperUser { get; set; }
-        public UserMembership Membership { get { return new UserMembership { Password = Password, Approved = true }; } }
+        public UserMembership Membership { get { return new UserMembership { Password = Password, Approved = true, Email = Email }; } }
         public string FullName { get { return (FirstName + " " + LastName).Trim(); } }
 
         public UserProfile Profile
@@ -339,6 +344,7 @@ namespace DotNetNuke.Security.Roles
     public class UserRoleInfo : RoleInfo
     {
         public int UserID { get; set; }
+        public string FullName { get; set; }
     }
 
     public class RoleController
@@ -359,6 +365,20 @@ namespace DotNetNuke.Security.Roles
             List<string> names = new List<string>();
             foreach (RoleInfo r in GetUserRoles(portalId, userId, true)) names.Add(r.RoleName);
             return names.ToArray();
+        }
+
+        public string[] GetRoleNames(int portalId)
+        {
+            List<string> names = new List<string>();
+            foreach (RoleInfo r in GetPortalRoles(portalId)) names.Add(r.RoleName);
+            return names.ToArray();
+        }
+
+        public ArrayList GetUsersByRoleName(int portalId, string roleName)
+        {
+            return DotNetNuke.Common.Utilities.CBO.FillCollection(Db.Reader(
+                "SELECT u.UserID, u.PortalID, u.Username, u.FirstName, u.LastName, u.DisplayName, u.Email, u.IsSuperUser FROM {q}Users u JOIN {q}UserRoles ur ON ur.UserID = u.UserID JOIN {q}Roles r ON r.RoleID = ur.RoleID WHERE r.PortalID = ? AND r.RoleName = ?",
+                portalId, roleName), typeof(UserInfo));
         }
 
         public RoleInfo GetRoleByName(int portalId, string roleName)
@@ -384,6 +404,9 @@ namespace DotNetNuke.Security
 
     public class PortalSecurity
     {
+        [Flags]
+        public enum FilterFlag { MultiLine = 1, NoMarkup = 2, NoScripting = 4, NoSQL = 8, NoAngleBrackets = 16 }
+
         /// <summary>True when the current user holds one of the roles in a ";role;role;" list.</summary>
         public static bool IsInRoles(string roles)
         {
@@ -401,6 +424,73 @@ namespace DotNetNuke.Security
         public string InputFilter(string userInput, int filterType)
         {
             return userInput;
+        }
+
+        /// <summary>With NoScripting, script elements, event attributes and javascript: addresses are taken out.</summary>
+        public string InputFilter(string userInput, FilterFlag filterType)
+        {
+            if (userInput == null || (filterType & FilterFlag.NoScripting) == 0) return userInput;
+            string text = System.Text.RegularExpressions.Regex.Replace(userInput, @"<script[^>]*>.*?</script\s*>|<script[^>]*>", "", System.Text.RegularExpressions.RegexOptions.IgnoreCase | System.Text.RegularExpressions.RegexOptions.Singleline);
+            text = System.Text.RegularExpressions.Regex.Replace(text, @"\son\w+\s*=\s*(""[^""]*""|'[^']*'|[^\s>]+)", "", System.Text.RegularExpressions.RegexOptions.IgnoreCase);
+            return System.Text.RegularExpressions.Regex.Replace(text, "javascript:", "", System.Text.RegularExpressions.RegexOptions.IgnoreCase);
+        }
+    }
+}
+
+namespace DotNetNuke.Security.Permissions
+{
+    public class PermissionInfo
+    {
+        public int PermissionID { get; set; }
+        public string PermissionCode { get; set; }
+        public string PermissionKey { get; set; }
+        public string PermissionName { get; set; }
+    }
+
+    public class PermissionController
+    {
+        public ArrayList GetPermissionByCodeAndKey(string permissionCode, string permissionKey)
+        {
+            return DotNetNuke.Common.Utilities.CBO.FillCollection(Db.Reader("SELECT * FROM {q}Permission WHERE PermissionCode = ? AND PermissionKey = ?", permissionCode, permissionKey), typeof(PermissionInfo));
+        }
+    }
+
+    public class FolderPermissionInfo
+    {
+        public int PermissionID { get; set; }
+        public int FolderID { get; set; }
+        public string FolderPath { get; set; }
+        public int RoleID { get; set; }
+        public string RoleName { get; set; }
+        public bool AllowAccess { get; set; }
+    }
+
+    public class FolderPermissionController
+    {
+        public int AddFolderPermission(FolderPermissionInfo objFolderPermission)
+        {
+            return Db.Insert("INSERT INTO {q}FolderPermission (FolderID, PermissionID, RoleID, AllowAccess) VALUES (?, ?, ?, ?)",
+                objFolderPermission.FolderID, objFolderPermission.PermissionID, objFolderPermission.RoleID, objFolderPermission.AllowAccess);
+        }
+    }
+}
+
+namespace DotNetNuke.Entities.Host
+{
+    /// <summary>The host settings, in the host's table.</summary>
+    public class HostSettingsController
+    {
+        public static Hashtable GetHostSettings()
+        {
+            Hashtable settings = new Hashtable();
+            foreach (DataRow r in Db.Table("SELECT SettingName, SettingValue FROM {q}HostSettings").Rows)
+                settings[r["SettingName"].ToString()] = r["SettingValue"].ToString();
+            return settings;
+        }
+
+        public void UpdateHostSetting(string settingName, string settingValue)
+        {
+            Db.Execute("REPLACE INTO {q}HostSettings (SettingName, SettingValue) VALUES (?, ?)", settingName, settingValue);
         }
     }
 }

@@ -23,7 +23,7 @@ using DotNetNuke.UI.Skins;
 
 namespace DotNetNuke.Framework
 {
-    public class DefaultPage : Page
+    public class DefaultPage : CDefault
     {
         protected HtmlGenericControl ContentPane;
         protected PlaceHolder MessagePane;

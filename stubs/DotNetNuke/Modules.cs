@@ -105,6 +105,21 @@ namespace DotNetNuke.Entities.Modules
 
         public string BusinessControllerClass { get { return DesktopModule.BusinessControllerClass; } }
 
+        /// <summary>The desktop module's name.</summary>
+        public string ModuleName { get { return DesktopModule.ModuleName; } }
+
+        /// <summary>The roles that may edit the module (";role;role;"): the administrators and the roles given EDIT on it.</summary>
+        public string AuthorizedEditRoles
+        {
+            get
+            {
+                string roles = ";Administrators;";
+                foreach (DataRow r in Db.Table("SELECT r.RoleName FROM {q}ModulePermission p JOIN {q}Roles r ON r.RoleID = p.RoleID WHERE p.ModuleID = ? AND p.PermissionKey = 'EDIT'", ModuleID).Rows)
+                    roles += r[0] + ";";
+                return roles;
+            }
+        }
+
         public ModuleInfo Clone()
         {
             return (ModuleInfo)MemberwiseClone();
@@ -146,6 +161,12 @@ namespace DotNetNuke.Entities.Modules
         public ArrayList GetAllTabsModules(int portalId, bool allTabs)
         {
             return CBO.FillCollection(Db.Reader(Select + "WHERE m.PortalID = ? AND (? OR NOT (tm.IsDeleted OR m.IsDeleted)) ORDER BY tm.TabID, tm.ModuleOrder", portalId, allTabs), typeof(ModuleInfo));
+        }
+
+        /// <summary>The portal's module instances, one per module (its first page).</summary>
+        public ArrayList GetModules(int portalId)
+        {
+            return CBO.FillCollection(Db.Reader(Select + "WHERE m.PortalID = ? AND tm.TabModuleID = (SELECT MIN(t2.TabModuleID) FROM {q}TabModules t2 WHERE t2.ModuleID = m.ModuleID) ORDER BY m.ModuleID", portalId), typeof(ModuleInfo));
         }
 
         public ArrayList GetModulesByDefinition(int portalId, string friendlyName)

@@ -219,6 +219,32 @@ namespace DotNetNuke.Services.Scheduling
         public string TypeFullName { get; set; }
         public string FriendlyName { get; set; }
         public bool Enabled { get; set; }
+        public int TimeLapse { get; set; }
+        public string TimeLapseMeasurement { get; set; }
+        public int RetryTimeLapse { get; set; }
+        public string RetryTimeLapseMeasurement { get; set; }
+        public int RetainHistoryNum { get; set; }
+        public string ObjectDependencies { get; set; }
+    }
+
+    /// <summary>The scheduler's task list (the host's Schedule table; the Host page runs a task).</summary>
+    public class SchedulingProvider
+    {
+        private static readonly SchedulingProvider instance = new SchedulingProvider();
+
+        public static SchedulingProvider Instance() { return instance; }
+
+        /// <summary>The task of a type (its full name, as registered), or null.</summary>
+        public ScheduleItem GetSchedule(string typeFullName, string server)
+        {
+            return DotNetNuke.Common.Utilities.CBO.FillObject<ScheduleItem>(Db.Reader("SELECT * FROM {q}Schedule WHERE TypeFullName = ?", typeFullName));
+        }
+
+        public int AddSchedule(ScheduleItem item)
+        {
+            return Db.Insert("INSERT INTO {q}Schedule (TypeFullName, TimeLapse, TimeLapseMeasurement, RetryTimeLapse, RetryTimeLapseMeasurement, RetainHistoryNum, Enabled, ObjectDependencies, FriendlyName) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?)",
+                item.TypeFullName, item.TimeLapse, item.TimeLapseMeasurement ?? "d", item.RetryTimeLapse, item.RetryTimeLapseMeasurement ?? "d", item.RetainHistoryNum, item.Enabled, item.ObjectDependencies ?? "", item.FriendlyName);
+        }
     }
 
     public class ScheduleHistoryItem : ScheduleItem

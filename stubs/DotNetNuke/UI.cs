@@ -236,6 +236,17 @@ namespace DotNetNuke.UI.UserControls
         }
     }
 
+    /// <summary>The link picker (a page, a file or an address): here a text box of the address.</summary>
+    public class UrlControl : TextBox
+    {
+        public string Url { get { return Text; } set { Text = value; } }
+    }
+
+    /// <summary>The heading of a collapsible section: here its text.</summary>
+    public class SectionHeadControl : Label
+    {
+    }
+
     /// <summary>The rich text editor: here a multi-line text box of HTML.</summary>
     public class TextEditor : TextBox
     {
@@ -279,6 +290,127 @@ namespace DotNetNuke.UI.Containers
             while (c != null && !(c is Container)) c = c.Parent;
             if (c != null && ((Container)c).ModuleConfiguration != null)
                 writer.Write("<h2 class=\"Head\">" + HttpUtility.HtmlEncode(((Container)c).ModuleConfiguration.ModuleTitle) + "</h2>");
+        }
+    }
+}
+
+namespace DotNetNuke.Framework
+{
+    /// <summary>Base of the site's pages: the page's culture, portal and resource file; it answers client API callbacks.</summary>
+    public class PageBase : Page
+    {
+        private string localResourceFile;
+
+        public System.Globalization.CultureInfo PageCulture { get { return System.Threading.Thread.CurrentThread.CurrentCulture; } }
+        public PortalSettings PortalSettings { get { return PortalController.GetCurrentPortalSettings(); } }
+
+        /// <summary>App_LocalResources/&lt;page file name&gt;.resx beside the page.</summary>
+        public string LocalResourceFile
+        {
+            get { return localResourceFile ?? (TemplateSourceDirectory + "/App_LocalResources/" + Path.GetFileName(Request.Path) + ".resx"); }
+            set { localResourceFile = value; }
+        }
+
+        protected override void OnLoadComplete(EventArgs e)
+        {
+            base.OnLoadComplete(e);
+            if (Request.Form["__DNNCAPISCI"] != null) DotNetNuke.UI.Utilities.ClientAPI.HandleClientAPICallbackEvent(this);
+        }
+    }
+
+    /// <summary>The page that shows the portal's pages (Default.aspx).</summary>
+    public class CDefault : PageBase
+    {
+    }
+}
+
+namespace DotNetNuke.UI.Utilities
+{
+    /// <summary>A control that answers calls from its page's script (dnn.xmlhttp.doCallBack).</summary>
+    public interface IClientAPICallbackEventHandler
+    {
+        string RaiseClientAPICallbackEvent(string eventArgument);
+    }
+
+    /// <summary>The same cache as DotNetNuke.Common.Utilities.DataCache.</summary>
+    public class DataCache
+    {
+        public static object GetCache(string cacheKey) { return DotNetNuke.Common.Utilities.DataCache.GetCache(cacheKey); }
+        public static void SetCache(string cacheKey, object objObject) { DotNetNuke.Common.Utilities.DataCache.SetCache(cacheKey, objObject); }
+        public static void RemoveCache(string cacheKey) { DotNetNuke.Common.Utilities.DataCache.RemoveCache(cacheKey); }
+    }
+
+    /// <summary>
+    /// DNN's client API: variables shared with the page's script (the hidden field __dnnVariable, read by
+    /// dnn.getVar and written by dnn.setVar in js/dnn.js), script blocks, and callbacks: the script posts
+    /// __DNNCAPISCI (the control's ID or client ID) and __DNNCAPISCP (the argument) to the page, and the
+    /// answer of the control's RaiseClientAPICallbackEvent is the response.
+    /// </summary>
+    public class ClientAPI
+    {
+        public enum ClientFunctionality { DHTML, XML, XSLT, Positioning, XMLJS, XMLHTTP, XMLHTTPJS, SingleCharDelimiters, UseExternalScripts, Motion }
+        public enum ClientNamespaceReferences { dnn, dnn_dom, dnn_dom_positioning, dnn_xml, dnn_xmlhttp, dnn_motion }
+
+        private const string VariableField = "__dnnVariable";
+
+        public static bool BrowserSupportsFunctionality(ClientFunctionality functionality) { return true; }
+
+        public static void RegisterClientReference(Page page, ClientNamespaceReferences reference)
+        {
+            page.ClientScript.RegisterClientScriptInclude(typeof(ClientAPI), "dnn", DotNetNuke.Common.Globals.ApplicationPath + "/js/dnn.js");
+        }
+
+        public static void RegisterClientScriptBlock(Page page, string key, string script)
+        {
+            if (!page.ClientScript.IsClientScriptBlockRegistered(typeof(ClientAPI), key)) page.ClientScript.RegisterClientScriptBlock(typeof(ClientAPI), key, script);
+        }
+
+        private static System.Collections.Generic.Dictionary<string, object> Variables(Page page)
+        {
+            System.Collections.Generic.Dictionary<string, object> vars = (System.Collections.Generic.Dictionary<string, object>)HttpContext.Current.Items[VariableField];
+            if (vars != null) return vars;
+            string posted = page.Request.Form[VariableField];
+            vars = string.IsNullOrEmpty(posted) ? new System.Collections.Generic.Dictionary<string, object>()
+                : new System.Web.Script.Serialization.JavaScriptSerializer().Deserialize<System.Collections.Generic.Dictionary<string, object>>(posted);
+            HttpContext.Current.Items[VariableField] = vars;
+            page.PreRenderComplete += (s, e) => page.ClientScript.RegisterHiddenField(VariableField, new System.Web.Script.Serialization.JavaScriptSerializer().Serialize(vars));
+            return vars;
+        }
+
+        public static void RegisterClientVariable(Page page, string name, string value, bool overwrite)
+        {
+            System.Collections.Generic.Dictionary<string, object> vars = Variables(page);
+            if (overwrite || !vars.ContainsKey(name)) vars[name] = value;
+        }
+
+        public static string GetClientVariable(Page page, string name)
+        {
+            object value;
+            return Variables(page).TryGetValue(name, out value) && value != null ? value.ToString() : "";
+        }
+
+        /// <summary>Answers a callback posted to the page, and ends the response.</summary>
+        public static void HandleClientAPICallbackEvent(Page page)
+        {
+            IClientAPICallbackEventHandler handler = null;
+            foreach (string id in page.Request.Form["__DNNCAPISCI"].Split(' '))
+                if (handler == null && id != "") handler = Find(page, id) as IClientAPICallbackEventHandler;
+            HttpResponse response = page.Response;
+            response.Clear();
+            if (handler == null) response.StatusCode = 404;
+            else response.Write(handler.RaiseClientAPICallbackEvent(page.Request.Form["__DNNCAPISCP"] ?? ""));
+            response.End();
+        }
+
+        private static Control Find(Control parent, string id)
+        {
+            foreach (Control c in parent.Controls)
+            {
+                if (c.ID == id || c.ClientID == id) return c;
+                Control found = Find(c, id);
+                if (found != null) return found;
+            }
+            return null;
         }
     }
 }

@@ -1,6 +1,6 @@
 Namespace Presentation
 Public Class SideNavAppearance
-    Inherits RenteRen.UltraPhotoGallery.Presentation.FlashGallerySettingBase
+    Inherits FlashGallerySettingBase
 
     Protected transition As System.Web.UI.WebControls.DropDownList
     Protected onClick As System.Web.UI.WebControls.DropDownList

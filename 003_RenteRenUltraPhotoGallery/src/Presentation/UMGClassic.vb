@@ -1,7 +1,7 @@
 Namespace Presentation
 
 	Public Class UMGClassic
-		Inherits RenteRen.UltraPhotoGallery.PresentationProvider
+		Inherits PresentationProvider
 
 		''' <summary>
 		''' Keeps the full width and reserves 120 pixels of height; 800x600 gives 800x480.

@@ -1,7 +1,7 @@
 Namespace Presentation
 
 	Public Class UMGProfessional
-		Inherits RenteRen.UltraPhotoGallery.PresentationProvider
+		Inherits PresentationProvider
 
 		''' <summary>
 		''' Photos may fill the whole gallery: the input size is returned unchanged, with no margin

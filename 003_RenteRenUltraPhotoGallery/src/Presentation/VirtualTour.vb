@@ -1,7 +1,7 @@
 Namespace Presentation
 
     Public Class VirtualTour
-        Inherits RenteRen.UltraPhotoGallery.PresentationProvider
+        Inherits PresentationProvider
 
         ''' <summary>
         ''' Overridden to False, so this is the one style here that reports no feed subscription.

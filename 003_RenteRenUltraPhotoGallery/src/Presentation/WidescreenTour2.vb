@@ -1,7 +1,7 @@
 Namespace Presentation
 
 	Public Class WidescreenTour2
-		Inherits RenteRen.UltraPhotoGallery.PresentationProvider
+		Inherits PresentationProvider
 
 		Public Overrides ReadOnly Property SupportMultipleAlbums() As RenteRen.UltraPhotoGallery.MultipleAlbumsSupport
 			Get

@@ -1,7 +1,7 @@
 Namespace Presentation
 
 	Public Class Widescreenshowroom
-		Inherits RenteRen.UltraPhotoGallery.PresentationProvider
+		Inherits PresentationProvider
 
 		''' <summary>
 		''' Keeps the full width and reserves 35 pixels of height; 800x600 gives 800x565.

@@ -164,3 +164,33 @@ CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}EventLog (
   LogProperties LONGTEXT NULL
 )
 GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}Folders (
+  FolderID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  PortalID INT NOT NULL,
+  FolderPath NVARCHAR(300) NOT NULL
+)
+GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}Files (
+  FileId INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  PortalId INT NOT NULL,
+  FileName NVARCHAR(100) NOT NULL,
+  FolderID INT NOT NULL,
+  Size INT NOT NULL DEFAULT 0,
+  ContentType NVARCHAR(200) NULL
+)
+GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}Permission (
+  PermissionID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  PermissionCode NVARCHAR(50) NOT NULL,
+  PermissionKey NVARCHAR(50) NOT NULL,
+  PermissionName NVARCHAR(50) NOT NULL
+)
+GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}FolderPermission (
+  FolderPermissionID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  FolderID INT NOT NULL,
+  PermissionID INT NOT NULL,
+  RoleID INT NOT NULL,
+  AllowAccess BOOLEAN NOT NULL DEFAULT 1
+)
+GO

@@ -21,3 +21,6 @@ INSERT INTO {databaseOwner}{objectQualifier}Portals (PortalID, PortalName, GUID,
 GO
 INSERT INTO {databaseOwner}{objectQualifier}Tabs (PortalID, TabName, TabOrder) VALUES (0, 'Home', 0)
 GO
+INSERT INTO {databaseOwner}{objectQualifier}Permission (PermissionCode, PermissionKey, PermissionName) VALUES
+  ('SYSTEM_FOLDER', 'READ', 'View Folder'), ('SYSTEM_FOLDER', 'WRITE', 'Write to Folder')
+GO
