@@ -376,7 +376,7 @@ Public Class GlbControlBase
 	Public ReadOnly Property PreferedProfileProvider() As RenteRen.Profile.ProfileProvider
 		Get
 			Dim strKey As String = "PreferedProfileProvider_" & PortalId.ToString
-			Dim objProvider As Profile.ProfileProvider = CType(DataCache.GetCache(strKey), Profile.ProfileProvider)
+			Dim objProvider As Profile.ProfileProvider = CType(DotNetNuke.Common.Utilities.DataCache.GetCache(strKey), Profile.ProfileProvider)
 			' The provider is cached per portal. A Nothing result is not cached, so the lookup
 			' runs again on every access.
 			If objProvider Is Nothing Then
@@ -384,7 +384,7 @@ Public Class GlbControlBase
 				If objProvider Is Nothing Then
 					Return objProvider
 				Else
-					DataCache.SetCache(strKey, objProvider)
+					DotNetNuke.Common.Utilities.DataCache.SetCache(strKey, objProvider)
 					Return objProvider
 				End If
 			Else

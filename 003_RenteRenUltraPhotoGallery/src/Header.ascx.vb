@@ -5,7 +5,7 @@
 Public Class Header
     Inherits UPGControlBase
 
-    Protected plhLinks As PlaceHolder
+    Protected plhLinks As System.Web.UI.WebControls.PlaceHolder
 
     Private Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         If UserPermission >= UPGPermission.AddPhoto Then
@@ -25,17 +25,17 @@ Public Class Header
             AddLink("WizardStep1", EditUrl("WizardStep1"))
             AddLink("About", EditUrl("About"))
         End If
-        AddLink("Gallery", NavigateURL(TabId))
+        AddLink("Gallery", DotNetNuke.Common.Globals.NavigateURL(TabId))
     End Sub
 
     Private Sub AddLink(ByVal key As String, ByVal url As String)
-        Dim lnk As New HyperLink()
+        Dim lnk As New System.Web.UI.WebControls.HyperLink()
         lnk.ID = "lnk" & key
         lnk.Text = Localize(key)
         lnk.NavigateUrl = url
         lnk.CssClass = "CommandButton"
         plhLinks.Controls.Add(lnk)
-        plhLinks.Controls.Add(New LiteralControl(" "))
+        plhLinks.Controls.Add(New System.Web.UI.LiteralControl(" "))
     End Sub
 
 End Class

@@ -3,6 +3,15 @@
 ' and the provider of the current presentation.
 Partial Public Class UPGControlBase
 
+    Public Property Item(ByVal key As String) As String
+        Get
+            Return UPGSetting(key)
+        End Get
+        Set(ByVal value As String)
+            UPGSetting(key) = value
+        End Set
+    End Property
+
     Public Property Item(ByVal key As UPGSettingKey_String) As String
         Get
             Return UPGSetting(key)

@@ -7,8 +7,8 @@ Public Class UltraPhotoGallery
     Inherits UPGControlBase
 
     Protected ctlHeader As Header
-    Protected plhPresentation As PlaceHolder
-    Protected lblMessage As Label
+    Protected plhPresentation As System.Web.UI.WebControls.PlaceHolder
+    Protected lblMessage As System.Web.UI.WebControls.Label
 
     Private Sub Page_Init(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Init
         ctlHeader.ID = "Header"

@@ -443,7 +443,7 @@ Public Class Utility
             End If
         Else
             ' get user info
-            Dim myRoles() As String = New Security.Roles.RoleController().GetRolesByUser(userId, portalId)
+            Dim myRoles() As String = New DotNetNuke.Security.Roles.RoleController().GetRolesByUser(userId, portalId)
             For i As Integer = 0 To myRoles.Length - 1
                 If ("," & strRoles & ",").IndexOf("," & myRoles(i) & ",") >= 0 Then
                     Return True

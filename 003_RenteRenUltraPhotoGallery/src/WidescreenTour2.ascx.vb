@@ -148,7 +148,7 @@ Public MustInherit Class WidescreenTour2
 
             sb.Append($"captionStyle:'{ModuleUserSetting("WST2_CaptionStyle")}', ")
             sb.Append($"useHtml5:{UseHtml5.ToString().ToLower()}, ")
-            sb.Append($"logoWidth:{CInt(Me(UPGSettingKey_Int.AlbumLogoWidth)).ToString()}, logoHeight:{CInt(Me(UPGSettingKey_Int.AlbumLogoHeight)).ToString()}, ")
+            sb.Append($"logoWidth:{CInt(UPGSetting(UPGSettingKey_Int.AlbumLogoWidth)).ToString()}, logoHeight:{CInt(UPGSetting(UPGSettingKey_Int.AlbumLogoHeight)).ToString()}, ")
 
             Dim n As String = ModuleUserSetting("WST2_MenuWidth")
             If n <> "" Then sb.Append($"menuWidth:{n}, ")

@@ -47,6 +47,7 @@ namespace DotNetNuke.Entities.Portals
         public int RegisteredRoleId { get; set; }
         public string RegisteredRoleName { get { return "Registered Users"; } }
         public string LogoFile { get { return ""; } }
+        public string FooterText { get { return ""; } }
         public int HomeTabId { get; set; }
         public TabInfo ActiveTab { get; set; }
         public PortalAliasInfo PortalAlias { get; set; }
@@ -262,6 +263,11 @@ namespace DotNetNuke.Entities.Users
             if (role == "Unauthenticated Users") return UserID < 0;
             return Array.Exists(Roles, r => string.Equals(r, role, StringComparison.OrdinalIgnoreCase));
         }
+    }
+
+    /// <summary>A user's role (DNN keeps the class under both names).</summary>
+    public class UserRoleInfo : DotNetNuke.Security.Roles.UserRoleInfo
+    {
     }
 
     public class UserController
