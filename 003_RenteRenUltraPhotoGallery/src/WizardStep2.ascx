@@ -1,0 +1,15 @@
+<%@ Control Language="C#" AutoEventWireup="false" Inherits="RenteRen.UltraPhotoGallery.WizardStep2" %>
+<asp:Label id="lblTitle" runat="server" />
+<asp:Label id="Label2" runat="server" />
+<asp:Label id="Label1" runat="server" />
+<asp:Button id="btnNextStep" runat="server" Text="btnNextStep" />
+<asp:Label id="Label3" runat="server" />
+<!-- TODO RegularExpressionValidator Regularexpressionvalidator7 -->
+<!-- TODO RangeValidator RangeValidator20 -->
+<asp:TextBox id="txtGalleryHeight" runat="server" />
+<!-- TODO RegularExpressionValidator Regularexpressionvalidator6 -->
+<!-- TODO RangeValidator RangeValidator19 -->
+<asp:TextBox id="txtGalleryWidth" runat="server" />
+<asp:Label id="plGalleryWidth" runat="server" />
+<asp:Label id="plGalleryHeight" runat="server" />
+<table id="tblGeneralSettings" runat="server"><tr><td></td></tr></table>
