@@ -1,0 +1,1 @@
+umgSlide.start('[MODULEID]', 5000);

@@ -1,0 +1,33 @@
+// The "Html Slideshow" player: shows the slides of a gallery one after another. Each slide is an image
+// (class "image", its address in src or largeurl) followed by its title, description, date and link; the
+// caption shows the current slide's title and description.
+var umgSlide = {
+    transitions: {},
+    start: function (moduleId, interval) {
+        var box = document.getElementById('UMGSlide' + moduleId);
+        if (!box) return;
+        var images = box.getElementsByClassName('image'), caption = document.createElement('div'), index = 0;
+        caption.className = 'caption';
+        box.appendChild(caption);
+        var effect = function (kind, element, show) {
+            var t = umgSlide.transitions[kind + moduleId];
+            if (t) t(element, show); else element.style.opacity = show ? 1 : 0;
+        };
+        var text = function (image, cls) {
+            for (var e = image.nextSibling; e && !(e.className == 'image'); e = e.nextSibling)
+                if (e.className == cls) return e.innerHTML;
+            return '';
+        };
+        var show = function (i) {
+            for (var j = 0; j < images.length; j++) images[j].style.display = j == i ? 'block' : 'none';
+            var image = images[i];
+            if (!image.getAttribute('src')) image.setAttribute('src', image.getAttribute('largeurl'));
+            effect('image', image, true);
+            caption.innerHTML = '<span class="title">' + text(image, 'title') + '</span><span class="description">' + text(image, 'description') + '</span>';
+            effect('caption', caption, true);
+        };
+        if (images.length == 0) return;
+        show(0);
+        if (images.length > 1) setInterval(function () { index = (index + 1) % images.length; show(index); }, interval);
+    }
+};
