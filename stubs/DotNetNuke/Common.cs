@@ -238,7 +238,10 @@ namespace DotNetNuke.Common.Utilities
             return path.StartsWith(home, StringComparison.OrdinalIgnoreCase) ? path.Substring(home.Length) : path;
         }
 
-        /// <summary>Saves a posted file into a folder (a physical path); "" when it is saved, else why not.</summary>
+        /// <summary>
+        /// Saves a posted file into a folder (a physical path); with unzip, a .zip file's entries are also
+        /// written into the folder (the zip file stays). "" when it is saved, else why not.
+        /// </summary>
         public static string UploadFile(string rootPath, HttpPostedFile objHtmlInputFile, bool unzip)
         {
             try
@@ -248,6 +251,15 @@ namespace DotNetNuke.Common.Utilities
                 string fileName = System.IO.Path.GetFileName(objHtmlInputFile.FileName.Replace('\\', '/'));
                 string path = System.IO.Path.Combine(folder, fileName);
                 objHtmlInputFile.SaveAs(path);
+                if (unzip && path.EndsWith(".zip", StringComparison.OrdinalIgnoreCase))
+                    using (System.IO.Compression.ZipArchive zip = System.IO.Compression.ZipFile.OpenRead(path))
+                        foreach (System.IO.Compression.ZipArchiveEntry entry in zip.Entries)
+                        {
+                            string target = System.IO.Path.GetFullPath(System.IO.Path.Combine(folder, entry.FullName));
+                            if (entry.Name == "" || !target.StartsWith(System.IO.Path.GetFullPath(folder), StringComparison.Ordinal)) continue;
+                            System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(target));
+                            System.IO.Compression.ZipFileExtensions.ExtractToFile(entry, target, true);
+                        }
                 DotNetNuke.Entities.Portals.PortalSettings ps = DotNetNuke.Entities.Portals.PortalController.GetCurrentPortalSettings();
                 new DotNetNuke.Services.FileSystem.FileController().AddFile(ps.PortalId, fileName, FolderPath(ps.HomeDirectoryMapPath, folder), objHtmlInputFile.ContentLength, objHtmlInputFile.ContentType);
                 return "";
