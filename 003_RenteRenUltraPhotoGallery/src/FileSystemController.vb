@@ -350,7 +350,7 @@ Public Class FileSystemController
             If objPhotoInfo.MediaWidth < 0 Then
                 Dim bmpSrc As Image
                 Try
-                    bmpSrc = Image.FromFile(strPath + objPhotoInfo.Src)
+                    bmpSrc = Image.FromFile((strPath + objPhotoInfo.Src).Replace("\", "/"))
                 Catch ex As Exception
                     Return ""
                 End Try
@@ -531,14 +531,14 @@ Public Class FileSystemController
     Private Sub SaveJpeg(ByVal strPath As String, ByVal i As Image)
         Dim jgpEncoder As ImageCodecInfo = GetImageCodec()
         If jgpEncoder Is Nothing Then
-            i.Save(strPath, ImageFormat.Jpeg)
+            i.Save(strPath.Replace("\", "/"), ImageFormat.Jpeg)
         Else
             Dim myEncoderParameters As New EncoderParameters()
 
 
             myEncoderParameters.Param(0) = New EncoderParameter(Encoder.Quality, CType(90, Long))
 
-            i.Save(strPath, jgpEncoder, myEncoderParameters)
+            i.Save(strPath.Replace("\", "/"), jgpEncoder, myEncoderParameters)
         End If
 
 
@@ -551,7 +551,7 @@ Public Class FileSystemController
         If WaterMark = "" Then Return
         Dim imgOutput As Image
         Try
-            imgOutput = Image.FromFile(strFilePath)
+            imgOutput = Image.FromFile(strFilePath.Replace("\", "/"))
         Catch ex As Exception
             Return
         End Try
@@ -567,7 +567,7 @@ Public Class FileSystemController
         grPhoto.DrawImage(imgOutput, New Rectangle(0, 0, intWidth, intHeight), 0, 0, intWidth, intHeight, GraphicsUnit.Pixel, attributes)
         Dim imgLogo As Image
         Try
-            imgLogo = Image.FromFile(WaterMark)
+            imgLogo = Image.FromFile(WaterMark.Replace("\", "/"))
         Catch ex As Exception
             Return
         End Try
@@ -638,7 +638,7 @@ Public Class FileSystemController
     Private Sub ResizePicture(ByVal strFilePath As String, ByRef intThumbnailWidth As Integer, ByRef intThumbnailHeight As Integer)
         Dim imgOutput As Image
         Try
-            imgOutput = Image.FromFile(strFilePath)
+            imgOutput = Image.FromFile(strFilePath.Replace("\", "/"))
         Catch ex As Exception
             Return
         End Try
@@ -716,7 +716,7 @@ Public Class FileSystemController
     Private Function SaveAsJpeg(ByVal strFilePath As String) As String
         Dim imgOutput As Image
         Try
-            imgOutput = Image.FromFile(strFilePath)
+            imgOutput = Image.FromFile(strFilePath.Replace("\", "/"))
         Catch ex As Exception
             Return ""
         End Try
@@ -754,7 +754,7 @@ Public Class FileSystemController
         Dim strFilePath As String = strSrcPath + strFileName
         Dim imgOutput As Image
         Try
-            imgOutput = Image.FromFile(strFilePath)
+            imgOutput = Image.FromFile(strFilePath.Replace("\", "/"))
         Catch ex As Exception
 
             Return
@@ -838,7 +838,7 @@ Public Class FileSystemController
 
         Dim imgOutput As Image
         Try
-            imgOutput = Image.FromFile(strFilePath)
+            imgOutput = Image.FromFile(strFilePath.Replace("\", "/"))
         Catch ex As Exception
 
             Return
@@ -882,7 +882,7 @@ Public Class FileSystemController
         grPhoto.DrawImage(imgOutput, New Rectangle(rectTargetDest.X, rectTargetDest.Y, rectTargetDest.Width, rectTargetDest.Height), rectTargetSrc.X, rectTargetSrc.Y, rectTargetSrc.Width, rectTargetSrc.Height, unit, attributes)
 
         If Not waterMark = "" Then
-            Dim imgWatermark As Image = Image.FromFile(waterMark)
+            Dim imgWatermark As Image = Image.FromFile(waterMark.Replace("\", "/"))
 
             ' The flag image is drawn unscaled at the top-left corner, over the icon.
             grPhoto.DrawImage(imgWatermark, New Point(0, 0))
@@ -902,7 +902,7 @@ Public Class FileSystemController
     Private Sub RotatePicture(ByVal strFileSrc As String, ByVal type As RotateFlipType)
         Dim imgOutput As Image
         Try
-            imgOutput = Image.FromFile(strFileSrc)
+            imgOutput = Image.FromFile(strFileSrc.Replace("\", "/"))
         Catch ex As Exception
 
             Return

@@ -467,7 +467,7 @@ Public Class PhotoController
     Private Shared Function NeedResizing(ByVal objAlbumInfo As AlbumInfo, ByVal strFile As String) As Boolean
         Dim w, h As Integer
         Try
-            Dim img As System.Drawing.Image = System.Drawing.Image.FromFile(strFile)
+            Dim img As System.Drawing.Image = System.Drawing.Image.FromFile(strFile.Replace("\", "/"))
             w = img.Width
             h = img.Height
             img.Dispose()
