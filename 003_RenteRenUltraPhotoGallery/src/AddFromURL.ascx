@@ -2,6 +2,6 @@
 <%@ Register TagPrefix="upg" TagName="Header" Src="~/DesktopModules/UltraMediaGallery/Header.ascx" %>
 <upg:Header id="ctlHeader" runat="server" />
 <asp:DropDownList id="cboParentAlbum" runat="server" />
-<asp:Button id="btnUpload" runat="server" Text="btnUpload" />
-<asp:Button id="btnCancel" runat="server" Text="btnCancel" />
+<asp:Button id="btnUpload" runat="server" Text="Upload" />
+<asp:Button id="btnCancel" runat="server" Text="Cancel" CausesValidation="false" />
 <asp:RadioButtonList id="optInfo" runat="server" />

@@ -4,10 +4,10 @@
 <asp:DropDownList id="lstDirectories" runat="server" />
 <asp:ListBox id="lstFiles" runat="server" />
 <asp:ListBox id="lstSelections" runat="server" />
-<asp:CheckBox id="chkIncludeUMGFolders" runat="server" />
-<asp:Button id="btnRight" runat="server" Text="btnRight" />
-<asp:Button id="btnLeft" runat="server" Text="btnLeft" />
+<asp:CheckBox id="chkIncludeUMGFolders" runat="server" Text="Include umgfolders" />
+<asp:Button id="btnRight" runat="server" Text="Right" />
+<asp:Button id="btnLeft" runat="server" Text="Left" />
 <asp:DropDownList id="cboParentAlbum" runat="server" />
-<asp:Button id="btnUpload" runat="server" Text="btnUpload" />
-<asp:Button id="btnCancel" runat="server" Text="btnCancel" />
+<asp:Button id="btnUpload" runat="server" Text="Upload" />
+<asp:Button id="btnCancel" runat="server" Text="Cancel" CausesValidation="false" />
 <asp:RadioButtonList id="optInfo" runat="server" />

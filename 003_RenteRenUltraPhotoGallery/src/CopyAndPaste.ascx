@@ -2,5 +2,5 @@
 <%@ Register TagPrefix="upg" TagName="Header" Src="~/DesktopModules/UltraMediaGallery/Header.ascx" %>
 <upg:Header id="ctlHeader" runat="server" />
 <asp:DropDownList id="cboParentAlbum" runat="server" />
-<asp:Button id="btnSave" runat="server" Text="btnSave" />
+<asp:Button id="btnSave" runat="server" Text="Save" />
 <asp:RadioButtonList id="optInfo" runat="server" />

@@ -2,4 +2,4 @@
 <%@ Register TagPrefix="upg" TagName="Header" Src="~/DesktopModules/UltraMediaGallery/Header.ascx" %>
 <asp:RadioButtonList id="optInfo" runat="server" />
 <upg:Header id="ctlHeader" runat="server" />
-<asp:Button id="btnQuicklyCreate" runat="server" Text="btnQuicklyCreate" />
+<asp:Button id="btnQuicklyCreate" runat="server" Text="Quickly create" />

@@ -2,6 +2,6 @@
 <%@ Register TagPrefix="upg" TagName="Header" Src="~/DesktopModules/UltraMediaGallery/Header.ascx" %>
 <upg:Header id="ctlHeader" runat="server" />
 <asp:DropDownList id="cboPresentation" runat="server" />
-<asp:Button id="btnCancel" runat="server" Text="btnCancel" />
-<asp:Button id="btnUpdate" runat="server" Text="btnUpdate" />
+<asp:Button id="btnCancel" runat="server" Text="Cancel" CausesValidation="false" />
+<asp:Button id="btnUpdate" runat="server" Text="Update" />
 <asp:Label id="lblShareLink" runat="server" />
