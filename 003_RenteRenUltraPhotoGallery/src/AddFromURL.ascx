@@ -2,6 +2,7 @@
 <%@ Register TagPrefix="upg" TagName="Header" Src="~/DesktopModules/UltraMediaGallery/Header.ascx" %>
 <upg:Header id="ctlHeader" runat="server" />
 <asp:DropDownList id="cboParentAlbum" runat="server" />
+<div>Addresses<br /><input type="text" name="file" size="60" /><br /><input type="text" name="file" size="60" /><br /><input type="text" name="file" size="60" /></div>
 <asp:Button id="btnUpload" runat="server" Text="Upload" />
 <asp:Button id="btnCancel" runat="server" Text="Cancel" CausesValidation="false" />
-<asp:RadioButtonList id="optInfo" runat="server" />
+<asp:RadioButtonList id="optInfo" runat="server" Visible="false" />

@@ -12,4 +12,4 @@
 <table><tr id="trViewRoles" runat="server"><td></td></tr></table>
 <asp:Button id="btnSave" runat="server" Text="Save" />
 <asp:Button id="btnCancel" runat="server" Text="Cancel" CausesValidation="false" />
-<asp:RadioButtonList id="optInfo" runat="server" />
+<asp:RadioButtonList id="optInfo" runat="server" Visible="false" />

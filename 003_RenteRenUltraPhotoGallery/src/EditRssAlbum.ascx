@@ -33,4 +33,4 @@
 <asp:Button id="btnCancel" runat="server" Text="Cancel" CausesValidation="false" />
 <asp:DropDownList id="lstParentAlbums" runat="server" />
 <asp:LinkButton id="cmdRefreshNow" runat="server" Text="Refresh now" />
-<asp:RadioButtonList id="optInfo" runat="server" />
+<asp:RadioButtonList id="optInfo" runat="server" Visible="false" />
