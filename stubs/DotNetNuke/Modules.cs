@@ -329,6 +329,32 @@ namespace DotNetNuke.Entities.Modules
             }
         }
 
+        /// <summary>
+        /// Mono keeps a naming container's table of child IDs from its first lookup, so a child that a module
+        /// renames in its Page_Load is not found by the name it rendered with; such a child is looked up again
+        /// by walking the controls.
+        /// </summary>
+        protected override Control FindControl(string id, int pathOffset)
+        {
+            Control found = base.FindControl(id, pathOffset);
+            if (found != null || pathOffset >= id.Length) return found;
+            string rest = id.Substring(pathOffset);
+            int separator = rest.IndexOf(IdSeparator);
+            Control child = FindChild(this, separator < 0 ? rest : rest.Substring(0, separator));
+            return child == null || separator < 0 ? child : child.FindControl(rest.Substring(separator + 1));
+        }
+
+        private static Control FindChild(Control parent, string id)
+        {
+            foreach (Control c in parent.Controls)
+            {
+                if (c.ID == id) return c;
+                Control found = c is INamingContainer ? null : FindChild(c, id);
+                if (found != null) return found;
+            }
+            return null;
+        }
+
         public int GetNextActionID()
         {
             nextActionId++;

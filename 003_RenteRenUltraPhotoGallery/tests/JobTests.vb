@@ -1,0 +1,111 @@
+Imports System.Drawing
+Imports System.IO
+Imports System.IO.Compression
+Imports System.Text.RegularExpressions
+Imports DnnSite.Tests
+Imports Xunit
+
+''' <summary>Each job of the gallery, through the running site as a user does it.</summary>
+Public Class JobTests
+
+    Private Shared Function Feed(name As String, ParamArray items As String()) As String
+        Dim xml As String = "<?xml version=""1.0""?><rss version=""2.0"" xmlns:media=""http://search.yahoo.com/mrss/""><channel><title>Feed</title><image><title>" & name & "</title><url></url></image>"
+        For Each item As String In items
+            File.WriteAllBytes(SitePath("Portals/0/" & item & ".png"), Png(40, 30, Color.Olive))
+            Dim address As String = SiteClient.BaseUrl & "/Portals/0/" & item & ".png"
+            xml &= "<item><title>" & item & "</title><media:content url=""" & address & """ /><media:thumbnail url=""" & address & """ width=""40"" height=""30"" /></item>"
+        Next
+        File.WriteAllText(SitePath("Portals/0/" & name & ".xml"), xml & "</channel></rss>")
+        Return SiteClient.BaseUrl & "/Portals/0/" & name & ".xml"
+    End Function
+
+    <Fact>
+    Public Sub Albums_CreateNestReorderEditDeleteAndImportAFeed()
+        Dim c As SiteClient = Host()
+        SiteClient.Sql("DELETE FROM Renteren_upg_album")
+        Dim a As Integer = NewAlbum(c, Unique("A"), New Dictionary(Of String, String) From {
+            {P("AddStdAlbum") & "txtThumbnailWidth", "80"}, {P("AddStdAlbum") & "txtThumbnailHeight", "60"},
+            {P("AddStdAlbum") & "chkNeedApproval", "on"}, {P("AddStdAlbum") & "ucRolePicker$rptRoles$ctl01$chkPermission", "on"}})
+        Dim b As Integer = NewAlbum(c, Unique("B"))
+        Dim sub1 As Integer = NewAlbum(c, Unique("C"), New Dictionary(Of String, String) From {{P("AddStdAlbum") & "lstParentAlbums", a.ToString()}}, "&Presentation=MediaLibrary")
+        Assert.Equal(80, Int("SELECT TnWidth FROM Renteren_upg_album WHERE ItemId = @p0", a))
+        Assert.Equal(1, Int("SELECT NeedApproval FROM Renteren_upg_album WHERE ItemId = @p0", a))
+        Assert.Equal("Administrators,Registered Users", Str("SELECT ComposeRoles FROM Renteren_upg_album WHERE ItemId = @p0", a))
+        Assert.Equal(a, Int("SELECT ParentId FROM Renteren_upg_album WHERE ItemId = @p0", sub1))
+        Assert.True(Directory.Exists(Path.Combine(AlbumFolder(sub1), "thumbs")))
+
+        c.Get(Url("Albums"))
+        Assert.True(c.Html.IndexOf(Str("SELECT Title FROM Renteren_upg_album WHERE ItemId = @p0", a)) < c.Html.IndexOf(Str("SELECT Title FROM Renteren_upg_album WHERE ItemId = @p0", b)))
+        c.Submit(Nothing, New Dictionary(Of String, String) From {{P("Albums") & "txtApplyDrag", "0/1"}})
+        Assert.True(Int("SELECT SortOrder FROM Renteren_upg_album WHERE ItemId = @p0", a) > Int("SELECT SortOrder FROM Renteren_upg_album WHERE ItemId = @p0", b))
+
+        c.Get(Url("EditStdAlbum", "&AlbumId=" & a))
+        c.PostMultipart(P("EditStdAlbum") & "btnUploadLogo", Nothing, P("EditStdAlbum") & "fileLogo", "logo.png", Png(200, 100, Color.Red))
+        Assert.Equal("logo.png", Str("SELECT Logo FROM Renteren_upg_album WHERE ItemId = @p0", a))
+        Assert.True(File.Exists(Path.Combine(AlbumFolder(a), "tn/logo.png")))
+        c.Submit(P("EditStdAlbum") & "btnSave", New Dictionary(Of String, String) From {{P("EditStdAlbum") & "txtTitle", "Renamed"}, {"__dnnVariable", "{""selectedItem"":""3""}"}})
+        Assert.Equal("Renamed", Str("SELECT Title FROM Renteren_upg_album WHERE ItemId = @p0", a))
+        Assert.Equal(3, Int("SELECT Owner FROM Renteren_upg_album WHERE ItemId = @p0", a))
+
+        c.Get(Url("Albums"))
+        Dim delete As Match = Regex.Match(c.Html, "<input[^>]*name=""([^""]*imgDelete)""[^>]*title=""" & b & """")
+        c.Submit(delete.Groups(1).Value)
+        Assert.Equal(0, Int("SELECT COUNT(*) FROM Renteren_upg_album WHERE ItemId = @p0", b))
+
+        c.Get(Url("AddRssAlbum"))
+        c.Submit(P("AddRSSAlbum") & "btnSave", New Dictionary(Of String, String) From {{P("AddRSSAlbum") & "txtRssUrl", Feed("FeedOne", "f1", "f2")}})
+        Dim feedAlbum As Integer = Int("SELECT ItemId FROM Renteren_upg_album WHERE Title = 'FeedOne'")
+        Assert.Equal(2, Int("SELECT COUNT(*) FROM Renteren_upg_photo WHERE AlbumId = @p0", feedAlbum))
+        c.Get(Url("EditRssAlbum", "&AlbumId=" & feedAlbum))
+        c.Submit(P("EditRssAlbum") & "btnSave", New Dictionary(Of String, String) From {{P("EditRssAlbum") & "txtRssUrl", Feed("FeedTwo", "g1", "g2", "g3")}})
+        Assert.Equal("g1,g2,g3", Str("SELECT GROUP_CONCAT(Title ORDER BY Title) FROM Renteren_upg_photo WHERE AlbumId = @p0", feedAlbum))
+        ClearItems()
+    End Sub
+
+    <Fact>
+    Public Sub Uploads_ClassicZipCapServerFileUrlHtmlAndCopyPaste()
+        Dim c As SiteClient = Host()
+        ClearItems()
+        Dim album As Integer = NewAlbum(c, Unique("Up"))
+        Assert.Equal("1 item(s) added.", Upload(c, album, "one.png", Png(640, 480, Color.Blue)))
+        Assert.True(File.Exists(Path.Combine(AlbumFolder(album), "thumbs/1.one.png")))
+        Dim zip As New MemoryStream()
+        Using z As New ZipArchive(zip, ZipArchiveMode.Create, True)
+            For Each name As String In {"z1.png", "z2.png"}
+                Using s As Stream = z.CreateEntry(name).Open()
+                    Dim bytes As Byte() = Png(50, 50, Color.Green)
+                    s.Write(bytes, 0, bytes.Length)
+                End Using
+            Next
+        End Using
+        Assert.Equal("2 item(s) added.", Upload(c, album, "pics.zip", zip.ToArray()))
+        Assert.Equal("one,z1,z2", Str("SELECT GROUP_CONCAT(Title ORDER BY Title) FROM Renteren_upg_photo WHERE AlbumId = @p0", album))
+        Assert.Contains("ctl=Activate", Upload(c, album, "four.png", Png(10, 10, Color.Black)))
+
+        ClearItems()
+        File.WriteAllBytes(SitePath("Portals/0/server.png"), Png(30, 30, Color.Gray))
+        c.Get(Url("ChooseFile"))
+        c.Submit(P("ChooseFile") & "btnRight", New Dictionary(Of String, String) From {{P("ChooseFile") & "lstFiles", Regex.Match(c.Html, "value=""([^""]*/server\.png)""").Groups(1).Value}})
+        c.Submit(P("ChooseFile") & "btnUpload", New Dictionary(Of String, String) From {{P("ChooseFile") & "cboParentAlbum", album.ToString()}})
+        Assert.Equal("1 item(s) added.", Alert(c.Html))
+        File.WriteAllBytes(SitePath("Portals/0/remote.png"), Png(30, 20, Color.Gray))
+        c.Get(Url("AddFromURL"))
+        c.Submit(P("AddFromURL") & "btnUpload", New Dictionary(Of String, String) From {{P("AddFromURL") & "cboParentAlbum", album.ToString()}, {"file", SiteClient.BaseUrl & "/Portals/0/remote.png"}})
+        Assert.Equal("1 item(s) added.", Alert(c.Html))
+        c.Get(Url("AddFromHTML"))
+        c.Submit(P("AddFromHTML") & "btnUpload", New Dictionary(Of String, String) From {{P("AddFromHTML") & "txtTitle", "Clip"}, {P("AddFromHTML") & "txtHtmlContent", "<embed src=""" & SiteClient.BaseUrl & "/clip.swf"" />"}})
+        Assert.Equal(2, Int("SELECT MediaType FROM Renteren_upg_photo WHERE Title = 'Clip'"))
+        Assert.Equal("Clip,remote,server", Str("SELECT GROUP_CONCAT(Title ORDER BY Title) FROM Renteren_upg_photo WHERE AlbumId = @p0", album))
+
+        ' the applet's uploads (jUpload.aspx) leave a blank description; the cap leaves room for two of them
+        SiteClient.Sql("DELETE FROM Renteren_upg_photo WHERE Title = 'Clip'")
+        SiteClient.Sql("UPDATE Renteren_upg_photo SET Description = ' '")
+        c.Get(Url("CopyAndPaste"))
+        c.Submit(P("CopyAndPaste") & "btnSave", New Dictionary(Of String, String) From {{"title1", "Pasted"}, {"description1", "Pasted text"}, {"tag1", "sea, sun"}})
+        Assert.Equal("2 images updated", Alert(c.Html))
+        Assert.Equal(2, Int("SELECT COUNT(*) FROM Renteren_upg_photo WHERE Title = 'Pasted'"))
+        Assert.Equal("sea,sun", Str("SELECT GROUP_CONCAT(DISTINCT t.Tag ORDER BY t.Tag) FROM Renteren_upg_tag t JOIN Renteren_upg_phototag pt ON pt.TagId = t.ItemId"))
+        ClearItems()
+    End Sub
+
+End Class
