@@ -246,6 +246,7 @@ Public Class Utility
                     Exit While
                 End If
             End While
+            httpResp.Close()
             msReturn.Position = 0
             retStream = msReturn
         Catch ex As Exception

@@ -40,10 +40,10 @@ Public Class JobTests
         Assert.True(Int("SELECT SortOrder FROM Renteren_upg_album WHERE ItemId = @p0", a) > Int("SELECT SortOrder FROM Renteren_upg_album WHERE ItemId = @p0", b))
 
         c.Get(Url("EditStdAlbum", "&AlbumId=" & a))
-        c.PostMultipart(P("EditStdAlbum") & "btnUploadLogo", Nothing, P("EditStdAlbum") & "fileLogo", "logo.png", Png(200, 100, Color.Red))
+        c.PostMultipart(P("Edit_EditStdAlbum") & "btnUploadLogo", Nothing, P("Edit_EditStdAlbum") & "fileLogo", "logo.png", Png(200, 100, Color.Red))
         Assert.Equal("logo.png", Str("SELECT Logo FROM Renteren_upg_album WHERE ItemId = @p0", a))
         Assert.True(File.Exists(Path.Combine(AlbumFolder(a), "tn/logo.png")))
-        c.Submit(P("EditStdAlbum") & "btnSave", New Dictionary(Of String, String) From {{P("EditStdAlbum") & "txtTitle", "Renamed"}, {"__dnnVariable", "{""selectedItem"":""3""}"}})
+        c.Submit(P("Edit_EditStdAlbum") & "btnSave", New Dictionary(Of String, String) From {{P("Edit_EditStdAlbum") & "txtTitle", "Renamed"}, {"__dnnVariable", "{""selectedItem"":""3""}"}})
         Assert.Equal("Renamed", Str("SELECT Title FROM Renteren_upg_album WHERE ItemId = @p0", a))
         Assert.Equal(3, Int("SELECT Owner FROM Renteren_upg_album WHERE ItemId = @p0", a))
 
