@@ -9,7 +9,7 @@
 <asp:ListItem Value="0">All</asp:ListItem><asp:ListItem Value="1">Images</asp:ListItem><asp:ListItem Value="2">Videos</asp:ListItem><asp:ListItem Value="4">Audios</asp:ListItem><asp:ListItem Value="8">Flashs</asp:ListItem>
 </asp:DropDownList>
 <asp:DropDownList id="cboPageSize" runat="server" AutoPostBack="true">
-<asp:ListItem>10</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>50</asp:ListItem>
+<asp:ListItem>2</asp:ListItem><asp:ListItem Selected="True">10</asp:ListItem><asp:ListItem>50</asp:ListItem>
 </asp:DropDownList>
 <asp:ImageButton id="imgSync" runat="server" ImageUrl="~/images/save.gif" AlternateText="Synchronize" />
 </div>

@@ -108,4 +108,93 @@ Public Class JobTests
         ClearItems()
     End Sub
 
+    <Fact>
+    Public Sub Manage_PagesFiltersReordersSavesThroughTheCallbackSynchronizesAndDeletes()
+        Dim c As SiteClient = Host()
+        ClearItems()
+        Dim album As Integer = NewAlbum(c, Unique("Man"))
+        Upload(c, album, "m1.png", Png(60, 40, Color.Red))
+        Upload(c, album, "m2.png", Png(60, 40, Color.Red))
+        c.Get(Url("Manage", "&AlbumId=" & album))
+        c.Submit(P("Manage") & "cboPageSize", New Dictionary(Of String, String) From {{P("Manage") & "cboPageSize", "2"}}, False)
+        File.WriteAllBytes(Path.Combine(AlbumFolder(album), "synced.png"), Png(60, 40, Color.Blue))
+        c.Submit(P("Manage") & "imgSync")
+        Assert.Equal(1, Int("SELECT COUNT(*) FROM Renteren_upg_photo WHERE AlbumId = @p0 AND Src = 'synced.png'", album))
+        Assert.Contains(">2</a>", c.Html)
+        Assert.Equal(2, Regex.Matches(c.Html, "imgDelete").Count)
+        c.Submit(P("Manage") & "ucNumericPagination", Nothing, False)
+        c.Submit(P("Manage") & "cboMediaType", New Dictionary(Of String, String) From {{P("Manage") & "cboMediaType", "2"}}, False)
+        Assert.Equal(0, Regex.Matches(c.Html, "imgDelete").Count)
+        c.Submit(P("Manage") & "cboMediaType", New Dictionary(Of String, String) From {{P("Manage") & "cboMediaType", "1"}, {P("Manage") & "cboPageSize", "10"}}, False)
+        Assert.Equal(3, Regex.Matches(c.Html, "imgDelete").Count)
+
+        Dim first As Integer = Int("SELECT ItemId FROM Renteren_upg_photo WHERE AlbumId = @p0 ORDER BY SortOrder DESC LIMIT 1", album)
+        c.Submit(Nothing, New Dictionary(Of String, String) From {{P("Manage") & "txtApplyDrag", "0/2"}})
+        Assert.Equal(first, Int("SELECT ItemId FROM Renteren_upg_photo WHERE AlbumId = @p0 ORDER BY SortOrder LIMIT 1", album))
+
+        c.Post(Url("Manage", "&AlbumId=" & album), "application/x-www-form-urlencoded",
+               Text.Encoding.UTF8.GetBytes("__DNNCAPISCI=Manage&__DNNCAPISCP=" & Web.HttpUtility.UrlEncode("save|" & first & "|Harbour|At dawn|boats, sea")))
+        Assert.Equal("Harbour|At dawn", Str("SELECT CONCAT(Title, '|', Description) FROM Renteren_upg_photo WHERE ItemId = @p0", first))
+        Assert.Equal("boats,sea", Str("SELECT GROUP_CONCAT(t.Tag ORDER BY t.Tag) FROM Renteren_upg_tag t JOIN Renteren_upg_phototag pt ON pt.TagId = t.ItemId WHERE pt.PhotoId = @p0", first))
+
+        c.Get(Url("Manage", "&AlbumId=" & album))
+        c.Submit(Regex.Match(c.Html, "<input[^>]*name=""([^""]*imgDelete)""[^>]*title=""" & first & """").Groups(1).Value)
+        Assert.Equal(0, Int("SELECT COUNT(*) FROM Renteren_upg_photo WHERE ItemId = @p0", first))
+        ClearItems()
+    End Sub
+
+    <Fact>
+    Public Sub EditPhoto_TitleTagsLinkRotateLogoAndMove()
+        Dim c As SiteClient = Host()
+        ClearItems()
+        Dim album As Integer = NewAlbum(c, Unique("Ed"))
+        Dim other As Integer = NewAlbum(c, Unique("Ot"))
+        Upload(c, album, "wide.png", Png(80, 40, Color.Red))
+        Dim photo As Integer = Int("SELECT ItemId FROM Renteren_upg_photo WHERE AlbumId = @p0", album)
+        c.Get(Url("EditPhoto", "&PhotoId=" & photo))
+        c.Submit(P("EditPhoto") & "lnkRotateRight", Nothing, False)
+        Using img As Image = Image.FromFile(Path.Combine(AlbumFolder(album), "1.wide.png"))
+            Assert.Equal(40, img.Width)
+        End Using
+        c.Submit(P("EditPhoto") & "lnkAlbumLogo", Nothing, False)
+        Assert.Equal("1.wide.png", Str("SELECT Logo FROM Renteren_upg_album WHERE ItemId = @p0", album))
+        c.Submit(P("EditPhoto") & "btnSave", New Dictionary(Of String, String) From {
+            {P("EditPhoto") & "txtTitle", "Lighthouse"}, {P("EditPhoto") & "ctlTagPicker$txtTag", "coast, light"}, {P("EditPhoto") & "ctlLink", "http://example.test/more"}})
+        Assert.Equal("Lighthouse|http://example.test/more", Str("SELECT CONCAT(Title, '|', Link) FROM Renteren_upg_photo WHERE ItemId = @p0", photo))
+        Assert.Equal("coast,light", Str("SELECT GROUP_CONCAT(t.Tag ORDER BY t.Tag) FROM Renteren_upg_tag t JOIN Renteren_upg_phototag pt ON pt.TagId = t.ItemId WHERE pt.PhotoId = @p0", photo))
+        c.Get(Url(""))
+        Assert.Contains("Lighthouse", c.Html)
+        c.Get(Url("EditPhoto", "&PhotoId=" & photo))
+        c.Submit(P("EditPhoto") & "btnMove", New Dictionary(Of String, String) From {{P("EditPhoto") & "cboParentAlbum", other.ToString()}})
+        Assert.Equal(other, Int("SELECT AlbumId FROM Renteren_upg_photo WHERE ItemId = @p0", photo))
+        Assert.True(File.Exists(Path.Combine(AlbumFolder(other), "1.wide.png")))
+        ClearItems()
+    End Sub
+
+    <Fact>
+    Public Sub Approve_AnItemUploadedIntoAnAlbumWithApprovalWaitsAndIsApprovedOrRejected()
+        Dim c As SiteClient = Host()
+        ClearItems()
+        Dim album As Integer = NewAlbum(c, Unique("Ap"), New Dictionary(Of String, String) From {{P("AddStdAlbum") & "chkNeedApproval", "on"}})
+        ' the member may edit the module (its Subscribers role), but only administrators approve in this album
+        SiteClient.Sql("INSERT INTO ModulePermission (ModuleID, PermissionKey, RoleID) VALUES (@p0, 'EDIT', 2)", ModuleId)
+        Try
+            Dim member As SiteClient = New SiteClient().Login("user", "user")
+            Upload(member, album, "a.png", Png(20, 20, Color.Red))
+            Upload(member, album, "b.png", Png(20, 20, Color.Blue))
+        Finally
+            SiteClient.Sql("DELETE FROM ModulePermission WHERE ModuleID = @p0 AND PermissionKey = 'EDIT' AND RoleID = 2", ModuleId)
+        End Try
+        Assert.Equal(2, Int("SELECT COUNT(*) FROM Renteren_upg_photo WHERE AlbumId = @p0 AND Approved = 0", album))
+        Dim a As Integer = Int("SELECT ItemId FROM Renteren_upg_photo WHERE Title = 'a'"), b As Integer = Int("SELECT ItemId FROM Renteren_upg_photo WHERE Title = 'b'")
+        c.Get(Url(""))
+        Assert.DoesNotContain(">a<", c.Html)
+        c.Get(Url("Approve"))
+        c.Submit(Regex.Match(c.Html, "<input[^>]*name=""([^""]*imgApprove)""[^>]*title=""" & a & """").Groups(1).Value)
+        Assert.Equal(1, Int("SELECT Approved FROM Renteren_upg_photo WHERE ItemId = @p0", a))
+        c.Submit(Regex.Match(c.Html, "<input[^>]*name=""([^""]*imgDelete)""[^>]*title=""" & b & """").Groups(1).Value)
+        Assert.Equal(0, Int("SELECT COUNT(*) FROM Renteren_upg_photo WHERE ItemId = @p0", b))
+        ClearItems()
+    End Sub
+
 End Class
