@@ -133,7 +133,7 @@ Public Class JobTests
         Assert.Equal(first, Int("SELECT ItemId FROM Renteren_upg_photo WHERE AlbumId = @p0 ORDER BY SortOrder LIMIT 1", album))
 
         c.Post(Url("Manage", "&AlbumId=" & album), "application/x-www-form-urlencoded",
-               Text.Encoding.UTF8.GetBytes("__DNNCAPISCI=Manage&__DNNCAPISCP=" & Web.HttpUtility.UrlEncode("save|" & first & "|Harbour|At dawn|boats, sea")))
+               System.Text.Encoding.UTF8.GetBytes("__DNNCAPISCI=Manage&__DNNCAPISCP=" & Web.HttpUtility.UrlEncode("save|" & first & "|Harbour|At dawn|boats, sea")))
         Assert.Equal("Harbour|At dawn", Str("SELECT CONCAT(Title, '|', Description) FROM Renteren_upg_photo WHERE ItemId = @p0", first))
         Assert.Equal("boats,sea", Str("SELECT GROUP_CONCAT(t.Tag ORDER BY t.Tag) FROM Renteren_upg_tag t JOIN Renteren_upg_phototag pt ON pt.TagId = t.ItemId WHERE pt.PhotoId = @p0", first))
 
