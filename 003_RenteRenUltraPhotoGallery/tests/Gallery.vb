@@ -64,6 +64,15 @@ Public Module Gallery
         Return Alert(c.Html)
     End Function
 
+    ''' <summary>Posts the page back to a control with an argument (a page link, as __doPostBack does).</summary>
+    Public Function PostBack(c As SiteClient, target As String, argument As String) As String
+        Dim fields As Dictionary(Of String, String) = SiteClient.FormFields(c.Html)
+        fields("__EVENTTARGET") = target
+        fields("__EVENTARGUMENT") = argument
+        Dim body As String = String.Join("&", fields.Select(Function(f) Web.HttpUtility.UrlEncode(f.Key) & "=" & Web.HttpUtility.UrlEncode(f.Value)))
+        Return c.Post(New Uri(c.Url).PathAndQuery, "application/x-www-form-urlencoded", System.Text.Encoding.UTF8.GetBytes(body))
+    End Function
+
     Public Function Alert(html As String) As String
         Dim m As Match = Regex.Match(html, "alert\('([^']*)'\)")
         Return If(m.Success, m.Groups(1).Value, "")
