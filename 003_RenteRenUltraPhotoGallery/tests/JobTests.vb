@@ -202,4 +202,51 @@ Public Class JobTests
         ClearItems()
     End Sub
 
+    <Fact>
+    Public Sub Settings_AreSavedTheOwnersShareLinkIsShownAndTheWizardSavesPresentationSizeAndSource()
+        Dim c As SiteClient = Host()
+        Dim s As String = P("ModuleSettings")
+        Try
+            c.Get(Url("ModuleSettings"))
+            c.Submit(s & "btnUpdate", New Dictionary(Of String, String) From {
+                {s & "txtGalleryWidth", "640"}, {s & "txtGalleryHeight", "480"}, {s & "cboFirstSortingField", "Title"}, {s & "cboOrder", "Ascending"},
+                {s & "chkSupportVideos", Nothing}, {s & "chkSupportAudios", Nothing}, {s & "chkSupportFlashs", Nothing},
+                {s & "cboModuleUserQuota", "20"}, {s & "cboWatermarkPosition", "Center"}, {s & "Mode", "rdoPersonalGallery"}})
+            Dim setting As Func(Of String, String) = Function(name) Str("SELECT SettingValue FROM ModuleSettings WHERE ModuleID = @p0 AND SettingName = @p1", ModuleId, name)
+            Assert.Equal("640x480", setting("GalleryWidth") & "x" & setting("GalleryHeight"))
+            Assert.Equal("Title Ascending Center 20 1", String.Join(" ", setting("FirstSortingField"), setting("SortOrder"), setting("WatermarkPosition"), setting("UserQuota"), setting("GalleryMode")))
+            Assert.Equal("True False", setting("SupportImages") & " " & setting("SupportVideos"))
+
+            Dim member As SiteClient = New SiteClient().Login("user", "user")
+            member.Get(Url("SharePG"))
+            Assert.Contains("UserKey=3", member.Html)
+
+            c.Get(Url("WizardStep1"))
+            c.Submit(P("WizardStep1") & "rdoHtml", New Dictionary(Of String, String) From {{P("WizardStep1") & "Category", "rdoHtml"}}, False)
+            c.Submit(P("WizardStep1") & "btnNextStep", New Dictionary(Of String, String) From {{P("WizardStep1") & "rdoPresentations", "18"}})
+            Assert.Contains("ctl=WizardStep2", c.Url)
+            Assert.Equal("18 0", setting("PreferedPresentation") & " " & setting("GalleryMode"))
+            c.Submit(P("WizardStep2") & "btnNextStep", New Dictionary(Of String, String) From {{P("WizardStep2") & "txtGalleryWidth", "700"}, {P("WizardStep2") & "txtGalleryHeight", "500"}})
+            Assert.Equal("700x500", setting("GalleryWidth") & "x" & setting("GalleryHeight"))
+            c.Submit(P("WizardStep3") & "btnNextStep", New Dictionary(Of String, String) From {{P("WizardStep3") & "Source", "rbRssSubscription"}})
+            Assert.Contains("ctl=AddRssAlbum", c.Url)
+        Finally
+            SiteClient.Sql("DELETE FROM ModuleSettings WHERE ModuleID = @p0", ModuleId)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub About_ShowsNotActivatedAndActivationIsRefused()
+        Dim c As SiteClient = Host()
+        c.Get(Url("About"))
+        Assert.Contains("unactivated copy", c.Html)
+        c.Get(Url("Activate"))
+        c.Submit(P("Activate") & "cmdUpdate", New Dictionary(Of String, String) From {{P("Activate") & "txtSerialNo", ""}})
+        Assert.DoesNotContain("activate this product", c.Html)
+        c.Submit(P("Activate") & "cmdUpdate", New Dictionary(Of String, String) From {{P("Activate") & "txtSerialNo", "UMG-1234-5678"}})
+        Assert.Contains("Failed to activate this product!", c.Html)
+        c.Get(Url("About"))
+        Assert.Contains("unactivated copy", c.Html)
+    End Sub
+
 End Class
