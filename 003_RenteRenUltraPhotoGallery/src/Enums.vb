@@ -62,18 +62,21 @@ Public Enum PermissionCode
     Read = UPGPermission.Moderate
 End Enum
 
-''' <summary>The kind of an item, as bit flags (All = 0 = any kind); the names are also icon file names.</summary>
+''' <summary>
+''' The kind of an item, as bit flags (All = 0 = any kind); the names are also icon file names. The slide
+''' presentations keep "HTML" or "Slide" items and items with HTML content, so those names are images too.
+''' </summary>
 Public Enum MediaType
     All = 0
     Image = 1
     Photo = Image
     Picture = Image
+    HTML = Image
+    Slide = Image
     Video = 2
     Audio = 4
     Flash = 8
-    HTML = 16
     Pdf = 32
-    Slide = 64
     Unknown = 128
 End Enum
 
