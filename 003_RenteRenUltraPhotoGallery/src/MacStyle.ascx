@@ -1,1 +1,5 @@
 <%@ Control Language="C#" AutoEventWireup="false" Inherits="RenteRen.UltraPhotoGallery.MacStyle" %>
+<%= IPhoneCss %>
+<div id="UMGContainer<%= ModuleId %>" style="width:<%= GalleryWidthEx %>px;height:<%= GalleryHeightEx %>px"><a href="<%= GetHtmlVersion() %>">HTML version</a></div>
+<script type="text/javascript" src="<%= ResolveUrl("Scripts/swfobject.js") %>"></script>
+<script type="text/javascript">swfobject.embedSWF("<%= ResolveUrl("MacStyle.swf") %>", "UMGContainer<%= ModuleId %>", "<%= GalleryWidthEx %>", "<%= GalleryHeightEx %>", "9.0.0", false, {}, { flashvars: "<%= FlashVars %>", wmode: "transparent", allowFullScreen: "<%= SupportFullScreen.ToString().ToLower() %>" });</script>
