@@ -1,8 +1,9 @@
 <%@ Control Language="C#" AutoEventWireup="false" Inherits="RenteRen.UltraPhotoGallery.WidescreenTour2" %>
 <%@ Register TagPrefix="upg" TagName="NumericPagination" Src="~/DesktopModules/UltraMediaGallery/NumericPagination.ascx" %>
-<asp:DropDownList id="cboParentAlbum" runat="server" />
+<asp:Panel id="pnlPageSize" runat="server" Visible="false">
+<table><tr id="trHeader" runat="server"><td><asp:DropDownList id="cboParentAlbum" runat="server" /><asp:DropDownList id="cboPageSize" runat="server" /></td></tr></table>
+<asp:DataList id="lstPhotoList" runat="server"><ItemTemplate></ItemTemplate></asp:DataList>
 <upg:NumericPagination id="ucNumericPagination" runat="server" />
-<!-- TODO DataList lstPhotoList -->
-<asp:DropDownList id="cboPageSize" runat="server" />
-<asp:Panel id="pnlPageSize" runat="server"></asp:Panel>
-<table><tr id="trHeader" runat="server"><td></td></tr></table>
+</asp:Panel>
+<div id="UMGWidescreen<%= ModuleId %>" class="UMGWidescreenTour2" style="position:relative;width:<%= GalleryWidthEx %>px;height:<%= GalleryHeightEx %>px;<%= BackgroundColor %>"><%= DataHtml %></div>
+<script type="text/javascript">jQuery(function ($) { $('#UMGWidescreen<%= ModuleId %>').WidescreenTour2({ <%= Params %> }); });</script>
