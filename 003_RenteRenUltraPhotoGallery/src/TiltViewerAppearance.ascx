@@ -1,7 +1,7 @@
 <%@ Control Language="C#" AutoEventWireup="false" Inherits="RenteRen.UltraPhotoGallery.TiltViewerAppearance" %>
 <%@ Register TagPrefix="upg" TagName="ucColorPicker" Src="~/DesktopModules/UltraMediaGallery/ucColorPicker.ascx" %>
-<asp:DropDownList id="cboRows" runat="server" />
-<asp:DropDownList id="cboColumns" runat="server" />
+<asp:DropDownList id="cboRows" runat="server"><asp:ListItem Value="2">2</asp:ListItem><asp:ListItem Value="3">3</asp:ListItem><asp:ListItem Value="4">4</asp:ListItem><asp:ListItem Value="5">5</asp:ListItem></asp:DropDownList>
+<asp:DropDownList id="cboColumns" runat="server"><asp:ListItem Value="2">2</asp:ListItem><asp:ListItem Value="3">3</asp:ListItem><asp:ListItem Value="4">4</asp:ListItem><asp:ListItem Value="5">5</asp:ListItem></asp:DropDownList>
 <upg:ucColorPicker id="backColor" runat="server" />
 <asp:CheckBox id="chkUseReloadButton" runat="server" />
 <asp:TextBox id="txtLinkLabel" runat="server" />

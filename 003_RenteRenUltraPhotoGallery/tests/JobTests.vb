@@ -249,4 +249,35 @@ Public Class JobTests
         Assert.Contains("unactivated copy", c.Html)
     End Sub
 
+    <Fact>
+    Public Sub Gallery_EachPresentationShowsTheAlbumAndItsAppearanceIsUsed()
+        Dim c As SiteClient = Host()
+        ClearItems()
+        Dim album As Integer = NewAlbum(c, Unique("Show"))
+        Upload(c, album, "harbour.png", Png(80, 60, Color.Navy))
+        Upload(c, album, "meadow.png", Png(80, 60, Color.Green))
+        For Each name As String In {"Html Slideshow", "CloudCarousel", "HtmlImageStack", "MediaLibrary", "PhotoStack", "SmoothGallery", "TagGroupedGrid", "WidescreenTour2"}
+            c.Get(Url("", "&Presentation=" & Uri.EscapeDataString(name)))
+            Assert.True(c.Html.Contains("1.harbour.png") AndAlso c.Html.Contains("1.meadow.png"), name)
+        Next
+        Dim cache As String = SitePath("Portals/0/UltraPhotoGallery/" & ModuleId & "/Cache/")
+        For Each name As String In {"MacStyle", "RandomPosition", "SideNav", "ThreeDCarousel", "TiltViewer"}
+            c.Get(Url("", "&Presentation=" & name))
+            Assert.Contains("/Cache/" & name & ".xml", c.Html)
+            Assert.Contains("1.meadow.png", File.ReadAllText(Path.Combine(cache, name & ".xml")))
+        Next
+
+        c.Get(Url("Appearance", "&Presentation=CloudCarousel"))
+        c.Submit(P("Appearance") & "Presentation/CloudCarouselAppearance$cmdUpdate", New Dictionary(Of String, String) From {{P("Appearance") & "Presentation/CloudCarouselAppearance$autoRotate", "left"}}, False)
+        c.Get(Url("", "&Presentation=CloudCarousel"))
+        Assert.Contains("autoRotate:'left'", c.Html)
+        c.Get(Url("Appearance", "&Presentation=SideNav"))
+        c.Submit(P("Appearance") & "Presentation/SideNavAppearance$cmdUpdate", New Dictionary(Of String, String) From {{P("Appearance") & "Presentation/SideNavAppearance$transition", "slide"}}, False)
+        Assert.Contains("transition=""slide""", File.ReadAllText(SitePath("Portals/0/UltraPhotoGallery/" & ModuleId & "/SideNavCfg.xml")))
+        c.Get(Url("", "&Presentation=SideNav"))
+        Assert.Contains("configuration=/Portals/0/UltraPhotoGallery/" & ModuleId & "/SideNavCfg.xml", c.Html)
+        SiteClient.Sql("DELETE FROM ModuleSettings WHERE ModuleID = @p0", ModuleId)
+        ClearItems()
+    End Sub
+
 End Class
