@@ -24,29 +24,31 @@ Public Class RuleTests
         Assert.Equal("1 item(s) added.", Upload(c, b, "c5.png", Png(10, 10, Color.Red)))
         ' before activation every presentation may be chosen (the edition filter applies only once activated)
         c.Get(Url("ModuleSettings"))
-        Assert.Equal(24, Regex.Matches(c.Html, "name=""" & Regex.Escape(P("ModuleSettings")) & "rdoPresentations""").Count +
-                         Regex.Matches(c.Html, "name=""" & Regex.Escape(P("ModuleSettings")) & "rdoHtmlPresentations""").Count - 10 + 10 - Regex.Matches(c.Html, "disabled=""disabled""[^>]*rdo").Count - 10)
+        Dim choices As MatchCollection = Regex.Matches(c.Html, "<input[^>]*name=""" & Regex.Escape(P("ModuleSettings")) & "rdo(Html)?Presentations""[^>]*>")
+        Assert.Equal(20, choices.Count)
+        Assert.DoesNotContain(choices.Cast(Of Match)(), Function(m) m.Value.Contains("disabled"))
         ClearItems()
     End Sub
 
     <Fact>
-    Public Sub AlbumRights_InAPersonalGalleryManagersSeeEveryAlbumAndOthersOnlyThoseTheyManage()
+    Public Sub AlbumRights_InACommunityTheGalleryRolesSeeEveryAlbumAndOthersOnlyTheirOwn()
         Dim c As SiteClient = Host()
         SiteClient.Sql("DELETE FROM Renteren_upg_album")
-        Dim managed As String = Unique("Managed"), composed As String = Unique("Composed")
-        NewAlbum(c, managed, New Dictionary(Of String, String) From {{P("AddStdAlbum") & "ucRolePicker2$rptRoles$ctl02$chkPermission", "on"}})
-        NewAlbum(c, composed, New Dictionary(Of String, String) From {{P("AddStdAlbum") & "ucRolePicker$rptRoles$ctl01$chkPermission", "on"}})
-        SiteClient.Sql("REPLACE INTO ModuleSettings (ModuleID, SettingName, SettingValue) VALUES (@p0, 'GalleryMode', '1')", ModuleId)
+        Dim hosts As String = Unique("Hosts")
+        NewAlbum(c, hosts, New Dictionary(Of String, String) From {{P("AddStdAlbum") & "ucRolePicker$rptRoles$ctl01$chkPermission", "on"}})
+        SiteClient.Sql("REPLACE INTO ModuleSettings (ModuleID, SettingName, SettingValue) VALUES (@p0, 'GalleryMode', '2'), (@p0, 'AuthorizedRoles', 'Subscribers')", ModuleId)
         Try
-            ' Manage is the user's right (Subscribers manage an album); Registered Users only add to the other
+            ' the user's Subscribers role manages the gallery; the guest may only use albums of the guest's own
             Dim member As SiteClient = New SiteClient().Login("user", "user")
-            member.Get(Url("Manage"))
-            Assert.Contains(managed, member.Html)
-            Assert.Contains(composed, member.Html)
+            member.Get(Url("ClassicUpload"))
+            Assert.Contains(hosts, member.Html)
             Dim guest As SiteClient = New SiteClient().Login("guest", "guest")
-            guest.Get(Url("Manage"))
-            Assert.DoesNotContain(managed, guest.Html)
-            Assert.DoesNotContain(composed, guest.Html)
+            guest.Get(Url("ClassicUpload"))
+            Assert.Contains("ctl=QuickCreateAlbum", guest.Url)
+            guest.Submit(P("QuickCreateAlbum") & "btnQuicklyCreate")
+            Assert.Contains("ctl=ClassicUpload", guest.Url)
+            Assert.Contains("Guest Member", guest.Html)
+            Assert.DoesNotContain(hosts, guest.Html)
         Finally
             SiteClient.Sql("DELETE FROM ModuleSettings WHERE ModuleID = @p0", ModuleId)
         End Try
