@@ -62,6 +62,26 @@ namespace DotNetNuke.Common
         {
             return url.StartsWith("~") ? ApplicationPath + url.Substring(1) : url;
         }
+
+        /// <summary>The host's settings (SMTP and others) from its HostSettings table.</summary>
+        public static Hashtable HostSettings
+        {
+            get { return DotNetNuke.Entities.Portals.PortalController.GetCurrentPortalSettings().HostSettings; }
+        }
+
+        /// <summary>The stand-in has no friendly URLs: the page's address is the path itself, resolved.</summary>
+        public static string FriendlyUrl(DotNetNuke.Entities.Tabs.TabInfo tab, string path, string pageName)
+        {
+            return ResolveUrl(path);
+        }
+
+        /// <summary>The element of the given name in an XML content string (the root when it is that element).</summary>
+        public static System.Xml.XmlNode GetContent(string content, string contentType)
+        {
+            System.Xml.XmlDocument doc = new System.Xml.XmlDocument();
+            doc.LoadXml(content);
+            return doc.DocumentElement.Name == contentType ? doc.DocumentElement : doc.DocumentElement.SelectSingleNode(contentType);
+        }
     }
 }
 
@@ -163,6 +183,14 @@ namespace DotNetNuke.Common.Utilities
             if (target == typeof(Guid)) return new Guid(value.ToString());
             if (target == typeof(bool) && value is string) return ((string)value) == "1" || bool.Parse((string)value);
             return Convert.ChangeType(value, target);
+        }
+    }
+
+    public class XmlUtils
+    {
+        public static string XMLEncode(string value)
+        {
+            return System.Security.SecurityElement.Escape(value ?? "");
         }
     }
 

@@ -29,6 +29,7 @@ namespace DotNetNuke.Entities.Portals
         public int RegisteredRoleId { get; set; }
         public string HomeDirectory { get; set; }
         public string HomeDirectoryMapPath { get { return System.IO.Path.Combine(DotNetNuke.Common.Globals.ApplicationMapPath, HomeDirectory.Replace('\\', '/')) + "/"; } }
+        public string DefaultLanguage { get { return "en-US"; } }
     }
 
     public class PortalSettings
@@ -141,6 +142,16 @@ namespace DotNetNuke.Entities.Tabs
         public string ContainerPath { get { return DotNetNuke.Common.Globals.ApplicationPath + "/Portals/_default/Containers/Default/"; } }
         /// <summary>The page's modules; the page renders those whose IsDeleted is still false.</summary>
         public ArrayList Modules { get; set; }
+        /// <summary>Every page of the stand-in is a root page (ParentId -1); the other values are kept on the object only.</summary>
+        public int ParentId { get; set; } = -1;
+        public int Level { get; set; }
+        public string IconFile { get; set; }
+        public bool DisableLink { get; set; }
+        public string Description { get; set; }
+        public string KeyWords { get; set; }
+        public string Url { get; set; }
+        public string TabPath { get; set; }
+        public DotNetNuke.Security.Permissions.TabPermissionCollection TabPermissions { get; set; } = new DotNetNuke.Security.Permissions.TabPermissionCollection();
     }
 
     public class TabController
@@ -176,6 +187,21 @@ namespace DotNetNuke.Entities.Tabs
         public ArrayList GetTabs(int portalId)
         {
             return new ArrayList(Load(portalId));
+        }
+
+        public TabInfo GetTabByName(string tabName, int portalId)
+        {
+            return Load(portalId).Find(t => !t.IsDeleted && string.Equals(t.TabName, tabName, StringComparison.OrdinalIgnoreCase));
+        }
+
+        public TabInfo GetTabByName(string tabName, int portalId, int parentId)
+        {
+            return Load(portalId).Find(t => !t.IsDeleted && t.ParentId == parentId && string.Equals(t.TabName, tabName, StringComparison.OrdinalIgnoreCase));
+        }
+
+        public ArrayList GetTabsByParentId(int parentId, int portalId)
+        {
+            return new ArrayList(Load(portalId).FindAll(t => !t.IsDeleted && t.ParentId == parentId));
         }
 
         public static List<TabInfo> GetPortalTabs(int portalId, int excludeTabId, bool includeNoneSpecified, string noneSpecifiedText, bool includeHidden, bool includeDeleted, bool includeURL, bool checkViewPermission, bool checkEditPermission)
@@ -374,6 +400,33 @@ namespace DotNetNuke.Security.Roles
         public void AddUserRole(int portalId, int userId, int roleId, DateTime expiryDate)
         {
             Db.Execute("INSERT IGNORE INTO {q}UserRoles (UserID, RoleID) VALUES (?, ?)", userId, roleId);
+        }
+    }
+}
+
+namespace DotNetNuke.Security.Permissions
+{
+    public class TabPermissionInfo
+    {
+        public int TabID { get; set; }
+        public int PermissionID { get; set; }
+        public int RoleID { get; set; }
+        public string RoleName { get; set; }
+        public bool AllowAccess { get; set; }
+    }
+
+    public class TabPermissionCollection : CollectionBase
+    {
+        public TabPermissionInfo this[int index] { get { return (TabPermissionInfo)List[index]; } }
+        public int Add(TabPermissionInfo value) { return List.Add(value); }
+    }
+
+    /// <summary>Page permissions: the stand-in's pages are open to all, so a page permission is only logged.</summary>
+    public class TabPermissionController
+    {
+        public void AddTabPermission(TabPermissionInfo permission)
+        {
+            Db.Execute("INSERT INTO {q}EventLog (LogTypeKey, LogCreateDate, LogProperties) VALUES ('TABPERMISSION_CREATED', NOW(), ?)", "TabID " + permission.TabID + " RoleID " + permission.RoleID);
         }
     }
 }

@@ -23,7 +23,12 @@ using DotNetNuke.UI.Skins;
 
 namespace DotNetNuke.Framework
 {
-    public class DefaultPage : Page
+    /// <summary>DNN's base of the site's default page.</summary>
+    public class CDefault : Page
+    {
+    }
+
+    public class DefaultPage : CDefault
     {
         protected HtmlGenericControl ContentPane;
         protected PlaceHolder MessagePane;

@@ -29,6 +29,8 @@ namespace DotNetNuke.Entities.Modules
 
     public interface IUpgradeable { string UpgradeModule(string version); }
 
+    public enum VisibilityState { Maximized, Minimized, None }
+
     public class DesktopModuleInfo
     {
         public int DesktopModuleID { get; set; }
@@ -38,6 +40,14 @@ namespace DotNetNuke.Entities.Modules
         public string Description { get; set; }
         public string Version { get; set; }
         public string BusinessControllerClass { get; set; }
+    }
+
+    public class DesktopModuleController
+    {
+        public DesktopModuleInfo GetDesktopModuleByModuleName(string moduleName)
+        {
+            return CBO.FillObject<DesktopModuleInfo>(Db.Reader("SELECT * FROM {q}DesktopModules WHERE ModuleName = ?", moduleName));
+        }
     }
 
     public class ModuleControlInfo
@@ -89,6 +99,14 @@ namespace DotNetNuke.Entities.Modules
         public string ContainerPath { get; set; }
         public string FriendlyName { get; set; }
         public int ModuleControlId { get; set; }
+        public int CacheTime { get; set; }
+        public bool DisplayTitle { get; set; }
+        public bool DisplayPrint { get; set; }
+        public bool DisplaySyndicate { get; set; }
+        public bool InheritViewPermissions { get; set; }
+        public VisibilityState Visibility { get; set; }
+        /// <summary>The name of the module's desktop module.</summary>
+        public string ModuleName { get { return DesktopModule.ModuleName; } }
 
         /// <summary>The control shown (the definition's view control unless another is chosen).</summary>
         public ModuleControlInfo ModuleControl

@@ -117,6 +117,56 @@ namespace DotNetNuke.Services.Localization
     }
 }
 
+namespace DotNetNuke.Services.Localization
+{
+    public class Locale
+    {
+        public string Code { get; set; }
+    }
+
+    /// <summary>The portal's languages: the current one is the thread's culture.</summary>
+    public class LocaleController
+    {
+        public Locale GetCurrentLocale(int portalId)
+        {
+            return new Locale { Code = Localization.CurrentCulture };
+        }
+    }
+}
+
+namespace DotNetNuke.Services.Log.EventLog
+{
+    public class EventLogController
+    {
+        public enum EventLogType { ADMIN_ALERT, HOST_ALERT, GENERAL_EXCEPTION }
+    }
+
+    public class LogInfo
+    {
+        private readonly System.Text.StringBuilder properties = new System.Text.StringBuilder();
+
+        public string LogTypeKey { get; set; }
+        public int LogUserID { get; set; }
+        public string LogUserName { get; set; }
+        public bool BypassBuffering { get; set; }
+        public string LogProperties { get { return properties.ToString(); } }
+
+        public void AddProperty(string propertyName, string propertyValue)
+        {
+            properties.Append(propertyName).Append(": ").Append(propertyValue).Append("\n");
+        }
+    }
+
+    /// <summary>Writes log entries to the host's EventLog table.</summary>
+    public class LogController
+    {
+        public void AddLog(LogInfo logInfo)
+        {
+            Db.Execute("INSERT INTO {q}EventLog (LogTypeKey, LogCreateDate, LogProperties) VALUES (?, NOW(), ?)", logInfo.LogTypeKey ?? "", logInfo.LogProperties);
+        }
+    }
+}
+
 namespace DotNetNuke.Services.Exceptions
 {
     [Microsoft.VisualBasic.CompilerServices.StandardModule]
@@ -151,6 +201,11 @@ namespace DotNetNuke.Services.Exceptions
         public static void ProcessModuleLoadException(string friendlyMessage, Control ctrl, Exception exc)
         {
             ProcessModuleLoadException(ctrl, exc, true);
+        }
+
+        public static void ProcessModuleLoadException(string friendlyMessage, Control ctrl, Exception exc, bool displayErrorMessage)
+        {
+            ProcessModuleLoadException(ctrl, exc, displayErrorMessage);
         }
 
         public static void ProcessPageLoadException(Exception exc)
@@ -219,6 +274,40 @@ namespace DotNetNuke.Services.Scheduling
         public string TypeFullName { get; set; }
         public string FriendlyName { get; set; }
         public bool Enabled { get; set; }
+        public int TimeLapse { get; set; }
+        public string TimeLapseMeasurement { get; set; }
+        public int RetryTimeLapse { get; set; }
+        public string RetryTimeLapseMeasurement { get; set; }
+        public int RetainHistoryNum { get; set; }
+        public string AttachToEvent { get; set; }
+        public bool CatchUpEnabled { get; set; }
+        public string ObjectDependencies { get; set; }
+        public string Servers { get; set; }
+    }
+
+    /// <summary>The schedule's store: the host's Schedule table (the host page runs an item on request).</summary>
+    public class SchedulingProvider
+    {
+        private static readonly SchedulingProvider instance = new SchedulingProvider();
+
+        public static SchedulingProvider Instance() { return instance; }
+
+        public ScheduleItem GetSchedule(string typeFullName, string server)
+        {
+            return DotNetNuke.Common.Utilities.CBO.FillObject<ScheduleItem>(Db.Reader("SELECT * FROM {q}Schedule WHERE TypeFullName = ? ORDER BY ScheduleID LIMIT 1", typeFullName));
+        }
+
+        public int AddSchedule(ScheduleItem item)
+        {
+            return Db.Insert("INSERT INTO {q}Schedule (TypeFullName, TimeLapse, TimeLapseMeasurement, RetryTimeLapse, RetryTimeLapseMeasurement, RetainHistoryNum, AttachToEvent, CatchUpEnabled, Enabled, ObjectDependencies, Servers, FriendlyName) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?)",
+                item.TypeFullName, item.TimeLapse, item.TimeLapseMeasurement ?? "d", item.RetryTimeLapse, item.RetryTimeLapseMeasurement ?? "d", item.RetainHistoryNum, item.AttachToEvent ?? "",
+                item.CatchUpEnabled, item.Enabled, item.ObjectDependencies ?? "", item.Servers, item.FriendlyName);
+        }
+
+        public void DeleteSchedule(ScheduleItem item)
+        {
+            Db.Execute("DELETE FROM {q}Schedule WHERE ScheduleID = ?", item.ScheduleID);
+        }
     }
 
     public class ScheduleHistoryItem : ScheduleItem
@@ -302,6 +391,7 @@ namespace DotNetNuke.Services.Search
         public string Content { get; set; }
         public string GUID { get; set; }
         public int ImageFileId { get; set; }
+        public int HitCount { get; set; }
     }
 
     public class SearchItemInfoCollection : CollectionBase

@@ -252,8 +252,38 @@ namespace DotNetNuke.UI.UserControls
     }
 }
 
+namespace DotNetNuke.UI.WebControls
+{
+    /// <summary>DNN's paging bar: page links of the current page's address with CurrentPage=N.</summary>
+    public class PagingControl : WebControl
+    {
+        public int CurrentPage { get; set; } = 1;
+        public int PageSize { get; set; } = 10;
+        public int TotalRecords { get; set; }
+        public int TabID { get; set; }
+        public string QuerystringParams { get; set; }
+
+        protected override void Render(HtmlTextWriter writer)
+        {
+            int pages = PageSize > 0 ? (TotalRecords + PageSize - 1) / PageSize : 0;
+            writer.Write("<div class=\"PagingTable\">");
+            for (int i = 1; i <= pages; i++)
+                writer.Write(i == CurrentPage ? "<span>" + i + "</span> " : "<a href=\"" + HttpUtility.HtmlAttributeEncode(DotNetNuke.Common.Globals.NavigateURL(TabID, "", QuerystringParams, "CurrentPage=" + i)) + "\">" + i + "</a> ");
+            writer.Write("</div>");
+        }
+    }
+}
+
 namespace DotNetNuke.Framework
 {
+    /// <summary>DNN's AJAX helpers: the site renders whole pages (no partial rendering), so AJAX counts as not installed.</summary>
+    public class AJAX
+    {
+        public static bool IsInstalled() { return false; }
+        public static void RegisterScriptManager() { }
+        public static Control WrapUpdatePanelControl(Control objControl, bool includeProgress) { return objControl; }
+    }
+
     /// <summary>The host's jQuery registration. The stand-in installs no jQuery of its own, so its version is empty.</summary>
     public class jQuery
     {

@@ -184,13 +184,13 @@ Public Class ControllerAuthor
 #Region "SeInfo"
 
 
-    Public Overrides Function GetSeInfoById(ByVal EntityID As Integer, ByVal PortalId As Integer) As Base.InfoObjectBase
+    Public Overrides Function GetSeInfoById(ByVal EntityID As Integer, ByVal PortalId As Integer) As InfoObjectBase
         ' Reads with Deleted set to False; the result is Nothing when no author matches.
         Dim Type = GetAuthor(EntityID, PortalId, False)
         Return Type
     End Function
 
-    Public Overrides Sub UpdateSeInfo(ByVal EntityID As Integer, ByVal infoObject As Base.InfoObjectBase)
+    Public Overrides Sub UpdateSeInfo(ByVal EntityID As Integer, ByVal infoObject As InfoObjectBase)
         ' Writes only the search-engine fields plus the homepage and detail tabs and templates;
         ' other author fields stay as they are.
         DataProvider.Instance().UpdateAuthorSeInfo(EntityID, infoObject.SeDescription, infoObject.SeKeywords, infoObject.SeUrlTitle, infoObject.SeTitle, infoObject.HomepageTabID, infoObject.HeaderTemplate, infoObject.ListTemplate, infoObject.DetailTabID, infoObject.DetailTemplate)

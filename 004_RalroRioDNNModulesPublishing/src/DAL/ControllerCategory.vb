@@ -146,11 +146,11 @@ Namespace DAL
         Public Sub AddCategoriesForNewLocales(ByVal PortalId As Integer, ByVal NewLocaleString As String, ByVal DefaultLocale As String)
             DataProvider.Instance().AddCategoriesForNewLocales_(PortalId, NewLocaleString, DefaultLocale)
         End Sub
-        Public Overrides Function GetSeInfoById(ByVal EntityID As Integer, ByVal PortalId As Integer) As Base.InfoObjectBase
+        Public Overrides Function GetSeInfoById(ByVal EntityID As Integer, ByVal PortalId As Integer) As InfoObjectBase
             ' GetCategoryByID takes PortalID first, so the arguments are swapped here on purpose.
             Return GetCategoryByID(PortalId, EntityID, True)
         End Function
-        Public Overrides Sub UpdateSeInfo(ByVal EntityID As Integer, ByVal InfoObject As Base.InfoObjectBase)
+        Public Overrides Sub UpdateSeInfo(ByVal EntityID As Integer, ByVal InfoObject As InfoObjectBase)
             DataProvider.Instance().UpdateCategorySeInfo(EntityID, InfoObject.SeDescription, InfoObject.SeKeywords, InfoObject.SeUrlTitle, InfoObject.SeTitle, InfoObject.HomepageTabID, InfoObject.HeaderTemplate, InfoObject.ListTemplate, InfoObject.DetailTabID, InfoObject.DetailTemplate)
         End Sub
     End Class

@@ -277,10 +277,10 @@ Namespace DAL
             Return DotNetNuke.Common.Utilities.CBO.FillCollection(Of InfoContentType)(DataProvider.Instance().GetAllSiblingContentTypesByContentID(PortalID, ContentID))
         End Function
 
-        Public Overrides Function GetSeInfoById(ByVal EntityID As Integer, ByVal PortalId As Integer) As Base.InfoObjectBase
+        Public Overrides Function GetSeInfoById(ByVal EntityID As Integer, ByVal PortalId As Integer) As InfoObjectBase
             Return GetContentType(EntityID, PortalId)
         End Function
-        Public Overrides Sub UpdateSeInfo(ByVal EntityID As Integer, ByVal infoObject As Base.InfoObjectBase)
+        Public Overrides Sub UpdateSeInfo(ByVal EntityID As Integer, ByVal infoObject As InfoObjectBase)
             DataProvider.Instance().UpdateContentTypeSeInfo_(EntityID, infoObject.SeDescription, infoObject.SeKeywords, infoObject.SeUrlTitle, infoObject.SeTitle, infoObject.HomepageTabID, infoObject.HeaderTemplate, infoObject.ListTemplate, infoObject.DetailTabID, infoObject.DetailTemplate, infoObject.VideoModuleID)
         End Sub
     End Class

@@ -4,12 +4,12 @@ Imports DotNetNuke.Common.Utilities
 Namespace DAL
 Public Class ControllerNotFoundMessage
 
-    Public Function GetNotFoundMessage(ByVal PortalID As Integer, ByVal Locale As String, ByVal DefaultLocale As String) As Entities.InfoNotFoundMessage
+    Public Function GetNotFoundMessage(ByVal PortalID As Integer, ByVal Locale As String, ByVal DefaultLocale As String) As InfoNotFoundMessage
         ' Both the requested locale and the default locale go to the query.
-        Return CBO.FillObject(DataProvider.Instance().GetNotFoundMessage_s(PortalID, Locale, DefaultLocale), GetType(Entities.InfoNotFoundMessage))
+        Return CBO.FillObject(DataProvider.Instance().GetNotFoundMessage_s(PortalID, Locale, DefaultLocale), GetType(InfoNotFoundMessage))
     End Function
 
-    Public Sub UpdateNotFoundMessage(ByVal objNotFoundMsg_ As Entities.InfoNotFoundMessage)
+    Public Sub UpdateNotFoundMessage(ByVal objNotFoundMsg_ As InfoNotFoundMessage)
         ' The first argument is always -1; the object supplies only portal, title, description and
         ' locale.
         DataProvider.Instance().UpdateNotFoundMessage_(-1, objNotFoundMsg_.PortalID, _

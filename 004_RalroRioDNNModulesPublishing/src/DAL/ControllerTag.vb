@@ -15,7 +15,7 @@ Public Class ControllerTag
     End Function
     Public Function GetTag(ByVal TagID As Integer, ByVal PortalID As Integer) As InfoTag
         ' TagID and PortalID both go to the lookup.
-        Return CBO.FillObject(DataProvider.Instance().GetTag_(TagID, PortalID), GetType(Entities.InfoTag))
+        Return CBO.FillObject(DataProvider.Instance().GetTag_(TagID, PortalID), GetType(InfoTag))
     End Function
 
     ''' <summary>

@@ -464,10 +464,10 @@ Namespace DAL
         ''' must match PF_Publish_Images_Insert position by position. anImage must not be Nothing,
         ''' because every property is read before the call.
         ''' </summary>
-        Public Overrides Function AddImages_(ByVal anImage As RalroRioInfo.InfoImages) As Integer
+        Public Overrides Function AddImages_(ByVal anImage As InfoImages) As Integer
             Dim ImageID As Integer
 
-            Dim dr As SqlDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Publish_Images_Insert"), anImage.ArticleID, anImage.Path, _
+            Dim dr As IDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Publish_Images_Insert"), anImage.ArticleID, anImage.Path, _
                                        anImage.Filename, anImage.FullFilename, anImage.Caption, anImage.IsDefaultImage, anImage.OrderIndex, _
                                                                 anImage.ExtensionString1, anImage.ExtensionString2, anImage.ExtensionString3, anImage.ExtensionString4, anImage.ExtensionString5, anImage.ExtensionString6, _
                                                                 anImage.ExtensionString7, anImage.ExtensionBigString1, anImage.ExtensionBigString2, anImage.ExtensionBigString3, anImage.ExtensionInteger1, _
@@ -497,7 +497,7 @@ Namespace DAL
         ''' This list is the AddImages_ list with ImageID put in front. Keep the two lists in step
         ''' when image fields are added or moved.
         ''' </summary>
-        Public Overrides Sub UpdateImages_(ByVal anImage As RalroRioInfo.InfoImages)
+        Public Overrides Sub UpdateImages_(ByVal anImage As InfoImages)
             SqlHelper.ExecuteNonQuery(ConnectionString, GetFullyQualifiedName("PF_Publish_Images_Update"), _
                                        anImage.ImageID, anImage.ArticleID, anImage.Path, _
                                        anImage.Filename, anImage.FullFilename, anImage.Caption, anImage.IsDefaultImage, anImage.OrderIndex, _
@@ -542,7 +542,7 @@ Namespace DAL
         Public Overrides Function GetCommentCountForArticle(ByVal ArticleID As Integer) As Integer
 
             Dim retValue As Integer = 0
-            Dim dr As SqlDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Publish_Comment_Count_For_Article"), ArticleID)
+            Dim dr As IDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Publish_Comment_Count_For_Article"), ArticleID)
             If dr.Read Then retValue = dr.GetInt32(0)
             dr.Close()
 
@@ -617,7 +617,7 @@ Namespace DAL
 
             Dim retValue As Integer = -1
 
-            Dim dr As SqlDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Publish_Category_Insert") _
+            Dim dr As IDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Publish_Category_Insert") _
                                                                  , PortalID, CategoryName, ParentID, Level, IsDeleted, Order, CategoryType, Description, Keywords, Image, HomepageTabID, HeaderTemplate, URLTitle, ListTemplate _
                                                                  , DetailTabID, DetailTemplate, Title, Locale, SiblingID)
             If dr.Read Then
@@ -636,7 +636,7 @@ Namespace DAL
         ''' </summary>
         Public Overrides Function GetSiblingCategoryID_(ByVal CategoryID As Integer, ByVal SiblingLocale As String) As Integer
             Dim retValue As Integer
-            Dim dr As SqlDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Publish_Category_GetSiblingCategoryID"), CategoryID, SiblingLocale)
+            Dim dr As IDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Publish_Category_GetSiblingCategoryID"), CategoryID, SiblingLocale)
             retValue = -1
             If dr.Read Then retValue = dr.GetInt32(0)
             dr.Close()
@@ -655,7 +655,7 @@ Namespace DAL
 
             Dim retValue As Integer = -1
 
-            Dim dr As SqlDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Publish_Category_InsertForAllLocales") _
+            Dim dr As IDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Publish_Category_InsertForAllLocales") _
                                                                  , PortalID, CategoryName, ParentID, Level, IsDeleted, Order, CategoryType, Description, Keywords, Image, HomepageTabID, HeaderTemplate, URLTitle, ListTemplate _
                                                                  , DetailTabID, DetailTemplate, Title, Locale, SiblingID, AllLocaleString, DefaultLocale, CurrentLocale)
             If dr.Read Then
@@ -819,7 +819,7 @@ Namespace DAL
         Public Overrides Function AddAuthor_(ByVal Type As Integer, ByVal PortalID As Integer, ByVal FirstName As String, ByVal LastName As String, ByVal Image As String, ByVal Label As String, ByVal Deleted As Boolean, ByVal AuthorBio As String, ByVal Keywords As String, ByVal HomepageTabID As Integer, ByVal URLTitle As String, ByVal HeaderTemplate As String, ByVal ListTemplate As String, ByVal DetailTabID As Integer, ByVal DetailTemplate As String, ByVal Title As String, ByVal Blog As String, ByVal RalroRioModuleID As Integer, ByVal Locale As String, ByVal SiblingID As Integer, ByVal DisplayOrder As Integer, ByVal UniversalAuthor As Boolean, ByVal IsArchive As Boolean) As Integer
             Dim retValue As Integer = -1
 
-            Dim dr As SqlDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Publish_Author_Insert") _
+            Dim dr As IDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Publish_Author_Insert") _
                                         , Type, PortalID, FirstName, LastName, Image, Label, Deleted, AuthorBio, Keywords, HomepageTabID, URLTitle, HeaderTemplate, ListTemplate, DetailTabID, DetailTemplate, Title, Blog, RalroRioModuleID, Locale, SiblingID, DisplayOrder, UniversalAuthor, IsArchive)
             If dr.Read Then
                 retValue = dr.GetInt32(0)
@@ -837,7 +837,7 @@ Namespace DAL
         Public Overrides Function AddAuthor_(ByVal Type As Integer, ByVal PortalID As Integer, ByVal FirstName As String, ByVal LastName As String, ByVal Image As String, ByVal Label As String, ByVal Deleted As Boolean, ByVal AuthorBio As String, ByVal Keywords As String, ByVal HomepageTabID As Integer, ByVal URLTitle As String, ByVal HeaderTemplate As String, ByVal ListTemplate As String, ByVal DetailTabID As Integer, ByVal DetailTemplate As String, ByVal Title As String, ByVal Blog As String, ByVal RalroRioModuleID As Integer, ByVal Locale As String, ByVal SiblingID As Integer, ByVal DisplayOrder As Integer, ByVal UniversalAuthor As Boolean, ByVal IsArchive As Boolean, ByVal AllLocalesString As String, ByVal DefaultLocale As String, ByVal CurrentLocale As String) As Integer
             Dim retValue As Integer = -1
 
-            Dim dr As SqlDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Publish_Author_InsertForAllLocales") _
+            Dim dr As IDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Publish_Author_InsertForAllLocales") _
                                         , Type, PortalID, FirstName, LastName, Image, Label, Deleted, AuthorBio, Keywords, HomepageTabID, URLTitle, HeaderTemplate, ListTemplate, DetailTabID, DetailTemplate, Title, Blog, RalroRioModuleID, Locale, SiblingID, DisplayOrder, UniversalAuthor, IsArchive, AllLocalesString, DefaultLocale, CurrentLocale)
             If dr.Read Then
                 retValue = dr.GetInt32(0)
@@ -1014,7 +1014,7 @@ Namespace DAL
         Public Overrides Function AddArticle_Roles_(ByVal ArticleID As Integer, ByVal RoleID As Integer) As Integer
             Dim retValue As Integer = -1
 
-            Dim dr As SqlDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Publish_Article_Roles_Insert"), _
+            Dim dr As IDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Publish_Article_Roles_Insert"), _
                                        ArticleID, RoleID)
             If dr.Read Then
                 retValue = dr.GetInt32(0)
@@ -1032,7 +1032,7 @@ Namespace DAL
         Public Overrides Function AddArticle_Roles_ForPublicationTab_(ByVal ArticleID As Integer, ByVal RoleID As Integer) As Integer
             Dim retValue As Integer = -1
 
-            Dim dr As SqlDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Publish_Article_Roles_Insert_ForPublicationTab"), _
+            Dim dr As IDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Publish_Article_Roles_Insert_ForPublicationTab"), _
                                        ArticleID, RoleID)
             If dr.Read Then
                 retValue = dr.GetInt32(0)
@@ -1629,7 +1629,7 @@ Namespace DAL
 #Region "Get_ArticleID_BySiblingID"
         Public Overrides Function Get_ArticleID_BySiblingID(ByVal SiblingID As Integer, ByVal Locale As String) As Integer
             Dim retValue As Integer
-            Dim dr As SqlDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Publish_Article_SearchArticleBYSibling"), SiblingID, Locale)
+            Dim dr As IDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Publish_Article_SearchArticleBYSibling"), SiblingID, Locale)
             retValue = -1
             If dr.Read Then
                 ' There are three possible outcomes here. -1 means the procedure returned no row.
@@ -1731,7 +1731,7 @@ Namespace DAL
             ' holders, never as the raw DateTime arguments. The new article ID is read from the
             ' first column of the first row, which must be a SQL int, and is -1 when no row comes
             ' back.
-            Dim dr As SqlDataReader = SqlHelper.ExecuteReader(ConnectionString, _
+            Dim dr As IDataReader = SqlHelper.ExecuteReader(ConnectionString, _
                                         GetFullyQualifiedName("PF_Publish_Article_Insert"), _
                                         PortalID, CreatedByUserID, CurrentOwnerUserID, _
                                         CreatedDate, Title, SubTitle, Description, _
@@ -1830,7 +1830,7 @@ Namespace DAL
             ' same values in the same order as the single-locale overload, then appends
             ' AllLocales, DefaultLocale and CurrentLocale at the end. The ID rule is unchanged:
             ' the first int column of the first row, or -1 when there is no row.
-            Dim dr As SqlDataReader = SqlHelper.ExecuteReader(ConnectionString, _
+            Dim dr As IDataReader = SqlHelper.ExecuteReader(ConnectionString, _
                                         GetFullyQualifiedName("PF_Publish_Article_InsertLocationsForAllLocales"), _
                                         PortalID, CreatedByUserID, CurrentOwnerUserID, _
                                         CreatedDate, Title, SubTitle, Description, _
@@ -2315,7 +2315,7 @@ Namespace DAL
         Public Overrides Function AddArticleFile(ByVal ArticleID As Integer, ByVal ContentTitle As String, ByVal ContentType As Integer, ByVal Path As String, ByVal Filename As String, ByVal FullFilename As String, ByVal DNNFileID As String) As Integer
             Dim retValue As Integer = -1
 
-            Dim dr As SqlDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Publish_ArticleFile_Insert"), _
+            Dim dr As IDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Publish_ArticleFile_Insert"), _
                                        ArticleID, ContentTitle, ContentType, Path, Filename, FullFilename, DNNFileID)
             If dr.Read Then
                 retValue = dr.GetInt32(0)
@@ -2572,7 +2572,7 @@ Namespace DAL
             ' the procedure returns no row.
             Dim retValue As Integer = -1
 
-            Dim dr As SqlDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Publish_ContentType_Insert") _
+            Dim dr As IDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Publish_ContentType_Insert") _
                                                                    , Name, IconFile, ParentID, IsSystemGenerated, PortalID, RalroRioModuleID, Locale, SiblingID, URLTitle, Title, Description, Keywords, _
                                                                    HomepageTabID, HeaderTemplate, ListTemplate, DetailTabId, DetailTemplate, VideoModuleId)
             If dr.Read Then
@@ -2596,7 +2596,7 @@ Namespace DAL
 
             Dim retValue As Integer = -1
 
-            Dim dr As SqlDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Publish_ContentType_InsertForAllLocales") _
+            Dim dr As IDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Publish_ContentType_InsertForAllLocales") _
                                                                    , Name, IconFile, ParentID, IsSystemGenerated, PortalID, RalroRioModuleID, Locale, SiblingID, URLTitle, Title, Description, Keywords, _
                                                                    HomepageTabID, HeaderTemplate, ListTemplate, DetailTabId, DetailTemplate, AllLocaleString, DefaultLocale, CurrentLocale, VideoModuleID)
             If dr.Read Then
@@ -2621,7 +2621,7 @@ Namespace DAL
 
             Dim retValue As Integer = -1
 
-            Dim dr As SqlDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Publish_ContentType_InsertUpdate") _
+            Dim dr As IDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Publish_ContentType_InsertUpdate") _
                                                                    , Name, IconFile, ParentID, IsSystemGenerated, PortalID, RalroRioModuleID, Locale, SiblingID, URLTitle, Title, Description, Keywords, _
                                                                    HomepageTabID, HeaderTemplate, ListTemplate, DetailTabId, DetailTemplate, VideoModuleID)
             If dr.Read Then
@@ -2727,7 +2727,7 @@ Namespace DAL
 
             Dim retValue As Integer = -1
 
-            Dim dr As SqlDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Video_VideoFile_Insert") _
+            Dim dr As IDataReader = SqlHelper.ExecuteReader(ConnectionString, GetFullyQualifiedName("PF_Video_VideoFile_Insert") _
                                                                  , VideoID, Path, Filename, FullFilename, HostedLocally, EmbedCode, HostedElsewhere, Url, AmazonBucket, AmazonFileName, _
                                                                  HostedAmazon, HostedOtherServer, QualityType)
 
