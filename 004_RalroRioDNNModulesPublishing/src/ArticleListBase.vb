@@ -740,7 +740,7 @@ Public MustInherit Class ArticleListBase
         'checks for article view restrictions, date restrictions and other settings
         Dim objLoader As New ControllerArticle
 
-        oArticles = objLoader.GetArticlesWithFilters(False, 0, "NONE", "ASC", "", "", "", False, ArticleID, Common.GetCurrentCulture)
+        oArticles = objLoader.GetArticlesWithFilters(False, ExternalPortalID, "NONE", "ASC", "", "", "", False, ArticleID, Common.GetCurrentCulture)
         Dim oPublishingModuleController As New ControllerRalroRioModule
         RalroRioModules = oPublishingModuleController.GetRalroRioModules(ExternalPortalID)
 
@@ -1109,7 +1109,8 @@ Public MustInherit Class ArticleListBase
             End If
         ElseIf priorityDetailLocation > 0 Then
             ArticleDetailsLocation = priorityDetailLocation
-        ElseIf ArticleDetailsLocation = GlobalArticleDetailsLocation Then
+        Else
+            ArticleDetailsLocation = GlobalArticleDetailsLocation
         End If
     End Sub
 
@@ -1120,7 +1121,8 @@ Public MustInherit Class ArticleListBase
             ArticleDetailsLocation = ContentTpeDetailLocation
         ElseIf priorityDetailLocation > 0 Then
             ArticleDetailsLocation = priorityDetailLocation
-        ElseIf ArticleDetailsLocation = GlobalArticleDetailsLocation Then
+        Else
+            ArticleDetailsLocation = GlobalArticleDetailsLocation
         End If
     End Sub
 #End Region

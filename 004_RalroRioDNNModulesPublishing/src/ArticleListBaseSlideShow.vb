@@ -467,100 +467,100 @@ Public MustInherit Class ArticleListBaseSlideshow
     ''' error.
     ''' </summary>
     Private Sub ReadSlideshowSettings()
-        If (Not Settings("SlideType") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideType")) Is Nothing) Then
             Me.settingSlideType = Settings(GetSettingKey("SlideType")).ToString
         End If
-        If (Not Settings("SlideMultipleSlides") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideMultipleSlides")) Is Nothing) Then
             Me.settingSlideMultipleSlides = Settings(GetSettingKey("SlideMultipleSlides")).ToString
         End If
-        If (Not Settings("SlideOverallWidth") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideOverallWidth")) Is Nothing) Then
             Me.settingSlideOverallWidth = Integer.Parse(Settings(GetSettingKey("SlideOverallWidth")).ToString())
         End If
-        If (Not Settings("SlideOverallHeight") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideOverallHeight")) Is Nothing) Then
             Me.settingSlideOverallHeight = Integer.Parse(Settings(GetSettingKey("SlideOverallHeight")).ToString())
         End If
-        If (Not Settings("SlideThumbnails") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideThumbnails")) Is Nothing) Then
             Me.settingSlideThumbnails = Integer.Parse(Settings(GetSettingKey("SlideThumbnails")).ToString())
         End If
-        If (Not Settings("SlideThumbnailWidth") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideThumbnailWidth")) Is Nothing) Then
             Me.settingSlideThumbnailWidth = Integer.Parse(Settings(GetSettingKey("SlideThumbnailWidth")).ToString())
         End If
-        If (Not Settings("SlideThumbnailHeight") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideThumbnailHeight")) Is Nothing) Then
             Me.settingSlideThumbnailHeight = Integer.Parse(Settings(GetSettingKey("SlideThumbnailHeight")).ToString())
         End If
-        If (Not Settings("SlideBorderWidth") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideBorderWidth")) Is Nothing) Then
             Me.settingSlideBorderWidth = Integer.Parse(Settings(GetSettingKey("SlideBorderWidth")).ToString())
         End If
-        If (Not Settings("SlideBackgroundColor") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideBackgroundColor")) Is Nothing) Then
             Me.settingSlideBackgroundColor = Settings(GetSettingKey("SlideBackgroundColor")).ToString
         End If
-        If (Not Settings("SlideHoldTime") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideHoldTime")) Is Nothing) Then
             Me.settingSlideHoldTime = Integer.Parse(Settings(GetSettingKey("SlideHoldTime")).ToString)
         End If
-        If (Not Settings("SlideTransitionTime") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideTransitionTime")) Is Nothing) Then
             Me.settingSlideTransitionTime = Integer.Parse(Settings(GetSettingKey("SlideTransitionTime")).ToString)
         End If
-        If (Not Settings("SlideStartAutomatically") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideStartAutomatically")) Is Nothing) Then
             Me.settingSlideStartAutomatically = Boolean.Parse(Settings(GetSettingKey("SlideStartAutomatically")).ToString)
         End If
-        If (Not Settings("SlideStopOnMouseover") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideStopOnMouseover")) Is Nothing) Then
             Me.settingSlideStopOnMouseover = Boolean.Parse(Settings(GetSettingKey("SlideStopOnMouseover")).ToString())
         End If
-        If (Not Settings("SlideLoopOnceOnly") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideLoopOnceOnly")) Is Nothing) Then
             Me.settingSlideLoopOnceOnly = Boolean.Parse(Settings(GetSettingKey("SlideLoopOnceOnly")).ToString())
         End If
-        If (Not Settings("SlideNumbersCssClass") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideNumbersCssClass")) Is Nothing) Then
             Me.settingSlideNumbersCssClass = Settings(GetSettingKey("SlideNumbersCssClass")).ToString()
         End If
-        If (Not Settings("SlideIncludePlayPause") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideIncludePlayPause")) Is Nothing) Then
             Me.settingSlideIncludePlayPause = Boolean.Parse(Settings(GetSettingKey("SlideIncludePlayPause")).ToString())
         End If
-        If (Not Settings("SlideIncludeNextPrev") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideIncludeNextPrev")) Is Nothing) Then
             Me.settingSlideIncludeNextPrev = Boolean.Parse(Settings(GetSettingKey("SlideIncludeNextPrev")).ToString())
         End If
-        If (Not Settings("SlideNextButton") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideNextButton")) Is Nothing) Then
             Me.settingSlideNextButton = Settings(GetSettingKey("SlideNextButton")).ToString()
         End If
-        If (Not Settings("SlidePreviousButton") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlidePreviousButton")) Is Nothing) Then
             Me.settingSlidePreviousButton = Settings(GetSettingKey("SlidePreviousButton")).ToString()
         End If
-        If (Not Settings("SlideTransitionEffect") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideTransitionEffect")) Is Nothing) Then
             Me.settingSlideTransitionEffect = Settings(GetSettingKey("SlideTransitionEffect")).ToString()
         End If
-        If (Not Settings("SlideTransition") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideTransition")) Is Nothing) Then
             Me.settingSlideTransition = Settings(GetSettingKey("SlideTransition")).ToString()
         End If
-        If (Not Settings("SlideTransitionOrientation") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideTransitionOrientation")) Is Nothing) Then
             Me.settingSlideTransitionOrientation = Settings(GetSettingKey("SlideTransitionOrientation")).ToString()
         End If
-        If (Not Settings("SlideSwitch") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideSwitch")) Is Nothing) Then
             Me.settingSlideSwitch = Settings(GetSettingKey("SlideSwitch")).ToString()
         End If
-        If (Not Settings("SlideKeyboardKeys") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideKeyboardKeys")) Is Nothing) Then
             Me.settingsSlideKeyboardKeys = Boolean.Parse(Settings(GetSettingKey("SlideKeyboardKeys")).ToString())
         End If
-        If (Not Settings("SlidePauseOnOver") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlidePauseOnOver")) Is Nothing) Then
             Me.settingsSlidePauseOnOver = Boolean.Parse(Settings(GetSettingKey("SlidePauseOnOver")).ToString())
         End If
-        If (Not Settings("SlideStopOnClick") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideStopOnClick")) Is Nothing) Then
             Me.settingsSlideStopOnClick = Boolean.Parse(Settings(GetSettingKey("SlideStopOnClick")).ToString)
         End If
-        If (Not Settings("SlideCaption") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideCaption")) Is Nothing) Then
             Me.settingSlideCaption = Settings(GetSettingKey("SlideCaption")).ToString
         End If
-        If (Not Settings("SlideUseThumbNails") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideUseThumbNails")) Is Nothing) Then
             Me.settingSlideUseThumbNails = Boolean.Parse(Settings(GetSettingKey("SlideUseThumbNails")).ToString())
         End If
-        If (Not Settings("SlideUseNumbers") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideUseNumbers")) Is Nothing) Then
             Me.settingSlideUseNumbers = Boolean.Parse(Settings(GetSettingKey("SlideUseNumbers")).ToString())
         End If
-        If (Not Settings("SlideThumbNailPosition") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideThumbNailPosition")) Is Nothing) Then
             Me.settingSlideThumbNailPosition = Settings(GetSettingKey("SlideThumbNailPosition")).ToString
         End If
-        If (Not Settings("SlideThumbNailDirection") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideThumbNailDirection")) Is Nothing) Then
             Me.settingSlideThumbNailDirection = Settings(GetSettingKey("SlideThumbNailDirection")).ToString
         End If
-        If (Not Settings("SlideThumbNailSlidex") Is Nothing) Then
+        If (Not Settings(GetSettingKey("SlideThumbNailSlidex")) Is Nothing) Then
             Me.settingSlideThumbnailSlidex = Settings(GetSettingKey("SlideThumbNailSlidex")).ToString
         End If
     End Sub

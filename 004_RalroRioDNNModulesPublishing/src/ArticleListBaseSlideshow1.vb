@@ -201,10 +201,10 @@ Public MustInherit Class ArticleListBaseSlideshow1
 	''' "True" or "False", in any case.
 	''' </summary>
 	Private Sub ReadSlideshowSettings()
-		If Not Settings("SlideType") Is Nothing Then
+		If Not Settings(GetSettingKey("SlideType")) Is Nothing Then
 			settingSlideType = CType(Settings(GetSettingKey("SlideType")).ToString, String)
 		End If
-		If Not Settings("SlideMultipleSlides") Is Nothing Then
+		If Not Settings(GetSettingKey("SlideMultipleSlides")) Is Nothing Then
 			settingSlideMultipleSlides = CType(Settings(GetSettingKey("SlideMultipleSlides")).ToString, String)
 		End If
 		If Not Settings(ContentWidthKey) Is Nothing Then

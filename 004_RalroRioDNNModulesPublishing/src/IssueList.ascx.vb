@@ -28,6 +28,7 @@ Public MustInherit Class IssueListBase
     ''' </summary>
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
+            FillIssueObject()
             If IssueList IsNot Nothing Then
                 If IssueList.Count > 0 Then
                     IssuePreview_Repeater.DataSource = IssueList

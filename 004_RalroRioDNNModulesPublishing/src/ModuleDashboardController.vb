@@ -299,6 +299,7 @@ Public Class ModuleDashboardController
 
                     For Each schedule As String In schedulesNeedToDieDuringUpgrade
                         If schedule = itemSchedule Then
+                            SchedulingProvider.Instance().DeleteSchedule(SchedulingProvider.Instance().GetSchedule(itemSchedule, ""))
                         End If
                     Next
                 End If

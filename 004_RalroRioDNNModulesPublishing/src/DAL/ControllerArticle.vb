@@ -401,10 +401,7 @@ Namespace DAL
             DataProvider.Instance.UpdateAllEntitiesLocale_(PortalId, DefaultLocale)
         End Sub
         Public Sub AddLocationsForNewLocales(ByVal PortalId As Integer, ByVal NewLocaleString As String, ByVal DefaultLocale As String)
-            ' NewLocaleString must hold an integer or CInt throws InvalidCastException. The
-            ' provider takes the arguments in a different order and receives the portal ID as a
-            ' string.
-            DataProvider.Instance.AddLocationsForNewLocales_(CInt(NewLocaleString), DefaultLocale, CStr(PortalId))
+            DataProvider.Instance.AddLocationsForNewLocales_(PortalId, NewLocaleString, DefaultLocale)
         End Sub
         Public Sub DeleteTabsAndModulesForUninstall(ByVal TabID As Integer, ByVal DesktopModuleIDs As String, ByVal PortalID As Integer)
             ' DesktopModuleIDs is passed as one string, with TabID and PortalID beside it.

@@ -8,7 +8,7 @@ Public Class ControllerVideoFile
     Public Function AddVideoFile(ByVal objVideoFile As InfoVideoFile) As Integer
         ' Sends every file field except FileID; the hosting flags and their related fields go as
         ' separate values.
-        DataProvider.Instance().AddVideoFile(objVideoFile.VideoID, objVideoFile.Path, objVideoFile.Filename, objVideoFile.FullFilename, objVideoFile.HostedLocally, objVideoFile.EmbedCode, objVideoFile.HostedElsewhere, objVideoFile.ExternalUrl, objVideoFile.AmazonBucket, objVideoFile.AmazonFileName, objVideoFile.HostedAmazon, objVideoFile.HostedOtherServer, objVideoFile.QualityType)
+        Return DataProvider.Instance().AddVideoFile(objVideoFile.VideoID, objVideoFile.Path, objVideoFile.Filename, objVideoFile.FullFilename, objVideoFile.HostedLocally, objVideoFile.EmbedCode, objVideoFile.HostedElsewhere, objVideoFile.ExternalUrl, objVideoFile.AmazonBucket, objVideoFile.AmazonFileName, objVideoFile.HostedAmazon, objVideoFile.HostedOtherServer, objVideoFile.QualityType)
     End Function
 
     Public Function GetVideoFileByVideoID(ByVal VideoID As Integer) As InfoVideoFile
