@@ -26,11 +26,13 @@ namespace Microsoft.ApplicationBlocks.Data
         private static MySqlCommand Procedure(MySqlConnection connection, string spName, object[] values)
         {
             values = values ?? new object[0];
+            if (spName.Length > 64) spName = spName.Substring(0, 64); // MariaDB's names have at most 64 characters
             string[] marks = new string[values.Length];
             for (int i = 0; i < marks.Length; i++) marks[i] = "?";
             MySqlCommand command = new MySqlCommand("CALL " + spName + "(" + string.Join(", ", marks) + ")", connection);
             foreach (object value in values)
-                command.Parameters.Add(new MySqlParameter { Value = value ?? DBNull.Value });
+                command.Parameters.Add(new MySqlParameter { Value = value is System.Data.SqlTypes.INullable && ((System.Data.SqlTypes.INullable)value).IsNull ? DBNull.Value
+                    : value is System.Data.SqlTypes.SqlDateTime ? ((System.Data.SqlTypes.SqlDateTime)value).Value : value ?? DBNull.Value });
             return command;
         }
 
