@@ -1,5 +1,7 @@
 // Stand-in for DNN's application: on start the host installs the parts (see Installer).
 using System;
+using System.Collections.Generic;
+using System.Text;
 using System.Web;
 
 namespace DotNetNuke.Common
@@ -33,6 +35,37 @@ namespace DotNetNuke.Common
             if (string.IsNullOrEmpty(language) || Array.IndexOf(DotNetNuke.Services.Localization.Localization.EnabledLocales, language) < 0) language = "en-US";
             System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo(language);
             System.Threading.Thread.CurrentThread.CurrentUICulture = System.Threading.Thread.CurrentThread.CurrentCulture;
+            RewriteFriendlyUrl();
+        }
+
+        /// <summary>
+        /// DNN's friendly URLs carry parameters as path segments ("/tabid/4/pfcatid/3/Default.aspx", or a
+        /// "pfcatid/3/" item that a module hands to NavigateURL); as DNN's URL rewriting does, each
+        /// name/value pair of segments becomes a query value of the page.
+        /// </summary>
+        private void RewriteFriendlyUrl()
+        {
+            string appPath = Request.ApplicationPath.TrimEnd('/');
+            List<string> query = new List<string>();
+            string[] segments = Request.Path.Substring(appPath.Length).Trim('/').Split('/');
+            bool inPath = segments.Length > 2 && segments.Length % 2 == 1 && Request.Path.EndsWith(".aspx", StringComparison.OrdinalIgnoreCase) && !System.IO.File.Exists(Request.PhysicalPath);
+            if (inPath) query.Add(string.Join("/", segments, 0, segments.Length - 1));
+            bool rewrite = inPath;
+            foreach (string item in Request.Url.Query.TrimStart('?').Split(new[] { '&' }, StringSplitOptions.RemoveEmptyEntries))
+            {
+                query.Add(item);
+                rewrite |= item.IndexOf('=') < 0 && item.IndexOf('/') > 0;
+            }
+            if (!rewrite) return;
+            for (int i = 0; i < query.Count; i++)
+            {
+                if (query[i].IndexOf('=') >= 0) continue;
+                string[] pair = query[i].Trim('/').Split('/');
+                StringBuilder values = new StringBuilder();
+                for (int j = 0; j + 1 < pair.Length; j += 2) values.Append(j == 0 ? "" : "&").Append(pair[j]).Append('=').Append(pair[j + 1]);
+                query[i] = values.ToString();
+            }
+            Context.RewritePath(inPath ? appPath + "/" + segments[segments.Length - 1] : Request.Path, "", string.Join("&", query.ToArray()));
         }
     }
 }
