@@ -67,6 +67,7 @@ db_start() {
 }
 
 serve() {
+  sed -i "s#//127.0.0.1:[0-9]*/social/#//127.0.0.1:$1/social/#" "$SITE/web.config"
   cd "$SITE" && exec mono bin/WebServer.exe "$SITE" "$1"
 }
 

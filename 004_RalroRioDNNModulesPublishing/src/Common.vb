@@ -132,10 +132,13 @@ Public Module Common
     Public Const xmlRootOpeningTag As String = "<root>"
     Public Const xmlRootClosingTag As String = "</root>"
 
+    ''' <summary>Facebook, Twitter and bit.ly are reached here: on this machine, the site's stand-in (web.config's SocialNetworkingUrl).</summary>
+    Private ReadOnly SocialNetworkingUrl As String = System.Configuration.ConfigurationManager.AppSettings("SocialNetworkingUrl")
+
     ''' <summary>The value of each global setting that is not stored yet, by its key name.</summary>
     Public ReadOnly GlobalSettingsDefaultValues As New Dictionary(Of String, String) From {
         {"ArticleThumbDefaultHeight", "100"}, {"ArticleThumbDefaultWidth", "100"},
-        {"BitlyAPIKey", ""}, {"BitlyLogin", ""}, {"BitlyURL", "http://api.bit.ly/v3/shorten?login={login}&apiKey={apikey}&longUrl={url}&format=xml"},
+        {"BitlyAPIKey", ""}, {"BitlyLogin", ""}, {"BitlyURL", SocialNetworkingUrl & "bitly.ashx?login={0}&apiKey={1}&longUrl={2}&format=xml"},
         {"CachingTime", "0"},
         {"DefaultArticleDetailPage", ""}, {"DefaultArticleListTemplate", "List.ascx"},
         {"DefaultArticleThumbCrop", "False"}, {"DefaultArticleThumbResize", "False"},
@@ -143,15 +146,15 @@ Public Module Common
         {"DefaultFeaturedIcon", ""}, {"DefaultFeaturedText", "Featured"},
         {"DefaultGalleryDetailsPage", ""}, {"DefaultIconCrop", "False"}, {"DefaultIconResize", "False"},
         {"DefaultSearchResultsPage", ""},
-        {"FacebookAccessToken", ""}, {"FacebookAccountQuery_URL", "https://graph.facebook.com/me/accounts?access_token={access_token}"},
-        {"FacebookPOST_URL", "https://graph.facebook.com/{user_id}/feed?access_token={access_token}"},
-        {"FacebookProfileName", ""}, {"FacebookRequestTokenURL", "https://www.facebook.com/dialog/oauth?client_id={client_id}&redirect_uri={redirect_url}&scope=publish_stream,manage_pages,offline_access"},
+        {"FacebookAccessToken", ""}, {"FacebookAccountQuery_URL", SocialNetworkingUrl & "facebook.ashx?accounts=me&access_token={access_token}"},
+        {"FacebookPOST_URL", SocialNetworkingUrl & "facebook.ashx?id={user_id}&access_token={access_token}"},
+        {"FacebookProfileName", ""}, {"FacebookRequestTokenURL", SocialNetworkingUrl & "facebook.ashx?dialog=oauth&client_id={client_id}&redirect_uri={redirect_url}&scope=publish_stream,manage_pages,offline_access"},
         {"FacebookUserID", ""}, {"IconDefaultHeight", "25"}, {"IconDefaultWidth", "25"},
         {"MLDefaultLanguage", ""}, {"NotFoundDisplayMessage", "True"},
         {"RoleIDsEditor", "Administrators"}, {"RoleIDsPublisher", "Administrators"},
         {"ShareThisButton", ""}, {"ShareThisLink", ""},
         {"TwitterAccessToken", ""}, {"TwitterAccessTokenSecret", ""}, {"TwitterApplicationID", ""}, {"TwitterApplicationSecret", ""},
-        {"TwitterPostURL", "https://api.twitter.com/1/statuses/update.xml"},
+        {"TwitterPostURL", SocialNetworkingUrl & "twitter.ashx"},
         {"VideoPayerPageModuleID", ""}, {"VideoPlayerPageID", ""}}
 #End Region
 

@@ -397,6 +397,8 @@ Namespace SocialNetworking
                 ' The content type is set but no body is written, so every parameter travels in
                 ' the query string and the header.
                 request.Method = httpMethod
+                ' An empty body is sent as such: Mono sends no length for it and servers refuse that.
+                request.ContentLength = 0
                 request.UserAgent = "Ralrorio"
 
                 Dim objResponseStream As Stream
