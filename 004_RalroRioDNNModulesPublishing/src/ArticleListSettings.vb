@@ -14,7 +14,9 @@ Public Class ArticleListSettings
         For Each f As String In Directory.GetFiles(Server.MapPath(Common.PathToArticleList & "Templates"), "*.ascx")
             ddlTemplate.Items.Add(Path.GetFileName(f))
         Next
-        Select1(ddlTemplate, CStr(Settings("ListTemplate")))
+        Dim template As String = CStr(Settings("ListTemplate"))
+        If String.IsNullOrEmpty(template) Then template = (New DAL.ControllerGlobalSettings).GetGlobalSettingLogical(PortalId, Common.GlobalSettingsKeys.DefaultArticleListTemplate)
+        Select1(ddlTemplate, template)
         Select1(ddlListContent, CStr(Settings("ListContent")))
         txtArticlesPerPage.Text = CStr(Settings("ArticlesPerPage"))
         ctlNextButton.SetSelectedImagePath(CStr(Settings("SlideNextButton")))

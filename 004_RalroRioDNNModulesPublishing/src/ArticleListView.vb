@@ -18,6 +18,9 @@ Public Class ArticleListView
         template.ModuleConfiguration = ModuleConfiguration
         Dim articleId As Integer
         If Integer.TryParse(Request.QueryString("ArticleID"), articleId) Then template.ArticleID = articleId
-        phTemplate.Controls.Add(template)
+        ' The carousel and slideshow scripts select the template's container as "#mainscroll" & ModuleId.
+        Dim container As New HtmlControls.HtmlGenericControl("div") With {.ID = "mainscroll" & ModuleId, .ClientIDMode = ClientIDMode.Static}
+        container.Controls.Add(template)
+        phTemplate.Controls.Add(container)
     End Sub
 End Class

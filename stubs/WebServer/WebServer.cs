@@ -178,7 +178,24 @@ namespace DotNetNuke.WebServer
         public override string GetFilePathTranslated() { return MapPath(GetUriPath()); }
         public override string GetAppPath() { return "/"; }
         public override string GetAppPathTranslated() { return HttpRuntime.AppDomainAppPath; }
-        public override string MapPath(string virtualPath) { return Path.Combine(HttpRuntime.AppDomainAppPath, (virtualPath ?? "").TrimStart('/', '~')); }
+        public override string MapPath(string virtualPath) { return FindIgnoringCase(Path.Combine(HttpRuntime.AppDomainAppPath, (virtualPath ?? "").TrimStart('/', '~'))); }
+
+        /// <summary>Windows finds a file whatever the case of its path, and the parts write theirs in several cases: a path that isn't there is looked up ignoring case.</summary>
+        private static string FindIgnoringCase(string path)
+        {
+            string root = HttpRuntime.AppDomainAppPath.TrimEnd('/');
+            if (File.Exists(path) || Directory.Exists(path) || !path.StartsWith(root)) return path;
+            string found = root;
+            foreach (string part in path.Substring(root.Length).Split(new[] { '/' }, StringSplitOptions.RemoveEmptyEntries))
+            {
+                string next = Path.Combine(found, part);
+                if (!File.Exists(next) && !Directory.Exists(next) && Directory.Exists(found))
+                    foreach (string entry in Directory.GetFileSystemEntries(found))
+                        if (string.Equals(Path.GetFileName(entry), part, StringComparison.OrdinalIgnoreCase)) { next = entry; break; }
+                found = next;
+            }
+            return found;
+        }
         public override string GetQueryString() { return query; }
         public override byte[] GetQueryStringRawBytes() { return System.Text.Encoding.UTF8.GetBytes(query); }
         public override string GetHttpVersion() { return "HTTP/1.1"; }
