@@ -1,6 +1,6 @@
 Imports System.IO
 
-''' <summary>The list module's settings: its template (a file of ArticleList/Templates), what it lists, the page size and the slideshow's next-button image.</summary>
+''' <summary>The list module's settings: its template (a file of ArticleList/Templates), what it lists, the page size and the slideshow's next-button image; a link to the XML export and import.</summary>
 Public Class ArticleListSettings
     Inherits DotNetNuke.Entities.Modules.ModuleSettingsBase
 
@@ -8,6 +8,7 @@ Public Class ArticleListSettings
     Protected ddlListContent As DropDownList
     Protected txtArticlesPerPage As TextBox
     Protected ctlNextButton As FckImageUpload
+    Protected lnkImportExport As HyperLink
 
     Public Overrides Sub LoadSettings()
         If IsPostBack Then Return
@@ -20,6 +21,7 @@ Public Class ArticleListSettings
         Select1(ddlListContent, CStr(Settings("ListContent")))
         txtArticlesPerPage.Text = CStr(Settings("ArticlesPerPage"))
         ctlNextButton.SetSelectedImagePath(CStr(Settings("SlideNextButton")))
+        lnkImportExport.NavigateUrl = EditUrl("ImportExport")
     End Sub
 
     Private Shared Sub Select1(ByVal list As DropDownList, ByVal value As String)

@@ -1,6 +1,6 @@
 // Stand-in for DNN's host pages: Default.aspx shows a page's modules or one module control by its
 // key, and the module settings page; Login.aspx signs a seeded user in; Host.aspx (hosts only)
-// runs a scheduled task, indexes search and exports or imports a module's content.
+// runs a scheduled task, indexes search, exports or imports a module's content and upgrades a module again.
 using System;
 using System.Collections;
 using System.Data;
@@ -184,6 +184,7 @@ namespace DotNetNuke.Framework
         protected DropDownList ddlModules;
         protected TextBox txtContent;
         protected Label lblMessage;
+        protected Repeater rptUpgrade;
 
         protected override void OnInit(EventArgs e)
         {
@@ -200,6 +201,25 @@ namespace DotNetNuke.Framework
             BindSearch();
             foreach (ModuleInfo m in new ModuleController().GetAllTabsModules(0, false))
                 if (Portable(m) != null) ddlModules.Items.Add(new ListItem(m.ModuleTitle + " (" + m.ModuleID + ")", m.ModuleID.ToString()));
+            DataTable upgradeable = Db.Table("SELECT DesktopModuleID, ModuleName, Version, BusinessControllerClass FROM {q}DesktopModules ORDER BY ModuleName");
+            foreach (DataRow row in upgradeable.Select())
+                if (Upgradeable(row["BusinessControllerClass"] as string) == null) row.Delete();
+            upgradeable.AcceptChanges();
+            rptUpgrade.DataSource = upgradeable;
+            rptUpgrade.DataBind();
+        }
+
+        private static IUpgradeable Upgradeable(string type)
+        {
+            try { return string.IsNullOrEmpty(type) ? null : Activator.CreateInstance(BuildManager.GetType(type, true, true)) as IUpgradeable; } catch (Exception) { return null; }
+        }
+
+        /// <summary>Upgrades a module again, as DNN does when its package is installed anew: its IUpgradeable is called with its version.</summary>
+        protected void rptUpgrade_ItemCommand(object source, RepeaterCommandEventArgs e)
+        {
+            DataTable module = Db.Table("SELECT ModuleName, Version, BusinessControllerClass FROM {q}DesktopModules WHERE DesktopModuleID = ?", int.Parse((string)e.CommandArgument));
+            string result = Upgradeable(module.Rows[0]["BusinessControllerClass"] as string).UpgradeModule((string)module.Rows[0]["Version"]);
+            lblMessage.Text = "Upgraded " + HttpUtility.HtmlEncode((string)module.Rows[0]["ModuleName"]) + ": " + HttpUtility.HtmlEncode(result);
         }
 
         private void BindSearch()

@@ -19,6 +19,10 @@
 <asp:Button id="cmdImport" runat="server" Text="Import" OnClick="cmdImport_Click" /><br />
 <asp:TextBox id="txtContent" runat="server" TextMode="MultiLine" Rows="10" Columns="80" />
 <asp:Label id="lblMessage" runat="server" />
+<h2>Upgrade</h2>
+<asp:Repeater id="rptUpgrade" runat="server" OnItemCommand="rptUpgrade_ItemCommand">
+  <ItemTemplate><div class="upgradeItem"><%# Eval("ModuleName") %> <%# Eval("Version") %> <asp:LinkButton id="cmdUpgrade" runat="server" Text="Upgrade" CommandArgument='<%# Eval("DesktopModuleID") %>' /></div></ItemTemplate>
+</asp:Repeater>
 </form>
 </body>
 </html>

@@ -10,3 +10,4 @@
 </asp:DropDownList></div>
 <div><asp:Label runat="server" AssociatedControlID="txtArticlesPerPage" Text="Articles per page" /> <asp:TextBox ID="txtArticlesPerPage" runat="server" /></div>
 <div>Slideshow next button <pf:Image ID="ctlNextButton" runat="server" HomeDirectory="Portals/0/" CurrentFolder="" BrowseText="Browse" RemoveText="Remove" ThumbWidth="100" Width="640" Height="480" Scrollbars="true" Name="ImageGallery" /></div>
+<div><asp:HyperLink ID="lnkImportExport" runat="server" Text="XML export and import of the articles" /></div>
