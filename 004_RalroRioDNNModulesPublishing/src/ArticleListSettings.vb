@@ -33,7 +33,7 @@ Public Class ArticleListSettings
         Dim mc As New DotNetNuke.Entities.Modules.ModuleController
         mc.UpdateModuleSetting(ModuleId, "ListTemplate", ddlTemplate.SelectedValue)
         mc.UpdateModuleSetting(ModuleId, "ListContent", ddlListContent.SelectedValue)
-        mc.UpdateModuleSetting(ModuleId, "ArticlesPerPage", txtArticlesPerPage.Text.Trim())
+        If txtArticlesPerPage.Text.Trim() = "" Then mc.DeleteModuleSetting(ModuleId, "ArticlesPerPage") Else mc.UpdateModuleSetting(ModuleId, "ArticlesPerPage", txtArticlesPerPage.Text.Trim())
         Dim image As String = ctlNextButton.GetSelectedImagePath()
         If image = "" Then mc.DeleteModuleSetting(ModuleId, "SlideNextButton") Else mc.UpdateModuleSetting(ModuleId, "SlideNextButton", image)
     End Sub

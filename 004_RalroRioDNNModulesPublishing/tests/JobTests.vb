@@ -18,6 +18,17 @@ Public Class JobTests
 
     Private Shared ReadOnly DetailsTab As Integer = Int("SELECT TabID FROM Tabs WHERE TabName = 'Details Page'")
 
+    ''' <summary>The __doPostBack target of the link that follows the text (a row of a host page's list).</summary>
+    Friend Shared Function LinkAfter(html As String, text As String) As String
+        Return Regex.Match(html, Regex.Escape(text) & "[^<]*<a id=""[^""]*"" href=""javascript:__doPostBack\(&#39;([^&]*)&#39;").Groups(1).Value
+    End Function
+
+    Friend Shared Function HostPage() As SiteClient
+        Dim c As SiteClient = New SiteClient().Login("host", "host")
+        c.Get("/Host.aspx")
+        Return c
+    End Function
+
     <Fact>
     Public Sub List_ShowsTheImportedArticles_ATagLinkNarrowsThem()
         Dim page As Integer() = SiteClient.PageOf("PF-List")
@@ -41,8 +52,89 @@ Public Class JobTests
             Dim last As List(Of String) = Titles(c.Get("/Default.aspx?tabid=" & page(0) & "&CurrentPage=3"))
             Assert.Equal(1, last.Count)
             Assert.DoesNotContain(last(0), first)
+            ' inside a category the page links carry the filter in DNN's path form (pfcatid/3)
+            Assert.Equal(New String() {"Museum night returns", "Interview with the festival director"}, Titles(c.Get("/Default.aspx?tabid=" & page(0) & "&pfcatid=3")).ToArray())
+            SiteClient.Sql("UPDATE ModuleSettings SET SettingValue = '1' WHERE ModuleID = @p0 AND SettingName = 'ArticlesPerPage'", page(1))
+            c.Get("/Default.aspx?tabid=" & page(0) & "&pfcatid=3")
+            Dim nextPage As String = Regex.Match(c.Html, "href=""([^""]*pfcatid/3[^""]*CurrentPage=2)""").Groups(1).Value
+            Assert.Equal(New String() {"Interview with the festival director"}, Titles(c.Get(System.Web.HttpUtility.HtmlDecode(nextPage))).ToArray())
         Finally
             SiteClient.Sql("DELETE FROM ModuleSettings WHERE ModuleID = @p0 AND SettingName = 'ArticlesPerPage'", page(1))
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Templates_ChosenInTheSettings_RenderTheArticles()
+        Dim page As Integer() = SiteClient.PageOf("PF-List")
+        Dim c As SiteClient = New SiteClient().Login("admin", "admin")
+        Try
+            For Each choice As String() In {New String() {"Carousel.ascx", "Articles", ">Council approves new park<"}, New String() {"Slideshow.ascx", "Articles", ">Council approves new park<"},
+                                            New String() {"Slideshow_Cassiopeia.ascx", "Articles", ">Council approves new park<"}, New String() {"Categories.ascx", "Category", ">Sports<"},
+                                            New String() {"Issues.ascx", "Issue", ">Spring issue<"}, New String() {"Article.ascx", "Articles", "<h2 class=""pf_title"">Museum night returns</h2>"}}
+                c.Get("/Default.aspx?tabid=" & page(0) & "&ctl=Module&ModuleId=" & page(1))
+                c.Submit("cmdUpdate", New Dictionary(Of String, String) From {{"ModuleSettings$ddlTemplate", choice(0)}, {"ModuleSettings$ddlListContent", choice(1)}}, asButton:=False)
+                If choice(0) = "Article.ascx" Then c.Get("/Default.aspx?tabid=" & page(0) & "&ArticleID=3")
+                Assert.Contains(choice(2), c.Html)
+                ' the carousel's and slideshows' scripts find the template's container by the module's id
+                Assert.Contains("<div id=""mainscroll" & page(1) & """>", c.Html)
+            Next
+        Finally
+            SiteClient.Sql("DELETE FROM ModuleSettings WHERE ModuleID = @p0", page(1))
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub IssueList_ShowsTheCoverStoryStoredForTheIssue()
+        Dim page As Integer() = SiteClient.PageOf("PF-IssueList")
+        Dim c As New SiteClient()
+        Assert.DoesNotContain("Museum night returns", c.Get("/Default.aspx?tabid=" & page(0)))
+        SiteClient.Sql("CALL PF_Publish_Issue_UpdateCoverStory(1, 3)")
+        Try
+            Assert.Contains(">Museum night returns</a>", c.Get("/Default.aspx?tabid=" & page(0)))
+        Finally
+            SiteClient.Sql("UPDATE PF_Publish_Issue SET CoverStoryArticleID = NULL WHERE IssueID = 1")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Headers_ShowTheAuthorAndTheContentTypeOfTheAddress()
+        Dim c As New SiteClient()
+        Dim author As String = c.Get("/Default.aspx?tabid=" & SiteClient.PageOf("PF-AuthorHeader")(0) & "&pfauthid=2")
+        Assert.Contains("<h2>Bruno Okafor</h2>", author)
+        Assert.Contains("Bruno covers sports.", author)
+        ' a content type as the dashboard would add it (kept: the module caches the portal's content types)
+        If Int("SELECT COUNT(*) FROM PF_Publish_ContentType WHERE Name = 'Feature'") = 0 Then
+            SiteClient.Sql("CALL PF_Publish_ContentType_Insert('Feature', '', -1, 0, 0, -1, 'en-US', -1, 'feature', 'Longer stories', 'Stories told at length.', 'feature', -1, '', '', -1, '', -1)")
+        End If
+        Dim header As String = c.Get("/Default.aspx?tabid=" & SiteClient.PageOf("PF-ContentTypeHeader")(0) & "&pfContentTypeid=" & Int("SELECT ContentID FROM PF_Publish_ContentType WHERE Name = 'Feature'"))
+        Assert.Contains("<h2>Feature</h2>", header)
+        Assert.Contains("Stories told at length.", header)
+    End Sub
+
+    <Fact>
+    Public Sub ImagePicker_KeepsTheChosenImage_RemoveClearsIt()
+        Dim page As Integer() = SiteClient.PageOf("PF-List")
+        Dim image As String = Path.Combine(SiteClient.SiteDir, "Portals", "0", "picker.png")
+        File.Copy(Path.Combine(SiteClient.SiteDir, "DesktopModules", "RalroRioPublish", "Resources", "testdata", "images", "article1.png"), image, True)
+        Try
+            Dim c As SiteClient = New SiteClient().Login("admin", "admin")
+            Dim settings As String = "/Default.aspx?tabid=" & page(0) & "&ctl=Module&ModuleId=" & page(1)
+            c.Get(settings)
+            Dim gallery As String = Regex.Match(c.Html, "window.open\(&#39;([^?&]*)").Groups(1).Value & "?RootFolder=Portals/0/&CurrentFolder=&OutsideID=ctlNextButton"
+            Dim chosen As String = Regex.Match(New SiteClient().Get(gallery), "setURL\('ctlNextButton', '([^']*picker.png)'\)").Groups(1).Value
+            Assert.Equal("/Portals/0/picker.png", chosen)
+            c.Get(settings)
+            c.Submit("cmdUpdate", New Dictionary(Of String, String) From {{"ModuleSettings$ctlNextButton$hidden_filePath", chosen}}, asButton:=False)
+            Assert.Equal("~/Portals/0/picker.png", SiteClient.Sql("SELECT SettingValue FROM ModuleSettings WHERE ModuleID = @p0 AND SettingName = 'SlideNextButton'", page(1)))
+            c.Get(settings)
+            Assert.Equal("~/Portals/0/picker.png", SiteClient.FormFields(c.Html)("ModuleSettings$ctlNextButton$hidden_filePath"))
+            c.Submit("ModuleSettings$ctlNextButton$btnRemove")
+            Assert.Equal("", SiteClient.FormFields(c.Html)("ModuleSettings$ctlNextButton$hidden_filePath"))
+            c.Submit("cmdUpdate", asButton:=False)
+            Assert.Null(SiteClient.Sql("SELECT SettingValue FROM ModuleSettings WHERE ModuleID = @p0 AND SettingName = 'SlideNextButton'", page(1)))
+        Finally
+            File.Delete(image)
+            SiteClient.Sql("DELETE FROM ModuleSettings WHERE ModuleID = @p0", page(1))
         End Try
     End Sub
 
@@ -77,14 +169,87 @@ Public Class JobTests
         Assert.Equal(0, Int("SELECT COUNT(*) FROM RalroRio_Module WHERE IsLicensed"))
         Assert.Equal(1, Int("SELECT COUNT(*) FROM Schedule WHERE TypeFullName LIKE 'RalroRio.DNN.Modules.Publishing.SocialNetworking%'"))
         Assert.Equal(5, Int("SELECT COUNT(*) FROM PF_Publish_Article WHERE PortalID = 0"))
+        ' a second upgrade, as the host calls it, keeps one schedule, one set of records and the articles
+        Dim c As SiteClient = HostPage()
+        c.Submit(LinkAfter(c.Html, "RalroRio_Publish 01.00.00"), asButton:=False)
+        Assert.Contains("Upgraded RalroRio_Publish: Success", c.Html)
+        Assert.Equal(1, Int("SELECT COUNT(*) FROM Schedule WHERE TypeFullName LIKE 'RalroRio.DNN.Modules.Publishing.SocialNetworking%'"))
+        Assert.Equal(10, Int("SELECT COUNT(*) FROM RalroRio_Module WHERE PortalID = 0"))
+        Assert.Equal(5, Int("SELECT COUNT(*) FROM PF_Publish_Article WHERE PortalID = 0"))
     End Sub
 
     <Fact>
     Public Sub Search_IndexesOneItemPerArticleForTheDetailModule()
-        Dim c As SiteClient = New SiteClient().Login("host", "host")
-        c.Get("/Host.aspx")
+        Dim c As SiteClient = HostPage()
         c.Submit("cmdIndex")
         Dim detailModule As Integer = Int("SELECT tm.ModuleID FROM TabModules tm WHERE tm.TabID = @p0 LIMIT 1", DetailsTab)
         Assert.Equal(5, Int("SELECT COUNT(*) FROM SearchItem WHERE ModuleId = @p0 AND Guid LIKE 'ArticleID=%'", detailModule))
+    End Sub
+
+    <Fact>
+    Public Sub HostExportAndImport_CarryTheListSettingsOver()
+        Dim landing As Integer = Int("SELECT tm.ModuleID FROM TabModules tm JOIN Tabs t ON t.TabID = tm.TabID WHERE t.TabName = 'Landing Page' ORDER BY tm.ModuleID LIMIT 1")
+        Dim target As Integer = SiteClient.PageOf("PF-List")(1)
+        Try
+            Dim c As SiteClient = HostPage()
+            c.Submit("cmdExport", New Dictionary(Of String, String) From {{"ddlModules", landing.ToString()}})
+            Assert.Contains("&lt;OrderBy&gt;PublishDate&lt;/OrderBy&gt;", c.Html)
+            c.Submit("cmdImport", New Dictionary(Of String, String) From {{"ddlModules", target.ToString()}})
+            Assert.Contains("Imported.", c.Html)
+            Assert.Equal("PublishDate", SiteClient.Sql("SELECT SettingValue FROM ModuleSettings WHERE ModuleID = @p0 AND SettingName = 'OrderBy'", target))
+            Assert.Equal(Int("SELECT COUNT(*) FROM ModuleSettings WHERE ModuleID = @p0", landing), Int("SELECT COUNT(*) FROM ModuleSettings WHERE ModuleID = @p0", target))
+        Finally
+            SiteClient.Sql("DELETE FROM ModuleSettings WHERE ModuleID = @p0", target)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SocialTask_PostsThePendingArticlesOnce()
+        Dim posts As String = Path.Combine(SiteClient.SiteDir, "social", "posts.log")
+        Dim before As Integer = If(File.Exists(posts), File.ReadAllLines(posts).Length, 0)
+        Dim tweet As String = "Harbour bridge reopens - " & SiteClient.BaseUrl & "/Default.aspx?tabid=" & DetailsTab & "&ArticleID=1"
+        ' what the settings screen (the accounts' tokens) and the article editor (pending posts) store
+        SiteClient.Sql("INSERT INTO PF_Publish_GlobalSettings (PortalID, SettingName, SettingValue) VALUES (0, 'FacebookAccessToken', 'fb-token'), (0, 'FacebookUserID', '1001'), (0, 'TwitterAccessToken', 'tw-token'), (0, 'TwitterAccessTokenSecret', 'tw-secret'), (0, 'TwitterApplicationID', 'app'), (0, 'TwitterApplicationSecret', 'app-secret')")
+        SiteClient.Sql("UPDATE PF_Publish_Article SET SNFacebookSubmitPending = 1, SNFacebookSubmittedTo = '1001|||fb-token|||PROFILE', SNFacebookSubmitByProfile = 1, SNHost = '127.0.0.1///article-1', SNFacebookText = 'Harbour bridge reopens', SNTwitterSubmitPending = 1, SNTwitterText = @p0 WHERE ArticleID = 1", tweet)
+        Try
+            Dim c As SiteClient = HostPage()
+            Dim run As String = LinkAfter(c.Html, "SocialNetworking.ScheduleSocialNetworking")
+            c.Submit(run, asButton:=False)
+            Dim lines As String() = File.ReadAllLines(posts).Skip(before).ToArray()
+            Assert.Equal(2, lines.Length)
+            Assert.Equal(New String() {"facebook", "1001", "Harbour bridge reopens", "article-1"}, lines(0).Split(ChrW(9)).Skip(1).ToArray())
+            Assert.Equal(New String() {"twitter", "tw-token", tweet}, lines(1).Split(ChrW(9)).Skip(1).Take(3).ToArray())
+            Assert.Equal(0, Int("SELECT COUNT(*) FROM PF_Publish_Article WHERE ArticleID = 1 AND (SNFacebookSubmitPending OR SNTwitterSubmitPending OR NOT SNFacebookSubmitted OR NOT SNTwitterSubmitted)"))
+            c.Submit(run, asButton:=False)
+            Assert.Equal(before + 2, File.ReadAllLines(posts).Length)
+        Finally
+            SiteClient.Sql("DELETE FROM PF_Publish_GlobalSettings WHERE SettingName LIKE 'Facebook%' OR SettingName LIKE 'Twitter%'")
+            SiteClient.Sql("UPDATE PF_Publish_Article SET SNFacebookSubmitPending = 0, SNFacebookSubmitted = 0, SNTwitterSubmitPending = 0, SNTwitterSubmitted = 0 WHERE ArticleID = 1")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub XmlExport_ReadsBackUnderNewIds()
+        Dim page As Integer() = SiteClient.PageOf("PF-List")
+        Dim lastArticle As Integer = Int("SELECT MAX(ArticleID) FROM PF_Publish_Article"), lastCategory As Integer = Int("SELECT MAX(CategoryID) FROM PF_Publish_Category")
+        Dim lastLink As Integer = Int("SELECT MAX(ID) FROM PF_Publish_ArticleCategory")
+        Try
+            Dim c As SiteClient = New SiteClient().Login("admin", "admin")
+            c.Get("/Default.aspx?tabid=" & page(0) & "&ctl=ImportExport&mid=" & page(1))
+            c.Submit("ctr" & page(1) & "$ImportExport$cmdExport")
+            Assert.Contains("Article: 5", c.Html)
+            Assert.True(File.Exists(Path.Combine(SiteClient.SiteDir, "Portals", "0", "RalroRioPublish.xml")))
+            c.Submit("ctr" & page(1) & "$ImportExport$cmdImport")
+            Assert.Contains("The XML file was read.", c.Html)
+            Assert.Equal(5, Int("SELECT COUNT(*) FROM PF_Publish_Article WHERE ArticleID > @p0", lastArticle))
+            Assert.Equal(3, Int("SELECT COUNT(*) FROM PF_Publish_Category WHERE CategoryID > @p0", lastCategory))
+            ' the category links of the new articles point at the new categories
+            Assert.Equal(5, Int("SELECT COUNT(*) FROM PF_Publish_ArticleCategory WHERE ID > @p0 AND ArticleID > @p1 AND CategoryID > @p2", lastLink, lastArticle, lastCategory))
+            Assert.Equal("Marathon draws record field", SiteClient.Sql("SELECT a.Title FROM PF_Publish_ArticleCategory x JOIN PF_Publish_Article a ON a.ArticleID = x.ArticleID JOIN PF_Publish_Category k ON k.CategoryID = x.CategoryID WHERE x.ID > @p0 AND k.CategoryName = 'Sports'", lastLink))
+        Finally
+            SiteClient.Sql("DELETE FROM PF_Publish_ArticleCategory WHERE ID > @p0", lastLink)
+            SiteClient.Sql("DELETE FROM PF_Publish_Article WHERE ArticleID > @p0", lastArticle)
+            SiteClient.Sql("DELETE FROM PF_Publish_Category WHERE CategoryID > @p0", lastCategory)
+        End Try
     End Sub
 End Class
