@@ -21,6 +21,10 @@ End Enum
 <Serializable()> _
 Public Enum StatusType
 
+    ''' <summary>
+    ''' Any (-1) asks for no status in particular.
+    ''' </summary>
+    Any = -1
     Draft = 1
     AwaitingApproval = 2
     Published = 3
@@ -35,6 +39,12 @@ Public Enum LinkType
     Workflow = 1
     PageWorkFlow = 2
     Translate = 3
+    ''' <summary>
+    ''' LinkModule links the modules of a page copied outside the page workflow; PublishedView marks
+    ''' a copy that is approved where it stands, by opening it to all users.
+    ''' </summary>
+    LinkModule = 4
+    PublishedView = 5
 
 End Enum
 
@@ -124,6 +134,25 @@ Namespace Business
     Public Enum WorkflowTarget
         Modules = 1
         Pages
+        ''' <summary>
+        ''' The history of pages is kept under Themes, which is Pages.
+        ''' </summary>
+        Themes = Pages
+    End Enum
+
+    ''' <summary>
+    ''' Status of a wrapped module or a page in the workflow, as the history keeps it. The values are
+    ''' those of the root StatusType; Any (-1) asks for no status in particular.
+    ''' </summary>
+    <Serializable()> _
+    Public Enum StatusType
+        Any = -1
+        Draft = 1
+        AwaitingApproval = 2
+        Published = 3
+        Canceled = 4
+        Rejected = 5
+        HistoryViewed = 6
     End Enum
 
 
@@ -173,6 +202,13 @@ Namespace Business
         AddContent
         EditContent
         EditModule
+        ''' <summary>
+        ''' How a draft's content reaches its origin on approval: added to it (AddContent), left out
+        ''' (EditContent, the settings alone are edited) or replacing it (EditModule).
+        ''' </summary>
+        OverWriteLinked = AddContent
+        KeepLinked = EditContent
+        CloneContent = EditModule
     End Enum
 
     Public Enum ModuleType

@@ -43,6 +43,12 @@ namespace DotNetNuke.Common
             return NavigateURL(ps.ActiveTab.TabID, controlKey);
         }
 
+        public static string NavigateURL(string controlKey, params string[] additionalParameters)
+        {
+            DotNetNuke.Entities.Portals.PortalSettings ps = DotNetNuke.Entities.Portals.PortalController.GetCurrentPortalSettings();
+            return NavigateURL(ps.ActiveTab.TabID, controlKey, additionalParameters);
+        }
+
         public static string NavigateURL(int tabID, string controlKey, params string[] additionalParameters)
         {
             string url = ApplicationPath + "/Default.aspx?tabid=" + tabID;
@@ -50,6 +56,50 @@ namespace DotNetNuke.Common
             foreach (string p in additionalParameters ?? new string[0])
                 if (!string.IsNullOrEmpty(p)) url += "&" + p;
             return url;
+        }
+
+        /// <summary>The role id and name DNN gives every user.</summary>
+        public const int glbRoleAllUsers = -1;
+        public const string glbRoleAllUsersName = "All Users";
+
+        public static DotNetNuke.Entities.Portals.PortalSettings GetPortalSettings()
+        {
+            return DotNetNuke.Entities.Portals.PortalController.GetCurrentPortalSettings();
+        }
+
+        /// <summary>The host settings (SMTP server and the like) by name.</summary>
+        public static Hashtable HostSettings
+        {
+            get
+            {
+                Hashtable settings = new Hashtable();
+                foreach (DataRow r in DotNetNuke.Data.Db.Table("SELECT SettingName, SettingValue FROM {q}HostSettings").Rows)
+                    settings[r["SettingName"].ToString()] = r["SettingValue"].ToString();
+                return settings;
+            }
+        }
+
+        public static string AddHTTP(string url)
+        {
+            if (string.IsNullOrEmpty(url) || url.StartsWith("http://") || url.StartsWith("https://") || url.StartsWith("mailto:")) return url;
+            return "http://" + url;
+        }
+
+        /// <summary>The application-relative address of a page.</summary>
+        public static string ApplicationURL(int tabID)
+        {
+            return "~/Default.aspx?tabid=" + tabID;
+        }
+
+        /// <summary>The portal's pages for a list, the "none" entries first as asked (TabID -1).</summary>
+        public static ArrayList GetPortalTabs(ArrayList objDesktopTabs, int currentTab, bool includeNoneSpecified, bool includeNoneAvailable, bool includeHidden, bool includeDeleted, bool includeURL)
+        {
+            ArrayList tabs = new ArrayList();
+            if (includeNoneSpecified) tabs.Add(new DotNetNuke.Entities.Tabs.TabInfo { TabID = -1, TabName = "<None Specified>" });
+            foreach (DotNetNuke.Entities.Tabs.TabInfo tab in objDesktopTabs)
+                if (tab.TabID != currentTab && (includeHidden || tab.IsVisible) && (includeDeleted || !tab.IsDeleted)) tabs.Add(tab);
+            if (includeNoneAvailable && tabs.Count == 0) tabs.Add(new DotNetNuke.Entities.Tabs.TabInfo { TabID = -1, TabName = "<None Available>" });
+            return tabs;
         }
 
         public static string CreateValidID(string inputValue)
@@ -209,5 +259,11 @@ namespace DotNetNuke.Common.Utilities
         }
 
         public static void RemoveCache(string cacheKey) { HttpRuntime.Cache.Remove(cacheKey); }
+
+        // The stand-in reads modules, their permissions and the page permissions from the database on
+        // every request and caches none of them, so there is nothing to clear.
+        public static void ClearModuleCache(int tabId) { }
+        public static void ClearModulePermissionsCache(int tabId) { }
+        public static void ClearTabPermissionsCache(int portalId) { }
     }
 }

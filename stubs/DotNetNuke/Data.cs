@@ -20,13 +20,13 @@ namespace DotNetNuke.Common.Utilities
 
         public static string GetDataBaseOwner()
         {
-            string owner = DotNetNuke.Framework.Providers.ProviderConfiguration.GetProviderConfiguration("data").DefaultProvider.Attributes["databaseOwner"] ?? "";
+            string owner = DotNetNuke.Framework.Providers.ProviderConfiguration.GetProviderConfiguration("data").DefaultProviderInfo.Attributes["databaseOwner"] ?? "";
             return owner != "" && !owner.EndsWith(".") ? owner + "." : owner;
         }
 
         public static string GetObjectQualifer()
         {
-            string qualifier = DotNetNuke.Framework.Providers.ProviderConfiguration.GetProviderConfiguration("data").DefaultProvider.Attributes["objectQualifier"] ?? "";
+            string qualifier = DotNetNuke.Framework.Providers.ProviderConfiguration.GetProviderConfiguration("data").DefaultProviderInfo.Attributes["objectQualifier"] ?? "";
             return qualifier != "" && !qualifier.EndsWith("_") ? qualifier + "_" : qualifier;
         }
     }
@@ -47,7 +47,10 @@ namespace DotNetNuke.Framework.Providers
         public string DefaultProviderName;
         public Hashtable Providers = new Hashtable();
 
-        public Provider DefaultProvider { get { return (Provider)Providers[DefaultProviderName]; } }
+        /// <summary>The default provider's name, the key of Providers (as in DNN).</summary>
+        public string DefaultProvider { get { return DefaultProviderName; } }
+
+        public Provider DefaultProviderInfo { get { return (Provider)Providers[DefaultProviderName]; } }
 
         public static ProviderConfiguration GetProviderConfiguration(string providerType)
         {
@@ -170,7 +173,7 @@ namespace DotNetNuke.Framework
         /// </summary>
         public static object CreateObject(string providerType, string objectNamespace, string objectAssemblyName)
         {
-            DotNetNuke.Framework.Providers.Provider provider = DotNetNuke.Framework.Providers.ProviderConfiguration.GetProviderConfiguration(providerType).DefaultProvider;
+            DotNetNuke.Framework.Providers.Provider provider = DotNetNuke.Framework.Providers.ProviderConfiguration.GetProviderConfiguration(providerType).DefaultProviderInfo;
             string typeName = objectNamespace + "." + provider.Name;
             Type type = objectAssemblyName != "" ? Type.GetType(typeName + ", " + objectAssemblyName, false) : null;
             if (type == null) type = System.Web.Compilation.BuildManager.GetType(typeName, true, true);

@@ -1,4 +1,5 @@
-// Stand-in for DNN's portals, pages (tabs), users and roles, kept in the host's MariaDB tables.
+// Stand-in for DNN's portals, pages (tabs), users and roles, host settings and permissions, kept in the
+// host's MariaDB tables.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -51,6 +52,18 @@ namespace DotNetNuke.Entities.Portals
         public string DefaultLanguage { get { return "en-US"; } }
         public string Version { get { return Version5; } }
         public string Email { get { return "admin@localhost"; } }
+        public int TimeZoneOffset { get { return 0; } }
+
+        /// <summary>The portal's pages (deleted ones left out), in menu order.</summary>
+        public ArrayList DesktopTabs
+        {
+            get
+            {
+                ArrayList tabs = new ArrayList();
+                foreach (TabInfo t in new TabController().GetTabs(PortalId)) if (!t.IsDeleted) tabs.Add(t);
+                return tabs;
+            }
+        }
         public UserInfo UserInfo { get { return UserController.GetCurrentUserInfo(); } }
         public int UserId { get { return UserInfo.UserID; } }
 
@@ -116,6 +129,19 @@ namespace DotNetNuke.Entities.Portals
             return null;
         }
 
+        public static Dictionary<string, string> GetPortalSettingsDictionary(int portalId)
+        {
+            Dictionary<string, string> settings = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
+            foreach (DataRow r in Db.Table("SELECT SettingName, SettingValue FROM {q}PortalSettings WHERE PortalID = ?", portalId).Rows)
+                settings[r["SettingName"].ToString()] = r["SettingValue"].ToString();
+            return settings;
+        }
+
+        public static void UpdatePortalSetting(int portalId, string settingName, string settingValue)
+        {
+            Db.Execute("REPLACE INTO {q}PortalSettings (PortalID, SettingName, SettingValue) VALUES (?, ?, ?)", portalId, settingName, settingValue);
+        }
+
         public ArrayList GetPortals()
         {
             return DotNetNuke.Common.Utilities.CBO.FillCollection(Db.Reader(
@@ -128,6 +154,10 @@ namespace DotNetNuke.Entities.Tabs
 {
     public class TabInfo
     {
+        private DotNetNuke.Security.Permissions.TabPermissionCollection tabPermissions;
+
+        public TabInfo() { IsVisible = true; ParentId = -1; }
+
         public int TabID { get; set; }
         public int PortalID { get; set; }
         public string TabName { get; set; }
@@ -141,6 +171,26 @@ namespace DotNetNuke.Entities.Tabs
         public string ContainerPath { get { return DotNetNuke.Common.Globals.ApplicationPath + "/Portals/_default/Containers/Default/"; } }
         /// <summary>The page's modules; the page renders those whose IsDeleted is still false.</summary>
         public ArrayList Modules { get; set; }
+        public int ParentId { get; set; }
+        public string Description { get; set; }
+        public string KeyWords { get; set; }
+        public bool IsAdminTab { get { return false; } }
+
+        /// <summary>The page's permissions, read when first asked for; AddTab saves them with a new page.</summary>
+        public DotNetNuke.Security.Permissions.TabPermissionCollection TabPermissions
+        {
+            get { return tabPermissions ?? (tabPermissions = TabID > 0 ? new DotNetNuke.Security.Permissions.TabPermissionController().GetTabPermissionsCollectionByTabID(TabID, PortalID) : new DotNetNuke.Security.Permissions.TabPermissionCollection()); }
+            set { tabPermissions = value; }
+        }
+
+        /// <summary>A copy of the page with a copy of its permissions.</summary>
+        public TabInfo Clone()
+        {
+            TabInfo copy = (TabInfo)MemberwiseClone();
+            copy.tabPermissions = new DotNetNuke.Security.Permissions.TabPermissionCollection();
+            foreach (DotNetNuke.Security.Permissions.TabPermissionInfo p in TabPermissions) copy.tabPermissions.Add(p);
+            return copy;
+        }
     }
 
     public class TabController
@@ -192,7 +242,29 @@ namespace DotNetNuke.Entities.Tabs
 
         public int AddTab(TabInfo tab)
         {
-            return Db.Insert("INSERT INTO {q}Tabs (PortalID, TabName, TabOrder, IsVisible, IsDeleted) VALUES (?, ?, ?, 1, 0)", tab.PortalID, tab.TabName, tab.TabOrder);
+            int tabId = Db.Insert("INSERT INTO {q}Tabs (PortalID, TabName, TabOrder, IsVisible, IsDeleted, ParentId, Title, Description, KeyWords) VALUES (?, ?, ?, ?, 0, ?, ?, ?, ?)",
+                tab.PortalID, tab.TabName, tab.TabOrder, tab.IsVisible, tab.ParentId, tab.Title, tab.Description, tab.KeyWords);
+            DotNetNuke.Security.Permissions.TabPermissionController permissions = new DotNetNuke.Security.Permissions.TabPermissionController();
+            foreach (DotNetNuke.Security.Permissions.TabPermissionInfo p in tab.TabPermissions)
+            {
+                p.TabID = tabId;
+                permissions.AddTabPermission(p);
+            }
+            return tabId;
+        }
+
+        public void UpdateTab(TabInfo tab)
+        {
+            Db.Execute("UPDATE {q}Tabs SET TabName = ?, Title = ?, Description = ?, KeyWords = ?, IsVisible = ?, ParentId = ? WHERE TabID = ?",
+                tab.TabName, tab.Title, tab.Description, tab.KeyWords, tab.IsVisible, tab.ParentId, tab.TabID);
+        }
+
+        /// <summary>Deletes the page with its module instances and permissions.</summary>
+        public void DeleteTab(int tabId, int portalId)
+        {
+            Db.Execute("DELETE FROM {q}TabPermission WHERE TabID = ?", tabId);
+            Db.Execute("DELETE FROM {q}TabModules WHERE TabID = ?", tabId);
+            Db.Execute("DELETE FROM {q}Tabs WHERE TabID = ?", tabId);
         }
     }
 }
@@ -214,6 +286,7 @@ namespace DotNetNuke.Entities.Users
 
     public class UserMembership
     {
+        public string Email { get; set; }
         public string Password { get; set; }
         public bool Approved { get; set; }
     }
@@ -234,7 +307,7 @@ namespace DotNetNuke.Entities.Users
         public string Email { get; set; }
         public string Password { get; set; }
         public bool IsSuperUser { get; set; }
-        public UserMembership Membership { get { return new UserMembership { Password = Password, Approved = true }; } }
+        public UserMembership Membership { get { return new UserMembership { Password = Password, Approved = true, Email = Email }; } }
         public string FullName { get { return (FirstName + " " + LastName).Trim(); } }
 
         public UserProfile Profile
@@ -257,6 +330,12 @@ namespace DotNetNuke.Entities.Users
             if (role == "Unauthenticated Users") return UserID < 0;
             return Array.Exists(Roles, r => string.Equals(r, role, StringComparison.OrdinalIgnoreCase));
         }
+    }
+
+    /// <summary>A role of a user (DNN keeps it with the users).</summary>
+    public class UserRoleInfo : DotNetNuke.Security.Roles.RoleInfo
+    {
+        public int UserID { get; set; }
     }
 
     public class UserController
@@ -336,11 +415,6 @@ namespace DotNetNuke.Security.Roles
         public string Description { get; set; }
     }
 
-    public class UserRoleInfo : RoleInfo
-    {
-        public int UserID { get; set; }
-    }
-
     public class RoleController
     {
         public ArrayList GetPortalRoles(int portalId)
@@ -376,6 +450,20 @@ namespace DotNetNuke.Security.Roles
             Db.Execute("INSERT IGNORE INTO {q}UserRoles (UserID, RoleID) VALUES (?, ?)", userId, roleId);
         }
     }
+
+    public class RoleProvider
+    {
+        private static readonly RoleProvider instance = new RoleProvider();
+
+        public static RoleProvider Instance() { return instance; }
+
+        /// <summary>The members of a role, as UserRoleInfo.</summary>
+        public virtual ArrayList GetUserRolesByRoleName(int portalId, string roleName)
+        {
+            return DotNetNuke.Common.Utilities.CBO.FillCollection(Db.Reader(
+                "SELECT r.*, ur.UserID FROM {q}Roles r JOIN {q}UserRoles ur ON ur.RoleID = r.RoleID WHERE r.PortalID = ? AND r.RoleName = ?", portalId, roleName), typeof(UserRoleInfo));
+        }
+    }
 }
 
 namespace DotNetNuke.Security
@@ -401,6 +489,246 @@ namespace DotNetNuke.Security
         public string InputFilter(string userInput, int filterType)
         {
             return userInput;
+        }
+    }
+}
+
+namespace DotNetNuke.Entities.Host
+{
+    public class HostSettings
+    {
+        /// <summary>A host setting's value, or null when it is not set.</summary>
+        public static string GetHostSetting(string key)
+        {
+            object value = Db.Scalar("SELECT SettingValue FROM {q}HostSettings WHERE SettingName = ?", key);
+            return value == null ? null : value.ToString();
+        }
+    }
+
+    public class HostSettingsController
+    {
+        public void UpdateHostSetting(string settingName, string settingValue)
+        {
+            Db.Execute("REPLACE INTO {q}HostSettings (SettingName, SettingValue) VALUES (?, ?)", settingName, settingValue);
+        }
+    }
+}
+
+namespace DotNetNuke.Security.Permissions
+{
+    using System.Text;
+    using DotNetNuke.Common.Utilities;
+
+    /// <summary>A kind of permission: its code (SYSTEM_MODULE_DEFINITION, SYSTEM_TAB or a module's own), key and definition (-1: all).</summary>
+    public class PermissionInfo
+    {
+        public PermissionInfo() { PermissionID = -1; ModuleDefID = -1; }
+
+        public int PermissionID { get; set; }
+        public string PermissionCode { get; set; }
+        public int ModuleDefID { get; set; }
+        public string PermissionKey { get; set; }
+        public string PermissionName { get; set; }
+    }
+
+    public class PermissionController
+    {
+        private const string Columns = "PermissionID, PermissionCode, ModuleDefID, PermissionKey, PermissionName";
+
+        /// <summary>A definition's own permissions and the module permissions every definition has.</summary>
+        public ArrayList GetPermissionsByModuleDefID(int moduleDefId)
+        {
+            return CBO.FillCollection(Db.Reader("SELECT " + Columns + " FROM {q}Permission WHERE ModuleDefID = ? OR (ModuleDefID = -1 AND PermissionCode = 'SYSTEM_MODULE_DEFINITION') ORDER BY PermissionID",
+                moduleDefId), typeof(PermissionInfo));
+        }
+
+        public ArrayList GetPermissionByCodeAndKey(string permissionCode, string permissionKey)
+        {
+            return CBO.FillCollection(Db.Reader("SELECT " + Columns + " FROM {q}Permission WHERE PermissionCode = ? AND PermissionKey = ? ORDER BY PermissionID",
+                permissionCode, permissionKey), typeof(PermissionInfo));
+        }
+
+        public int AddPermission(PermissionInfo permission)
+        {
+            permission.PermissionID = Db.Insert("INSERT INTO {q}Permission (PermissionCode, ModuleDefID, PermissionKey, PermissionName) VALUES (?, ?, ?, ?)",
+                permission.PermissionCode, permission.ModuleDefID, permission.PermissionKey, permission.PermissionName);
+            return permission.PermissionID;
+        }
+
+        public void UpdatePermission(PermissionInfo permission)
+        {
+            Db.Execute("UPDATE {q}Permission SET PermissionCode = ?, ModuleDefID = ?, PermissionKey = ?, PermissionName = ? WHERE PermissionID = ?",
+                permission.PermissionCode, permission.ModuleDefID, permission.PermissionKey, permission.PermissionName, permission.PermissionID);
+        }
+
+        public void DeletePermission(int permissionID)
+        {
+            Db.Execute("DELETE FROM {q}Permission WHERE PermissionID = ?", permissionID);
+        }
+    }
+
+    /// <summary>A right on a module, given to a role (UserID -1) or to one user (RoleID -1).</summary>
+    public class ModulePermissionInfo : PermissionInfo
+    {
+        public ModulePermissionInfo() { ModulePermissionID = -1; ModuleID = -1; RoleID = -1; UserID = -1; }
+
+        public int ModulePermissionID { get; set; }
+        public int ModuleID { get; set; }
+        public bool AllowAccess { get; set; }
+        public int RoleID { get; set; }
+        public string RoleName { get; set; }
+        public int UserID { get; set; }
+        public string Username { get; set; }
+
+        public override bool Equals(object obj)
+        {
+            ModulePermissionInfo other = obj as ModulePermissionInfo;
+            return other != null && other.ModuleID == ModuleID && other.PermissionID == PermissionID && other.PermissionKey == PermissionKey &&
+                other.RoleID == RoleID && other.UserID == UserID && other.AllowAccess == AllowAccess;
+        }
+
+        public override int GetHashCode() { return ModuleID ^ (PermissionID << 8) ^ (RoleID << 16) ^ UserID; }
+    }
+
+    public class ModulePermissionCollection : CollectionBase
+    {
+        public ModulePermissionInfo this[int index] { get { return (ModulePermissionInfo)List[index]; } }
+        public int Add(ModulePermissionInfo value) { return List.Add(value); }
+        public void Remove(ModulePermissionInfo value) { List.Remove(value); }
+        public bool Contains(ModulePermissionInfo value) { return List.Contains(value); }
+    }
+
+    public class ModulePermissionController
+    {
+        private const string Select =
+            "SELECT mp.ModulePermissionID, mp.ModuleID, IFNULL(mp.PermissionID, -1) AS PermissionID, IFNULL(p.PermissionCode, 'SYSTEM_MODULE_DEFINITION') AS PermissionCode, " +
+            "IFNULL(p.ModuleDefID, -1) AS ModuleDefID, mp.PermissionKey, IFNULL(p.PermissionName, mp.PermissionKey) AS PermissionName, mp.AllowAccess, mp.RoleID, " +
+            "IFNULL(r.RoleName, CASE mp.RoleID WHEN -1 THEN 'All Users' ELSE '' END) AS RoleName, mp.UserID, IFNULL(u.Username, '') AS Username " +
+            "FROM {q}ModulePermission mp LEFT JOIN {q}Permission p ON p.PermissionID = mp.PermissionID LEFT JOIN {q}Roles r ON r.RoleID = mp.RoleID " +
+            "LEFT JOIN {q}Users u ON u.UserID = mp.UserID ";
+
+        public ModulePermissionCollection GetModulePermissionsCollectionByModuleID(int moduleID, int tabId)
+        {
+            ModulePermissionCollection permissions = new ModulePermissionCollection();
+            foreach (ModulePermissionInfo p in CBO.FillCollection(Db.Reader(Select + "WHERE mp.ModuleID = ? ORDER BY mp.ModulePermissionID", moduleID), typeof(ModulePermissionInfo)))
+                permissions.Add(p);
+            return permissions;
+        }
+
+        /// <summary>The roles given a permission, as ";role;role;".</summary>
+        public string GetModulePermissions(ModulePermissionCollection modulePermissions, string permissionKey)
+        {
+            StringBuilder roles = new StringBuilder(";");
+            foreach (ModulePermissionInfo p in modulePermissions)
+                if (p.AllowAccess && p.PermissionKey == permissionKey && p.UserID < 0 && !string.IsNullOrEmpty(p.RoleName)) roles.Append(p.RoleName).Append(';');
+            return roles.ToString();
+        }
+
+        /// <summary>Whether the current user holds the permission on the module, through a role or as a user.</summary>
+        public static bool HasModulePermission(ModulePermissionCollection modulePermissions, string permissionKey)
+        {
+            UserInfo user = UserController.GetCurrentUserInfo();
+            if (user.IsSuperUser) return true;
+            foreach (ModulePermissionInfo p in modulePermissions)
+            {
+                if (!p.AllowAccess || p.PermissionKey != permissionKey) continue;
+                if (p.UserID >= 0 ? p.UserID == user.UserID : user.IsInRole(p.RoleName)) return true;
+            }
+            return false;
+        }
+
+        public int AddModulePermission(ModulePermissionInfo permission)
+        {
+            permission.ModulePermissionID = Db.Insert("INSERT INTO {q}ModulePermission (ModuleID, PermissionKey, RoleID, PermissionID, AllowAccess, UserID) VALUES (?, ?, ?, ?, ?, ?)",
+                permission.ModuleID, permission.PermissionKey, permission.RoleID, permission.PermissionID, permission.AllowAccess, permission.UserID);
+            return permission.ModulePermissionID;
+        }
+
+        public void DeleteModulePermission(int modulePermissionID)
+        {
+            Db.Execute("DELETE FROM {q}ModulePermission WHERE ModulePermissionID = ?", modulePermissionID);
+        }
+
+        /// <summary>Replaces the module's permissions by those of the collection.</summary>
+        public void SaveModulePermissions(int moduleId, ModulePermissionCollection permissions)
+        {
+            Db.Execute("DELETE FROM {q}ModulePermission WHERE ModuleID = ?", moduleId);
+            foreach (ModulePermissionInfo p in permissions)
+            {
+                p.ModuleID = moduleId;
+                AddModulePermission(p);
+            }
+        }
+    }
+
+    /// <summary>A right on a page, given to a role (UserID -1) or to one user.</summary>
+    public class TabPermissionInfo : PermissionInfo
+    {
+        public TabPermissionInfo() { TabPermissionID = -1; TabID = -1; RoleID = -1; UserID = -1; }
+
+        public int TabPermissionID { get; set; }
+        public int TabID { get; set; }
+        public bool AllowAccess { get; set; }
+        public int RoleID { get; set; }
+        public string RoleName { get; set; }
+        public int UserID { get; set; }
+        public string Username { get; set; }
+
+        public override bool Equals(object obj)
+        {
+            TabPermissionInfo other = obj as TabPermissionInfo;
+            return other != null && other.TabID == TabID && other.PermissionID == PermissionID && other.RoleID == RoleID && other.UserID == UserID && other.AllowAccess == AllowAccess;
+        }
+
+        public override int GetHashCode() { return TabID ^ (PermissionID << 8) ^ (RoleID << 16) ^ UserID; }
+    }
+
+    public class TabPermissionCollection : CollectionBase
+    {
+        public TabPermissionInfo this[int index] { get { return (TabPermissionInfo)List[index]; } }
+        public int Add(TabPermissionInfo value) { return List.Add(value); }
+        public void Remove(TabPermissionInfo value) { List.Remove(value); }
+        public bool Contains(TabPermissionInfo value) { return List.Contains(value); }
+    }
+
+    public class TabPermissionController
+    {
+        public TabPermissionCollection GetTabPermissionsCollectionByTabID(int tabId, int portalId)
+        {
+            TabPermissionCollection permissions = new TabPermissionCollection();
+            foreach (TabPermissionInfo p in CBO.FillCollection(Db.Reader(
+                "SELECT tp.TabPermissionID, tp.TabID, tp.PermissionID, p.PermissionCode, p.ModuleDefID, p.PermissionKey, p.PermissionName, tp.AllowAccess, tp.RoleID, " +
+                "IFNULL(r.RoleName, CASE tp.RoleID WHEN -1 THEN 'All Users' ELSE '' END) AS RoleName, tp.UserID, IFNULL(u.Username, '') AS Username " +
+                "FROM {q}TabPermission tp JOIN {q}Permission p ON p.PermissionID = tp.PermissionID LEFT JOIN {q}Roles r ON r.RoleID = tp.RoleID LEFT JOIN {q}Users u ON u.UserID = tp.UserID " +
+                "WHERE tp.TabID = ? ORDER BY tp.TabPermissionID", tabId), typeof(TabPermissionInfo)))
+                permissions.Add(p);
+            return permissions;
+        }
+
+        public int AddTabPermission(TabPermissionInfo permission)
+        {
+            permission.TabPermissionID = Db.Insert("INSERT INTO {q}TabPermission (TabID, PermissionID, RoleID, UserID, AllowAccess) VALUES (?, ?, ?, ?, ?)",
+                permission.TabID, permission.PermissionID, permission.RoleID, permission.UserID, permission.AllowAccess);
+            return permission.TabPermissionID;
+        }
+
+        public void DeleteTabPermission(int tabPermissionID)
+        {
+            Db.Execute("DELETE FROM {q}TabPermission WHERE TabPermissionID = ?", tabPermissionID);
+        }
+
+        /// <summary>Whether the user may see the page: open to all unless VIEW rights are set on it.</summary>
+        public static bool CanViewPage(TabInfo tab, UserInfo user)
+        {
+            if (user.IsSuperUser || user.IsInRole("Administrators")) return true;
+            bool restricted = false;
+            foreach (TabPermissionInfo p in tab.TabPermissions)
+            {
+                if (p.PermissionKey != "VIEW" || p.PermissionCode != "SYSTEM_TAB" || !p.AllowAccess) continue;
+                restricted = true;
+                if (p.UserID >= 0 ? p.UserID == user.UserID : p.RoleID == DotNetNuke.Common.Globals.glbRoleAllUsers || user.IsInRole(p.RoleName)) return true;
+            }
+            return !restricted;
         }
     }
 }

@@ -23,7 +23,22 @@ using DotNetNuke.UI.Skins;
 
 namespace DotNetNuke.Framework
 {
-    public class DefaultPage : Page
+    /// <summary>The page class modules address: its title, description and keywords go into the page's head.</summary>
+    public class CDefault : Page
+    {
+        public string Description { get; set; }
+        public string KeyWords { get; set; }
+
+        protected override void OnPreRender(EventArgs e)
+        {
+            base.OnPreRender(e);
+            if (Header == null) return;
+            if (!string.IsNullOrEmpty(Description)) Header.Controls.Add(new HtmlMeta { Name = "description", Content = Description });
+            if (!string.IsNullOrEmpty(KeyWords) && KeyWords.Trim(',', ' ') != "") Header.Controls.Add(new HtmlMeta { Name = "keywords", Content = KeyWords.Trim(',', ' ') });
+        }
+    }
+
+    public class DefaultPage : CDefault
     {
         protected HtmlGenericControl ContentPane;
         protected PlaceHolder MessagePane;
@@ -31,6 +46,7 @@ namespace DotNetNuke.Framework
         private ModuleSettingsBase settingsControl;
         private TextBox settingsTitle;
         private ModuleInfo settingsModule;
+        private System.Collections.Generic.List<System.Collections.Generic.KeyValuePair<DotNetNuke.Security.Permissions.PermissionInfo, CheckBoxList>> permissionLists;
 
         protected override void OnInit(EventArgs e)
         {
@@ -38,12 +54,23 @@ namespace DotNetNuke.Framework
             PortalSettings ps = PortalController.GetCurrentPortalSettings();
             UserInfo user = UserController.GetCurrentUserInfo();
             Title = ps.ActiveTab.TabName;
+            Description = ps.ActiveTab.Description;
+            KeyWords = ps.ActiveTab.KeyWords;
             Menu.Text = BuildMenu(ps, user);
+            if (!DotNetNuke.Security.Permissions.TabPermissionController.CanViewPage(ps.ActiveTab, user)) { Deny(user); return; }
+            // the skin objects registered by the modules (controls of no definition) show above the content
+            foreach (ModuleControlInfo skinObject in ModuleControlController.GetModuleControls(-1))
+                if (skinObject.ControlType == SecurityAccessLevel.SkinObject)
+                {
+                    Control c = LoadControl("~/" + skinObject.ControlSrc.TrimStart('~', '/'));
+                    c.ID = "dnn" + skinObject.ControlKey;
+                    Form.Controls.AddAt(Form.Controls.IndexOf(ContentPane), c);
+                }
             string ctl = Request.QueryString["ctl"];
             if (string.IsNullOrEmpty(ctl))
             {
                 foreach (ModuleInfo module in ps.ActiveTab.Modules)
-                    if (!module.IsDeleted && ModuleController.CanView(module, user)) new Pane(ContentPane).InjectModule(module);
+                    if (!module.IsDeleted && ModuleController.CanView(module, user) && Allowed(module.ModuleControl, module, user)) new Pane(ContentPane).InjectModule(module);
             }
             else if (ctl == "Module") ShowSettings(ps, user);
             else ShowControl(ps, user, ctl);
@@ -114,6 +141,23 @@ namespace DotNetNuke.Framework
             settingsTitle = new TextBox { ID = "ModuleTitle" };
             ContentPane.Controls.Add(settingsTitle);
             if (!IsPostBack) settingsTitle.Text = settingsModule.ModuleTitle;
+            // the module's rights by role: view and edit, and the permissions of its definition
+            permissionLists = new System.Collections.Generic.List<System.Collections.Generic.KeyValuePair<DotNetNuke.Security.Permissions.PermissionInfo, CheckBoxList>>();
+            foreach (DotNetNuke.Security.Permissions.PermissionInfo permission in new DotNetNuke.Security.Permissions.PermissionController().GetPermissionsByModuleDefID(settingsModule.ModuleDefID))
+            {
+                CheckBoxList roles = new CheckBoxList { ID = "Permission" + permission.PermissionKey, RepeatDirection = RepeatDirection.Horizontal, RepeatLayout = RepeatLayout.Flow };
+                foreach (DotNetNuke.Security.Roles.RoleInfo role in new DotNetNuke.Security.Roles.RoleController().GetPortalRoles(ps.PortalId)) roles.Items.Add(new ListItem(role.RoleName, role.RoleID.ToString()));
+                if (!IsPostBack)
+                    foreach (DotNetNuke.Security.Permissions.ModulePermissionInfo granted in settingsModule.ModulePermissions)
+                    {
+                        ListItem item = granted.PermissionKey == permission.PermissionKey && granted.UserID < 0 && granted.AllowAccess ? roles.Items.FindByValue(granted.RoleID.ToString()) : null;
+                        if (item != null) item.Selected = true;
+                    }
+                ContentPane.Controls.Add(new LiteralControl("<div class=\"dnnPermission\"><label>" + HttpUtility.HtmlEncode(permission.PermissionName) + "</label> "));
+                ContentPane.Controls.Add(roles);
+                ContentPane.Controls.Add(new LiteralControl("</div>"));
+                permissionLists.Add(new System.Collections.Generic.KeyValuePair<DotNetNuke.Security.Permissions.PermissionInfo, CheckBoxList>(permission, roles));
+            }
             ModuleControlInfo control = ModuleControlInfo.GetModuleControlByControlKey("Settings", settingsModule.ModuleDefID);
             if (control != null)
             {
@@ -131,12 +175,21 @@ namespace DotNetNuke.Framework
         protected override void OnLoad(EventArgs e)
         {
             base.OnLoad(e);
-            if (settingsControl != null) settingsControl.LoadSettings();
+            if (settingsControl != null && !IsPostBack) settingsControl.LoadSettings();
         }
 
         private void UpdateSettings(object sender, EventArgs e)
         {
             settingsModule.ModuleTitle = settingsTitle.Text;
+            DotNetNuke.Security.Permissions.ModulePermissionCollection granted = new DotNetNuke.Security.Permissions.ModulePermissionCollection();
+            foreach (DotNetNuke.Security.Permissions.ModulePermissionInfo p in settingsModule.ModulePermissions)
+                if (p.UserID >= 0 || !permissionLists.Exists(l => l.Key.PermissionKey == p.PermissionKey)) granted.Add(p);
+            foreach (System.Collections.Generic.KeyValuePair<DotNetNuke.Security.Permissions.PermissionInfo, CheckBoxList> list in permissionLists)
+                foreach (ListItem role in list.Value.Items)
+                    if (role.Selected)
+                        granted.Add(new DotNetNuke.Security.Permissions.ModulePermissionInfo { ModuleID = settingsModule.ModuleID, PermissionID = list.Key.PermissionID, PermissionCode = list.Key.PermissionCode,
+                            PermissionKey = list.Key.PermissionKey, PermissionName = list.Key.PermissionName, RoleID = int.Parse(role.Value), RoleName = role.Text, AllowAccess = true });
+            settingsModule.ModulePermissions = granted;
             new ModuleController().UpdateModule(settingsModule);
             if (settingsControl != null) settingsControl.UpdateSettings();
             Response.Redirect(DotNetNuke.Common.Globals.NavigateURL(settingsModule.TabID), true);

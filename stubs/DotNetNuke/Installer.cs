@@ -1,6 +1,6 @@
 // Stand-in for DNN's installer: on start it creates the host's tables and seed data, then installs
 // every part whose manifest (DesktopModules/*/*.dnn) is not yet registered: runs its SQL scripts,
-// registers its desktop module, definitions and controls, calls IUpgradeable, and adds one page per
+// registers its desktop module, definitions, controls and permissions, calls IUpgradeable, and adds one page per
 // module definition holding an instance of it.
 using System;
 using System.Collections.Generic;
@@ -83,6 +83,9 @@ namespace DotNetNuke.Services.Installer
                             (int)(DotNetNuke.Security.SecurityAccessLevel)Enum.Parse(typeof(DotNetNuke.Security.SecurityAccessLevel), Text(control, "controlType")),
                             Text(control, "supportsPartialRendering").ToLowerInvariant() == "true");
                     }
+                    foreach (XmlElement permission in definition.SelectNodes("permissions/permission"))
+                        Db.Execute("INSERT INTO {q}Permission (PermissionCode, ModuleDefID, PermissionKey, PermissionName) VALUES (?, ?, ?, ?)",
+                            permission.GetAttribute("code"), moduleDefId, permission.GetAttribute("key"), permission.GetAttribute("name"));
                     definitions.Add(new KeyValuePair<int, string>(moduleDefId, friendlyName));
                 }
 

@@ -40,6 +40,24 @@ namespace DotNetNuke.Entities.Modules
         public string BusinessControllerClass { get; set; }
     }
 
+    public class DesktopModuleController
+    {
+        public DesktopModuleInfo GetDesktopModuleByModuleName(string moduleName)
+        {
+            return CBO.FillObject<DesktopModuleInfo>(Db.Reader("SELECT * FROM {q}DesktopModules WHERE ModuleName = ?", moduleName));
+        }
+
+        public ArrayList GetDesktopModules()
+        {
+            return CBO.FillCollection(Db.Reader("SELECT * FROM {q}DesktopModules ORDER BY FriendlyName"), typeof(DesktopModuleInfo));
+        }
+
+        public DesktopModuleInfo GetDesktopModule(int desktopModuleId)
+        {
+            return CBO.FillObject<DesktopModuleInfo>(Db.Reader("SELECT * FROM {q}DesktopModules WHERE DesktopModuleID = ?", desktopModuleId));
+        }
+    }
+
     public class ModuleControlInfo
     {
         public int ModuleControlID { get; set; }
@@ -51,6 +69,7 @@ namespace DotNetNuke.Entities.Modules
         public string IconFile { get; set; }
         public string HelpURL { get; set; }
         public bool SupportsPartialRendering { get; set; }
+        public int ViewOrder { get; set; }
 
         /// <summary>The control of a definition with the given key ("" or null for the view).</summary>
         public static ModuleControlInfo GetModuleControlByControlKey(string controlKey, int moduleDefId)
@@ -60,10 +79,41 @@ namespace DotNetNuke.Entities.Modules
         }
     }
 
+    /// <summary>The controls of the module definitions (ModuleDefID -1: skin objects).</summary>
+    public class ModuleControlController
+    {
+        public static ArrayList GetModuleControls(int moduleDefId)
+        {
+            return CBO.FillCollection(Db.Reader("SELECT * FROM {q}ModuleControls WHERE IFNULL(ModuleDefID, -1) = ? ORDER BY ModuleControlID", moduleDefId), typeof(ModuleControlInfo));
+        }
+
+        public static ArrayList GetModuleControlsByKey(string controlKey, int moduleDefId)
+        {
+            return CBO.FillCollection(Db.Reader("SELECT * FROM {q}ModuleControls WHERE IFNULL(ModuleDefID, -1) = ? AND IFNULL(ControlKey, '') = ? ORDER BY ModuleControlID",
+                moduleDefId, controlKey ?? ""), typeof(ModuleControlInfo));
+        }
+
+        public static ModuleControlInfo GetModuleControlByKeyAndSrc(int moduleDefId, string controlKey, string controlSrc)
+        {
+            return CBO.FillObject<ModuleControlInfo>(Db.Reader("SELECT * FROM {q}ModuleControls WHERE IFNULL(ModuleDefID, -1) = ? AND IFNULL(ControlKey, '') = ? AND ControlSrc = ?",
+                moduleDefId, controlKey ?? "", controlSrc));
+        }
+
+        public static int AddModuleControl(ModuleControlInfo control)
+        {
+            control.ModuleControlID = Db.Insert("INSERT INTO {q}ModuleControls (ModuleDefID, ControlKey, ControlTitle, ControlSrc, ControlType, IconFile, HelpURL, SupportsPartialRendering) VALUES (?, ?, ?, ?, ?, ?, ?, ?)",
+                control.ModuleDefID, control.ControlKey, control.ControlTitle, control.ControlSrc, (int)control.ControlType, control.IconFile, control.HelpURL, control.SupportsPartialRendering);
+            return control.ModuleControlID;
+        }
+    }
+
+    public enum VisibilityState { Maximized, Minimized, None }
+
     public class ModuleInfo
     {
         private ModuleControlInfo moduleControl;
         private DesktopModuleInfo desktopModule;
+        private DotNetNuke.Security.Permissions.ModulePermissionCollection modulePermissions;
 
         public ModuleInfo()
         {
@@ -89,6 +139,26 @@ namespace DotNetNuke.Entities.Modules
         public string ContainerPath { get; set; }
         public string FriendlyName { get; set; }
         public int ModuleControlId { get; set; }
+        public string Alignment { get; set; }
+        public int CacheTime { get; set; }
+        public VisibilityState Visibility { get; set; }
+        public bool InheritViewPermissions { get; set; }
+
+        /// <summary>The module's permissions, read when first asked for; UpdateModule saves them once read or set.</summary>
+        public DotNetNuke.Security.Permissions.ModulePermissionCollection ModulePermissions
+        {
+            get { return modulePermissions ?? (modulePermissions = ModuleID < 0 ? new DotNetNuke.Security.Permissions.ModulePermissionCollection() : new DotNetNuke.Security.Permissions.ModulePermissionController().GetModulePermissionsCollectionByModuleID(ModuleID, TabID)); }
+            set { modulePermissions = value; }
+        }
+
+        internal bool HasModulePermissions { get { return modulePermissions != null; } }
+
+        /// <summary>A new module of the portal with DNN's defaults.</summary>
+        public void Initialize(int portalId)
+        {
+            PortalID = portalId; ModuleID = -1; TabModuleID = -1; ModuleDefID = -1; ModuleTitle = ""; PaneName = "ContentPane"; ModuleOrder = -1;
+            Alignment = ""; CacheTime = 0; Visibility = VisibilityState.Maximized; AllTabs = false; InheritViewPermissions = true;
+        }
 
         /// <summary>The control shown (the definition's view control unless another is chosen).</summary>
         public ModuleControlInfo ModuleControl
@@ -107,7 +177,9 @@ namespace DotNetNuke.Entities.Modules
 
         public ModuleInfo Clone()
         {
-            return (ModuleInfo)MemberwiseClone();
+            ModuleInfo copy = (ModuleInfo)MemberwiseClone();
+            copy.modulePermissions = null;
+            return copy;
         }
     }
 
@@ -179,6 +251,18 @@ namespace DotNetNuke.Entities.Modules
         public void UpdateModule(ModuleInfo module)
         {
             Db.Execute("UPDATE {q}TabModules SET ModuleTitle = ? WHERE TabModuleID = ?", module.ModuleTitle, module.TabModuleID);
+            if (module.HasModulePermissions) new DotNetNuke.Security.Permissions.ModulePermissionController().SaveModulePermissions(module.ModuleID, module.ModulePermissions);
+        }
+
+        /// <summary>Deletes the module with its instances on pages, its settings and its permissions.</summary>
+        public void DeleteModule(int moduleId)
+        {
+            foreach (DataRow r in Db.Table("SELECT TabModuleID FROM {q}TabModules WHERE ModuleID = ?", moduleId).Rows)
+                DeleteTabModuleSettings(Convert.ToInt32(r[0]));
+            Db.Execute("DELETE FROM {q}TabModules WHERE ModuleID = ?", moduleId);
+            DeleteModuleSettings(moduleId);
+            Db.Execute("DELETE FROM {q}ModulePermission WHERE ModuleID = ?", moduleId);
+            Db.Execute("DELETE FROM {q}Modules WHERE ModuleID = ?", moduleId);
         }
 
         public void DeleteTabModule(int tabId, int moduleId)
@@ -217,23 +301,47 @@ namespace DotNetNuke.Entities.Modules
             Db.Execute("DELETE FROM {q}ModuleSettings WHERE ModuleID = ? AND SettingName = ?", moduleId, settingName);
         }
 
+        public void DeleteModuleSettings(int moduleId)
+        {
+            Db.Execute("DELETE FROM {q}ModuleSettings WHERE ModuleID = ?", moduleId);
+        }
+
+        public void DeleteTabModuleSettings(int tabModuleId)
+        {
+            Db.Execute("DELETE FROM {q}TabModuleSettings WHERE TabModuleID = ?", tabModuleId);
+        }
+
+        public void CopyTabModuleSettings(ModuleInfo fromModule, ModuleInfo toModule)
+        {
+            foreach (DictionaryEntry e in GetTabModuleSettings(fromModule.TabModuleID))
+                UpdateTabModuleSetting(toModule.TabModuleID, e.Key.ToString(), e.Value.ToString());
+        }
+
         /// <summary>Whether the user may edit the module: host, administrators, or a role given EDIT on it.</summary>
         public static bool CanEdit(ModuleInfo module, UserInfo user)
         {
             if (user.IsSuperUser || user.IsInRole("Administrators")) return true;
             if (user.UserID < 0 || module == null) return false;
             return Convert.ToInt32(Db.Scalar("SELECT COUNT(*) FROM {q}ModulePermission p JOIN {q}UserRoles ur ON ur.RoleID = p.RoleID WHERE p.ModuleID = ? AND p.PermissionKey = 'EDIT' AND ur.UserID = ?",
-                module.ModuleID, user.UserID)) > 0;
+                module.ModuleID, user.UserID)) > 0 || HasUserPermission(module, user, "EDIT");
+        }
+
+        /// <summary>A right given to the user himself rather than to a role.</summary>
+        private static bool HasUserPermission(ModuleInfo module, UserInfo user, string permissionKey)
+        {
+            return user.UserID >= 0 && Convert.ToInt32(Db.Scalar("SELECT COUNT(*) FROM {q}ModulePermission WHERE ModuleID = ? AND PermissionKey = ? AND UserID = ?",
+                module.ModuleID, permissionKey, user.UserID)) > 0;
         }
 
         /// <summary>Whether the user may see the module: open to all unless VIEW roles are set on it.</summary>
         public static bool CanView(ModuleInfo module, UserInfo user)
         {
             if (CanEdit(module, user)) return true;
-            DataTable roles = Db.Table("SELECT p.RoleID FROM {q}ModulePermission p WHERE p.ModuleID = ? AND p.PermissionKey = 'VIEW'", module.ModuleID);
+            DataTable roles = Db.Table("SELECT p.RoleID, p.UserID FROM {q}ModulePermission p WHERE p.ModuleID = ? AND p.PermissionKey = 'VIEW'", module.ModuleID);
             if (roles.Rows.Count == 0) return true;
             foreach (DataRow r in roles.Rows)
             {
+                if (Convert.ToInt32(r[1]) >= 0) { if (Convert.ToInt32(r[1]) == user.UserID) return true; continue; }
                 int roleId = Convert.ToInt32(r[0]);
                 if (roleId == -1 && user.UserID < 0) return true;
                 if (roleId == -2) return true;
@@ -355,6 +463,7 @@ namespace DotNetNuke.Entities.Modules.Definitions
         public int ModuleDefID { get; set; }
         public int DesktopModuleID { get; set; }
         public string FriendlyName { get; set; }
+        public int DefaultCacheTime { get; set; }
     }
 
     public class ModuleDefinitionController
@@ -362,6 +471,11 @@ namespace DotNetNuke.Entities.Modules.Definitions
         public ModuleDefinitionInfo GetModuleDefinition(int moduleDefId)
         {
             return CBO.FillObject<ModuleDefinitionInfo>(Db.Reader("SELECT * FROM {q}ModuleDefinitions WHERE ModuleDefID = ?", moduleDefId));
+        }
+
+        public ArrayList GetModuleDefinitions(int desktopModuleId)
+        {
+            return CBO.FillCollection(Db.Reader("SELECT * FROM {q}ModuleDefinitions WHERE DesktopModuleID = ? ORDER BY ModuleDefID", desktopModuleId), typeof(ModuleDefinitionInfo));
         }
 
         public ModuleDefinitionInfo GetModuleDefinitionByName(int desktopModuleId, string friendlyName)
@@ -390,6 +504,12 @@ namespace DotNetNuke.Entities.Modules.Actions
 
     public class ModuleAction
     {
+        public ModuleAction(int id, string title, string cmdName, string cmdArg, string icon, string url, string clientScript, bool useActionEvent, SecurityAccessLevel secure, bool visible, bool newWindow)
+            : this(id, title, cmdName, cmdArg, icon, url, useActionEvent, secure, visible, newWindow)
+        {
+            ClientScript = clientScript;
+        }
+
         public ModuleAction(int id, string title, string cmdName, string cmdArg, string icon, string url, bool useActionEvent, SecurityAccessLevel secure, bool visible, bool newWindow)
         {
             ID = id; Title = title; CommandName = cmdName; CommandArgument = cmdArg; Icon = icon; Url = url;
@@ -408,7 +528,22 @@ namespace DotNetNuke.Entities.Modules.Actions
         public bool Visible { get; set; }
         public bool NewWindow { get; set; }
         public ModuleActionCollection Actions { get; set; }
+        public string ClientScript { get; set; }
     }
+
+    /// <summary>An action chosen in the action menu, for the handlers the module registered (Skin.RegisterModuleActionEvent).</summary>
+    public class ActionEventArgs : EventArgs
+    {
+        public ActionEventArgs(ModuleAction action, ModuleInfo moduleConfiguration)
+        {
+            Action = action; ModuleConfiguration = moduleConfiguration;
+        }
+
+        public ModuleAction Action { get; private set; }
+        public ModuleInfo ModuleConfiguration { get; private set; }
+    }
+
+    public delegate void ActionEventHandler(object sender, ActionEventArgs e);
 
     public class ModuleActionCollection : CollectionBase
     {
@@ -427,7 +562,7 @@ namespace DotNetNuke.Entities.Modules.Actions
 
         public ModuleAction Add(int id, string title, string cmdName, string cmdArg, string icon, string url, string clientScript, bool useActionEvent, SecurityAccessLevel secure, bool visible, bool newWindow)
         {
-            return Add(new ModuleAction(id, title, cmdName, cmdArg, icon, url, useActionEvent, secure, visible, newWindow));
+            return Add(new ModuleAction(id, title, cmdName, cmdArg, icon, url, clientScript, useActionEvent, secure, visible, newWindow));
         }
     }
 }

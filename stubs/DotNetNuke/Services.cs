@@ -21,6 +21,13 @@ namespace DotNetNuke.Services.Localization
 {
     public enum CultureDropDownTypes { DisplayName, EnglishName, Lcid, Name, NativeName, TwoLetterIsoCode, ThreeLetterIsoCode }
 
+    /// <summary>A language of the site: its code and its name.</summary>
+    public class Locale
+    {
+        public string Code { get; set; }
+        public string Text { get; set; }
+    }
+
     public class Localization
     {
         public const string LocalResourceDirectory = "App_LocalResources";
@@ -90,6 +97,23 @@ namespace DotNetNuke.Services.Localization
             }
             HttpRuntime.Cache.Insert(cacheKey, (object)values ?? "none");
             return values;
+        }
+
+        /// <summary>The enabled languages by code.</summary>
+        public static Dictionary<string, Locale> GetEnabledLocales()
+        {
+            Dictionary<string, Locale> locales = new Dictionary<string, Locale>(StringComparer.OrdinalIgnoreCase);
+            foreach (string name in EnabledLocales) locales[name] = new Locale { Code = name, Text = new CultureInfo(name).DisplayName };
+            return locales;
+        }
+
+        /// <summary>A control's title from its resource file (ControlTitle_&lt;key&gt;), else the title it was registered with.</summary>
+        public static string LocalizeControlTitle(string controlTitle, string controlSrc, string subFolder)
+        {
+            string src = "~/" + (controlSrc ?? "").TrimStart('~', '/');
+            string file = src.Substring(0, src.LastIndexOf('/') + 1) + LocalResourceDirectory + "/" + src.Substring(src.LastIndexOf('/') + 1);
+            string title = GetString("ControlTitle_" + (subFolder ?? "").ToLowerInvariant() + ".Text", file);
+            return title != "" ? title : controlTitle;
         }
 
         public static void LocalizeDataGrid(ref DataGrid grid, string resourceFile)
@@ -309,5 +333,21 @@ namespace DotNetNuke.Services.Search
         public SearchItemInfo this[int index] { get { return (SearchItemInfo)List[index]; } }
         public int Add(SearchItemInfo item) { return List.Add(item); }
         public void AddRange(SearchItemInfoCollection items) { foreach (SearchItemInfo i in items) Add(i); }
+    }
+}
+
+namespace DotNetNuke.Services.Log.EventLog
+{
+    /// <summary>The host's event log (EventLog table): one row per logged event.</summary>
+    public class EventLogController
+    {
+        public enum EventLogType { MODULE_CREATED, MODULE_UPDATED, MODULE_DELETED, TAB_CREATED, TAB_UPDATED, TAB_DELETED }
+
+        public void AddLog(object objCBO, PortalSettings portalSettings, int userID, string userName, EventLogType logType)
+        {
+            ModuleInfo module = objCBO as ModuleInfo;
+            string properties = module != null ? "ModuleID: " + module.ModuleID + ", ModuleTitle: " + module.ModuleTitle + ", TabID: " + module.TabID : Convert.ToString(objCBO);
+            Db.Execute("INSERT INTO {q}EventLog (LogTypeKey, LogCreateDate, LogProperties) VALUES (?, NOW(), ?)", logType.ToString(), "UserID: " + userID + ", " + properties);
+        }
     }
 }

@@ -28,6 +28,32 @@ namespace DotNetNuke.UI.Skins
 {
     public class Skin
     {
+        private readonly System.Collections.Generic.Dictionary<int, ActionEventHandler> actionHandlers = new System.Collections.Generic.Dictionary<int, ActionEventHandler>();
+
+        /// <summary>The skin of the page the control is on (one per request).</summary>
+        public static Skin GetParentSkin(Control control)
+        {
+            HttpContext ctx = HttpContext.Current;
+            Skin skin = (Skin)ctx.Items["DotNetNuke.UI.Skins.Skin"];
+            if (skin == null) ctx.Items["DotNetNuke.UI.Skins.Skin"] = skin = new Skin();
+            return skin;
+        }
+
+        /// <summary>A module's handler of the actions of its menu that use the action event.</summary>
+        public void RegisterModuleActionEvent(int moduleId, ActionEventHandler e)
+        {
+            ActionEventHandler current;
+            actionHandlers.TryGetValue(moduleId, out current);
+            if (current == null || Array.IndexOf(current.GetInvocationList(), e) < 0) actionHandlers[moduleId] = (ActionEventHandler)Delegate.Combine(current, e);
+        }
+
+        /// <summary>Calls the handlers the module registered with the chosen action.</summary>
+        public void ProcessModuleAction(object sender, ModuleInfo module, ModuleAction action)
+        {
+            ActionEventHandler handler;
+            if (actionHandlers.TryGetValue(module.ModuleID, out handler)) handler(sender, new ActionEventArgs(action, module));
+        }
+
         public static void AddModuleMessage(Control control, string message, ModuleMessage.ModuleMessageType moduleMessageType)
         {
             AddModuleMessage(control, "", message, moduleMessageType);
@@ -160,8 +186,33 @@ namespace DotNetNuke.UI.Containers
     }
 
     /// <summary>The action menu of a container: the module's actions the user may use, and its Settings.</summary>
-    public class ActionsMenu : Control
+    public class ActionsMenu : Control, IPostBackEventHandler
     {
+        /// <summary>An action that uses the action event was chosen: the module's registered handlers get it.</summary>
+        public void RaisePostBackEvent(string eventArgument)
+        {
+            Control c = Parent;
+            while (c != null && !(c is Container)) c = c.Parent;
+            Container container = (Container)c;
+            IActionable actionable = container == null ? null : container.ModuleControl as IActionable;
+            if (actionable == null) return;
+            UserInfo user = UserController.GetCurrentUserInfo();
+            ModuleAction action = Find(actionable.ModuleActions, eventArgument);
+            if (action != null && Allowed(action, ModuleController.CanEdit(container.ModuleConfiguration, user), user))
+                DotNetNuke.UI.Skins.Skin.GetParentSkin(this).ProcessModuleAction(this, container.ModuleConfiguration, action);
+        }
+
+        private static ModuleAction Find(ModuleActionCollection actions, string id)
+        {
+            foreach (ModuleAction action in actions)
+            {
+                if (action.ID.ToString() == id) return action;
+                ModuleAction child = Find(action.Actions, id);
+                if (child != null) return child;
+            }
+            return null;
+        }
+
         protected override void Render(HtmlTextWriter writer)
         {
             Control c = Parent;
@@ -192,10 +243,12 @@ namespace DotNetNuke.UI.Containers
             }
         }
 
-        private static void Write(StringBuilder html, ModuleAction action, bool canEdit, UserInfo user)
+        private void Write(StringBuilder html, ModuleAction action, bool canEdit, UserInfo user)
         {
             if (!Allowed(action, canEdit, user)) return;
-            if (!string.IsNullOrEmpty(action.Url))
+            if (string.IsNullOrEmpty(action.Url) && action.UseActionEvent)
+                html.Append("<a class=\"dnnAction\" href=\"" + HttpUtility.HtmlAttributeEncode(Page.ClientScript.GetPostBackClientHyperlink(this, action.ID.ToString())) + "\">" + HttpUtility.HtmlEncode(action.Title) + "</a> ");
+            else if (!string.IsNullOrEmpty(action.Url))
                 html.Append("<a class=\"dnnAction\" href=\"" + HttpUtility.HtmlAttributeEncode(action.Url) + "\"" + (action.NewWindow ? " target=\"_blank\"" : "") + ">" + HttpUtility.HtmlEncode(action.Title) + "</a> ");
             else
                 html.Append("<span class=\"dnnAction\">" + HttpUtility.HtmlEncode(action.Title) + "</span> ");
@@ -279,6 +332,227 @@ namespace DotNetNuke.UI.Containers
             while (c != null && !(c is Container)) c = c.Parent;
             if (c != null && ((Container)c).ModuleConfiguration != null)
                 writer.Write("<h2 class=\"Head\">" + HttpUtility.HtmlEncode(((Container)c).ModuleConfiguration.ModuleTitle) + "</h2>");
+        }
+    }
+}
+
+namespace DotNetNuke.UI.UserControls
+{
+    /// <summary>The heading of a section of a form.</summary>
+    public class SectionHeadControl : Control
+    {
+        public string Text { get; set; }
+        public string ResourceKey { get; set; }
+        public string Section { get; set; }
+        public bool IncludeRule { get; set; }
+        public bool IsExpanded { get; set; }
+
+        protected override void Render(HtmlTextWriter writer)
+        {
+            string text = Text;
+            if (string.IsNullOrEmpty(text) && !string.IsNullOrEmpty(ResourceKey))
+            {
+                Control c = Parent;
+                while (c != null && !(c is PortalModuleBase)) c = c.Parent;
+                text = DotNetNuke.Services.Localization.Localization.GetString(ResourceKey, c == null ? null : ((PortalModuleBase)c).LocalResourceFile);
+            }
+            writer.Write("<h3 class=\"Head\">" + HttpUtility.HtmlEncode(text) + "</h3>");
+        }
+    }
+
+    /// <summary>A help mark: its text (by HelpKey or ResourceKey from the module's resources) shows on hover.</summary>
+    public class HelpButtonControl : Control
+    {
+        public string HelpKey { get; set; }
+        public string ResourceKey { get; set; }
+        public string ControlName { get; set; }
+        public string HelpText { get; set; }
+
+        protected override void Render(HtmlTextWriter writer)
+        {
+            Control c = Parent;
+            while (c != null && !(c is PortalModuleBase)) c = c.Parent;
+            string text = HelpText;
+            if (string.IsNullOrEmpty(text))
+                text = DotNetNuke.Services.Localization.Localization.GetString(string.IsNullOrEmpty(HelpKey) ? ResourceKey + ".Help" : HelpKey, c == null ? null : ((PortalModuleBase)c).LocalResourceFile);
+            if (!string.IsNullOrEmpty(text)) writer.Write("<span class=\"dnnHelp\" title=\"" + HttpUtility.HtmlAttributeEncode(text) + "\">?</span>");
+        }
+    }
+}
+
+namespace DotNetNuke.UI.WebControls
+{
+    using System.Collections.Specialized;
+    using System.ComponentModel;
+    using System.Reflection;
+
+    public enum LabelMode { None, Left, Right, Top, Bottom }
+
+    /// <summary>Where a property editor puts a property's label.</summary>
+    [AttributeUsage(AttributeTargets.Property)]
+    public class LabelModeAttribute : Attribute
+    {
+        public LabelModeAttribute(LabelMode mode) { Mode = mode; }
+        public LabelMode Mode { get; private set; }
+    }
+
+    /// <summary>A link button whose text comes from the module's resources by ResourceKey.</summary>
+    public class CommandButton : LinkButton
+    {
+        public string ResourceKey { get; set; }
+        public string ImageUrl { get; set; }
+        public bool DisplayLink { get; set; }
+        public bool DisplayIcon { get; set; }
+
+        protected override void Render(HtmlTextWriter writer)
+        {
+            if (!string.IsNullOrEmpty(ResourceKey))
+            {
+                Control c = Parent;
+                while (c != null && !(c is PortalModuleBase)) c = c.Parent;
+                string text = DotNetNuke.Services.Localization.Localization.GetString(ResourceKey, c == null ? null : ((PortalModuleBase)c).LocalResourceFile);
+                if (text != "") Text = text;
+            }
+            if (string.IsNullOrEmpty(Text)) Text = ID;
+            base.Render(writer);
+        }
+    }
+
+    public class PropertyEditorEventArgs : EventArgs
+    {
+        public PropertyEditorEventArgs(string name, object newValue, object oldValue) { Name = name; Value = newValue; OldValue = oldValue; }
+        public string Name { get; private set; }
+        public object Value { get; private set; }
+        public object OldValue { get; private set; }
+    }
+
+    public delegate void PropertyChangedEventHandler(object sender, PropertyEditorEventArgs e);
+
+    /// <summary>Base of the editors of one property: a text field unless a subclass renders otherwise.</summary>
+    public abstract class EditControl : WebControl, IPostBackDataHandler
+    {
+        public string Name { get; set; }
+        public object Value { get; set; }
+        public object OldValue { get; set; }
+        public string LocalResourceFile { get; set; }
+        public event PropertyChangedEventHandler ValueChanged;
+
+        protected virtual string StringValue
+        {
+            get { return Convert.ToString(Value); }
+            set { Value = value; }
+        }
+
+        public virtual bool LoadPostData(string postDataKey, NameValueCollection postCollection)
+        {
+            string posted = postCollection[postDataKey];
+            if (posted == null || posted == StringValue) return false;
+            OldValue = Value;
+            StringValue = posted;
+            return true;
+        }
+
+        public virtual void RaisePostDataChangedEvent()
+        {
+            OnValueChanged(new PropertyEditorEventArgs(Name, Value, OldValue));
+        }
+
+        protected virtual void OnValueChanged(PropertyEditorEventArgs e)
+        {
+            if (ValueChanged != null) ValueChanged(this, e);
+        }
+
+        protected override void OnPreRender(EventArgs e)
+        {
+            base.OnPreRender(e);
+            if (Page != null) Page.RegisterRequiresPostBack(this);
+        }
+
+        protected override void Render(HtmlTextWriter writer)
+        {
+            writer.Write("<input type=\"text\" name=\"" + UniqueID + "\" id=\"" + ClientID + "\" value=\"" + HttpUtility.HtmlAttributeEncode(StringValue) + "\" />");
+        }
+    }
+
+    /// <summary>
+    /// Edits the public properties of an object (DataSource): a text field, check box or list per
+    /// property, or the editor its Editor attribute names. Changed values are written back to the
+    /// object when the form is posted, before the page's click events.
+    /// </summary>
+    public class PropertyEditorControl : WebControl, INamingContainer
+    {
+        public object DataSource { get; set; }
+        public string LocalResourceFile { get; set; }
+
+        public PropertyEditorControl() : base(HtmlTextWriterTag.Div) { }
+
+        public override void DataBind()
+        {
+            Controls.Clear();
+            ChildControlsCreated = true;
+            if (DataSource == null) return;
+            foreach (PropertyInfo property in DataSource.GetType().GetProperties(BindingFlags.Public | BindingFlags.Instance))
+            {
+                if (!property.CanRead || !property.CanWrite || property.GetIndexParameters().Length > 0) continue;
+                BrowsableAttribute browsable = (BrowsableAttribute)Attribute.GetCustomAttribute(property, typeof(BrowsableAttribute));
+                if (browsable != null && !browsable.Browsable) continue;
+                Control editor = CreateEditor(property);
+                if (editor == null) continue;
+                string label = DotNetNuke.Services.Localization.Localization.GetString(property.Name + ".Text", LocalResourceFile ?? ParentResourceFile());
+                Controls.Add(new LiteralControl("<div class=\"dnnFormItem\"><label for=\"" + ClientID + "_" + property.Name + "\">" + HttpUtility.HtmlEncode(label == "" ? property.Name : label) + "</label> "));
+                Controls.Add(editor);
+                Controls.Add(new LiteralControl("</div>"));
+            }
+        }
+
+        private string ParentResourceFile()
+        {
+            Control c = Parent;
+            while (c != null && !(c is PortalModuleBase)) c = c.Parent;
+            return c == null ? null : ((PortalModuleBase)c).LocalResourceFile;
+        }
+
+        private Control CreateEditor(PropertyInfo property)
+        {
+            object source = DataSource;
+            object value = property.GetValue(source, null);
+            Type type = property.PropertyType;
+            EditorAttribute editorAttribute = (EditorAttribute)Attribute.GetCustomAttribute(property, typeof(EditorAttribute));
+            if (editorAttribute != null)
+            {
+                Type editorType = System.Web.Compilation.BuildManager.GetType(editorAttribute.EditorTypeName.Split(',')[0].Trim(), false, true);
+                if (editorType != null && typeof(EditControl).IsAssignableFrom(editorType))
+                {
+                    EditControl edit = (EditControl)Activator.CreateInstance(editorType);
+                    edit.ID = property.Name;
+                    edit.Name = property.Name;
+                    edit.Value = value;
+                    edit.LocalResourceFile = LocalResourceFile;
+                    edit.ValueChanged += (sender, e) => property.SetValue(source, e.Value, null);
+                    return edit;
+                }
+            }
+            if (type == typeof(bool))
+            {
+                CheckBox box = new CheckBox { ID = property.Name, Checked = (bool)value };
+                box.CheckedChanged += (sender, e) => property.SetValue(source, ((CheckBox)sender).Checked, null);
+                return box;
+            }
+            if (type.IsEnum)
+            {
+                DropDownList list = new DropDownList { ID = property.Name };
+                foreach (string name in Enum.GetNames(type)) list.Items.Add(name);
+                list.SelectedValue = value.ToString();
+                list.SelectedIndexChanged += (sender, e) => property.SetValue(source, Enum.Parse(type, ((DropDownList)sender).SelectedValue), null);
+                return list;
+            }
+            if (type == typeof(string) || type.IsPrimitive || type == typeof(decimal) || type == typeof(DateTime))
+            {
+                TextBox box = new TextBox { ID = property.Name, Text = Convert.ToString(value) };
+                box.TextChanged += (sender, e) => property.SetValue(source, Convert.ChangeType(((TextBox)sender).Text, type), null);
+                return box;
+            }
+            return null;
         }
     }
 }

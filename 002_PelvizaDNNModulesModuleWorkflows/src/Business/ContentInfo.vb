@@ -703,10 +703,10 @@ Namespace Business
                 If _contentList Is Nothing Then
                     ' At portal scope the settings belong to the portal, so the portal id is used
                     ' instead of scopeId.
-                    If _moduleController.GetScope = Settings.SettingsScope.PortalSettings Then
-                        _contentList = Settings.SettingsController.GetModuleSettings(Of SerializableDictionary(Of Integer, ContentInfo))(_moduleController.GetScope, NukeHelper.PortalId, Nothing, True, _moduleController.GetCacheKey)
+                    If _moduleController.GetScope = Pelviza.DNN.Settings.SettingsScope.PortalSettings Then
+                        _contentList = Pelviza.DNN.Settings.SettingsController.GetModuleSettings(Of SerializableDictionary(Of Integer, ContentInfo))(_moduleController.GetScope, NukeHelper.PortalId, Nothing, True, _moduleController.GetCacheKey)
                     Else
-                        _contentList = Settings.SettingsController.GetModuleSettings(Of SerializableDictionary(Of Integer, ContentInfo))(_moduleController.GetScope, _scopeId, Nothing, True, _moduleController.GetCacheKey)
+                        _contentList = Pelviza.DNN.Settings.SettingsController.GetModuleSettings(Of SerializableDictionary(Of Integer, ContentInfo))(_moduleController.GetScope, _scopeId, Nothing, True, _moduleController.GetCacheKey)
                     End If
                 End If
                 Return _contentList
@@ -736,10 +736,10 @@ Namespace Business
             ' Nothing is written if the list was never read, because there are then no changes to
             ' save.
             If _contentList IsNot Nothing Then
-                If _moduleController.GetScope = Settings.SettingsScope.PortalSettings Then
-                    Settings.SettingsController.SetModuleSettings(Of SerializableDictionary(Of Integer, ContentInfo))(_moduleController.GetScope, NukeHelper.PortalId, _contentList, True, _moduleController.GetCacheKey)
+                If _moduleController.GetScope = Pelviza.DNN.Settings.SettingsScope.PortalSettings Then
+                    Pelviza.DNN.Settings.SettingsController.SetModuleSettings(Of SerializableDictionary(Of Integer, ContentInfo))(_moduleController.GetScope, NukeHelper.PortalId, _contentList, True, _moduleController.GetCacheKey)
                 Else
-                    Settings.SettingsController.SetModuleSettings(Of SerializableDictionary(Of Integer, ContentInfo))(_moduleController.GetScope, _scopeId, _contentList)
+                    Pelviza.DNN.Settings.SettingsController.SetModuleSettings(Of SerializableDictionary(Of Integer, ContentInfo))(_moduleController.GetScope, _scopeId, _contentList)
                 End If
             End If
         End Sub

@@ -156,6 +156,7 @@ Namespace Business
                 Dim filtered As New List(Of ModuleInfo)
                 For Each _module As ModuleInfo In _modules
                     Dim settings = SettingsController.GetModuleSettings(Of WrapperSettings)(SettingsScope.ModuleSettings, _module.ModuleID)
+                    If settings.WorkflowModuleId = targetModuleId Then filtered.Add(_module)
                 Next
                 _modules = filtered
             End If
@@ -486,7 +487,7 @@ Namespace Business
                     Dim wrapperSettingsTarget = CType(ReflectionHelper.CloneObject(wrapperSettings), WrapperSettings)
                     wrapperSettingsTarget.WrapperContent.ModuleID = targetModuleId
                     wrapperSettingsTarget.EditContentMode = editMode
-                    InitWrapperContent(wrapperSettingsTarget.WrapperContent, moduleId, user, StatusType.Draft)
+                    InitWrapperContent(wrapperSettingsTarget.WrapperContent, targetModuleId, user, StatusType.Draft)
 
                     Dim originModuleId = moduleId
                     wrapperSettingsTarget.IsLocalized = True
@@ -504,7 +505,7 @@ Namespace Business
                 ' clones the module into a separate draft, linked as WorkFlow, or as Translate
                 ' when a locale is given.
                 Case WorkflowTransition.Change
-                    Select Case lastAction.StatusID - 1
+                    Select Case lastAction.StatusID
                         Case StatusType.AwaitingApproval, StatusType.Rejected, StatusType.Canceled
                             If newComment IsNot Nothing AndAlso newComment.Comment <> "" Then
                                 CommentController.AddComment(WorkflowTarget.Modules, workflowLink.ModuleIDOrigin, newComment)
@@ -519,7 +520,7 @@ Namespace Business
                             Dim wrapperSettingsTarget = CType(ReflectionHelper.CloneObject(wrapperSettings), WrapperSettings)
                             wrapperSettingsTarget.WrapperContent.ModuleID = targetModuleId
                             wrapperSettingsTarget.EditContentMode = editMode
-                            InitWrapperContent(wrapperSettingsTarget.WrapperContent, moduleId, user, StatusType.Draft)
+                            InitWrapperContent(wrapperSettingsTarget.WrapperContent, targetModuleId, user, StatusType.Draft)
 
                             Dim originModuleId = moduleId
                             If (locale <> "") Then
@@ -608,7 +609,7 @@ Namespace Business
             Select Case wTransition
 
                 Case WorkflowTransition.Change
-                    Select Case lastAction.StatusID - 1
+                    Select Case lastAction.StatusID
                         Case StatusType.AwaitingApproval, StatusType.Rejected, StatusType.Canceled
                             If newComment IsNot Nothing AndAlso newComment.Comment <> "" Then
 

@@ -110,6 +110,18 @@ Namespace Data
 
 #End Region
 
+#Region " Comments "
+
+        Public Overrides Function AddComment(targetType As Integer, targetId As Integer, contentId As Integer, userId As Integer, comment As String, userName As String, email As String, firstName As String, lastName As String) As Integer
+            Return CInt(SqlHelper.ExecuteScalar(ConnectionString, DatabaseOwner & ObjectQualifier & "MwAddComment", targetType, targetId, GetNull(contentId), GetNull(userId), comment, userName, email, firstName, lastName))
+        End Function
+
+        Public Overrides Sub DeleteComments(targetType As Integer, targetId As Integer)
+            SqlHelper.ExecuteNonQuery(ConnectionString, DatabaseOwner & ObjectQualifier & "MwDeleteComments", targetType, targetId)
+        End Sub
+
+#End Region
+
 
 #End Region
 

@@ -9,6 +9,13 @@ Namespace Services
         Moderators = 1
         Publisher = 2
         Admin = 4
+        ''' <summary>
+        ''' The recipients of each target: the moderators are the approvers, the publisher is the
+        ''' author, the admin is the site's administrator.
+        ''' </summary>
+        ApproversOnly = Moderators
+        AuthorOnly = Publisher
+        SiteAdminOnly = Admin
     End Enum
 
 End Namespace

@@ -164,3 +164,53 @@ CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}EventLog (
   LogProperties LONGTEXT NULL
 )
 GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}Permission (
+  PermissionID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  PermissionCode NVARCHAR(50) NOT NULL,
+  ModuleDefID INT NOT NULL,
+  PermissionKey NVARCHAR(20) NOT NULL,
+  PermissionName NVARCHAR(50) NOT NULL
+)
+GO
+ALTER TABLE {databaseOwner}{objectQualifier}ModulePermission
+  ADD COLUMN IF NOT EXISTS PermissionID INT NULL,
+  ADD COLUMN IF NOT EXISTS AllowAccess BOOLEAN NOT NULL DEFAULT 1,
+  ADD COLUMN IF NOT EXISTS UserID INT NOT NULL DEFAULT -1
+GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}TabPermission (
+  TabPermissionID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  TabID INT NOT NULL,
+  PermissionID INT NOT NULL,
+  AllowAccess BOOLEAN NOT NULL DEFAULT 1,
+  RoleID INT NOT NULL DEFAULT -1,
+  UserID INT NOT NULL DEFAULT -1
+)
+GO
+ALTER TABLE {databaseOwner}{objectQualifier}Tabs
+  ADD COLUMN IF NOT EXISTS ParentId INT NOT NULL DEFAULT -1,
+  ADD COLUMN IF NOT EXISTS Description NVARCHAR(500) NULL,
+  ADD COLUMN IF NOT EXISTS KeyWords NVARCHAR(500) NULL
+GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}PortalSettings (
+  PortalID INT NOT NULL,
+  SettingName NVARCHAR(255) NOT NULL,
+  SettingValue LONGTEXT NULL,
+  PRIMARY KEY (PortalID, SettingName)
+)
+GO
+ALTER TABLE {databaseOwner}{objectQualifier}ModuleSettings MODIFY SettingName NVARCHAR(255) NOT NULL, MODIFY SettingValue LONGTEXT NULL
+GO
+ALTER TABLE {databaseOwner}{objectQualifier}TabModuleSettings MODIFY SettingName NVARCHAR(255) NOT NULL, MODIFY SettingValue LONGTEXT NULL
+GO
+ALTER TABLE {databaseOwner}{objectQualifier}HostSettings MODIFY SettingName NVARCHAR(255) NOT NULL, MODIFY SettingValue LONGTEXT NULL
+GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}HtmlText (
+  ModuleID INT NOT NULL PRIMARY KEY,
+  DesktopHtml LONGTEXT NULL,
+  DesktopSummary LONGTEXT NULL,
+  CreatedByUser INT NULL,
+  CreatedDate DATETIME NULL,
+  LastModifiedByUser INT NULL,
+  LastModifiedOnDate DATETIME NULL
+)
+GO

@@ -21,3 +21,11 @@ INSERT INTO {databaseOwner}{objectQualifier}Portals (PortalID, PortalName, GUID,
 GO
 INSERT INTO {databaseOwner}{objectQualifier}Tabs (PortalID, TabName, TabOrder) VALUES (0, 'Home', 0)
 GO
+INSERT INTO {databaseOwner}{objectQualifier}Permission (PermissionCode, ModuleDefID, PermissionKey, PermissionName) VALUES
+  ('SYSTEM_MODULE_DEFINITION', -1, 'VIEW', 'View'),
+  ('SYSTEM_MODULE_DEFINITION', -1, 'EDIT', 'Edit'),
+  ('SYSTEM_TAB', -1, 'VIEW', 'View Tab'),
+  ('SYSTEM_TAB', -1, 'EDIT', 'Edit Tab')
+GO
+INSERT INTO {databaseOwner}{objectQualifier}HostSettings (SettingName, SettingValue) VALUES ('SMTPServer', 'localhost'), ('SMTPAuthentication', '0')
+GO

@@ -7,6 +7,12 @@ Namespace UI.Controls
         WrapModule
         EditContent
         AddWrappedModule
+        ''' <summary>
+        ''' Editing a wrapped module (a draft of it) is EditContent; adding a new module and wrapping
+        ''' it is WrapModule.
+        ''' </summary>
+        EditWrappedModule = EditContent
+        EditNewModule = WrapModule
 
     End Enum
 

@@ -272,23 +272,23 @@ Namespace UI.Controls
         ''' </summary>
         Private Sub FilterPostedData()
             Dim currentModuleDef As DotNetNuke.Entities.Modules.Definitions.ModuleDefinitionInfo = NukeHelper.ModuleDefinitionController.GetModuleDefinition(Me.WrapperSettings.ModuleDefId)
-            For Each filterInfo As Services.Filtering.FilterInfo In Me.WorkflowSettings.FilteringSettings.PostBackFilters
+            For Each filterInfo As Pelviza.DNN.Services.Filtering.FilterInfo In Me.WorkflowSettings.FilteringSettings.PostBackFilters
                 ' Filters without transforms are skipped.
                 If filterInfo.Expression.TransformList.Count > 0 Then
-                    Dim stringEscaper As New Services.Filtering.StringEscaper(filterInfo.Expression)
+                    Dim stringEscaper As New Pelviza.DNN.Services.Filtering.StringEscaper(filterInfo.Expression)
                     Dim currentModuleFound As Boolean = False
-                    For Each FilterModuleInfo As Services.Filtering.FilterModuleInfo In filterInfo.Modules
+                    For Each FilterModuleInfo As Pelviza.DNN.Services.Filtering.FilterModuleInfo In filterInfo.Modules
                         ' Only the first module entry with a matching name is applied. Later
                         ' entries with the same name are ignored.
                         If Not currentModuleFound Then
                             If FilterModuleInfo.FriendlyName = currentModuleDef.FriendlyName Then
                                 currentModuleFound = True
-                                For Each FilterKeyInfo As Services.Filtering.FilterKeyInfo In FilterModuleInfo.Keys
+                                For Each FilterKeyInfo As Pelviza.DNN.Services.Filtering.FilterKeyInfo In FilterModuleInfo.Keys
                                     ' AndAlso binds tighter than OrElse. An empty key therefore
                                     ' matches requests without "ctl", and any other key must equal
                                     ' the "ctl" value.
                                     If Me.Request.Params("ctl") Is Nothing AndAlso String.IsNullOrEmpty(FilterKeyInfo.Key) OrElse FilterKeyInfo.Key = Me.Request.Params("ctl") Then
-                                        For Each filterControlInfo As Services.Filtering.FilterControlInfo In FilterKeyInfo.WebControls
+                                        For Each filterControlInfo As Pelviza.DNN.Services.Filtering.FilterControlInfo In FilterKeyInfo.WebControls
                                             Dim webControl As Control = Me.Page.FindControl(filterControlInfo.ControlId)
                                             ' Controls missing from the page are skipped, but a
                                             ' named property the control lacks throws.

@@ -196,7 +196,7 @@ Namespace UI.Controls
                             Dim moduleSetting As WrapperSettings = SettingsController.GetModuleSettings(Of WrapperSettings)(SettingsScope.ModuleSettings, module1.ModuleID)
                             FillListContent(CurrentContent, ListRelatedContent, moduleSetting.WrapperContent, module1.ModuleID, module1.TabID, controller.GetQueryString, 5)
                         Else
-                            Dim ctrlContentList As New Business.ContentListController(controller, Me.ModuleID)
+                            Dim ctrlContentList As New Business.ContentListController(controller, module1.ModuleID)
                             For Each content As ContentInfo In ctrlContentList.ContentList.Values
                                 ' On ne met pas dans la liste des related le contenu courant lui-même
                                 If Not (CurrentContent.ContentID = content.ContentID AndAlso ModuleFlow.GetMainItemType() Is currentModuleFlow.GetMainItemType) Then

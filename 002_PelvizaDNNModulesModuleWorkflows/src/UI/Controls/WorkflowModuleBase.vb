@@ -37,6 +37,7 @@ Namespace UI.Controls
 
 
         Protected _WorkflowSettings As WorkflowSettings
+        Private _CanPerformAction As New Hashtable
 
 #End Region
 
@@ -136,24 +137,24 @@ Namespace UI.Controls
                 Dim objModules As New ModuleController
                 WorkFlowPermissions.ResetPermissions()
                 AddPageSkinObject()
-                Response.Redirect(Common.Globals.NavigateURL())
+                Response.Redirect(DotNetNuke.Common.Globals.NavigateURL())
             End If
 
         End Sub
 
         Private Sub AddPageSkinObject()
             Const controlKey As String = "PAGEWORKFLOW"
-            Dim objModuleControlInfo As New Entities.Modules.ModuleControlInfo()
+            Dim objModuleControlInfo As New DotNetNuke.Entities.Modules.ModuleControlInfo()
             objModuleControlInfo.ControlKey = controlKey
             objModuleControlInfo.ControlTitle = "SKIN"
-            objModuleControlInfo.ControlType = SecurityAccessLevel.SkinObject
+            objModuleControlInfo.ControlType = DotNetNuke.Security.SecurityAccessLevel.SkinObject
             objModuleControlInfo.ControlSrc = "DesktopModules/Pelviza.ModuleWorkflows/PageWorkFlow.ascx"
             ' The -1 definition id and the key/src pair match the lookup below, so repeated runs
             ' do not register a second control.
             objModuleControlInfo.ModuleDefID = -1
             'Check if control already exists
-            If Entities.Modules.ModuleControlController.GetModuleControlByKeyAndSrc(-1, controlKey, "DesktopModules/Pelviza.ModuleWorkflows/PageWorkFlow.ascx") Is Nothing Then
-                Entities.Modules.ModuleControlController.AddModuleControl(objModuleControlInfo)
+            If DotNetNuke.Entities.Modules.ModuleControlController.GetModuleControlByKeyAndSrc(-1, controlKey, "DesktopModules/Pelviza.ModuleWorkflows/PageWorkFlow.ascx") Is Nothing Then
+                DotNetNuke.Entities.Modules.ModuleControlController.AddModuleControl(objModuleControlInfo)
             End If
         End Sub
 

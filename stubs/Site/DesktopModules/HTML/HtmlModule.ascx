@@ -1,0 +1,2 @@
+<%@ Control Language="C#" AutoEventWireup="true" Inherits="DotNetNuke.Modules.HTML.HtmlModule" %>
+<div class="Normal"><asp:Literal id="lblContent" runat="server" /></div>
