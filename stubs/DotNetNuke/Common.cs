@@ -67,18 +67,6 @@ namespace DotNetNuke.Common
             return DotNetNuke.Entities.Portals.PortalController.GetCurrentPortalSettings();
         }
 
-        /// <summary>The host settings (SMTP server and the like) by name.</summary>
-        public static Hashtable HostSettings
-        {
-            get
-            {
-                Hashtable settings = new Hashtable();
-                foreach (DataRow r in DotNetNuke.Data.Db.Table("SELECT SettingName, SettingValue FROM {q}HostSettings").Rows)
-                    settings[r["SettingName"].ToString()] = r["SettingValue"].ToString();
-                return settings;
-            }
-        }
-
         public static string AddHTTP(string url)
         {
             if (string.IsNullOrEmpty(url) || url.StartsWith("http://") || url.StartsWith("https://") || url.StartsWith("mailto:")) return url;
@@ -111,6 +99,26 @@ namespace DotNetNuke.Common
         public static string ResolveUrl(string url)
         {
             return url.StartsWith("~") ? ApplicationPath + url.Substring(1) : url;
+        }
+
+        /// <summary>The host's settings (SMTP and others) from its HostSettings table.</summary>
+        public static Hashtable HostSettings
+        {
+            get { return DotNetNuke.Entities.Portals.PortalController.GetCurrentPortalSettings().HostSettings; }
+        }
+
+        /// <summary>The stand-in has no friendly URLs: the page's address is the path itself, resolved.</summary>
+        public static string FriendlyUrl(DotNetNuke.Entities.Tabs.TabInfo tab, string path, string pageName)
+        {
+            return ResolveUrl(path);
+        }
+
+        /// <summary>The element of the given name in an XML content string (the root when it is that element).</summary>
+        public static System.Xml.XmlNode GetContent(string content, string contentType)
+        {
+            System.Xml.XmlDocument doc = new System.Xml.XmlDocument();
+            doc.LoadXml(content);
+            return doc.DocumentElement.Name == contentType ? doc.DocumentElement : doc.DocumentElement.SelectSingleNode(contentType);
         }
     }
 }
@@ -213,6 +221,14 @@ namespace DotNetNuke.Common.Utilities
             if (target == typeof(Guid)) return new Guid(value.ToString());
             if (target == typeof(bool) && value is string) return ((string)value) == "1" || bool.Parse((string)value);
             return Convert.ChangeType(value, target);
+        }
+    }
+
+    public class XmlUtils
+    {
+        public static string XMLEncode(string value)
+        {
+            return System.Security.SecurityElement.Escape(value ?? "");
         }
     }
 

@@ -30,6 +30,7 @@ namespace DotNetNuke.Entities.Portals
         public int RegisteredRoleId { get; set; }
         public string HomeDirectory { get; set; }
         public string HomeDirectoryMapPath { get { return System.IO.Path.Combine(DotNetNuke.Common.Globals.ApplicationMapPath, HomeDirectory.Replace('\\', '/')) + "/"; } }
+        public string DefaultLanguage { get { return "en-US"; } }
     }
 
     public class PortalSettings
@@ -172,6 +173,11 @@ namespace DotNetNuke.Entities.Tabs
         /// <summary>The page's modules; the page renders those whose IsDeleted is still false.</summary>
         public ArrayList Modules { get; set; }
         public int ParentId { get; set; }
+        public int Level { get; set; }
+        public string IconFile { get; set; }
+        public bool DisableLink { get; set; }
+        public string Url { get; set; }
+        public string TabPath { get; set; }
         public string Description { get; set; }
         public string KeyWords { get; set; }
         public bool IsAdminTab { get { return false; } }
@@ -226,6 +232,21 @@ namespace DotNetNuke.Entities.Tabs
         public ArrayList GetTabs(int portalId)
         {
             return new ArrayList(Load(portalId));
+        }
+
+        public TabInfo GetTabByName(string tabName, int portalId)
+        {
+            return Load(portalId).Find(t => !t.IsDeleted && string.Equals(t.TabName, tabName, StringComparison.OrdinalIgnoreCase));
+        }
+
+        public TabInfo GetTabByName(string tabName, int portalId, int parentId)
+        {
+            return Load(portalId).Find(t => !t.IsDeleted && t.ParentId == parentId && string.Equals(t.TabName, tabName, StringComparison.OrdinalIgnoreCase));
+        }
+
+        public ArrayList GetTabsByParentId(int parentId, int portalId)
+        {
+            return new ArrayList(Load(portalId).FindAll(t => !t.IsDeleted && t.ParentId == parentId));
         }
 
         public static List<TabInfo> GetPortalTabs(int portalId, int excludeTabId, bool includeNoneSpecified, string noneSpecifiedText, bool includeHidden, bool includeDeleted, bool includeURL, bool checkViewPermission, bool checkEditPermission)

@@ -23,7 +23,7 @@ using DotNetNuke.UI.Skins;
 
 namespace DotNetNuke.Framework
 {
-    /// <summary>The page class modules address: its title, description and keywords go into the page's head.</summary>
+    /// <summary>DNN's base of the site's default page: the title, description and keywords modules give it go into its head.</summary>
     public class CDefault : Page
     {
         public string Description { get; set; }

@@ -29,6 +29,8 @@ namespace DotNetNuke.Entities.Modules
 
     public interface IUpgradeable { string UpgradeModule(string version); }
 
+    public enum VisibilityState { Maximized, Minimized, None }
+
     public class DesktopModuleInfo
     {
         public int DesktopModuleID { get; set; }
@@ -107,8 +109,6 @@ namespace DotNetNuke.Entities.Modules
         }
     }
 
-    public enum VisibilityState { Maximized, Minimized, None }
-
     public class ModuleInfo
     {
         private ModuleControlInfo moduleControl;
@@ -141,8 +141,13 @@ namespace DotNetNuke.Entities.Modules
         public int ModuleControlId { get; set; }
         public string Alignment { get; set; }
         public int CacheTime { get; set; }
-        public VisibilityState Visibility { get; set; }
+        public bool DisplayTitle { get; set; }
+        public bool DisplayPrint { get; set; }
+        public bool DisplaySyndicate { get; set; }
         public bool InheritViewPermissions { get; set; }
+        public VisibilityState Visibility { get; set; }
+        /// <summary>The name of the module's desktop module.</summary>
+        public string ModuleName { get { return DesktopModule.ModuleName; } }
 
         /// <summary>The module's permissions, read when first asked for; UpdateModule saves them once read or set.</summary>
         public DotNetNuke.Security.Permissions.ModulePermissionCollection ModulePermissions
