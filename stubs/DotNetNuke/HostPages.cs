@@ -46,7 +46,7 @@ namespace DotNetNuke.Framework
         private ModuleSettingsBase settingsControl;
         private TextBox settingsTitle;
         private ModuleInfo settingsModule;
-        private System.Collections.Generic.List<System.Collections.Generic.KeyValuePair<DotNetNuke.Security.Permissions.PermissionInfo, CheckBoxList>> permissionLists;
+        private System.Collections.Generic.List<System.Tuple<DotNetNuke.Security.Permissions.PermissionInfo, DotNetNuke.Security.Roles.RoleInfo, CheckBox>> permissionBoxes;
 
         protected override void OnInit(EventArgs e)
         {
@@ -142,21 +142,20 @@ namespace DotNetNuke.Framework
             ContentPane.Controls.Add(settingsTitle);
             if (!IsPostBack) settingsTitle.Text = settingsModule.ModuleTitle;
             // the module's rights by role: view and edit, and the permissions of its definition
-            permissionLists = new System.Collections.Generic.List<System.Collections.Generic.KeyValuePair<DotNetNuke.Security.Permissions.PermissionInfo, CheckBoxList>>();
+            permissionBoxes = new System.Collections.Generic.List<System.Tuple<DotNetNuke.Security.Permissions.PermissionInfo, DotNetNuke.Security.Roles.RoleInfo, CheckBox>>();
             foreach (DotNetNuke.Security.Permissions.PermissionInfo permission in new DotNetNuke.Security.Permissions.PermissionController().GetPermissionsByModuleDefID(settingsModule.ModuleDefID))
             {
-                CheckBoxList roles = new CheckBoxList { ID = "Permission" + permission.PermissionKey, RepeatDirection = RepeatDirection.Horizontal, RepeatLayout = RepeatLayout.Flow };
-                foreach (DotNetNuke.Security.Roles.RoleInfo role in new DotNetNuke.Security.Roles.RoleController().GetPortalRoles(ps.PortalId)) roles.Items.Add(new ListItem(role.RoleName, role.RoleID.ToString()));
-                if (!IsPostBack)
-                    foreach (DotNetNuke.Security.Permissions.ModulePermissionInfo granted in settingsModule.ModulePermissions)
-                    {
-                        ListItem item = granted.PermissionKey == permission.PermissionKey && granted.UserID < 0 && granted.AllowAccess ? roles.Items.FindByValue(granted.RoleID.ToString()) : null;
-                        if (item != null) item.Selected = true;
-                    }
                 ContentPane.Controls.Add(new LiteralControl("<div class=\"dnnPermission\"><label>" + HttpUtility.HtmlEncode(permission.PermissionName) + "</label> "));
-                ContentPane.Controls.Add(roles);
+                foreach (DotNetNuke.Security.Roles.RoleInfo role in new DotNetNuke.Security.Roles.RoleController().GetPortalRoles(ps.PortalId))
+                {
+                    CheckBox box = new CheckBox { ID = "Permission" + permission.PermissionKey + "_" + role.RoleID, Text = role.RoleName };
+                    if (!IsPostBack)
+                        foreach (DotNetNuke.Security.Permissions.ModulePermissionInfo granted in settingsModule.ModulePermissions)
+                            if (granted.PermissionKey == permission.PermissionKey && granted.UserID < 0 && granted.AllowAccess && granted.RoleID == role.RoleID) box.Checked = true;
+                    ContentPane.Controls.Add(box);
+                    permissionBoxes.Add(System.Tuple.Create(permission, role, box));
+                }
                 ContentPane.Controls.Add(new LiteralControl("</div>"));
-                permissionLists.Add(new System.Collections.Generic.KeyValuePair<DotNetNuke.Security.Permissions.PermissionInfo, CheckBoxList>(permission, roles));
             }
             ModuleControlInfo control = ModuleControlInfo.GetModuleControlByControlKey("Settings", settingsModule.ModuleDefID);
             if (control != null)
@@ -183,12 +182,11 @@ namespace DotNetNuke.Framework
             settingsModule.ModuleTitle = settingsTitle.Text;
             DotNetNuke.Security.Permissions.ModulePermissionCollection granted = new DotNetNuke.Security.Permissions.ModulePermissionCollection();
             foreach (DotNetNuke.Security.Permissions.ModulePermissionInfo p in settingsModule.ModulePermissions)
-                if (p.UserID >= 0 || !permissionLists.Exists(l => l.Key.PermissionKey == p.PermissionKey)) granted.Add(p);
-            foreach (System.Collections.Generic.KeyValuePair<DotNetNuke.Security.Permissions.PermissionInfo, CheckBoxList> list in permissionLists)
-                foreach (ListItem role in list.Value.Items)
-                    if (role.Selected)
-                        granted.Add(new DotNetNuke.Security.Permissions.ModulePermissionInfo { ModuleID = settingsModule.ModuleID, PermissionID = list.Key.PermissionID, PermissionCode = list.Key.PermissionCode,
-                            PermissionKey = list.Key.PermissionKey, PermissionName = list.Key.PermissionName, RoleID = int.Parse(role.Value), RoleName = role.Text, AllowAccess = true });
+                if (p.UserID >= 0 || !permissionBoxes.Exists(b => b.Item1.PermissionKey == p.PermissionKey)) granted.Add(p);
+            foreach (System.Tuple<DotNetNuke.Security.Permissions.PermissionInfo, DotNetNuke.Security.Roles.RoleInfo, CheckBox> box in permissionBoxes)
+                if (box.Item3.Checked)
+                    granted.Add(new DotNetNuke.Security.Permissions.ModulePermissionInfo { ModuleID = settingsModule.ModuleID, PermissionID = box.Item1.PermissionID, PermissionCode = box.Item1.PermissionCode,
+                        PermissionKey = box.Item1.PermissionKey, PermissionName = box.Item1.PermissionName, RoleID = box.Item2.RoleID, RoleName = box.Item2.RoleName, AllowAccess = true });
             settingsModule.ModulePermissions = granted;
             new ModuleController().UpdateModule(settingsModule);
             if (settingsControl != null) settingsControl.UpdateSettings();

@@ -197,9 +197,17 @@ namespace DotNetNuke.UI.Containers
             IActionable actionable = container == null ? null : container.ModuleControl as IActionable;
             if (actionable == null) return;
             UserInfo user = UserController.GetCurrentUserInfo();
-            ModuleAction action = Find(actionable.ModuleActions, eventArgument);
+            ModuleAction action = Find(Actions(actionable), eventArgument);
             if (action != null && Allowed(action, ModuleController.CanEdit(container.ModuleConfiguration, user), user))
                 DotNetNuke.UI.Skins.Skin.GetParentSkin(this).ProcessModuleAction(this, container.ModuleConfiguration, action);
+        }
+
+        private ModuleActionCollection actions;
+
+        /// <summary>The module's actions, asked for once per request so that their ids stay those the menu showed.</summary>
+        private ModuleActionCollection Actions(IActionable actionable)
+        {
+            return actions ?? (actions = actionable.ModuleActions);
         }
 
         private static ModuleAction Find(ModuleActionCollection actions, string id)
@@ -225,7 +233,7 @@ namespace DotNetNuke.UI.Containers
             bool canEdit = ModuleController.CanEdit(module, user);
             IActionable actionable = container.ModuleControl as IActionable;
             if (actionable != null)
-                foreach (ModuleAction action in actionable.ModuleActions) Write(html, action, canEdit, user);
+                foreach (ModuleAction action in Actions(actionable)) Write(html, action, canEdit, user);
             if (canEdit)
                 html.Append("<a class=\"dnnAction\" href=\"" + HttpUtility.HtmlAttributeEncode(DotNetNuke.Common.Globals.NavigateURL(module.TabID, "Module", "ModuleId=" + module.ModuleID)) + "\">Settings</a> ");
             if (html.Length > 0) writer.Write("<div class=\"dnnActions\">" + html + "</div>");

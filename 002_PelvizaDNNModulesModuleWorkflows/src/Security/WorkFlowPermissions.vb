@@ -398,7 +398,7 @@ Namespace Security
                         ' -1 marks a new row for AddModulePermission.
                         objPermission.ModulePermissionID = -1
 
-                        objPermission.PermissionID = SubmitPermission.PermissionID
+                        objPermission.PermissionID = PermissionInfo(WorkFlowPermission.Submit).PermissionID
                         objPermission.PermissionCode = SubmitPermission.PermissionCode
                         objPermission.PermissionKey = SubmitPermission.PermissionKey
                         objPermission.PermissionName = SubmitPermission.PermissionName
@@ -415,7 +415,7 @@ Namespace Security
                         objPermission2.ModuleID = ModuleId
                         objPermission2.ModulePermissionID = -1
 
-                        objPermission2.PermissionID = ApprovePermission.PermissionID
+                        objPermission2.PermissionID = PermissionInfo(WorkFlowPermission.Aprove).PermissionID
                         objPermission2.PermissionCode = ApprovePermission.PermissionCode
                         objPermission2.PermissionKey = ApprovePermission.PermissionKey
                         objPermission2.PermissionName = ApprovePermission.PermissionName

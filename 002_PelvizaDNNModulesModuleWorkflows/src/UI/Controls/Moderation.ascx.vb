@@ -70,7 +70,14 @@ Namespace UI.Controls
             Next
         End Sub
 
+        ''' <summary>Raises Modify with the action, when the step shown offers it.</summary>
         Private Sub Raise(ByVal action As WorkflowAction)
+            Dim mode As WorkflowTransition = ModerationMode
+            If Not ((mode = WorkflowTransition.Change AndAlso (action = WorkflowAction.Change OrElse (action = WorkflowAction.Localize AndAlso EnableLocalize))) OrElse
+                    (mode = WorkflowTransition.Submit AndAlso (action = WorkflowAction.Submit OrElse action = WorkflowAction.Cancel)) OrElse
+                    (mode = WorkflowTransition.Aprove AndAlso (action = WorkflowAction.Aprove OrElse action = WorkflowAction.Reject))) Then
+                Exit Sub
+            End If
             Dim args As New WorkflowEventArgs
             args.Action = action
             If rblVersion.SelectedValue = VersionField.Major.ToString Then
@@ -80,7 +87,7 @@ Namespace UI.Controls
                 args.LocalizationMode = LocalizationMode.Localized
                 args.SelectedLocale = cboLocales.SelectedValue
             End If
-            args.Comment.Comment = txtComment.Text
+            args.Comment.Comment = txtComment.Text.Trim
             args.Comment.UserID = UserInfo.UserID
             args.Comment.AuthorUserName = UserInfo.Username
             args.Comment.AuthorEmail = UserInfo.Email

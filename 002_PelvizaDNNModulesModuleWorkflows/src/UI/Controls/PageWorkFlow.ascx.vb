@@ -50,6 +50,7 @@ Namespace UI.Controls
             Dim canSubmit As Boolean = HasPermission(WorkFlowPermission.SubmitTab, WorkFlowPermission.Submit)
             Dim canApprove As Boolean = HasPermission(WorkFlowPermission.ApproveTab, WorkFlowPermission.Aprove)
             If Not canSubmit AndAlso Not canApprove Then
+                ctlModeration.ModerationMode = WorkflowTransition.None
                 Visible = False
                 Exit Sub
             End If

@@ -28,6 +28,7 @@ Namespace UI.Controls
 
         Private Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
             If Not DisplayWorkflow Then
+                ctlModeration.ModerationMode = WorkflowTransition.None
                 Visible = False
                 Exit Sub
             End If
