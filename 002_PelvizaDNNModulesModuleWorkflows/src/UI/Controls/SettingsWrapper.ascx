@@ -13,11 +13,11 @@
     <div><sys:UserControl id="lblTabModuleBlog" runat="server" /><dnn:LabelControl id="plTabModuleBlog" runat="server" ControlName="ddlTabModuleBlog" />
       <asp:DropDownList id="ddlTabModuleBlog" runat="server" AutoPostBack="true" DataTextField="TabName" DataValueField="TabID" AppendDataBoundItems="true"><asp:ListItem Value="0" Text="" /></asp:DropDownList></div>
     <div><sys:UserControl id="lblModuleBlog" runat="server" /><dnn:LabelControl id="plModuleBlog" runat="server" ControlName="ddlModuleBlog" />
-      <asp:DropDownList id="ddlModuleBlog" runat="server" DataTextField="ModuleTitle" DataValueField="ModuleID" /></div>
+      <asp:DropDownList id="ddlModuleBlog" runat="server" DataTextField="ModuleTitle" DataValueField="ModuleID" AppendDataBoundItems="true"><asp:ListItem Value="0" Text="" /></asp:DropDownList></div>
     <div><sys:UserControl id="lblTabModuleViewBlog" runat="server" /><dnn:LabelControl id="plTabModuleViewBlog" runat="server" ControlName="ddlTabModuleViewBlog" />
       <asp:DropDownList id="ddlTabModuleViewBlog" runat="server" AutoPostBack="true" DataTextField="TabName" DataValueField="TabID" AppendDataBoundItems="true"><asp:ListItem Value="0" Text="" /></asp:DropDownList></div>
     <div><dnn:LabelControl id="lblModuleViewBlog" runat="server" ControlName="ddlModuleViewBlog" />
-      <asp:DropDownList id="ddlModuleViewBlog" runat="server" DataTextField="ModuleTitle" DataValueField="ModuleID" /></div>
+      <asp:DropDownList id="ddlModuleViewBlog" runat="server" DataTextField="ModuleTitle" DataValueField="ModuleID" AppendDataBoundItems="true"><asp:ListItem Value="0" Text="" /></asp:DropDownList></div>
   </asp:Panel>
   <asp:Label id="lblMessage" runat="server" CssClass="NormalRed" />
   <dnnwc:PropertyEditorControl id="ProviderSettings" runat="server" />
