@@ -44,7 +44,7 @@ Public Class RuleTests
         Dim draft As Integer = DraftOf(page(1))
         Assert.Equal(page(0), Int("SELECT TabID FROM TabModules WHERE ModuleID = @p0", draft))
         Assert.Equal("<p>Origin text</p>", SiteClient.Sql("SELECT DesktopHtml FROM HtmlText WHERE ModuleID = @p0", draft))
-        Assert.Equal(String.Join(",", {RoleId("Subscribers"), RoleId("Approvers")}.OrderBy(Function(r) r)),
+        Assert.Equal(String.Join(",", {RoleId("Subscribers"), RoleId("Workflow Approvers")}.OrderBy(Function(r) r)),
             SiteClient.Sql("SELECT GROUP_CONCAT(RoleID ORDER BY RoleID) FROM ModulePermission WHERE ModuleID = @p0 AND PermissionKey = 'VIEW'", draft))
 
         EditText(user, page(0), draft, "<p>Draft only</p>")
@@ -66,7 +66,7 @@ Public Class RuleTests
         GiveRights()
         Dim page As Integer() = NewHtmlModule("Notices", "<p>Notice text</p>")
         Wrap(New SiteClient().Login("host", "host"), page(1))
-        Dim approvers As Integer = RoleId("Approvers")
+        Dim approvers As Integer = RoleId("Workflow Approvers")
         SiteClient.Sql("INSERT INTO UserRoles (UserID, RoleID) SELECT UserID, @p0 FROM Users WHERE Username = 'guest'", approvers)
         Try
             Dim user As SiteClient = New SiteClient().Login("user", "user")

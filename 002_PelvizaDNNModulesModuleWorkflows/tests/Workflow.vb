@@ -25,21 +25,23 @@ Friend Module Workflow
     Private _RightsGiven As Boolean
 
     ''' <summary>
-    ''' The role Approvers (admin in it) and the rights of the console module, given on its settings
-    ''' page: Submit to Subscribers (the user "user"), Aprove to Approvers. Wrapping passes them on.
+    ''' The role Workflow Approvers (admin in it; named to sort after the seeded roles, which other
+    ''' parts' tests list by position) and the rights of the console module, given on its settings
+    ''' page: Submit to Subscribers (the user "user"), Aprove to Workflow Approvers. Wrapping passes
+    ''' them on.
     ''' </summary>
     Public Sub GiveRights()
         If _RightsGiven Then
             Exit Sub
         End If
-        If Int("SELECT COUNT(*) FROM Roles WHERE RoleName = 'Approvers'") = 0 Then
-            SiteClient.Sql("INSERT INTO Roles (PortalID, RoleName, Description) VALUES (0, 'Approvers', 'Approve changes')")
-            SiteClient.Sql("INSERT INTO UserRoles (UserID, RoleID) SELECT UserID, @p0 FROM Users WHERE Username = 'admin'", RoleId("Approvers"))
+        If Int("SELECT COUNT(*) FROM Roles WHERE RoleName = 'Workflow Approvers'") = 0 Then
+            SiteClient.Sql("INSERT INTO Roles (PortalID, RoleName, Description) VALUES (0, 'Workflow Approvers', 'Approve changes')")
+            SiteClient.Sql("INSERT INTO UserRoles (UserID, RoleID) SELECT UserID, @p0 FROM Users WHERE Username = 'admin'", RoleId("Workflow Approvers"))
         End If
         Dim host As SiteClient = New SiteClient().Login("host", "host")
         host.Get("/Default.aspx?tabid=" & Console(0) & "&ctl=Module&ModuleId=" & Console(1))
         host.Submit("cmdUpdate", New Dictionary(Of String, String) From {
-            {"PermissionSUBMIT_" & RoleId("Subscribers"), "on"}, {"PermissionAPROVE_" & RoleId("Approvers"), "on"}}, False)
+            {"PermissionSUBMIT_" & RoleId("Subscribers"), "on"}, {"PermissionAPROVE_" & RoleId("Workflow Approvers"), "on"}}, False)
         _RightsGiven = True
     End Sub
 
