@@ -424,7 +424,7 @@ namespace DotNetNuke.UI.WebControls
     using System.ComponentModel;
     using System.Reflection;
 
-    public enum LabelMode { None, Left, Right, Top, Bottom }
+    public enum LabelMode { Top }
 
     /// <summary>Where a property editor puts a property's label.</summary>
     [AttributeUsage(AttributeTargets.Property)]

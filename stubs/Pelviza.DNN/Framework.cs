@@ -91,7 +91,7 @@ namespace Pelviza.DNN.Settings
 
 namespace Pelviza.DNN.Security.Trial
 {
-    public enum TrialLimitation { Functionalities, Modules }
+    public enum TrialLimitation { Functionalities }
 
     /// <summary>What a module's trial is: whether it is one, the module's name, what it limits once over, and its days.</summary>
     public class TrialConfigInfo
@@ -129,7 +129,7 @@ namespace Pelviza.DNN.Security.Trial
             return new TrialController(provider.GetTrialConfigInfo());
         }
 
-        public DateTime TrialStart
+        private DateTime TrialStart
         {
             get
             {

@@ -87,9 +87,6 @@ namespace Pelviza.DNN.Services
             this.module = module;
         }
 
-        /// <summary>The names of the objects whose properties can be used as tokens.</summary>
-        public ICollection<string> ObjectNames { get { return objects.Keys; } }
-
         public string ReplaceAllTokens(string source)
         {
             if (string.IsNullOrEmpty(source)) return source;

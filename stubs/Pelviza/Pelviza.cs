@@ -113,9 +113,9 @@ namespace Pelviza.Services
 
 namespace Pelviza.ComponentModel
 {
-    public enum IconName { Users, Edit, Delete, Add }
+    public enum IconName { Users }
 
-    public enum IconOptions { Normal, Small, Large }
+    public enum IconOptions { Normal }
 
     /// <summary>Marks an enum value that an editor shows as a button with an icon.</summary>
     [AttributeUsage(AttributeTargets.Field | AttributeTargets.Property)]
@@ -173,8 +173,8 @@ namespace Pelviza.ComponentModel
 
 namespace Pelviza.Business.Filters
 {
-    /// <summary>How several filter values combine: all must match, or any.</summary>
-    public enum ScopeOperator { All, Any }
+    /// <summary>How several filter values combine: all must match.</summary>
+    public enum ScopeOperator { All }
 }
 
 namespace Pelviza.Web.UI.WebControls

@@ -168,7 +168,7 @@ namespace SD.LLBLGen.Pro.ORMSupportClasses
         }
     }
 
-    public enum ComparisonOperator { Equal, NotEqual, LesserThan, GreaterThan }
+    public enum ComparisonOperator { Equal, NotEqual }
 
     public interface IPredicate
     {
@@ -198,8 +198,7 @@ namespace SD.LLBLGen.Pro.ORMSupportClasses
         {
             if (Value == null) return column(Field) + (Operator == ComparisonOperator.NotEqual ? " IS NOT NULL" : " IS NULL");
             parameters.Add(Value);
-            string op = Operator == ComparisonOperator.NotEqual ? "<>" : Operator == ComparisonOperator.LesserThan ? "<" : Operator == ComparisonOperator.GreaterThan ? ">" : "=";
-            return column(Field) + " " + op + " @p" + (parameters.Count - 1);
+            return column(Field) + (Operator == ComparisonOperator.NotEqual ? " <> " : " = ") + "@p" + (parameters.Count - 1);
         }
     }
 
@@ -220,8 +219,6 @@ namespace SD.LLBLGen.Pro.ORMSupportClasses
             parts.Add(new KeyValuePair<PredicateExpressionOperator, IPredicate>(PredicateExpressionOperator.And, predicate));
             return this;
         }
-
-        public PredicateExpression AddWithAnd(IPredicate predicate) { return Add(predicate); }
 
         public PredicateExpression AddWithOr(IPredicate predicate)
         {
@@ -369,9 +366,9 @@ namespace SD.LLBLGen.Pro.ORMSupportClasses
         public Type ActualDotNetType { get; private set; }
     }
 
-    public enum SchemaNameUsage { Default, Clear, ForceName }
+    public enum SchemaNameUsage { Default }
 
-    public enum CatalogNameUsage { Default, Clear, ForceName }
+    public enum CatalogNameUsage { Clear }
 
     /// <summary>Schema names of the generated code mapped to the names of this database ("" or none: no schema).</summary>
     public class SchemaNameOverwriteHashtable : Hashtable
@@ -408,8 +405,6 @@ namespace SD.LLBLGen.Pro.ORMSupportClasses
         protected abstract IFieldPersistenceInfo[] GetFieldPersistenceInfos(IEntity2 entity);
         protected abstract IFieldPersistenceInfo[] GetFieldPersistenceInfos(string entityName);
 
-        public bool KeepConnectionOpen { get { return keepConnectionOpen; } }
-
         private MySqlConnection Open()
         {
             if (connection == null) connection = new MySqlConnection(connectionString);
@@ -420,11 +415,6 @@ namespace SD.LLBLGen.Pro.ORMSupportClasses
         private void Release()
         {
             if (!keepConnectionOpen && connection != null) connection.Close();
-        }
-
-        public void CloseConnection()
-        {
-            if (connection != null) connection.Close();
         }
 
         public void Dispose()
@@ -438,11 +428,7 @@ namespace SD.LLBLGen.Pro.ORMSupportClasses
         private string Table(IFieldPersistenceInfo info)
         {
             string schema = info.SourceSchemaName ?? "";
-            if (schemaOverwrites != null)
-            {
-                if (schemaOverwrites.Usage == SchemaNameUsage.Clear) schema = "";
-                else if (schemaOverwrites.ContainsKey(schema)) schema = (string)schemaOverwrites[schema] ?? "";
-            }
+            if (schemaOverwrites != null && schemaOverwrites.ContainsKey(schema)) schema = (string)schemaOverwrites[schema] ?? "";
             return (schema == "" ? "" : Quote(schema) + ".") + Quote(info.SourceObjectName);
         }
 
