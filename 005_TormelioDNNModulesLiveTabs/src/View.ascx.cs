@@ -208,12 +208,12 @@ namespace Tormelio.DNN.Modules.LiveTabs
             {
                 Initialize();
 
-                //If module doesnt have tabs dont do any other logic
-                if (livetabs.Tabs.Count > 0)
-                {
-                    //This function should be called after all modules have been loaded else it changes the module.DesktopModuleID, which is used to find the Physical Desktop Module path
-                    HideModules();
+                //This function should be called after all modules have been loaded else it changes the module.DesktopModuleID, which is used to find the Physical Desktop Module path
+                HideModules();
 
+                //If module doesnt have tabs the visitor may see dont do any other logic
+                if (livetabs.GetVisibleTabs().Count > 0)
+                {
                     LinkJSCSS();
                     InitializeJS();
                     Render();

@@ -19,19 +19,26 @@ namespace DalveTo.MiveVio
 	/// <summary>
 	/// The library's page, only as far as its controls and pop-ups need one: it sets the library's
 	/// user and folders for the request (XSSecurity), makes the root folder on first use, lists the
-	/// documents of a folder with their download links, holds the upload pane (XSUploadDocument,
-	/// opened by an Anthem callback from JavaScripts/xsutils.js) and offers the statistics and
-	/// tracking views in its menu.
+	/// documents of a folder or a category with their download links (a folder view or category view
+	/// is logged for the statistics) and offers to track each, holds the upload pane (XSUploadDocument,
+	/// opened by an Anthem callback from JavaScripts/xsutils.js) with the status element the uploader
+	/// writes to, and offers the statistics and tracking views in its menu.
 	/// </summary>
 	public abstract class MiveVioView : PortalModuleBase, IActionable
 	{
 		#region Controls
 		protected DropDownList cboFolder;
+		protected DropDownList cboCategory;
+		protected HtmlGenericControl spnStatus;
+		protected XSUploadDocument xsUploadDocument;
 		protected HtmlAnchor cmdUpload;
 		protected Repeater repDocuments;
 		protected Label lblNoDocuments;
 		protected HtmlGenericControl divXSDetail;
 		#endregion
+
+		protected bool bTrackDoc;
+		protected string sTrackText;
 
 		#region Web Form Designer generated code
 		override protected void OnInit(EventArgs e)
@@ -43,6 +50,8 @@ namespace DalveTo.MiveVio
 		private void InitializeComponent()
 		{
 			cboFolder.SelectedIndexChanged += new EventHandler(cboFolder_SelectedIndexChanged);
+			cboCategory.SelectedIndexChanged += new EventHandler(cboCategory_SelectedIndexChanged);
+			repDocuments.ItemCommand += new RepeaterCommandEventHandler(repDocuments_ItemCommand);
 			Load += new EventHandler(Page_Load);
 		}
 		#endregion
@@ -53,11 +62,12 @@ namespace DalveTo.MiveVio
 			try
 			{
 				SetupLibrary();
+				xsUploadDocument.StatusID = spnStatus.ClientID;
 				Page.ClientScript.RegisterClientScriptInclude(GetType(), "xsutils", ResolveUrl("JavaScripts/xsutils.js"));
 				if (!Page.IsPostBack)
 				{
 					BindFolders();
-					BindData();
+					BindData(true);
 				}
 			}
 			catch (Exception exc)
@@ -68,7 +78,19 @@ namespace DalveTo.MiveVio
 
 		private void cboFolder_SelectedIndexChanged(object sender, EventArgs e)
 		{
-			BindData();
+			cboCategory.SelectedIndex = 0;
+			BindData(true);
+		}
+
+		private void cboCategory_SelectedIndexChanged(object sender, EventArgs e)
+		{
+			BindData(true);
+		}
+
+		private void repDocuments_ItemCommand(object source, RepeaterCommandEventArgs e)
+		{
+			new MiveVioController().InsertDocumentTrack(int.Parse((string)e.CommandArgument), UserId);
+			BindData(false);
 		}
 		#endregion
 
@@ -119,20 +141,43 @@ namespace DalveTo.MiveVio
 			}
 			cboFolder.DataSource = arrFolders;
 			cboFolder.DataBind();
+			// xsfid opens a folder (a search result, the return after an upload)
+			if (cboFolder.Items.FindByValue(Request.QueryString["xsfid"] ?? "") != null)
+				cboFolder.SelectedValue = Request.QueryString["xsfid"];
+
+			ArrayList arrCategories = new MiveVioController().SelectCategoryAll(true, PortalId);
+			foreach (MiveVioInfoCategory oCategory in arrCategories)
+			{
+				for (int i = 1; i < oCategory.CategoryLevel; i++)
+					oCategory.CategoryName = "... " + oCategory.CategoryName;
+			}
+			cboCategory.Items[0].Text = Localization.GetString("cboCategory", LocalResourceFile);
+			cboCategory.DataSource = arrCategories;
+			cboCategory.DataBind();
 		}
 
 		/// <summary>
-		/// The documents of the chosen folder, when the user may view it.
+		/// The documents of the chosen category, or else of the chosen folder, when the user may
+		/// view it; bLogView logs the view for the folder or category statistics.
 		/// </summary>
-		private void BindData()
+		private void BindData(bool bLogView)
 		{
 			int iFolderId = cboFolder.SelectedValue == string.Empty ? -1 : int.Parse(cboFolder.SelectedValue);
-			Hashtable oRights = XSSecurity.GetUserFolderSecurity(iFolderId);
+			bool bIsFolder = cboCategory.SelectedValue == string.Empty;
+			int iId = bIsFolder ? iFolderId : int.Parse(cboCategory.SelectedValue);
+			Hashtable oRights = bIsFolder ? XSSecurity.GetUserFolderSecurity(iId) : XSSecurity.GetUserCategorySecurity(iId);
 			bool bView = oRights != null && (bool)oRights["view"];
-			cmdUpload.Visible = oRights != null && (bool)oRights["adddoc"];
+			bTrackDoc = bView && UserId >= 0 && (bool)(oRights["trackdoc"] ?? true);
+			sTrackText = Localization.GetString("cmdTrack", LocalResourceFile);
+			cmdUpload.Visible = bIsFolder && oRights != null && (bool)oRights["adddoc"];
 			cmdUpload.InnerText = Localization.GetString("cmdUpload", LocalResourceFile);
 			cmdUpload.Attributes["onclick"] = "xsUploadDocument(" + iFolderId + ");return false;";
-			ArrayList arrDocuments = bView ? new MiveVioController().SelectDocumentByFolderId(iFolderId) : new ArrayList();
+			MiveVioController oController = new MiveVioController();
+			ArrayList arrDocuments = bView ? oController.SelectDocumentPaging(iId, "DocumentName ASC", 1, int.MaxValue, bIsFolder, false, UserId) : new ArrayList();
+			if (bView && bLogView && bIsFolder)
+				oController.InsertFolderStats(iId, TabModuleId, UserId, UserInfo.Profile.FullName);
+			else if (bView && bLogView)
+				oController.InsertCategoryStats(iId, TabModuleId, UserId, UserInfo.Profile.FullName);
 			repDocuments.DataSource = arrDocuments;
 			repDocuments.DataBind();
 			lblNoDocuments.Text = Localization.GetString("lblNoDocuments", LocalResourceFile);

@@ -1104,23 +1104,23 @@ namespace DalveTo.MiveVio
 							{
 								alFolders.Add( sFolderPath + @"\" + sFolderPathContained.ToLower() );
 							}
-							string sFolderPathContainedTop = sFolderPathContained;
-							while( sFolderPathContainedTop.IndexOf( "\\" ) > 0 )
-							{
-								sFolderPathContainedTop = sFolderPathContainedTop.Substring( 0, sFolderPathContainedTop.Length - ( sFolderPathContainedTop.Length - sFolderPathContainedTop.LastIndexOf( "\\" ) ) );
-								if( !alFolders.Contains( sFolderPath + @"\" + sFolderPathContainedTop.ToLower() ) )
-								{
-									alFolders.Add( sFolderPath + @"\" + sFolderPathContainedTop.ToLower() );
-								}
-							}
 						}
 						else
 						{
 							char[] sTrimChar = {'\\'};
-							sFolderPathContained = System.IO.Path.GetDirectoryName( objZipEntry.Name.Replace( "/", @"\" ).TrimEnd( sTrimChar ) );
+							sFolderPathContained = System.IO.Path.GetDirectoryName( objZipEntry.Name.Replace( "/", @"\" ).TrimEnd( sTrimChar ) ).Replace( "/", @"\" );
 							if( !alFolders.Contains( sFolderPath + @"\" + sFolderPathContained.ToLower() ) && !alFolders.Contains( sFolderPath + @"\" + sFolderPathContained.ToLower() ) )
 							{
 								alFolders.Add( sFolderPath + @"\" + sFolderPathContained.ToLower() );
+							}
+						}
+						string sFolderPathContainedTop = sFolderPathContained;
+						while( sFolderPathContainedTop.IndexOf( "\\" ) > 0 )
+						{
+							sFolderPathContainedTop = sFolderPathContainedTop.Substring( 0, sFolderPathContainedTop.Length - ( sFolderPathContainedTop.Length - sFolderPathContainedTop.LastIndexOf( "\\" ) ) );
+							if( !alFolders.Contains( sFolderPath + @"\" + sFolderPathContainedTop.ToLower() ) )
+							{
+								alFolders.Add( sFolderPath + @"\" + sFolderPathContainedTop.ToLower() );
 							}
 						}
 					}
@@ -1144,7 +1144,7 @@ namespace DalveTo.MiveVio
 					//folder already exists in db?
 					foreach (MiveVioInfoFolder oMiveVioInfoFolder in alPortalFolders)
 					{
-						if( sFolderPathZip.ToLower() == oMiveVioInfoFolder.FolderPath.ToLower() )
+						if( sFolderPathZip.Replace( "/", @"\" ).ToLower() == oMiveVioInfoFolder.FolderPath.Replace( "/", @"\" ).ToLower() )
 						{
 							bFoundInDb = true;
 							iFolderIdModifying = oMiveVioInfoFolder.FolderId;
@@ -1157,7 +1157,7 @@ namespace DalveTo.MiveVio
 					{
 						foreach (MiveVioInfoFolder oMiveVioInfoFolder in alPortalFolders )
 						{
-							if( sFolderPathZip.Substring( 0, sFolderPathZip.LastIndexOf( @"\" ) ).ToLower() == oMiveVioInfoFolder.FolderPath.ToLower() )
+							if( sFolderPathZip.Substring( 0, sFolderPathZip.LastIndexOf( @"\" ) ).Replace( "/", @"\" ).ToLower() == oMiveVioInfoFolder.FolderPath.Replace( "/", @"\" ).ToLower() )
 							{
 								bFoundInPortalRoot = true;
 								iFolderIdModifyingParent = oMiveVioInfoFolder.FolderId;
@@ -1171,7 +1171,7 @@ namespace DalveTo.MiveVio
 							System.IO.DirectoryInfo objDirectoryInfo = System.IO.Directory.CreateDirectory( sFolderPathZip );
 
 							//Create folder in portal root
-							iFolderIdModifying = objMiveVioController.InsertFolder( iFolderIdModifyingParent, objDirectoryInfo.Name, sFolderPathZip.ToLower(), true, false, "", this.PortalID );
+							iFolderIdModifying = objMiveVioController.InsertFolder( iFolderIdModifyingParent, objDirectoryInfo.Name, objDirectoryInfo.FullName, true, false, "", this.PortalID );
 							
 							//Folder added in cache
 							MiveVioInfoFolder oMiveVioInfoFolder = new MiveVioInfoFolder();

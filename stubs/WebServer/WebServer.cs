@@ -72,9 +72,12 @@ namespace DotNetNuke.WebServer
                 List<string[]> headers = new List<string[]>();
                 foreach (string name in q.Headers.AllKeys) headers.Add(new[] { name, q.Headers[name] });
                 // A path starting "//" (a link made of the site address and "/" + a rooted path) is taken as "/".
+                string rawUrl = "/" + q.RawUrl.TrimStart('/');
+                // The site's root serves its default document, the home page.
+                if (rawUrl == "/" || rawUrl.StartsWith("/?")) rawUrl = "/Default.aspx" + rawUrl.Substring(1);
                 RequestData request = new RequestData
                 {
-                    Verb = q.HttpMethod, RawUrl = "/" + q.RawUrl.TrimStart('/'), Headers = headers.ToArray(), Body = body.ToArray(),
+                    Verb = q.HttpMethod, RawUrl = rawUrl, Headers = headers.ToArray(), Body = body.ToArray(),
                     RemoteAddress = q.RemoteEndPoint.Address.ToString(), RemotePort = q.RemoteEndPoint.Port,
                     LocalAddress = q.LocalEndPoint.Address.ToString(), LocalPort = q.LocalEndPoint.Port, ServerName = q.Url.Host
                 };

@@ -2,6 +2,7 @@
 var g_oDetailPanes = new Array();
 var g_sIFrameId = '';
 var g_sWidthElementId = '';
+var g_iUploadFolderId = -1;
 
 // Opens a pop-up window (the user picker, the downloader).
 function popUp3(sUrl, sName) {
@@ -26,18 +27,26 @@ function displayDetailPanes(iPane) {
 
 // Opens the upload pane (XSUploadDocument) for a folder through its Anthem callback.
 function xsUploadDocument(iFolderId) {
+  g_iUploadFolderId = iFolderId;
   Anthem_InvokeControlMethod(g_sXSUploadDocumentClientId, 'BindData', [-1, iFolderId], function () { displayDetailPanes(4); });
 }
 
-// The uploader is done: a document was added or replaced, or a zip was unpacked.
+// The uploader is done: a document was added or replaced, or a zip was unpacked; the page
+// opens again on the folder uploaded into (its xsfid parameter).
 function fileUploaderExecuted(iDocumentId, sIsFolderModerated) {
   displayDetailPanes(-1);
-  window.location.href = window.location.href;
+  window.location.href = uploadFolderUrl();
 }
 
 function fileUploaderExecutedUnzip(sDocumentIds) {
   displayDetailPanes(-1);
-  window.location.href = window.location.href;
+  window.location.href = uploadFolderUrl();
+}
+
+function uploadFolderUrl() {
+  var sUrl = window.location.href.replace(/#.*$/, '').replace(/[?&]xsfid=[^&]*/g, '');
+  if (sUrl.indexOf('?') < 0) sUrl = sUrl.replace('&', '?');
+  return sUrl + (sUrl.indexOf('?') < 0 ? '?' : '&') + 'xsfid=' + g_iUploadFolderId;
 }
 
 // A folder made by an unzip; the page is reloaded when the upload ends.
