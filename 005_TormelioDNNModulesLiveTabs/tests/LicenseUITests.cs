@@ -16,6 +16,15 @@ namespace Tormelio.DNN.Modules.LiveTabs.Tests
             SiteClient host = new SiteClient().Login("host", "host");
             host.Get("/Default.aspx?tabid=" + page[0] + "&ctl=License&mid=" + page[1]);
             Assert.Matches("Status: Trial - \\d+ Days Remaining", host.Html);
+            // each menu button shows a picture of its own
+            HashSet<string> images = new HashSet<string>();
+            foreach (Match m in Regex.Matches(host.Html, "<input type=\"image\"[^>]*src=\"([^\"]*)\""))
+            {
+                SiteClient image = new SiteClient();
+                image.Get(m.Groups[1].Value);
+                images.Add(System.Convert.ToBase64String(image.Body));
+            }
+            Assert.Equal(3, images.Count);
 
             host.Submit(p + "bRequestKey");
             host.Submit(p + "bRequestKeySubmit", new Dictionary<string, string> { { p + "tbEmail", "not an address" } });

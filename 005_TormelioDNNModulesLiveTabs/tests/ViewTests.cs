@@ -42,6 +42,31 @@ namespace Tormelio.DNN.Modules.LiveTabs.Tests
         }
 
         [Fact]
+        public void WhenNoTabIsVisibleToTheVisitorShowsNeitherTabsNorTheModulesTheyEmbed()
+        {
+            int[] page = LiveTabsSite.NewModule("Hidden Tabs Test");
+            int[] source = LiveTabsSite.NewModule("Hidden Source");
+            SiteClient.Sql("UPDATE TabModules SET TabID = @p0, ModuleOrder = 2 WHERE ModuleID = @p1", page[0], source[1]);
+            LiveTabs inner = new LiveTabs();
+            inner.Tabs.Add(LiveTabsSite.HtmlTab(0, "Inner", "<p>embedded body</p>"));
+            LiveTabsSite.Store(source[1], inner);
+            LiveTabs livetabs = new LiveTabs();
+            Tab members = LiveTabsSite.HtmlTab(0, "Members", "<p>members only</p>", "1");
+            members.iModules.Add(new iModule(source[1], page[0], "Hidden Source"));
+            livetabs.Tabs.Add(members);
+            LiveTabsSite.Store(page[1], livetabs);
+
+            SiteClient anonymous = new SiteClient();
+            string html = anonymous.Get(PageUrl(page));
+            Assert.Equal(200, anonymous.Status);
+            Assert.DoesNotContain("LiveTabsWrapper" + page[1], html);
+            Assert.DoesNotContain("embedded body", html);
+            html = new SiteClient().Login("user", "user").Get(PageUrl(page));
+            Assert.Contains("members only", html);
+            Assert.Contains("embedded body", html);
+        }
+
+        [Fact]
         public void AfterTheTrialDaysShowsTheExpiredMessageInsteadOfTabs()
         {
             int[] page = LiveTabsSite.NewModule("Expiry Test");
@@ -90,8 +115,21 @@ namespace Tormelio.DNN.Modules.LiveTabs.Tests
             livetabs.Tabs.Add(LiveTabsSite.HtmlTab(page[1], "Linked", "<p>two</p>"));
             LiveTabsSite.Store(page[1], livetabs);
 
-            string html = new SiteClient().Get(PageUrl(page, "&LiveTabId=" + page[1] + page[1]));
+            SiteClient client = new SiteClient();
+            string html = client.Get(PageUrl(page, "&LiveTabId=" + page[1] + page[1]));
             Assert.Contains("jQuery('#LiveTabsWrapper" + page[1] + "').tabs({selected:1", html);
+            Assert.Contains("jQuery.scrollTo('#LiveTabsWrapper" + page[1] + "'", html);
+
+            // the embedded scrollTo uses jQuery.Tween (jQuery 1.8) only where the embedded jQuery has it
+            string jquery = "", scrollTo = "";
+            foreach (Match m in Regex.Matches(html, "<script src=\"([^\"]*WebResource.axd[^\"]*)\""))
+            {
+                string script = client.Get(System.Web.HttpUtility.HtmlDecode(m.Groups[1].Value));
+                if (script.Contains("/*! jQuery v")) jquery = script;
+                if (script.Contains("scrollTo=")) scrollTo = script;
+            }
+            Assert.NotEqual("", jquery);
+            Assert.True(jquery.Contains("Tween") || !scrollTo.Contains("Tween"), "scrollTo needs a newer jQuery than the one embedded");
         }
     }
 }

@@ -99,6 +99,17 @@ namespace DalveTo.MiveVio.Tests
             return HttpUtility.HtmlDecode(link.Groups[1].Value);
         }
 
+        /// <summary>Asserts that each image the page at the address names (src="..." or src='...') is served.</summary>
+        public static void ImagesLoad(string pageUrl, string html)
+        {
+            foreach (Match m in Regex.Matches(html, "src=[\"']([^\"']*\\.(?:png|gif))[\"']"))
+            {
+                SiteClient c = new SiteClient();
+                c.Get(new Uri(new Uri(SiteClient.BaseUrl + pageUrl), HttpUtility.HtmlDecode(m.Groups[1].Value)).PathAndQuery);
+                Assert.True(c.Status == 200, m.Groups[1].Value + " answers " + c.Status);
+            }
+        }
+
         /// <summary>Clicks an image button (posts its click position).</summary>
         public static string Click(SiteClient c, string name)
         {
