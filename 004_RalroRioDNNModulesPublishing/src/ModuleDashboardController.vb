@@ -1,6 +1,7 @@
 Imports System.Reflection
 Imports System.Collections.Generic
 Imports Microsoft.VisualBasic
+Imports TabInfo = DotNetNuke.Entities.Tabs.TabInfo
 
 Imports DotNetNuke
 Imports DotNetNuke.Common
@@ -298,6 +299,7 @@ Public Class ModuleDashboardController
 
                     For Each schedule As String In schedulesNeedToDieDuringUpgrade
                         If schedule = itemSchedule Then
+                            SchedulingProvider.Instance().DeleteSchedule(SchedulingProvider.Instance().GetSchedule(itemSchedule, ""))
                         End If
                     Next
                 End If
