@@ -92,6 +92,23 @@ namespace DotNetNuke.Services.Localization
             return values;
         }
 
+        /// <summary>The enabled languages by code.</summary>
+        public static Dictionary<string, Locale> GetEnabledLocales()
+        {
+            Dictionary<string, Locale> locales = new Dictionary<string, Locale>(StringComparer.OrdinalIgnoreCase);
+            foreach (string name in EnabledLocales) locales[name] = new Locale { Code = name, Text = new CultureInfo(name).DisplayName };
+            return locales;
+        }
+
+        /// <summary>A control's title from its resource file (ControlTitle_&lt;key&gt;), else the title it was registered with.</summary>
+        public static string LocalizeControlTitle(string controlTitle, string controlSrc, string subFolder)
+        {
+            string src = "~/" + (controlSrc ?? "").TrimStart('~', '/');
+            string file = src.Substring(0, src.LastIndexOf('/') + 1) + LocalResourceDirectory + "/" + src.Substring(src.LastIndexOf('/') + 1);
+            string title = GetString("ControlTitle_" + (subFolder ?? "").ToLowerInvariant() + ".Text", file);
+            return title != "" ? title : controlTitle;
+        }
+
         public static void LocalizeDataGrid(ref DataGrid grid, string resourceFile)
         {
             foreach (DataGridColumn column in grid.Columns)
@@ -122,6 +139,7 @@ namespace DotNetNuke.Services.Localization
     public class Locale
     {
         public string Code { get; set; }
+        public string Text { get; set; }
     }
 
     /// <summary>The portal's languages: the current one is the thread's culture.</summary>
@@ -138,7 +156,15 @@ namespace DotNetNuke.Services.Log.EventLog
 {
     public class EventLogController
     {
-        public enum EventLogType { ADMIN_ALERT, HOST_ALERT, GENERAL_EXCEPTION }
+        public enum EventLogType { ADMIN_ALERT, HOST_ALERT, GENERAL_EXCEPTION, MODULE_CREATED, MODULE_UPDATED }
+
+        /// <summary>Logs an event of a module (or any object) in the host's event log.</summary>
+        public void AddLog(object objCBO, PortalSettings portalSettings, int userID, string userName, EventLogType logType)
+        {
+            ModuleInfo module = objCBO as ModuleInfo;
+            string properties = module != null ? "ModuleID: " + module.ModuleID + ", ModuleTitle: " + module.ModuleTitle + ", TabID: " + module.TabID : Convert.ToString(objCBO);
+            Db.Execute("INSERT INTO {q}EventLog (LogTypeKey, LogCreateDate, LogProperties) VALUES (?, NOW(), ?)", logType.ToString(), "UserID: " + userID + ", " + properties);
+        }
     }
 
     public class LogInfo
