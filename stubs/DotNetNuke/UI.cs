@@ -135,6 +135,14 @@ namespace DotNetNuke.UI.Skins
             container.ID = "ctr" + module.ModuleID;
             container.ModuleConfiguration = module;
             PaneControl.Controls.Add(container);
+            // as DNN does, the page links the module.css of the module's folder
+            string css = "~/DesktopModules/" + module.DesktopModule.FolderName + "/module.css";
+            if (page.Header != null && page.Header.FindControl("css" + module.DesktopModuleID) == null && File.Exists(page.Server.MapPath(css)))
+            {
+                HtmlLink link = new HtmlLink { ID = "css" + module.DesktopModuleID, Href = page.ResolveUrl(css) };
+                link.Attributes["rel"] = "stylesheet";
+                page.Header.Controls.Add(link);
+            }
             Control ctrl;
             try
             {
