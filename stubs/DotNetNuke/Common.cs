@@ -26,12 +26,6 @@ namespace DotNetNuke.Common
 
         public static string HostPath { get { return ApplicationPath + "/Portals/_default/"; } }
 
-        /// <summary>The host settings, read from the host's table.</summary>
-        public static Hashtable HostSettings
-        {
-            get { return DotNetNuke.Entities.Host.HostSettingsController.GetHostSettings(); }
-        }
-
         public static string NavigateURL()
         {
             DotNetNuke.Entities.Portals.PortalSettings ps = DotNetNuke.Entities.Portals.PortalController.GetCurrentPortalSettings();
@@ -49,6 +43,12 @@ namespace DotNetNuke.Common
             return NavigateURL(ps.ActiveTab.TabID, controlKey);
         }
 
+        public static string NavigateURL(string controlKey, params string[] additionalParameters)
+        {
+            DotNetNuke.Entities.Portals.PortalSettings ps = DotNetNuke.Entities.Portals.PortalController.GetCurrentPortalSettings();
+            return NavigateURL(ps.ActiveTab.TabID, controlKey, additionalParameters);
+        }
+
         public static string NavigateURL(int tabID, string controlKey, params string[] additionalParameters)
         {
             string url = ApplicationPath + "/Default.aspx?tabid=" + tabID;
@@ -56,6 +56,38 @@ namespace DotNetNuke.Common
             foreach (string p in additionalParameters ?? new string[0])
                 if (!string.IsNullOrEmpty(p)) url += "&" + p;
             return url;
+        }
+
+        /// <summary>The role id and name DNN gives every user.</summary>
+        public const int glbRoleAllUsers = -1;
+        public const string glbRoleAllUsersName = "All Users";
+
+        public static DotNetNuke.Entities.Portals.PortalSettings GetPortalSettings()
+        {
+            return DotNetNuke.Entities.Portals.PortalController.GetCurrentPortalSettings();
+        }
+
+        public static string AddHTTP(string url)
+        {
+            if (string.IsNullOrEmpty(url) || url.StartsWith("http://") || url.StartsWith("https://") || url.StartsWith("mailto:")) return url;
+            return "http://" + url;
+        }
+
+        /// <summary>The application-relative address of a page.</summary>
+        public static string ApplicationURL(int tabID)
+        {
+            return "~/Default.aspx?tabid=" + tabID;
+        }
+
+        /// <summary>The portal's pages for a list, the "none" entries first as asked (TabID -1).</summary>
+        public static ArrayList GetPortalTabs(ArrayList objDesktopTabs, int currentTab, bool includeNoneSpecified, bool includeNoneAvailable, bool includeHidden, bool includeDeleted, bool includeURL)
+        {
+            ArrayList tabs = new ArrayList();
+            if (includeNoneSpecified) tabs.Add(new DotNetNuke.Entities.Tabs.TabInfo { TabID = -1, TabName = "<None Specified>" });
+            foreach (DotNetNuke.Entities.Tabs.TabInfo tab in objDesktopTabs)
+                if (tab.TabID != currentTab && (includeHidden || tab.IsVisible) && (includeDeleted || !tab.IsDeleted)) tabs.Add(tab);
+            if (includeNoneAvailable && tabs.Count == 0) tabs.Add(new DotNetNuke.Entities.Tabs.TabInfo { TabID = -1, TabName = "<None Available>" });
+            return tabs;
         }
 
         public static string CreateValidID(string inputValue)
@@ -67,6 +99,26 @@ namespace DotNetNuke.Common
         public static string ResolveUrl(string url)
         {
             return url.StartsWith("~") ? ApplicationPath + url.Substring(1) : url;
+        }
+
+        /// <summary>The host's settings (SMTP and others) from its HostSettings table.</summary>
+        public static Hashtable HostSettings
+        {
+            get { return DotNetNuke.Entities.Portals.PortalController.GetCurrentPortalSettings().HostSettings; }
+        }
+
+        /// <summary>The stand-in has no friendly URLs: the page's address is the path itself, resolved.</summary>
+        public static string FriendlyUrl(DotNetNuke.Entities.Tabs.TabInfo tab, string path, string pageName)
+        {
+            return ResolveUrl(path);
+        }
+
+        /// <summary>The element of the given name in an XML content string (the root when it is that element).</summary>
+        public static System.Xml.XmlNode GetContent(string content, string contentType)
+        {
+            System.Xml.XmlDocument doc = new System.Xml.XmlDocument();
+            doc.LoadXml(content);
+            return doc.DocumentElement.Name == contentType ? doc.DocumentElement : doc.DocumentElement.SelectSingleNode(contentType);
         }
     }
 }
@@ -172,6 +224,14 @@ namespace DotNetNuke.Common.Utilities
         }
     }
 
+    public class XmlUtils
+    {
+        public static string XMLEncode(string value)
+        {
+            return System.Security.SecurityElement.Escape(value ?? "");
+        }
+    }
+
     public class HtmlUtils
     {
         /// <summary>Removes tags and entities; with removePunctuation also punctuation.</summary>
@@ -215,6 +275,12 @@ namespace DotNetNuke.Common.Utilities
         }
 
         public static void RemoveCache(string cacheKey) { HttpRuntime.Cache.Remove(cacheKey); }
+
+        // The stand-in reads modules, their permissions and the page permissions from the database on
+        // every request and caches none of them, so there is nothing to clear.
+        public static void ClearModuleCache(int tabId) { }
+        public static void ClearModulePermissionsCache(int tabId) { }
+        public static void ClearTabPermissionsCache(int portalId) { }
     }
 
     /// <summary>Folders and files of a portal on disk, with their records in the host's tables.</summary>

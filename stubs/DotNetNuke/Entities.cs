@@ -1,4 +1,5 @@
-// Stand-in for DNN's portals, pages (tabs), users and roles, kept in the host's MariaDB tables.
+// Stand-in for DNN's portals, pages (tabs), users and roles, host settings and permissions, kept in the
+// host's MariaDB tables.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -29,6 +30,7 @@ namespace DotNetNuke.Entities.Portals
         public int RegisteredRoleId { get; set; }
         public string HomeDirectory { get; set; }
         public string HomeDirectoryMapPath { get { return System.IO.Path.Combine(DotNetNuke.Common.Globals.ApplicationMapPath, HomeDirectory.Replace('\\', '/')) + "/"; } }
+        public string DefaultLanguage { get { return "en-US"; } }
     }
 
     public class PortalSettings
@@ -54,6 +56,18 @@ namespace DotNetNuke.Entities.Portals
         public string DefaultLanguage { get { return "en-US"; } }
         public string Version { get { return Version5; } }
         public string Email { get { return "admin@localhost"; } }
+        public int TimeZoneOffset { get { return 0; } }
+
+        /// <summary>The portal's pages (deleted ones left out), in menu order.</summary>
+        public ArrayList DesktopTabs
+        {
+            get
+            {
+                ArrayList tabs = new ArrayList();
+                foreach (TabInfo t in new TabController().GetTabs(PortalId)) if (!t.IsDeleted) tabs.Add(t);
+                return tabs;
+            }
+        }
         public UserInfo UserInfo { get { return UserController.GetCurrentUserInfo(); } }
         public int UserId { get { return UserInfo.UserID; } }
 
@@ -119,6 +133,19 @@ namespace DotNetNuke.Entities.Portals
             return null;
         }
 
+        public static Dictionary<string, string> GetPortalSettingsDictionary(int portalId)
+        {
+            Dictionary<string, string> settings = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
+            foreach (DataRow r in Db.Table("SELECT SettingName, SettingValue FROM {q}PortalSettings WHERE PortalID = ?", portalId).Rows)
+                settings[r["SettingName"].ToString()] = r["SettingValue"].ToString();
+            return settings;
+        }
+
+        public static void UpdatePortalSetting(int portalId, string settingName, string settingValue)
+        {
+            Db.Execute("REPLACE INTO {q}PortalSettings (PortalID, SettingName, SettingValue) VALUES (?, ?, ?)", portalId, settingName, settingValue);
+        }
+
         public ArrayList GetPortals()
         {
             return DotNetNuke.Common.Utilities.CBO.FillCollection(Db.Reader(
@@ -131,6 +158,10 @@ namespace DotNetNuke.Entities.Tabs
 {
     public class TabInfo
     {
+        private DotNetNuke.Security.Permissions.TabPermissionCollection tabPermissions;
+
+        public TabInfo() { IsVisible = true; ParentId = -1; }
+
         public int TabID { get; set; }
         public int PortalID { get; set; }
         public string TabName { get; set; }
@@ -146,6 +177,31 @@ namespace DotNetNuke.Entities.Tabs
         public string ContainerPath { get { return DotNetNuke.Common.Globals.ApplicationPath + "/Portals/_default/Containers/Default/"; } }
         /// <summary>The page's modules; the page renders those whose IsDeleted is still false.</summary>
         public ArrayList Modules { get; set; }
+        public int ParentId { get; set; }
+        public int Level { get; set; }
+        public string IconFile { get; set; }
+        public bool DisableLink { get; set; }
+        public string Url { get; set; }
+        public string TabPath { get; set; }
+        public string Description { get; set; }
+        public string KeyWords { get; set; }
+        public bool IsAdminTab { get { return false; } }
+
+        /// <summary>The page's permissions, read when first asked for; AddTab saves them with a new page.</summary>
+        public DotNetNuke.Security.Permissions.TabPermissionCollection TabPermissions
+        {
+            get { return tabPermissions ?? (tabPermissions = TabID > 0 ? new DotNetNuke.Security.Permissions.TabPermissionController().GetTabPermissionsCollectionByTabID(TabID, PortalID) : new DotNetNuke.Security.Permissions.TabPermissionCollection()); }
+            set { tabPermissions = value; }
+        }
+
+        /// <summary>A copy of the page with a copy of its permissions.</summary>
+        public TabInfo Clone()
+        {
+            TabInfo copy = (TabInfo)MemberwiseClone();
+            copy.tabPermissions = new DotNetNuke.Security.Permissions.TabPermissionCollection();
+            foreach (DotNetNuke.Security.Permissions.TabPermissionInfo p in TabPermissions) copy.tabPermissions.Add(p);
+            return copy;
+        }
     }
 
     public class TabController
@@ -183,6 +239,21 @@ namespace DotNetNuke.Entities.Tabs
             return new ArrayList(Load(portalId));
         }
 
+        public TabInfo GetTabByName(string tabName, int portalId)
+        {
+            return Load(portalId).Find(t => !t.IsDeleted && string.Equals(t.TabName, tabName, StringComparison.OrdinalIgnoreCase));
+        }
+
+        public TabInfo GetTabByName(string tabName, int portalId, int parentId)
+        {
+            return Load(portalId).Find(t => !t.IsDeleted && t.ParentId == parentId && string.Equals(t.TabName, tabName, StringComparison.OrdinalIgnoreCase));
+        }
+
+        public ArrayList GetTabsByParentId(int parentId, int portalId)
+        {
+            return new ArrayList(Load(portalId).FindAll(t => !t.IsDeleted && t.ParentId == parentId));
+        }
+
         public static List<TabInfo> GetPortalTabs(int portalId, int excludeTabId, bool includeNoneSpecified, string noneSpecifiedText, bool includeHidden, bool includeDeleted, bool includeURL, bool checkViewPermission, bool checkEditPermission)
         {
             List<TabInfo> list = new List<TabInfo>();
@@ -197,7 +268,29 @@ namespace DotNetNuke.Entities.Tabs
 
         public int AddTab(TabInfo tab)
         {
-            return Db.Insert("INSERT INTO {q}Tabs (PortalID, TabName, TabOrder, IsVisible, IsDeleted) VALUES (?, ?, ?, 1, 0)", tab.PortalID, tab.TabName, tab.TabOrder);
+            int tabId = Db.Insert("INSERT INTO {q}Tabs (PortalID, TabName, TabOrder, IsVisible, IsDeleted, ParentId, Title, Description, KeyWords) VALUES (?, ?, ?, ?, 0, ?, ?, ?, ?)",
+                tab.PortalID, tab.TabName, tab.TabOrder, tab.IsVisible, tab.ParentId, tab.Title, tab.Description, tab.KeyWords);
+            DotNetNuke.Security.Permissions.TabPermissionController permissions = new DotNetNuke.Security.Permissions.TabPermissionController();
+            foreach (DotNetNuke.Security.Permissions.TabPermissionInfo p in tab.TabPermissions)
+            {
+                p.TabID = tabId;
+                permissions.AddTabPermission(p);
+            }
+            return tabId;
+        }
+
+        public void UpdateTab(TabInfo tab)
+        {
+            Db.Execute("UPDATE {q}Tabs SET TabName = ?, Title = ?, Description = ?, KeyWords = ?, IsVisible = ?, ParentId = ? WHERE TabID = ?",
+                tab.TabName, tab.Title, tab.Description, tab.KeyWords, tab.IsVisible, tab.ParentId, tab.TabID);
+        }
+
+        /// <summary>Deletes the page with its module instances and permissions.</summary>
+        public void DeleteTab(int tabId, int portalId)
+        {
+            Db.Execute("DELETE FROM {q}TabPermission WHERE TabID = ?", tabId);
+            Db.Execute("DELETE FROM {q}TabModules WHERE TabID = ?", tabId);
+            Db.Execute("DELETE FROM {q}Tabs WHERE TabID = ?", tabId);
         }
     }
 }
@@ -219,9 +312,9 @@ namespace DotNetNuke.Entities.Users
 
     public class UserMembership
     {
+        public string Email { get; set; }
         public string Password { get; set; }
         public bool Approved { get; set; }
-        public string Email { get; set; }
     }
 
     public class UserInfo
@@ -265,9 +358,11 @@ namespace DotNetNuke.Entities.Users
         }
     }
 
-    /// <summary>A user's role (DNN keeps the class under both names).</summary>
-    public class UserRoleInfo : DotNetNuke.Security.Roles.UserRoleInfo
+    /// <summary>A role of a user (DNN keeps it with the users).</summary>
+    public class UserRoleInfo : DotNetNuke.Security.Roles.RoleInfo
     {
+        public int UserID { get; set; }
+        public string FullName { get; set; }
     }
 
     public class UserController
@@ -347,14 +442,22 @@ namespace DotNetNuke.Security.Roles
         public string Description { get; set; }
     }
 
-    public class UserRoleInfo : RoleInfo
-    {
-        public int UserID { get; set; }
-        public string FullName { get; set; }
-    }
-
     public class RoleController
     {
+        public string[] GetRoleNames(int portalId)
+        {
+            List<string> names = new List<string>();
+            foreach (RoleInfo r in GetPortalRoles(portalId)) names.Add(r.RoleName);
+            return names.ToArray();
+        }
+
+        public ArrayList GetUsersByRoleName(int portalId, string roleName)
+        {
+            return DotNetNuke.Common.Utilities.CBO.FillCollection(Db.Reader(
+                "SELECT u.UserID, u.PortalID, u.Username, u.FirstName, u.LastName, u.DisplayName, u.Email, u.IsSuperUser FROM {q}Users u JOIN {q}UserRoles ur ON ur.UserID = u.UserID JOIN {q}Roles r ON r.RoleID = ur.RoleID WHERE r.PortalID = ? AND r.RoleName = ?",
+                portalId, roleName), typeof(UserInfo));
+        }
+
         public ArrayList GetPortalRoles(int portalId)
         {
             return DotNetNuke.Common.Utilities.CBO.FillCollection(Db.Reader("SELECT * FROM {q}Roles WHERE PortalID = ? ORDER BY RoleName", portalId), typeof(RoleInfo));
@@ -373,20 +476,6 @@ namespace DotNetNuke.Security.Roles
             return names.ToArray();
         }
 
-        public string[] GetRoleNames(int portalId)
-        {
-            List<string> names = new List<string>();
-            foreach (RoleInfo r in GetPortalRoles(portalId)) names.Add(r.RoleName);
-            return names.ToArray();
-        }
-
-        public ArrayList GetUsersByRoleName(int portalId, string roleName)
-        {
-            return DotNetNuke.Common.Utilities.CBO.FillCollection(Db.Reader(
-                "SELECT u.UserID, u.PortalID, u.Username, u.FirstName, u.LastName, u.DisplayName, u.Email, u.IsSuperUser FROM {q}Users u JOIN {q}UserRoles ur ON ur.UserID = u.UserID JOIN {q}Roles r ON r.RoleID = ur.RoleID WHERE r.PortalID = ? AND r.RoleName = ?",
-                portalId, roleName), typeof(UserInfo));
-        }
-
         public RoleInfo GetRoleByName(int portalId, string roleName)
         {
             return DotNetNuke.Common.Utilities.CBO.FillObject<RoleInfo>(Db.Reader("SELECT * FROM {q}Roles WHERE PortalID = ? AND RoleName = ?", portalId, roleName));
@@ -402,6 +491,20 @@ namespace DotNetNuke.Security.Roles
             Db.Execute("INSERT IGNORE INTO {q}UserRoles (UserID, RoleID) VALUES (?, ?)", userId, roleId);
         }
     }
+
+    public class RoleProvider
+    {
+        private static readonly RoleProvider instance = new RoleProvider();
+
+        public static RoleProvider Instance() { return instance; }
+
+        /// <summary>The members of a role, as UserRoleInfo.</summary>
+        public virtual ArrayList GetUserRolesByRoleName(int portalId, string roleName)
+        {
+            return DotNetNuke.Common.Utilities.CBO.FillCollection(Db.Reader(
+                "SELECT r.*, ur.UserID FROM {q}Roles r JOIN {q}UserRoles ur ON ur.RoleID = r.RoleID WHERE r.PortalID = ? AND r.RoleName = ?", portalId, roleName), typeof(UserRoleInfo));
+        }
+    }
 }
 
 namespace DotNetNuke.Security
@@ -412,6 +515,15 @@ namespace DotNetNuke.Security
     {
         [Flags]
         public enum FilterFlag { MultiLine = 1, NoMarkup = 2, NoScripting = 4, NoSQL = 8, NoAngleBrackets = 16 }
+
+        /// <summary>With NoScripting, script elements, event attributes and javascript: addresses are taken out.</summary>
+        public string InputFilter(string userInput, FilterFlag filterType)
+        {
+            if (userInput == null || (filterType & FilterFlag.NoScripting) == 0) return userInput;
+            string text = System.Text.RegularExpressions.Regex.Replace(userInput, @"<script[^>]*>.*?</script\s*>|<script[^>]*>", "", System.Text.RegularExpressions.RegexOptions.IgnoreCase | System.Text.RegularExpressions.RegexOptions.Singleline);
+            text = System.Text.RegularExpressions.Regex.Replace(text, @"\son\w+\s*=\s*(""[^""]*""|'[^']*'|[^\s>]+)", "", System.Text.RegularExpressions.RegexOptions.IgnoreCase);
+            return System.Text.RegularExpressions.Regex.Replace(text, "javascript:", "", System.Text.RegularExpressions.RegexOptions.IgnoreCase);
+        }
 
         /// <summary>True when the current user holds one of the roles in a ";role;role;" list.</summary>
         public static bool IsInRoles(string roles)
@@ -431,33 +543,80 @@ namespace DotNetNuke.Security
         {
             return userInput;
         }
+    }
+}
 
-        /// <summary>With NoScripting, script elements, event attributes and javascript: addresses are taken out.</summary>
-        public string InputFilter(string userInput, FilterFlag filterType)
+namespace DotNetNuke.Entities.Host
+{
+    public class HostSettings
+    {
+        /// <summary>A host setting's value, or null when it is not set.</summary>
+        public static string GetHostSetting(string key)
         {
-            if (userInput == null || (filterType & FilterFlag.NoScripting) == 0) return userInput;
-            string text = System.Text.RegularExpressions.Regex.Replace(userInput, @"<script[^>]*>.*?</script\s*>|<script[^>]*>", "", System.Text.RegularExpressions.RegexOptions.IgnoreCase | System.Text.RegularExpressions.RegexOptions.Singleline);
-            text = System.Text.RegularExpressions.Regex.Replace(text, @"\son\w+\s*=\s*(""[^""]*""|'[^']*'|[^\s>]+)", "", System.Text.RegularExpressions.RegexOptions.IgnoreCase);
-            return System.Text.RegularExpressions.Regex.Replace(text, "javascript:", "", System.Text.RegularExpressions.RegexOptions.IgnoreCase);
+            object value = Db.Scalar("SELECT SettingValue FROM {q}HostSettings WHERE SettingName = ?", key);
+            return value == null ? null : value.ToString();
+        }
+    }
+
+    public class HostSettingsController
+    {
+        public void UpdateHostSetting(string settingName, string settingValue)
+        {
+            Db.Execute("REPLACE INTO {q}HostSettings (SettingName, SettingValue) VALUES (?, ?)", settingName, settingValue);
         }
     }
 }
 
 namespace DotNetNuke.Security.Permissions
 {
+    using System.Text;
+    using DotNetNuke.Common.Utilities;
+
+    /// <summary>A kind of permission: its code (SYSTEM_MODULE_DEFINITION, SYSTEM_TAB or a module's own), key and definition (-1: all).</summary>
     public class PermissionInfo
     {
+        public PermissionInfo() { PermissionID = -1; ModuleDefID = -1; }
+
         public int PermissionID { get; set; }
         public string PermissionCode { get; set; }
+        public int ModuleDefID { get; set; }
         public string PermissionKey { get; set; }
         public string PermissionName { get; set; }
     }
 
     public class PermissionController
     {
+        private const string Columns = "PermissionID, PermissionCode, ModuleDefID, PermissionKey, PermissionName";
+
+        /// <summary>A definition's own permissions and the module permissions every definition has.</summary>
+        public ArrayList GetPermissionsByModuleDefID(int moduleDefId)
+        {
+            return CBO.FillCollection(Db.Reader("SELECT " + Columns + " FROM {q}Permission WHERE ModuleDefID = ? OR (ModuleDefID = -1 AND PermissionCode = 'SYSTEM_MODULE_DEFINITION') ORDER BY PermissionID",
+                moduleDefId), typeof(PermissionInfo));
+        }
+
         public ArrayList GetPermissionByCodeAndKey(string permissionCode, string permissionKey)
         {
-            return DotNetNuke.Common.Utilities.CBO.FillCollection(Db.Reader("SELECT * FROM {q}Permission WHERE PermissionCode = ? AND PermissionKey = ?", permissionCode, permissionKey), typeof(PermissionInfo));
+            return CBO.FillCollection(Db.Reader("SELECT " + Columns + " FROM {q}Permission WHERE PermissionCode = ? AND PermissionKey = ? ORDER BY PermissionID",
+                permissionCode, permissionKey), typeof(PermissionInfo));
+        }
+
+        public int AddPermission(PermissionInfo permission)
+        {
+            permission.PermissionID = Db.Insert("INSERT INTO {q}Permission (PermissionCode, ModuleDefID, PermissionKey, PermissionName) VALUES (?, ?, ?, ?)",
+                permission.PermissionCode, permission.ModuleDefID, permission.PermissionKey, permission.PermissionName);
+            return permission.PermissionID;
+        }
+
+        public void UpdatePermission(PermissionInfo permission)
+        {
+            Db.Execute("UPDATE {q}Permission SET PermissionCode = ?, ModuleDefID = ?, PermissionKey = ?, PermissionName = ? WHERE PermissionID = ?",
+                permission.PermissionCode, permission.ModuleDefID, permission.PermissionKey, permission.PermissionName, permission.PermissionID);
+        }
+
+        public void DeletePermission(int permissionID)
+        {
+            Db.Execute("DELETE FROM {q}Permission WHERE PermissionID = ?", permissionID);
         }
     }
 
@@ -479,24 +638,169 @@ namespace DotNetNuke.Security.Permissions
                 objFolderPermission.FolderID, objFolderPermission.PermissionID, objFolderPermission.RoleID, objFolderPermission.AllowAccess);
         }
     }
-}
 
-namespace DotNetNuke.Entities.Host
-{
-    /// <summary>The host settings, in the host's table.</summary>
-    public class HostSettingsController
+    /// <summary>A right on a module, given to a role (UserID -1) or to one user (RoleID -1).</summary>
+    public class ModulePermissionInfo : PermissionInfo
     {
-        public static Hashtable GetHostSettings()
+        public ModulePermissionInfo() { ModulePermissionID = -1; ModuleID = -1; RoleID = -1; UserID = -1; }
+
+        public int ModulePermissionID { get; set; }
+        public int ModuleID { get; set; }
+        public bool AllowAccess { get; set; }
+        public int RoleID { get; set; }
+        public string RoleName { get; set; }
+        public int UserID { get; set; }
+        public string Username { get; set; }
+
+        public override bool Equals(object obj)
         {
-            Hashtable settings = new Hashtable();
-            foreach (DataRow r in Db.Table("SELECT SettingName, SettingValue FROM {q}HostSettings").Rows)
-                settings[r["SettingName"].ToString()] = r["SettingValue"].ToString();
-            return settings;
+            ModulePermissionInfo other = obj as ModulePermissionInfo;
+            return other != null && other.ModuleID == ModuleID && other.PermissionID == PermissionID && other.PermissionKey == PermissionKey &&
+                other.RoleID == RoleID && other.UserID == UserID && other.AllowAccess == AllowAccess;
         }
 
-        public void UpdateHostSetting(string settingName, string settingValue)
+        public override int GetHashCode() { return ModuleID ^ (PermissionID << 8) ^ (RoleID << 16) ^ UserID; }
+    }
+
+    public class ModulePermissionCollection : CollectionBase
+    {
+        public ModulePermissionInfo this[int index] { get { return (ModulePermissionInfo)List[index]; } }
+        public int Add(ModulePermissionInfo value) { return List.Add(value); }
+        public void Remove(ModulePermissionInfo value) { List.Remove(value); }
+        public bool Contains(ModulePermissionInfo value) { return List.Contains(value); }
+    }
+
+    public class ModulePermissionController
+    {
+        private const string Select =
+            "SELECT mp.ModulePermissionID, mp.ModuleID, IFNULL(mp.PermissionID, -1) AS PermissionID, IFNULL(p.PermissionCode, 'SYSTEM_MODULE_DEFINITION') AS PermissionCode, " +
+            "IFNULL(p.ModuleDefID, -1) AS ModuleDefID, mp.PermissionKey, IFNULL(p.PermissionName, mp.PermissionKey) AS PermissionName, mp.AllowAccess, mp.RoleID, " +
+            "IFNULL(r.RoleName, CASE mp.RoleID WHEN -1 THEN 'All Users' ELSE '' END) AS RoleName, mp.UserID, IFNULL(u.Username, '') AS Username " +
+            "FROM {q}ModulePermission mp LEFT JOIN {q}Permission p ON p.PermissionID = mp.PermissionID LEFT JOIN {q}Roles r ON r.RoleID = mp.RoleID " +
+            "LEFT JOIN {q}Users u ON u.UserID = mp.UserID ";
+
+        public ModulePermissionCollection GetModulePermissionsCollectionByModuleID(int moduleID, int tabId)
         {
-            Db.Execute("REPLACE INTO {q}HostSettings (SettingName, SettingValue) VALUES (?, ?)", settingName, settingValue);
+            ModulePermissionCollection permissions = new ModulePermissionCollection();
+            foreach (ModulePermissionInfo p in CBO.FillCollection(Db.Reader(Select + "WHERE mp.ModuleID = ? ORDER BY mp.ModulePermissionID", moduleID), typeof(ModulePermissionInfo)))
+                permissions.Add(p);
+            return permissions;
+        }
+
+        /// <summary>The roles given a permission, as ";role;role;".</summary>
+        public string GetModulePermissions(ModulePermissionCollection modulePermissions, string permissionKey)
+        {
+            StringBuilder roles = new StringBuilder(";");
+            foreach (ModulePermissionInfo p in modulePermissions)
+                if (p.AllowAccess && p.PermissionKey == permissionKey && p.UserID < 0 && !string.IsNullOrEmpty(p.RoleName)) roles.Append(p.RoleName).Append(';');
+            return roles.ToString();
+        }
+
+        /// <summary>Whether the current user holds the permission on the module, through a role or as a user.</summary>
+        public static bool HasModulePermission(ModulePermissionCollection modulePermissions, string permissionKey)
+        {
+            UserInfo user = UserController.GetCurrentUserInfo();
+            if (user.IsSuperUser) return true;
+            foreach (ModulePermissionInfo p in modulePermissions)
+            {
+                if (!p.AllowAccess || p.PermissionKey != permissionKey) continue;
+                if (p.UserID >= 0 ? p.UserID == user.UserID : user.IsInRole(p.RoleName)) return true;
+            }
+            return false;
+        }
+
+        public int AddModulePermission(ModulePermissionInfo permission)
+        {
+            permission.ModulePermissionID = Db.Insert("INSERT INTO {q}ModulePermission (ModuleID, PermissionKey, RoleID, PermissionID, AllowAccess, UserID) VALUES (?, ?, ?, ?, ?, ?)",
+                permission.ModuleID, permission.PermissionKey, permission.RoleID, permission.PermissionID, permission.AllowAccess, permission.UserID);
+            return permission.ModulePermissionID;
+        }
+
+        public void DeleteModulePermission(int modulePermissionID)
+        {
+            Db.Execute("DELETE FROM {q}ModulePermission WHERE ModulePermissionID = ?", modulePermissionID);
+        }
+
+        /// <summary>Replaces the module's permissions by those of the collection.</summary>
+        public void SaveModulePermissions(int moduleId, ModulePermissionCollection permissions)
+        {
+            Db.Execute("DELETE FROM {q}ModulePermission WHERE ModuleID = ?", moduleId);
+            foreach (ModulePermissionInfo p in permissions)
+            {
+                p.ModuleID = moduleId;
+                AddModulePermission(p);
+            }
+        }
+    }
+
+    /// <summary>A right on a page, given to a role (UserID -1) or to one user.</summary>
+    public class TabPermissionInfo : PermissionInfo
+    {
+        public TabPermissionInfo() { TabPermissionID = -1; TabID = -1; RoleID = -1; UserID = -1; }
+
+        public int TabPermissionID { get; set; }
+        public int TabID { get; set; }
+        public bool AllowAccess { get; set; }
+        public int RoleID { get; set; }
+        public string RoleName { get; set; }
+        public int UserID { get; set; }
+        public string Username { get; set; }
+
+        public override bool Equals(object obj)
+        {
+            TabPermissionInfo other = obj as TabPermissionInfo;
+            return other != null && other.TabID == TabID && other.PermissionID == PermissionID && other.RoleID == RoleID && other.UserID == UserID && other.AllowAccess == AllowAccess;
+        }
+
+        public override int GetHashCode() { return TabID ^ (PermissionID << 8) ^ (RoleID << 16) ^ UserID; }
+    }
+
+    public class TabPermissionCollection : CollectionBase
+    {
+        public TabPermissionInfo this[int index] { get { return (TabPermissionInfo)List[index]; } }
+        public int Add(TabPermissionInfo value) { return List.Add(value); }
+        public void Remove(TabPermissionInfo value) { List.Remove(value); }
+        public bool Contains(TabPermissionInfo value) { return List.Contains(value); }
+    }
+
+    public class TabPermissionController
+    {
+        public TabPermissionCollection GetTabPermissionsCollectionByTabID(int tabId, int portalId)
+        {
+            TabPermissionCollection permissions = new TabPermissionCollection();
+            foreach (TabPermissionInfo p in CBO.FillCollection(Db.Reader(
+                "SELECT tp.TabPermissionID, tp.TabID, tp.PermissionID, p.PermissionCode, p.ModuleDefID, p.PermissionKey, p.PermissionName, tp.AllowAccess, tp.RoleID, " +
+                "IFNULL(r.RoleName, CASE tp.RoleID WHEN -1 THEN 'All Users' ELSE '' END) AS RoleName, tp.UserID, IFNULL(u.Username, '') AS Username " +
+                "FROM {q}TabPermission tp JOIN {q}Permission p ON p.PermissionID = tp.PermissionID LEFT JOIN {q}Roles r ON r.RoleID = tp.RoleID LEFT JOIN {q}Users u ON u.UserID = tp.UserID " +
+                "WHERE tp.TabID = ? ORDER BY tp.TabPermissionID", tabId), typeof(TabPermissionInfo)))
+                permissions.Add(p);
+            return permissions;
+        }
+
+        public int AddTabPermission(TabPermissionInfo permission)
+        {
+            permission.TabPermissionID = Db.Insert("INSERT INTO {q}TabPermission (TabID, PermissionID, RoleID, UserID, AllowAccess) VALUES (?, ?, ?, ?, ?)",
+                permission.TabID, permission.PermissionID, permission.RoleID, permission.UserID, permission.AllowAccess);
+            return permission.TabPermissionID;
+        }
+
+        public void DeleteTabPermission(int tabPermissionID)
+        {
+            Db.Execute("DELETE FROM {q}TabPermission WHERE TabPermissionID = ?", tabPermissionID);
+        }
+
+        /// <summary>Whether the user may see the page: open to all unless VIEW rights are set on it.</summary>
+        public static bool CanViewPage(TabInfo tab, UserInfo user)
+        {
+            if (user.IsSuperUser || user.IsInRole("Administrators")) return true;
+            bool restricted = false;
+            foreach (TabPermissionInfo p in tab.TabPermissions)
+            {
+                if (p.PermissionKey != "VIEW" || p.PermissionCode != "SYSTEM_TAB" || !p.AllowAccess) continue;
+                restricted = true;
+                if (p.UserID >= 0 ? p.UserID == user.UserID : p.RoleID == DotNetNuke.Common.Globals.glbRoleAllUsers || user.IsInRole(p.RoleName)) return true;
+            }
+            return !restricted;
         }
     }
 }

@@ -92,6 +92,23 @@ namespace DotNetNuke.Services.Localization
             return values;
         }
 
+        /// <summary>The enabled languages by code.</summary>
+        public static Dictionary<string, Locale> GetEnabledLocales()
+        {
+            Dictionary<string, Locale> locales = new Dictionary<string, Locale>(StringComparer.OrdinalIgnoreCase);
+            foreach (string name in EnabledLocales) locales[name] = new Locale { Code = name, Text = new CultureInfo(name).DisplayName };
+            return locales;
+        }
+
+        /// <summary>A control's title from its resource file (ControlTitle_&lt;key&gt;), else the title it was registered with.</summary>
+        public static string LocalizeControlTitle(string controlTitle, string controlSrc, string subFolder)
+        {
+            string src = "~/" + (controlSrc ?? "").TrimStart('~', '/');
+            string file = src.Substring(0, src.LastIndexOf('/') + 1) + LocalResourceDirectory + "/" + src.Substring(src.LastIndexOf('/') + 1);
+            string title = GetString("ControlTitle_" + (subFolder ?? "").ToLowerInvariant() + ".Text", file);
+            return title != "" ? title : controlTitle;
+        }
+
         public static void LocalizeDataGrid(ref DataGrid grid, string resourceFile)
         {
             foreach (DataGridColumn column in grid.Columns)
@@ -113,6 +130,65 @@ namespace DotNetNuke.Services.Localization
             }
             ListItem selected = list.Items.FindByValue(selectedValue);
             if (selected != null) selected.Selected = true;
+        }
+    }
+}
+
+namespace DotNetNuke.Services.Localization
+{
+    public class Locale
+    {
+        public string Code { get; set; }
+        public string Text { get; set; }
+    }
+
+    /// <summary>The portal's languages: the current one is the thread's culture.</summary>
+    public class LocaleController
+    {
+        public Locale GetCurrentLocale(int portalId)
+        {
+            return new Locale { Code = Localization.CurrentCulture };
+        }
+    }
+}
+
+namespace DotNetNuke.Services.Log.EventLog
+{
+    public class EventLogController
+    {
+        public enum EventLogType { ADMIN_ALERT, HOST_ALERT, GENERAL_EXCEPTION, MODULE_CREATED, MODULE_UPDATED }
+
+        /// <summary>Logs an event of a module (or any object) in the host's event log.</summary>
+        public void AddLog(object objCBO, PortalSettings portalSettings, int userID, string userName, EventLogType logType)
+        {
+            ModuleInfo module = objCBO as ModuleInfo;
+            string properties = module != null ? "ModuleID: " + module.ModuleID + ", ModuleTitle: " + module.ModuleTitle + ", TabID: " + module.TabID : Convert.ToString(objCBO);
+            Db.Execute("INSERT INTO {q}EventLog (LogTypeKey, LogCreateDate, LogProperties) VALUES (?, NOW(), ?)", logType.ToString(), "UserID: " + userID + ", " + properties);
+        }
+    }
+
+    public class LogInfo
+    {
+        private readonly System.Text.StringBuilder properties = new System.Text.StringBuilder();
+
+        public string LogTypeKey { get; set; }
+        public int LogUserID { get; set; }
+        public string LogUserName { get; set; }
+        public bool BypassBuffering { get; set; }
+        public string LogProperties { get { return properties.ToString(); } }
+
+        public void AddProperty(string propertyName, string propertyValue)
+        {
+            properties.Append(propertyName).Append(": ").Append(propertyValue).Append("\n");
+        }
+    }
+
+    /// <summary>Writes log entries to the host's EventLog table.</summary>
+    public class LogController
+    {
+        public void AddLog(LogInfo logInfo)
+        {
+            Db.Execute("INSERT INTO {q}EventLog (LogTypeKey, LogCreateDate, LogProperties) VALUES (?, NOW(), ?)", logInfo.LogTypeKey ?? "", logInfo.LogProperties);
         }
     }
 }
@@ -151,6 +227,11 @@ namespace DotNetNuke.Services.Exceptions
         public static void ProcessModuleLoadException(string friendlyMessage, Control ctrl, Exception exc)
         {
             ProcessModuleLoadException(ctrl, exc, true);
+        }
+
+        public static void ProcessModuleLoadException(string friendlyMessage, Control ctrl, Exception exc, bool displayErrorMessage)
+        {
+            ProcessModuleLoadException(ctrl, exc, displayErrorMessage);
         }
 
         public static void ProcessPageLoadException(Exception exc)
@@ -224,26 +305,34 @@ namespace DotNetNuke.Services.Scheduling
         public int RetryTimeLapse { get; set; }
         public string RetryTimeLapseMeasurement { get; set; }
         public int RetainHistoryNum { get; set; }
+        public string AttachToEvent { get; set; }
+        public bool CatchUpEnabled { get; set; }
         public string ObjectDependencies { get; set; }
+        public string Servers { get; set; }
     }
 
-    /// <summary>The scheduler's task list (the host's Schedule table; the Host page runs a task).</summary>
+    /// <summary>The schedule's store: the host's Schedule table (the host page runs an item on request).</summary>
     public class SchedulingProvider
     {
         private static readonly SchedulingProvider instance = new SchedulingProvider();
 
         public static SchedulingProvider Instance() { return instance; }
 
-        /// <summary>The task of a type (its full name, as registered), or null.</summary>
         public ScheduleItem GetSchedule(string typeFullName, string server)
         {
-            return DotNetNuke.Common.Utilities.CBO.FillObject<ScheduleItem>(Db.Reader("SELECT * FROM {q}Schedule WHERE TypeFullName = ?", typeFullName));
+            return DotNetNuke.Common.Utilities.CBO.FillObject<ScheduleItem>(Db.Reader("SELECT * FROM {q}Schedule WHERE TypeFullName = ? ORDER BY ScheduleID LIMIT 1", typeFullName));
         }
 
         public int AddSchedule(ScheduleItem item)
         {
-            return Db.Insert("INSERT INTO {q}Schedule (TypeFullName, TimeLapse, TimeLapseMeasurement, RetryTimeLapse, RetryTimeLapseMeasurement, RetainHistoryNum, Enabled, ObjectDependencies, FriendlyName) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?)",
-                item.TypeFullName, item.TimeLapse, item.TimeLapseMeasurement ?? "d", item.RetryTimeLapse, item.RetryTimeLapseMeasurement ?? "d", item.RetainHistoryNum, item.Enabled, item.ObjectDependencies ?? "", item.FriendlyName);
+            return Db.Insert("INSERT INTO {q}Schedule (TypeFullName, TimeLapse, TimeLapseMeasurement, RetryTimeLapse, RetryTimeLapseMeasurement, RetainHistoryNum, AttachToEvent, CatchUpEnabled, Enabled, ObjectDependencies, Servers, FriendlyName) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?)",
+                item.TypeFullName, item.TimeLapse, item.TimeLapseMeasurement ?? "d", item.RetryTimeLapse, item.RetryTimeLapseMeasurement ?? "d", item.RetainHistoryNum, item.AttachToEvent ?? "",
+                item.CatchUpEnabled, item.Enabled, item.ObjectDependencies ?? "", item.Servers, item.FriendlyName);
+        }
+
+        public void DeleteSchedule(ScheduleItem item)
+        {
+            Db.Execute("DELETE FROM {q}Schedule WHERE ScheduleID = ?", item.ScheduleID);
         }
     }
 
@@ -328,6 +417,7 @@ namespace DotNetNuke.Services.Search
         public string Content { get; set; }
         public string GUID { get; set; }
         public int ImageFileId { get; set; }
+        public int HitCount { get; set; }
     }
 
     public class SearchItemInfoCollection : CollectionBase
