@@ -1,5 +1,6 @@
 <%@ Control Language="C#" AutoEventWireup="false" Inherits="RenteRen.UltraPhotoGallery.AddFromHTML" %>
 <%@ Register TagPrefix="upg" TagName="Header" Src="~/DesktopModules/UltraMediaGallery/Header.ascx" %>
+<script type="text/javascript" src="<%= ResolveUrl("Scripts/Albums.js") %>"></script>
 <upg:Header id="ctlHeader" runat="server" />
 <asp:DropDownList id="cboParentAlbum" runat="server" />
 <asp:Button id="btnUpload" runat="server" Text="Upload" />

@@ -1,5 +1,6 @@
 <%@ Control Language="C#" AutoEventWireup="false" Inherits="RenteRen.UltraPhotoGallery.ChooseFile" %>
 <%@ Register TagPrefix="upg" TagName="Header" Src="~/DesktopModules/UltraMediaGallery/Header.ascx" %>
+<script type="text/javascript" src="<%= ResolveUrl("Scripts/Albums.js") %>"></script>
 <upg:Header id="ctlHeader" runat="server" />
 <asp:DropDownList id="lstDirectories" runat="server" AutoPostBack="true" />
 <asp:ListBox id="lstFiles" runat="server" SelectionMode="Multiple" Rows="8" />

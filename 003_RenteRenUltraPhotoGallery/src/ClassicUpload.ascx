@@ -1,5 +1,6 @@
 <%@ Control Language="C#" AutoEventWireup="false" Inherits="RenteRen.UltraPhotoGallery.ClassicUpload" %>
 <%@ Register TagPrefix="upg" TagName="Header" Src="~/DesktopModules/UltraMediaGallery/Header.ascx" %>
+<script type="text/javascript" src="<%= ResolveUrl("Scripts/Albums.js") %>"></script>
 <upg:Header id="ctlHeader" runat="server" />
 <table class="UMGForm">
 <tr><td>Album</td><td><asp:DropDownList id="cboParentAlbum" runat="server" /></td></tr>

@@ -2,6 +2,7 @@
 <%@ Register TagPrefix="dnn" Namespace="DotNetNuke.UI.UserControls" Assembly="DotNetNuke" %>
 <%@ Register TagPrefix="upg" TagName="Header" Src="~/DesktopModules/UltraMediaGallery/Header.ascx" %>
 <%@ Register TagPrefix="upg" TagName="TagPicker" Src="~/DesktopModules/UltraMediaGallery/TagPicker.ascx" %>
+<script type="text/javascript" src="<%= ResolveUrl("Scripts/Albums.js") %>"></script>
 <upg:Header id="ctlHeader" runat="server" />
 <h3><asp:Label id="lblTitle" runat="server" /></h3>
 <div class="UMGPhotoInfo">#<asp:Label id="lblPhotoId" runat="server" /> <asp:Label id="lblType" runat="server" /> <asp:Label id="lblMediaSize" runat="server" /> <asp:Label id="lblAlbum" runat="server" /> <asp:Label id="lblAuthor" runat="server" /> <asp:Label id="lblCreatedDate" runat="server" /></div>

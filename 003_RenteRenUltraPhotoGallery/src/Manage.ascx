@@ -2,6 +2,7 @@
 <%@ Register TagPrefix="upg" TagName="Header" Src="~/DesktopModules/UltraMediaGallery/Header.ascx" %>
 <%@ Register TagPrefix="upg" TagName="NumericPagination" Src="~/DesktopModules/UltraMediaGallery/NumericPagination.ascx" %>
 <script type="text/javascript" src="<%= ResolveUrl("Scripts/UMGCallback.js") %>"></script>
+<script type="text/javascript" src="<%= ResolveUrl("Scripts/Albums.js") %>"></script>
 <upg:Header id="ctlHeader" runat="server" />
 <div class="UMGFilter">
 <asp:DropDownList id="cboParentAlbum" runat="server" AutoPostBack="true" />

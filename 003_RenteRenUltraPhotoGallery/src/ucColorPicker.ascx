@@ -1,2 +1,2 @@
 <%@ Control Language="C#" AutoEventWireup="false" Inherits="RenteRen.UltraPhotoGallery.ucColorPicker" %>
-<asp:TextBox id="txtColor" runat="server" />
+<asp:TextBox id="txtColor" runat="server" CssClass="color" />
