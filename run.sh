@@ -68,6 +68,7 @@ db_start() {
 
 serve() {
   sed -i "s#//127.0.0.1:[0-9]*/social/#//127.0.0.1:$1/social/#" "$SITE/web.config"
+  sed -i "s#//127.0.0.1:[0-9]*/s3/#//127.0.0.1:$1/s3/#; s#//127.0.0.1:[0-9]*/paypal/#//127.0.0.1:$1/paypal/#" "$SITE/web.config"
   cd "$SITE" && exec mono bin/WebServer.exe "$SITE" "$1"
 }
 

@@ -34,7 +34,7 @@ Public Class CommentController
         Dim itemId As Integer
 
         ' Returns the id the provider assigns to the new comment.
-        itemId = DataProvider.Instance().AddComment(objComment.PhotoId, objComment.UserId, objComment.UserIP, objComment.UserFullName, objComment.Email, objComment.Comment, DateTime.Now)
+        itemId = DataProvider.Instance().AddComment(objComment.PhotoId, objComment.UserId, objComment.UserIP, objComment.UserFullName, objComment.Comment, objComment.Email, DateTime.Now)
         Return itemId
     End Function
 

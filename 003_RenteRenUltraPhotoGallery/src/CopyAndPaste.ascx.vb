@@ -104,7 +104,7 @@ Partial Public MustInherit Class CopyAndPaste
 
                 BindParents()
                 If cboParentAlbum.Items.Count = 0 Then
-                    Response.Redirect(EditUrl("Return", "AddFromHTML", "QuickCreateAlbum"))
+                    Response.Redirect(EditUrl("Return", "CopyAndPaste", "QuickCreateAlbum"))
                 End If
 
                 Try

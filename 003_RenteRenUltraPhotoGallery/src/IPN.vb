@@ -238,7 +238,7 @@ Public Class IPN
            ' the original order and encoding.
            Dim strResponse As String = Encoding.ASCII.GetString(Request.BinaryRead(Request.ContentLength))
            Dim pptrRequest As HttpWebRequest
-           pptrRequest = DirectCast(WebRequest.Create("https://www.paypal.com/cgi-bin/webscr?"), HttpWebRequest)
+           pptrRequest = DirectCast(WebRequest.Create(Utility.PayPalUrl & "?"), HttpWebRequest)
            pptrRequest.Method = "POST"
            pptrRequest.ContentType = "application/x-www-form-urlencoded"
            Dim strNewValue As String = strResponse & "&cmd=_notify-validate"

@@ -60,7 +60,7 @@ Public MustInherit Class PhotoCalendar
     Private Sub BindData()
         ' This local shadows the field. The field is still set below because GetDate and
         ' LaunchNormalView read it, so it must be assigned before either is used.
-        Dim _groupbyTakendate As Boolean = (Me("GroupbyTakendate") = "True")
+        Dim _groupbyTakendate As Boolean = (ModuleSetting("GroupbyTakendate") = "True")
 
 
         If _groupbyTakendate Then Me._groupbyTakendate = True Else Me._groupbyTakendate = False
@@ -448,7 +448,7 @@ Public MustInherit Class PhotoCalendar
         Get
             ' DefaultMonth is read as four digits of year followed by two digits of month. An
             ' empty setting means the current month.
-            Dim strDefaultMonth As String = Me("DefaultMonth")
+            Dim strDefaultMonth As String = ModuleSetting("DefaultMonth")
             Dim year As Int32
             Dim month As Int32
             If strDefaultMonth = "" Then
@@ -583,8 +583,8 @@ Public MustInherit Class PhotoCalendar
             ' Both settings are read together so that whichever property is used first initialises
             ' the other.
             If Not _moduleSettingsInited Then
-                _bolUseLightbox = (Me("UseLightBox") = "True")
-                _bolWeekCalendar = (Me("WeekCalendar") = "True")
+                _bolUseLightbox = (ModuleSetting("UseLightBox") = "True")
+                _bolWeekCalendar = (ModuleSetting("WeekCalendar") = "True")
                 _moduleSettingsInited = True
             End If
             Return _bolUseLightbox
@@ -594,8 +594,8 @@ Public MustInherit Class PhotoCalendar
     Public ReadOnly Property WeekCalendar() As Boolean
         Get
             If Not _moduleSettingsInited Then
-                _bolUseLightbox = (Me("UseLightBox") = "True")
-                _bolWeekCalendar = (Me("WeekCalendar") = "True")
+                _bolUseLightbox = (ModuleSetting("UseLightBox") = "True")
+                _bolWeekCalendar = (ModuleSetting("WeekCalendar") = "True")
                 _moduleSettingsInited = True
             End If
             Return _bolWeekCalendar
@@ -607,7 +607,7 @@ Public MustInherit Class PhotoCalendar
             ' The fallback to the first gallery instance is returned without being stored, so the
             ' lookup repeats on every read while LinkedTab is unset.
             If _firstTab <= 0 Then
-                _firstTab = Utility.SafeParse(Me("LinkedTab"))
+                _firstTab = Utility.SafeParse(ModuleSetting("LinkedTab"))
 
                 If _firstTab <= 0 Then
                     Dim arrModules As ArrayList = GetModuleInstances("RenteRen - UltraPhotoGallery")
@@ -637,7 +637,7 @@ Public MustInherit Class PhotoCalendar
             ' -1 marks the setting as not yet read. Negative settings become 0, so the setting is
             ' read only once.
             If _galleryId < 0 Then
-                _galleryId = Utility.SafeToInt(Me("LinkedModule"))
+                _galleryId = Utility.SafeToInt(ModuleSetting("LinkedModule"))
                 If _galleryId < 0 Then _galleryId = 0
             End If
             Return _galleryId

@@ -38,7 +38,7 @@ Public MustInherit Class PhotoCalendarSettings
         Dim list As ArrayList = GetModuleInstances("RenteRen - UltraPhotoGallery")
         For i As Integer = 0 To list.Count - 1
             Dim objModule As Entities.Modules.ModuleInfo = CType(list(i), Entities.Modules.ModuleInfo)
-            cboModules.Items.Add(New ListItem(objModule.ModuleTitle, objModule.TabID.ToString & "|" & objModule.ModuleID.ToString))
+            cboModules.Items.Add(New ListItem(objModule.ModuleTitle, objModule.ModuleID.ToString & "|" & objModule.TabID.ToString))
         Next
 
         cboModules.Items.Insert(0, New ListItem("<" & Localization.GetString("AllModules", LocalResourceFile) & ">", "0|0"))

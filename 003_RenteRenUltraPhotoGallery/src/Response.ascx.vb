@@ -138,7 +138,7 @@ MustInherit Public Class Response
                 Dim unsubscribers As String = Convert.ToString(settings("UMGUnsubscribedUsers"))
 
                 unsubscribers = "," & unsubscribers & ","
-                Dim body = Utility.ReadText(ModulePath & "\Texts\CommentNotification.txt")
+                Dim body = Utility.ReadText(Server.MapPath(ModulePath & "/Texts/CommentNotification.txt"))
                 If body = "" Then
                     Return ""
                 End If

@@ -107,6 +107,7 @@ Public MustInherit Class ShoppingCart
 		Dim itemObj As New CartItemInfo()
 		itemObj.Description = description
 		itemObj.PhotoId = photoId
+		itemObj.DownloadId = photoId
 		itemObj.PortalId = PortalId
 		itemObj.Title = title
 		itemObj.Tn = tn

@@ -182,7 +182,7 @@ Public MustInherit Class ShoppingCartConfirm
         Else
             Dim returnUrl As String
             ' Single-item payment request; business is the account id from the host settings.
-            returnUrl = "https://www.paypal.com/cgi-bin/webscr?cmd=_xclick&business=" & Server.UrlEncode(HostSettingsController.GetHostSettings(PortalId, "ProcesserId"))
+            returnUrl = Utility.PayPalUrl & "?cmd=_xclick&business=" & Server.UrlEncode(HostSettingsController.GetHostSettings(PortalId, "ProcesserId"))
             returnUrl &= "&charset=" & Utility.UrlEncode("UTF-8")
             returnUrl &= "&item_name=" & Utility.UrlEncode(itemName)
             returnUrl &= "&item_number=" & objInvoice.ItemId.ToString()

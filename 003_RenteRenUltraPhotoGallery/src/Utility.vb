@@ -580,6 +580,15 @@ Public Class Utility
         Return money.ToString("0.00", myCulture)
     End Function
 
+    ''' <summary>The payment service's address: web.config appSettings "PayPalUrl", PayPal's own when unset.</summary>
+    Public Shared ReadOnly Property PayPalUrl() As String
+        Get
+            Dim url As String = System.Configuration.ConfigurationManager.AppSettings("PayPalUrl")
+            If url = "" Then url = "https://www.paypal.com/cgi-bin/webscr"
+            Return url
+        End Get
+    End Property
+
     ' Major version for 05.01.02 will get 5
     Public Shared ReadOnly Property dnnMajorVersion() As Integer
         Get
