@@ -73,6 +73,7 @@ namespace DotNetNuke.Framework
                     if (!module.IsDeleted && ModuleController.CanView(module, user) && Allowed(module.ModuleControl, module, user)) new Pane(ContentPane).InjectModule(module);
             }
             else if (ctl == "Module") ShowSettings(ps, user);
+            else if (ctl == "Login") Response.Redirect(DotNetNuke.Common.Globals.ApplicationPath + "/Login.aspx?ReturnUrl=" + HttpUtility.UrlEncode(Request.QueryString["returnurl"] ?? DotNetNuke.Common.Globals.NavigateURL(ps.ActiveTab.TabID)), true);
             else ShowControl(ps, user, ctl);
         }
 

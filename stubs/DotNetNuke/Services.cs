@@ -88,7 +88,7 @@ namespace DotNetNuke.Services.Localization
                     values[data.GetAttribute("name")] = v == null ? "" : v.InnerText;
                 }
             }
-            HttpRuntime.Cache.Insert(cacheKey, (object)values ?? "none");
+            HttpRuntime.Cache.Insert(cacheKey, (object)values ?? "none", values == null ? null : new System.Web.Caching.CacheDependency(path));
             return values;
         }
 
