@@ -62,6 +62,23 @@ namespace DotNetNuke.WebServer
             }
         }
 
+        /// <summary>The data of a body in HTTP/1.1 chunks ("size in hex CRLF data CRLF", up to the chunk of size 0).</summary>
+        private static byte[] Dechunk(byte[] framed)
+        {
+            MemoryStream data = new MemoryStream();
+            int i = 0;
+            while (i < framed.Length)
+            {
+                int end = Array.IndexOf(framed, (byte)'\n', i);
+                if (end < 0) break;
+                int size = Convert.ToInt32(System.Text.Encoding.ASCII.GetString(framed, i, end - i).Split(';')[0].Trim(), 16);
+                if (size == 0) break;
+                data.Write(framed, end + 1, size);
+                i = end + 1 + size + 2;
+            }
+            return data.ToArray();
+        }
+
         private static void Serve(HttpListenerContext context)
         {
             try
@@ -100,6 +117,8 @@ namespace DotNetNuke.WebServer
                     else if (name == "location") r.RedirectLocation = h.Value;
                     else r.Headers.Add(h.Key, h.Value);
                 }
+                // a response the application flushed before its end comes framed in chunks: it is sent whole
+                if (response.Headers.Exists(h => h.Key.ToLowerInvariant() == "transfer-encoding" && h.Value.ToLowerInvariant().Contains("chunked"))) response.Body = Dechunk(response.Body);
                 r.ContentLength64 = response.Body.Length;
                 r.OutputStream.Write(response.Body, 0, response.Body.Length);
                 r.Close();
