@@ -261,16 +261,17 @@ Public Class IPN
            Dim pstrResponse As String
            ' Only the first chunk of up to 256 characters is compared, and it must be exactly
            ' "VERIFIED". An empty reply skips the loop, and the function returns the Boolean
-           ' default, False.
+           ' default, False. The answer is closed either way, so its connection is free again.
            Do While (pintCount > 0)
                pstrResponse = New [String](pcharBuffer, 0, pintCount)
                pintCount = preadstrmReadStream.Read(pcharBuffer, 0, 256)
 
                If pstrResponse = "VERIFIED" Then
-                   Return True
+                   IsIPNVerified = True
                Else
-                   Return False
+                   IsIPNVerified = False
                End If
+               Exit Do
            Loop
            preadstrmReadStream.Close()
            pptrResponse.Close()

@@ -99,4 +99,71 @@ Public Module Gallery
     Public Function AlbumFolder(albumId As Integer) As String
         Return SitePath("Portals/0/" & Str("SELECT ServerPath FROM Renteren_upg_album WHERE ItemId = @p0", albumId).Replace("\", "/"))
     End Function
+
+    ''' <summary>The page and the module of one of the gallery's side modules (its definition's name after "RenteRen - ").</summary>
+    Public Function SidePage(name As String) As Integer()
+        Return SiteClient.PageOf("RenteRen - " & name)
+    End Function
+
+    ''' <summary>Uploads one file into an album and gives the new item's id.</summary>
+    Public Function NewItem(c As SiteClient, albumId As Integer, fileName As String, content As Byte()) As Integer
+        Upload(c, albumId, fileName, content)
+        Return Int("SELECT MAX(ItemId) FROM Renteren_upg_photo WHERE AlbumId = @p0", albumId)
+    End Function
+
+    ''' <summary>A client API callback of a module control (its ID) on a page, as dnn.js posts it; gives the answer.</summary>
+    Public Function Callback(c As SiteClient, address As String, control As String, argument As String) As String
+        Return c.Post(address, "application/x-www-form-urlencoded", System.Text.Encoding.UTF8.GetBytes("__DNNCAPISCI=" & Uri.EscapeDataString(control) & "&__DNNCAPISCP=" & Uri.EscapeDataString(argument)))
+    End Function
+
+    Public Sub SetSetting(moduleId As Integer, name As String, value As String)
+        SiteClient.Sql("REPLACE INTO ModuleSettings (ModuleID, SettingName, SettingValue) VALUES (@p0, @p1, @p2)", moduleId, name, value)
+    End Sub
+
+    ''' <summary>A JPEG of one color with an EXIF block (camera, taken date and, when latitude is given, a GPS position in whole degrees).</summary>
+    Public Function Jpeg(color As Color, taken As Date, Optional latitude As Integer = -1, Optional longitude As Integer = 0) As Byte()
+        Dim image As Byte()
+        Using bmp As New Bitmap(64, 48), ms As New MemoryStream()
+            Using g As Graphics = Graphics.FromImage(bmp)
+                g.Clear(color)
+            End Using
+            bmp.Save(ms, Imaging.ImageFormat.Jpeg)
+            image = ms.ToArray()
+        End Using
+        Dim ascii As Func(Of String, Byte()) = Function(t) System.Text.Encoding.ASCII.GetBytes(t & ChrW(0))
+        Dim degrees As Func(Of Integer, Byte()) = Function(n) BitConverter.GetBytes(n).Concat(New Byte() {1, 0, 0, 0, 0, 0, 0, 0, 1, 0, 0, 0, 0, 0, 0, 0, 1, 0, 0, 0}).ToArray()
+        Dim exif As New List(Of Tuple(Of Integer, Integer, Integer, Byte())) From {Tuple.Create(&H9003, 2, 20, ascii(taken.ToString("yyyy:MM:dd HH:mm:ss")))}
+        Dim gps As New List(Of Tuple(Of Integer, Integer, Integer, Byte())) From {
+            Tuple.Create(1, 2, 2, ascii("N")), Tuple.Create(2, 5, 3, degrees(latitude)), Tuple.Create(3, 2, 2, ascii("E")), Tuple.Create(4, 5, 3, degrees(longitude))}
+        Dim main As Func(Of Integer, Integer, List(Of Tuple(Of Integer, Integer, Integer, Byte()))) =
+            Function(exifAt, gpsAt)
+                Dim entries As New List(Of Tuple(Of Integer, Integer, Integer, Byte())) From {
+                    Tuple.Create(&H10F, 2, 9, ascii("TestMake")), Tuple.Create(&H110, 2, 10, ascii("TestModel")), Tuple.Create(&H8769, 4, 1, BitConverter.GetBytes(exifAt))}
+                If latitude >= 0 Then entries.Add(Tuple.Create(&H8825, 4, 1, BitConverter.GetBytes(gpsAt)))
+                Return entries
+            End Function
+        Dim size0 As Integer = Ifd(main(0, 0), 8).Length
+        Dim exifIfd As Byte() = Ifd(exif, 8 + size0)
+        Dim tiff As Byte() = New Byte() {&H49, &H49, &H2A, 0, 8, 0, 0, 0}.Concat(Ifd(main(8 + size0, 8 + size0 + exifIfd.Length), 8)).Concat(exifIfd) _
+            .Concat(If(latitude >= 0, Ifd(gps, 8 + size0 + exifIfd.Length), New Byte() {})).ToArray()
+        Dim app1 As Byte() = System.Text.Encoding.ASCII.GetBytes("Exif" & ChrW(0) & ChrW(0)).Concat(tiff).ToArray()
+        Return image.Take(2).Concat(New Byte() {&HFF, &HE1, CByte((app1.Length + 2) \ 256), CByte((app1.Length + 2) Mod 256)}).Concat(app1).Concat(image.Skip(2)).ToArray()
+    End Function
+
+    ''' <summary>One TIFF directory at an offset: its entries (tag, type, count, value), the values of more than 4 bytes after it.</summary>
+    Private Function Ifd(entries As List(Of Tuple(Of Integer, Integer, Integer, Byte())), start As Integer) As Byte()
+        Dim head As New List(Of Byte)(BitConverter.GetBytes(CUShort(entries.Count)))
+        Dim data As New List(Of Byte)()
+        For Each e In entries
+            head.AddRange(BitConverter.GetBytes(CUShort(e.Item1)).Concat(BitConverter.GetBytes(CUShort(e.Item2))).Concat(BitConverter.GetBytes(e.Item3)))
+            If e.Item4.Length <= 4 Then
+                head.AddRange(e.Item4.Concat(New Byte(3 - e.Item4.Length) {}))
+            Else
+                head.AddRange(BitConverter.GetBytes(start + 2 + 12 * entries.Count + 4 + data.Count))
+                data.AddRange(e.Item4)
+                If data.Count Mod 2 = 1 Then data.Add(0)
+            End If
+        Next
+        Return head.Concat(BitConverter.GetBytes(0)).Concat(data).ToArray()
+    End Function
 End Module

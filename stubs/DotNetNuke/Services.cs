@@ -73,8 +73,9 @@ namespace DotNetNuke.Services.Localization
         private static Hashtable Load(string file)
         {
             string cacheKey = "resx:" + file.ToLowerInvariant();
-            object cached = HttpRuntime.Cache[cacheKey];
-            if (cached != null) return cached as Hashtable;
+            object[] cached = HttpRuntime.Cache[cacheKey] as object[];
+            // a file written anew (a settings screen saves one) is read again
+            if (cached != null && (cached[1] == null || File.GetLastWriteTimeUtc((string)cached[1]).Ticks == (long)cached[2])) return cached[0] as Hashtable;
             string path = file.StartsWith("~") || file.StartsWith("/") ? HostingEnvironment.MapPath(file.StartsWith("/") && DotNetNuke.Common.Globals.ApplicationPath != "" && !file.StartsWith(DotNetNuke.Common.Globals.ApplicationPath) ? "~" + file : file) : file;
             Hashtable values = null;
             if (path != null && File.Exists(path))
@@ -88,7 +89,7 @@ namespace DotNetNuke.Services.Localization
                     values[data.GetAttribute("name")] = v == null ? "" : v.InnerText;
                 }
             }
-            HttpRuntime.Cache.Insert(cacheKey, (object)values ?? "none", values == null ? null : new System.Web.Caching.CacheDependency(path));
+            HttpRuntime.Cache.Insert(cacheKey, new object[] { values, values == null ? null : path, values == null ? 0L : File.GetLastWriteTimeUtc(path).Ticks });
             return values;
         }
 

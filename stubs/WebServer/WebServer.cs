@@ -62,7 +62,7 @@ namespace DotNetNuke.WebServer
             }
         }
 
-        /// <summary>The data of a body in HTTP/1.1 chunks ("size in hex CRLF data CRLF", up to the chunk of size 0).</summary>
+        /// <summary>The data of a body in HTTP/1.1 chunks (a line with the size in hex, then the data; up to the chunk of size 0).</summary>
         private static byte[] Dechunk(byte[] framed)
         {
             MemoryStream data = new MemoryStream();
@@ -71,10 +71,12 @@ namespace DotNetNuke.WebServer
             {
                 int end = Array.IndexOf(framed, (byte)'\n', i);
                 if (end < 0) break;
-                int size = Convert.ToInt32(System.Text.Encoding.ASCII.GetString(framed, i, end - i).Split(';')[0].Trim(), 16);
-                if (size == 0) break;
-                data.Write(framed, end + 1, size);
-                i = end + 1 + size + 2;
+                string size = System.Text.Encoding.ASCII.GetString(framed, i, end - i).Split(';')[0].Trim();
+                i = end + 1;
+                if (size == "") continue;
+                if (size == "0") break;
+                data.Write(framed, i, Convert.ToInt32(size, 16));
+                i += Convert.ToInt32(size, 16);
             }
             return data.ToArray();
         }
