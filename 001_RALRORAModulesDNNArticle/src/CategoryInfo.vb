@@ -244,6 +244,20 @@ Public Class CategoryInfo
         End Set
     End Property
 
+    ''' <summary>The page that lists the category's articles (the module's page with ?ArticleCategory).</summary>
+    Public ReadOnly Property htmlUrl() As String
+        Get
+            Return DotNetNuke.Common.Globals.NavigateURL(pubModule.GetTabIDByModuleId(ModuleID), "", "smid=" & ModuleID.ToString, "ArticleCategory=" & ItemID.ToString)
+        End Get
+    End Property
+
+    ''' <summary>The category's RSS feed.</summary>
+    Public ReadOnly Property rssUrl() As String
+        Get
+            Return DotNetNuke.Common.Globals.ResolveUrl("~/DesktopModules/DNNArticle/DNNArticleRSS.aspx?moduleid=" & ModuleID.ToString & "&tabid=" & pubModule.GetTabIDByModuleId(ModuleID).ToString & "&categoryid=" & ItemID.ToString)
+        End Get
+    End Property
+
     ''' <summary>
     ''' Looks up the exact code, then its two-letter prefix, then falls back to Title. With only
     ''' "fr-FR" stored, "fr-BE" returns the fr-FR title. language must have at least two characters.

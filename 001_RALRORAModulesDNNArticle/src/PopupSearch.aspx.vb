@@ -25,7 +25,14 @@ Partial Public MustInherit Class PopupSearch
 
     End Sub
 
-    
+    Private Sub BindPortal()
+        pubModule.BindPortals(cboPortals)
+        If cboPortals.Items.FindByValue(PortalID.ToString) IsNot Nothing Then cboPortals.SelectedValue = PortalID.ToString
+    End Sub
+
+    Private Sub BindTabs()
+        pubModule.BindTabs(PortalID, cboTabs)
+    End Sub
 
 #End Region
 

@@ -61,7 +61,7 @@ Public Class ctlRelatedArticles
                 If Not IsNumeric(txtKey.Text) Then
                     Dim d As New DNNArticleController
                     Dim dartlecurrent As DNNArticleInfo = d.GetDNNArticleByItemID(ItemID)
-                    Dim search As New Entities.SearchCondition()
+                    Dim search As New SearchCondition()
                     search.SearchKey = txtKey.Text
                     ' The search is confined to the module that holds the current article. Results
                     ' are ordered by Title and capped at 1000.
@@ -130,7 +130,7 @@ Public Class ctlRelatedArticles
     Private Sub BindAll()
         Dim d As New DNNArticleController
         Dim dartlecurrent As DNNArticleInfo = d.GetDNNArticleByItemID(ItemID)
-        Dim search As New Entities.SearchCondition()
+        Dim search As New SearchCondition()
         search.modules = dartlecurrent.ModuleId.ToString
 
         Dim List As List(Of DNNArticleInfo) = d.GetTopArticlesBySQL(search, "Title", 1000, ParentModule.UserId, True)

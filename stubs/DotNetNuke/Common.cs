@@ -62,6 +62,93 @@ namespace DotNetNuke.Common
         {
             return url.StartsWith("~") ? ApplicationPath + url.Substring(1) : url;
         }
+
+        /// <summary>The host settings (table HostSettings) by name.</summary>
+        public static Hashtable HostSettings
+        {
+            get { return DotNetNuke.Entities.Portals.PortalController.GetCurrentPortalSettings().HostSettings; }
+        }
+
+        public static string AddHTTP(string url)
+        {
+            if (string.IsNullOrEmpty(url) || url.Contains("://") || url.StartsWith("mailto:", StringComparison.OrdinalIgnoreCase)) return url;
+            return (HttpContext.Current != null && HttpContext.Current.Request.IsSecureConnection ? "https://" : "http://") + url;
+        }
+
+        /// <summary>The site's address without the scheme: host, port and application path.</summary>
+        public static string GetDomainName(HttpRequest request)
+        {
+            return request.Url.Authority + ApplicationPath;
+        }
+
+        /// <summary>A page's address; the stand-in has no friendly URLs, so the path is only resolved.</summary>
+        public static string FriendlyUrl(DotNetNuke.Entities.Tabs.TabInfo tab, string path, string pageName)
+        {
+            return ResolveUrl(path);
+        }
+
+        public static string FriendlyUrl(DotNetNuke.Entities.Tabs.TabInfo tab, string path)
+        {
+            return ResolveUrl(path);
+        }
+
+        /// <summary>
+        /// The address of a link: a page id, "FileID=n" (the file under the portal's home folder) or an
+        /// address. The stand-in keeps no click log, so the link is given directly.
+        /// </summary>
+        public static string LinkClick(string link, int tabId, int moduleId, bool trackClicks)
+        {
+            int id;
+            if (string.IsNullOrEmpty(link)) return "";
+            if (int.TryParse(link, out id)) return NavigateURL(id);
+            if (link.StartsWith("FileID=", StringComparison.OrdinalIgnoreCase) && int.TryParse(link.Substring(7), out id))
+            {
+                DotNetNuke.Entities.Portals.PortalSettings ps = DotNetNuke.Entities.Portals.PortalController.GetCurrentPortalSettings();
+                DotNetNuke.Services.FileSystem.FileInfo file = new DotNetNuke.Services.FileSystem.FileController().GetFileById(id, ps.PortalId);
+                return file == null ? "" : ps.HomeDirectory + file.Folder + file.FileName;
+            }
+            return ResolveUrl(link);
+        }
+
+        /// <summary>The portal's pages; with noneSpecified a first entry "&lt;None Specified&gt;" (TabID -1).</summary>
+        public static ArrayList GetPortalTabs(int portalId, bool noneSpecified, bool hidden, bool deleted, bool url, bool checkAuthorised)
+        {
+            return new ArrayList(DotNetNuke.Entities.Tabs.TabController.GetPortalTabs(portalId, -1, noneSpecified, "<None Specified>", hidden, deleted, url, checkAuthorised, false));
+        }
+
+        /// <summary>The first node of the document named by the path (from the root).</summary>
+        public static System.Xml.XmlNode GetContent(string content, string contentType)
+        {
+            System.Xml.XmlDocument doc = new System.Xml.XmlDocument();
+            doc.LoadXml(content);
+            return contentType == "" ? doc.DocumentElement : doc.SelectSingleNode(contentType);
+        }
+
+        /// <summary>The files of a portal folder whose extension is in the list ("xml" or "jpg,gif").</summary>
+        public static ArrayList GetFileList(int portalId, string strExtensions, bool noneSpecified, string folder)
+        {
+            ArrayList list = new ArrayList();
+            if (noneSpecified) list.Add(new FileItem("", "<None Specified>"));
+            DotNetNuke.Services.FileSystem.FolderInfo f = new DotNetNuke.Services.FileSystem.FolderController().GetFolder(portalId, folder, false);
+            if (f == null) return list;
+            string dir = System.IO.Path.Combine(new DotNetNuke.Entities.Portals.PortalController().GetPortal(portalId).HomeDirectoryMapPath, f.FolderPath);
+            string[] extensions = (strExtensions ?? "").ToLowerInvariant().Split(',');
+            foreach (string file in System.IO.Directory.GetFiles(dir))
+            {
+                string ext = System.IO.Path.GetExtension(file).TrimStart('.').ToLowerInvariant();
+                if (strExtensions == "" || Array.IndexOf(extensions, ext) >= 0)
+                    list.Add(new FileItem(System.IO.Path.GetFileName(file), System.IO.Path.GetFileName(file)));
+            }
+            return list;
+        }
+    }
+
+    public class FileItem
+    {
+        public FileItem(string value, string text) { Value = value; Text = text; }
+
+        public string Value { get; set; }
+        public string Text { get; set; }
     }
 }
 
@@ -140,9 +227,29 @@ namespace DotNetNuke.Common.Utilities
             return (T)FillObject(dr, typeof(T));
         }
 
+        /// <summary>The type's public properties.</summary>
+        public static ArrayList GetPropertyInfo(Type objType)
+        {
+            return new ArrayList(objType.GetProperties());
+        }
+
+        /// <summary>Sets each writable property to its null value.</summary>
+        public static object InitializeObject(object objObject, Type objType)
+        {
+            foreach (PropertyInfo p in objType.GetProperties(BindingFlags.Public | BindingFlags.Instance))
+                if (p.CanWrite && p.GetIndexParameters().Length == 0) p.SetValue(objObject, Null.SetNull(p.PropertyType), null);
+            return objObject;
+        }
+
         private static object CreateObject(IDataReader dr, Type objType)
         {
             object obj = Activator.CreateInstance(objType);
+            DotNetNuke.Entities.Modules.IHydratable hydratable = obj as DotNetNuke.Entities.Modules.IHydratable;
+            if (hydratable != null)
+            {
+                hydratable.Fill(dr);
+                return obj;
+            }
             foreach (PropertyInfo p in objType.GetProperties(BindingFlags.Public | BindingFlags.Instance))
             {
                 if (!p.CanWrite || p.GetIndexParameters().Length > 0) continue;
@@ -187,6 +294,35 @@ namespace DotNetNuke.Common.Utilities
         public static string StripTags(string html, bool retainSpace)
         {
             return Regex.Replace(html ?? "", "<[^>]*>", retainSpace ? " " : "");
+        }
+    }
+
+    /// <summary>The portal's folders and the types of files, as the modules ask for them.</summary>
+    public class FileSystemUtils
+    {
+        public static string GetContentType(string extension)
+        {
+            return MimeMapping.GetMimeMapping("f." + (extension ?? "").TrimStart('.'));
+        }
+
+        /// <summary>The portal's folders (the stand-in gives every user every folder).</summary>
+        public static ArrayList GetFoldersByUser(int portalId, bool includeSecure, bool includeDatabase, string permissions)
+        {
+            return new DotNetNuke.Services.FileSystem.FolderController().GetFoldersByPortal(portalId);
+        }
+    }
+
+    /// <summary>Tracked links; the stand-in keeps no click log, so an update records nothing.</summary>
+    public class UrlController
+    {
+        public void UpdateUrl(int portalId, string url, string urlType, bool logActivity, bool trackClicks, int moduleId, bool newWindow) { }
+    }
+
+    public class XmlUtils
+    {
+        public static string XMLEncode(string html)
+        {
+            return "<![CDATA[" + (html ?? "").Replace("]]>", "]]]]><![CDATA[>") + "]]>";
         }
     }
 

@@ -20,13 +20,15 @@ namespace DotNetNuke.Common.Utilities
 
         public static string GetDataBaseOwner()
         {
-            string owner = DotNetNuke.Framework.Providers.ProviderConfiguration.GetProviderConfiguration("data").DefaultProvider.Attributes["databaseOwner"] ?? "";
+            DotNetNuke.Framework.Providers.ProviderConfiguration config = DotNetNuke.Framework.Providers.ProviderConfiguration.GetProviderConfiguration("data");
+            string owner = ((DotNetNuke.Framework.Providers.Provider)config.Providers[config.DefaultProvider]).Attributes["databaseOwner"] ?? "";
             return owner != "" && !owner.EndsWith(".") ? owner + "." : owner;
         }
 
         public static string GetObjectQualifer()
         {
-            string qualifier = DotNetNuke.Framework.Providers.ProviderConfiguration.GetProviderConfiguration("data").DefaultProvider.Attributes["objectQualifier"] ?? "";
+            DotNetNuke.Framework.Providers.ProviderConfiguration config = DotNetNuke.Framework.Providers.ProviderConfiguration.GetProviderConfiguration("data");
+            string qualifier = ((DotNetNuke.Framework.Providers.Provider)config.Providers[config.DefaultProvider]).Attributes["objectQualifier"] ?? "";
             return qualifier != "" && !qualifier.EndsWith("_") ? qualifier + "_" : qualifier;
         }
     }
@@ -47,7 +49,8 @@ namespace DotNetNuke.Framework.Providers
         public string DefaultProviderName;
         public Hashtable Providers = new Hashtable();
 
-        public Provider DefaultProvider { get { return (Provider)Providers[DefaultProviderName]; } }
+        /// <summary>The name of the default provider (the key of Providers).</summary>
+        public string DefaultProvider { get { return DefaultProviderName; } }
 
         public static ProviderConfiguration GetProviderConfiguration(string providerType)
         {
@@ -138,6 +141,27 @@ namespace DotNetNuke.Data
 
         public static DataProvider Instance() { return instance; }
 
+        /// <summary>Runs SQL text with DNN's tokens replaced (SQL Server's constructs made MariaDB's); null when it fails.</summary>
+        public virtual IDataReader ExecuteSQL(string sql)
+        {
+            sql = sql.Replace("{databaseOwner}", DotNetNuke.Common.Utilities.Config.GetDataBaseOwner()).Replace("{objectQualifier}", DotNetNuke.Common.Utilities.Config.GetObjectQualifer());
+            try { return Microsoft.ApplicationBlocks.Data.SqlHelper.ExecuteReader(DotNetNuke.Common.Utilities.Config.GetConnectionString(), CommandType.Text, sql); }
+            catch (MySqlException ex) { DotNetNuke.Services.Exceptions.Exceptions.LogException(ex); return null; }
+        }
+
+        /// <summary>Calls one of the host's procedures with the values in order.</summary>
+        public virtual IDataReader ExecuteReader(string procedureName, params object[] commandParameters)
+        {
+            return Microsoft.ApplicationBlocks.Data.SqlHelper.ExecuteReader(DotNetNuke.Common.Utilities.Config.GetConnectionString(),
+                DotNetNuke.Common.Utilities.Config.GetDataBaseOwner() + DotNetNuke.Common.Utilities.Config.GetObjectQualifer() + procedureName, commandParameters);
+        }
+
+        /// <summary>The portal (column PortalID) that answers to an alias: the stand-in's aliases are the addresses it is asked at.</summary>
+        public virtual IDataReader GetPortalByAlias(string portalAlias)
+        {
+            return Db.Reader("SELECT PortalID FROM {q}Portals WHERE ? = ? ORDER BY PortalID LIMIT 1", portalAlias ?? "", DotNetNuke.Entities.Portals.PortalAliasController.CurrentAlias);
+        }
+
         public virtual void DeleteSearchItems(int moduleId)
         {
             Db.Execute("DELETE FROM {q}SearchItem WHERE ModuleId = ?", moduleId);
@@ -170,7 +194,8 @@ namespace DotNetNuke.Framework
         /// </summary>
         public static object CreateObject(string providerType, string objectNamespace, string objectAssemblyName)
         {
-            DotNetNuke.Framework.Providers.Provider provider = DotNetNuke.Framework.Providers.ProviderConfiguration.GetProviderConfiguration(providerType).DefaultProvider;
+            DotNetNuke.Framework.Providers.ProviderConfiguration config = DotNetNuke.Framework.Providers.ProviderConfiguration.GetProviderConfiguration(providerType);
+            DotNetNuke.Framework.Providers.Provider provider = (DotNetNuke.Framework.Providers.Provider)config.Providers[config.DefaultProvider];
             string typeName = objectNamespace + "." + provider.Name;
             Type type = objectAssemblyName != "" ? Type.GetType(typeName + ", " + objectAssemblyName, false) : null;
             if (type == null) type = System.Web.Compilation.BuildManager.GetType(typeName, true, true);

@@ -18,6 +18,28 @@ namespace DotNetNuke.Entities.Portals
         public string HTTPAlias { get; set; }
     }
 
+    /// <summary>The portal's aliases by name; the stand-in's one portal answers to the address it is asked at.</summary>
+    public class PortalAliasCollection : System.Collections.Specialized.NameObjectCollectionBase
+    {
+        public PortalAliasInfo this[string key] { get { return (PortalAliasInfo)BaseGet(key); } set { BaseSet(key, value); } }
+        public void Add(string key, PortalAliasInfo value) { BaseAdd(key, value); }
+    }
+
+    public class PortalAliasController
+    {
+        public static string CurrentAlias
+        {
+            get { return HttpContext.Current != null ? HttpContext.Current.Request.Url.Authority + DotNetNuke.Common.Globals.ApplicationPath : "localhost"; }
+        }
+
+        public PortalAliasCollection GetPortalAliasByPortalID(int portalId)
+        {
+            PortalAliasCollection aliases = new PortalAliasCollection();
+            if (new PortalController().GetPortal(portalId) != null) aliases.Add(CurrentAlias, new PortalAliasInfo { PortalID = portalId, HTTPAlias = CurrentAlias });
+            return aliases;
+        }
+    }
+
     public class PortalInfo
     {
         public int PortalID { get; set; }
@@ -51,6 +73,11 @@ namespace DotNetNuke.Entities.Portals
         public string DefaultLanguage { get { return "en-US"; } }
         public string Version { get { return Version5; } }
         public string Email { get { return "admin@localhost"; } }
+        public string FooterText { get { return "Copyright " + DateTime.Now.Year + " " + PortalName; } }
+        /// <summary>The portal's disk quota in MB (0: no limit).</summary>
+        public int HostSpace { get { return 0; } }
+        public int SuperTabId { get { return -1; } }
+        public static PortalSettings Current { get { return PortalController.GetCurrentPortalSettings(); } }
         public UserInfo UserInfo { get { return UserController.GetCurrentUserInfo(); } }
         public int UserId { get { return UserInfo.UserID; } }
 
@@ -116,10 +143,32 @@ namespace DotNetNuke.Entities.Portals
             return null;
         }
 
+        /// <summary>The bytes of the files under the portal's home folder.</summary>
+        public long GetPortalSpaceUsedBytes(int portalId)
+        {
+            string dir = GetPortal(portalId).HomeDirectoryMapPath;
+            long total = 0;
+            if (System.IO.Directory.Exists(dir))
+                foreach (string f in System.IO.Directory.GetFiles(dir, "*", System.IO.SearchOption.AllDirectories)) total += new System.IO.FileInfo(f).Length;
+            return total;
+        }
+
         public ArrayList GetPortals()
         {
             return DotNetNuke.Common.Utilities.CBO.FillCollection(Db.Reader(
                 "SELECT p.*, r.RoleName AS AdministratorRoleName FROM {q}Portals p LEFT JOIN {q}Roles r ON r.RoleID = p.AdministratorRoleId ORDER BY p.PortalID"), typeof(PortalInfo));
+        }
+    }
+}
+
+namespace DotNetNuke.Entities.Host
+{
+    public class HostSettings
+    {
+        /// <summary>A host setting's value ("" when it has none).</summary>
+        public static string GetHostSetting(string key)
+        {
+            return Convert.ToString(DotNetNuke.Entities.Portals.PortalController.GetCurrentPortalSettings().HostSettings[key]);
         }
     }
 }
@@ -137,6 +186,10 @@ namespace DotNetNuke.Entities.Tabs
         public bool IsDeleted { get; set; }
         public string SkinSrc { get; set; }
         public string ContainerSrc { get; set; }
+        public int ParentId { get; set; }
+        private ArrayList breadCrumbs;
+        /// <summary>The page and its parents, the top one first (pages here have no parents).</summary>
+        public ArrayList BreadCrumbs { get { return breadCrumbs ?? (breadCrumbs = new ArrayList { this }); } set { breadCrumbs = value; } }
         public string SkinPath { get { return DotNetNuke.Common.Globals.ApplicationPath + "/Portals/_default/Skins/Default/"; } }
         public string ContainerPath { get { return DotNetNuke.Common.Globals.ApplicationPath + "/Portals/_default/Containers/Default/"; } }
         /// <summary>The page's modules; the page renders those whose IsDeleted is still false.</summary>
@@ -199,12 +252,14 @@ namespace DotNetNuke.Entities.Tabs
 
 namespace DotNetNuke.Entities.Users
 {
+    [Serializable]
     public class UserProfile
     {
         public string FirstName { get; set; }
         public string LastName { get; set; }
         public string FullName { get { return (FirstName + " " + LastName).Trim(); } }
         public string PreferredLocale { get; set; }
+        public string Website { get; set; }
         public string GetPropertyValue(string name)
         {
             System.Reflection.PropertyInfo p = GetType().GetProperty(name);
@@ -212,12 +267,14 @@ namespace DotNetNuke.Entities.Users
         }
     }
 
+    [Serializable]
     public class UserMembership
     {
         public string Password { get; set; }
         public bool Approved { get; set; }
     }
 
+    [Serializable]
     public class UserInfo
     {
         private UserProfile profile;
@@ -278,6 +335,11 @@ namespace DotNetNuke.Entities.Users
             return user;
         }
 
+        public static UserInfo GetCachedUser(int portalId, string userName)
+        {
+            return GetUserByName(portalId, userName);
+        }
+
         public static UserInfo GetUserByName(int portalId, string userName)
         {
             return DotNetNuke.Common.Utilities.CBO.FillObject<UserInfo>(Db.Reader("SELECT " + Columns + " FROM {q}Users WHERE Username = ?", userName));
@@ -304,6 +366,11 @@ namespace DotNetNuke.Entities.Users
             return GetUsersByUserName(portalId, isHydrated, "%", pageIndex, pageSize, ref totalRecords);
         }
 
+        public static ArrayList GetUsers(int portalId, bool isHydrated)
+        {
+            return GetUsers(portalId);
+        }
+
         public static ArrayList GetUsers(int portalId)
         {
             int total = 0;
@@ -322,6 +389,15 @@ namespace DotNetNuke.Entities.Users
         {
             UserInfo user = GetUserByName(0, userName);
             return user != null && user.Password == password;
+        }
+
+        /// <summary>The user when the name and password match, else null with LOGIN_FAILURE.</summary>
+        public static UserInfo ValidateUser(int portalId, string userName, string password, string verificationCode, string portalName, string ip, ref DotNetNuke.Security.Membership.UserLoginStatus loginStatus)
+        {
+            UserInfo user = GetUserByName(portalId, userName);
+            if (user == null || user.Password != password) { loginStatus = DotNetNuke.Security.Membership.UserLoginStatus.LOGIN_FAILURE; return null; }
+            loginStatus = user.IsSuperUser ? DotNetNuke.Security.Membership.UserLoginStatus.LOGIN_SUPERUSER : DotNetNuke.Security.Membership.UserLoginStatus.LOGIN_SUCCESS;
+            return user;
         }
     }
 }
@@ -401,6 +477,113 @@ namespace DotNetNuke.Security
         public string InputFilter(string userInput, int filterType)
         {
             return userInput;
+        }
+    }
+}
+
+namespace DotNetNuke.Security.Membership
+{
+    public enum UserLoginStatus { LOGIN_FAILURE = 0, LOGIN_SUCCESS = 1, LOGIN_SUPERUSER = 2, LOGIN_USERLOCKEDOUT = 3, LOGIN_USERNOTAPPROVED = 4 }
+}
+
+namespace DotNetNuke.Security.Permissions
+{
+    /// <summary>A permission a module definition offers: code, key and name (table Permission).</summary>
+    [Serializable]
+    public class PermissionInfo
+    {
+        public PermissionInfo() { PermissionID = -1; ModuleDefID = -1; }
+
+        public int PermissionID { get; set; }
+        public string PermissionCode { get; set; }
+        public int ModuleDefID { get; set; }
+        public string PermissionKey { get; set; }
+        public string PermissionName { get; set; }
+    }
+
+    public class PermissionController
+    {
+        public int AddPermission(PermissionInfo permission)
+        {
+            return Db.Insert("INSERT INTO {q}Permission (PermissionCode, ModuleDefID, PermissionKey, PermissionName) VALUES (?, ?, ?, ?)",
+                permission.PermissionCode, permission.ModuleDefID, permission.PermissionKey, permission.PermissionName);
+        }
+
+        public ArrayList GetPermissionByCodeAndKey(string permissionCode, string permissionKey)
+        {
+            return DotNetNuke.Common.Utilities.CBO.FillCollection(Db.Reader("SELECT * FROM {q}Permission WHERE PermissionCode = ? AND PermissionKey = ?", permissionCode, permissionKey), typeof(PermissionInfo));
+        }
+
+        public ArrayList GetPermissionsByModuleDefID(int moduleDefId)
+        {
+            return DotNetNuke.Common.Utilities.CBO.FillCollection(Db.Reader("SELECT * FROM {q}Permission WHERE ModuleDefID = ? ORDER BY PermissionID", moduleDefId), typeof(PermissionInfo));
+        }
+    }
+
+    /// <summary>A permission given on a module to a role (RoleID; -1 all users, -3 unauthenticated users) or to one user (UserID).</summary>
+    [Serializable]
+    public class ModulePermissionInfo : PermissionInfo
+    {
+        public ModulePermissionInfo() { ModulePermissionID = -1; ModuleID = -1; RoleID = -4; UserID = -1; AllowAccess = true; }
+
+        public int ModulePermissionID { get; set; }
+        public int ModuleID { get; set; }
+        public int RoleID { get; set; }
+        public string RoleName { get; set; }
+        public int UserID { get; set; }
+        public bool AllowAccess { get; set; }
+    }
+
+    public class ModulePermissionCollection : CollectionBase
+    {
+        public ModulePermissionInfo this[int index] { get { return (ModulePermissionInfo)List[index]; } }
+        public int Add(ModulePermissionInfo value) { return List.Add(value); }
+    }
+
+    public class ModulePermissionController
+    {
+        public int AddModulePermission(ModulePermissionInfo permission)
+        {
+            object key = Db.Scalar("SELECT PermissionKey FROM {q}Permission WHERE PermissionID = ?", permission.PermissionID);
+            return Db.Insert("INSERT INTO {q}ModulePermission (ModuleID, PermissionKey, RoleID, PermissionID, UserID, AllowAccess) VALUES (?, ?, ?, ?, ?, ?)",
+                permission.ModuleID, key ?? permission.PermissionKey, permission.RoleID, permission.PermissionID, permission.UserID, permission.AllowAccess);
+        }
+
+        public ModulePermissionCollection GetModulePermissionsCollectionByModuleID(int moduleId)
+        {
+            ModulePermissionCollection list = new ModulePermissionCollection();
+            foreach (ModulePermissionInfo p in DotNetNuke.Common.Utilities.CBO.FillCollection(Db.Reader(
+                "SELECT mp.ModulePermissionID, mp.ModuleID, mp.PermissionKey, mp.RoleID, IFNULL(mp.PermissionID, -1) AS PermissionID, IFNULL(mp.UserID, -1) AS UserID, IFNULL(mp.AllowAccess, 1) AS AllowAccess, r.RoleName " +
+                "FROM {q}ModulePermission mp LEFT JOIN {q}Roles r ON r.RoleID = mp.RoleID WHERE mp.ModuleID = ?", moduleId), typeof(ModulePermissionInfo))) list.Add(p);
+            return list;
+        }
+
+        /// <summary>The roles and users given a key on a module, as ";role;[userid];".</summary>
+        public string GetModulePermissionsByModuleID(DotNetNuke.Entities.Modules.ModuleInfo module, string permissionKey)
+        {
+            string roles = ";";
+            foreach (ModulePermissionInfo p in GetModulePermissionsCollectionByModuleID(module.ModuleID))
+            {
+                if (!p.AllowAccess || !string.Equals(p.PermissionKey, permissionKey, StringComparison.OrdinalIgnoreCase)) continue;
+                if (p.UserID > -1) roles += "[" + p.UserID + "];";
+                else if (p.RoleID == -1) roles += "All Users;";
+                else if (p.RoleID == -3) roles += "Unauthenticated Users;";
+                else if (p.RoleName != "") roles += p.RoleName + ";";
+            }
+            return roles;
+        }
+
+        /// <summary>True when the current user is given the key by one of the permissions.</summary>
+        public static bool HasModulePermission(ModulePermissionCollection permissions, string permissionKey)
+        {
+            UserInfo user = UserController.GetCurrentUserInfo();
+            if (user.IsSuperUser) return true;
+            foreach (ModulePermissionInfo p in permissions)
+            {
+                if (!p.AllowAccess || !string.Equals(p.PermissionKey, permissionKey, StringComparison.OrdinalIgnoreCase)) continue;
+                if (p.UserID > -1 ? p.UserID == user.UserID : p.RoleID == -1 || (p.RoleID == -3 && user.UserID < 0) || (p.RoleName != "" && user.IsInRole(p.RoleName))) return true;
+            }
+            return false;
         }
     }
 }

@@ -23,7 +23,49 @@ using DotNetNuke.UI.Skins;
 
 namespace DotNetNuke.Framework
 {
-    public class DefaultPage : Page
+    /// <summary>Base of the host's pages: the portal of the request.</summary>
+    public class PageBase : Page
+    {
+        public PortalSettings PortalSettings { get { return PortalController.GetCurrentPortalSettings(); } }
+    }
+
+    /// <summary>DNN's page class (Default.aspx): style sheets, description and keywords in the head.</summary>
+    public class CDefault : PageBase
+    {
+        public string Description { get; set; }
+        public string KeyWords { get; set; }
+
+        /// <summary>Adds a style sheet link to the head once per id; isFirst puts it before the others.</summary>
+        public void AddStyleSheet(string id, string href, bool isFirst)
+        {
+            if (Header == null || Header.FindControl(id) != null) return;
+            HtmlLink link = new HtmlLink { ID = id, Href = href };
+            link.Attributes["rel"] = "stylesheet";
+            link.Attributes["type"] = "text/css";
+            if (isFirst) Header.Controls.AddAt(0, link); else Header.Controls.Add(link);
+        }
+
+        public void AddStyleSheet(string id, string href)
+        {
+            AddStyleSheet(id, href, false);
+        }
+
+        protected override void OnPreRender(EventArgs e)
+        {
+            base.OnPreRender(e);
+            if (Header == null) return;
+            if (!string.IsNullOrEmpty(Description)) Header.Controls.Add(new HtmlMeta { Name = "description", Content = Description });
+            if (!string.IsNullOrEmpty(KeyWords)) Header.Controls.Add(new HtmlMeta { Name = "keywords", Content = KeyWords });
+        }
+    }
+
+    /// <summary>Base of the modules' own user controls: the portal of the request.</summary>
+    public class UserControlBase : UserControl
+    {
+        public PortalSettings PortalSettings { get { return PortalController.GetCurrentPortalSettings(); } }
+    }
+
+    public class DefaultPage : CDefault
     {
         protected HtmlGenericControl ContentPane;
         protected PlaceHolder MessagePane;

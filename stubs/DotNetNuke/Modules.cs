@@ -29,6 +29,13 @@ namespace DotNetNuke.Entities.Modules
 
     public interface IUpgradeable { string UpgradeModule(string version); }
 
+    /// <summary>An info class that fills itself from a data row (CBO calls Fill instead of setting properties).</summary>
+    public interface IHydratable
+    {
+        int KeyID { get; set; }
+        void Fill(IDataReader dr);
+    }
+
     public class DesktopModuleInfo
     {
         public int DesktopModuleID { get; set; }
@@ -38,6 +45,14 @@ namespace DotNetNuke.Entities.Modules
         public string Description { get; set; }
         public string Version { get; set; }
         public string BusinessControllerClass { get; set; }
+    }
+
+    public class DesktopModuleController
+    {
+        public DesktopModuleInfo GetDesktopModuleByModuleName(string moduleName)
+        {
+            return CBO.FillObject<DesktopModuleInfo>(Db.Reader("SELECT * FROM {q}DesktopModules WHERE ModuleName = ?", moduleName));
+        }
     }
 
     public class ModuleControlInfo
@@ -104,6 +119,30 @@ namespace DotNetNuke.Entities.Modules
         }
 
         public string BusinessControllerClass { get { return DesktopModule.BusinessControllerClass; } }
+        public string ModuleName { get { return DesktopModule.ModuleName; } }
+
+        /// <summary>The source of the definition's view control.</summary>
+        public string ControlSrc
+        {
+            get { ModuleControlInfo view = ModuleControlInfo.GetModuleControlByControlKey("", ModuleDefID); return view == null ? "" : view.ControlSrc; }
+        }
+
+        /// <summary>The roles given EDIT on the module, as ";role;role;" (administrators always).</summary>
+        public string AuthorizedEditRoles
+        {
+            get
+            {
+                string roles = ";Administrators;";
+                foreach (DataRow r in Db.Table("SELECT r.RoleName FROM {q}ModulePermission p JOIN {q}Roles r ON r.RoleID = p.RoleID WHERE p.ModuleID = ? AND p.PermissionKey = 'EDIT'", ModuleID).Rows)
+                    roles += r[0] + ";";
+                return roles;
+            }
+        }
+
+        public DotNetNuke.Security.Permissions.ModulePermissionCollection ModulePermissions
+        {
+            get { return new DotNetNuke.Security.Permissions.ModulePermissionController().GetModulePermissionsCollectionByModuleID(ModuleID); }
+        }
 
         public ModuleInfo Clone()
         {
@@ -133,6 +172,12 @@ namespace DotNetNuke.Entities.Modules
         public ArrayList GetPortalTabModules(int portalId, int tabId)
         {
             return CBO.FillCollection(Db.Reader(Select + "WHERE tm.TabID = ? ORDER BY tm.PaneName, tm.ModuleOrder, tm.TabModuleID", tabId), typeof(ModuleInfo));
+        }
+
+        /// <summary>Every module of the portal, one row per module.</summary>
+        public ArrayList GetModules(int portalId)
+        {
+            return CBO.FillCollection(Db.Reader(Select + "WHERE m.PortalID = ? AND tm.TabModuleID = (SELECT MIN(t2.TabModuleID) FROM {q}TabModules t2 WHERE t2.ModuleID = m.ModuleID) ORDER BY m.ModuleID", portalId), typeof(ModuleInfo));
         }
 
         public Dictionary<int, ModuleInfo> GetTabModules(int tabId)
@@ -345,6 +390,52 @@ namespace DotNetNuke.Entities.Modules
 
         public virtual void LoadSettings() { }
         public virtual void UpdateSettings() { }
+    }
+}
+
+namespace DotNetNuke.Entities.Modules.Communications
+{
+    public class ModuleCommunicationEventArgs : EventArgs
+    {
+        public string Sender { get; set; }
+        public string Target { get; set; }
+        public string Text { get; set; }
+        public string Type { get; set; }
+        public object Value { get; set; }
+    }
+
+    public delegate void ModuleCommunicationEventHandler(object sender, ModuleCommunicationEventArgs e);
+
+    /// <summary>A module that sends messages to the other modules of the page.</summary>
+    public interface IModuleCommunicator { event ModuleCommunicationEventHandler ModuleCommunication; }
+
+    /// <summary>A module that receives the messages of the page's communicators.</summary>
+    public interface IModuleListener { void OnModuleCommunication(object s, ModuleCommunicationEventArgs e); }
+
+    /// <summary>Joins the module controls of one request: every communicator's messages reach every listener.</summary>
+    public class ModuleCommunicate
+    {
+        public static void LoadCommunicator(System.Web.UI.Control ctrl)
+        {
+            HttpContext ctx = HttpContext.Current;
+            if (ctx == null) return;
+            List<IModuleCommunicator> senders = (List<IModuleCommunicator>)ctx.Items["ModuleCommunicators"] ?? new List<IModuleCommunicator>();
+            List<IModuleListener> listeners = (List<IModuleListener>)ctx.Items["ModuleListeners"] ?? new List<IModuleListener>();
+            ctx.Items["ModuleCommunicators"] = senders;
+            ctx.Items["ModuleListeners"] = listeners;
+            IModuleCommunicator sender = ctrl as IModuleCommunicator;
+            IModuleListener listener = ctrl as IModuleListener;
+            if (sender != null)
+            {
+                foreach (IModuleListener l in listeners) sender.ModuleCommunication += l.OnModuleCommunication;
+                senders.Add(sender);
+            }
+            if (listener != null)
+            {
+                foreach (IModuleCommunicator c in senders) if (!ReferenceEquals(c, listener)) c.ModuleCommunication += listener.OnModuleCommunication;
+                listeners.Add(listener);
+            }
+        }
     }
 }
 

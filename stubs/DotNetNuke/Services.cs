@@ -21,6 +21,19 @@ namespace DotNetNuke.Services.Localization
 {
     public enum CultureDropDownTypes { DisplayName, EnglishName, Lcid, Name, NativeName, TwoLetterIsoCode, ThreeLetterIsoCode }
 
+    public class Locale
+    {
+        public string Code { get; set; }
+        public string Text { get; set; }
+    }
+
+    public class LocaleCollection : System.Collections.Specialized.NameObjectCollectionBase
+    {
+        public Locale this[string key] { get { return (Locale)BaseGet(key); } }
+        public void Add(string key, Locale value) { BaseAdd(key, value); }
+        public object[] AllValues { get { return BaseGetAllValues(); } }
+    }
+
     public class Localization
     {
         public const string LocalResourceDirectory = "App_LocalResources";
@@ -30,6 +43,29 @@ namespace DotNetNuke.Services.Localization
         public static readonly string[] EnabledLocales = { "en-US", "de-DE" };
 
         public static string CurrentCulture { get { return System.Threading.Thread.CurrentThread.CurrentCulture.Name; } }
+
+        /// <summary>The languages in addresses: the stand-in passes the language as a parameter, not in the path.</summary>
+        public static bool UseLanguageInUrl() { return false; }
+
+        public static LocaleCollection GetSupportedLocales()
+        {
+            LocaleCollection locales = new LocaleCollection();
+            foreach (string name in EnabledLocales) locales.Add(name, new Locale { Code = name, Text = new CultureInfo(name).NativeName });
+            return locales;
+        }
+
+        public static Dictionary<string, Locale> GetEnabledLocales()
+        {
+            Dictionary<string, Locale> locales = new Dictionary<string, Locale>();
+            foreach (string name in EnabledLocales) locales[name] = new Locale { Code = name, Text = new CultureInfo(name).NativeName };
+            return locales;
+        }
+
+        /// <summary>A resource file named by the code, in App_LocalResources beside the control.</summary>
+        public static string GetResourceFile(Control ctrl, string fileName)
+        {
+            return ctrl.TemplateSourceDirectory + "/" + LocalResourceDirectory + "/" + fileName;
+        }
 
         public static string GetString(string key)
         {
@@ -169,6 +205,18 @@ namespace DotNetNuke.Services.Tokens
     public class TokenReplace
     {
         private readonly Dictionary<string, object> sources = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
+
+        public TokenReplace(Scope accessLevel) : this(accessLevel, CultureInfo.CurrentCulture.Name, PortalController.GetCurrentPortalSettings(), UserController.GetCurrentUserInfo(), -1) { }
+
+        /// <summary>The user the [User:…] and [Profile:…] tokens show.</summary>
+        public UserInfo User
+        {
+            get { return (UserInfo)sources["User"]; }
+            set { sources["User"] = value; sources["Profile"] = value == null ? null : value.Profile; }
+        }
+
+        /// <summary>The user who looks at the text.</summary>
+        public UserInfo AccessingUser { get; set; }
 
         public TokenReplace() : this(Scope.DefaultSettings, CultureInfo.CurrentCulture.Name, PortalController.GetCurrentPortalSettings(), UserController.GetCurrentUserInfo(), -1) { }
 

@@ -124,6 +124,7 @@ namespace DotNetNuke.UI.Skins
             }
             container.ModuleControl = ctrl;
             container.ContentPane.Controls.Add(ctrl);
+            DotNetNuke.Entities.Modules.Communications.ModuleCommunicate.LoadCommunicator(ctrl);
             return container;
         }
 
@@ -236,6 +237,155 @@ namespace DotNetNuke.UI.UserControls
         }
     }
 
+    /// <summary>The help icon beside a field label: here its help text as a tooltip.</summary>
+    public class HelpButtonControl : Label
+    {
+        public string HelpKey { get; set; }
+        public string ResourceKey { get; set; }
+        public string HelpText { get { return ToolTip; } set { ToolTip = value; } }
+    }
+
+    /// <summary>A section's heading; a click on it shows or hides the section (the control named by Section).</summary>
+    public class SectionHeadControl : Control
+    {
+        public SectionHeadControl() { IsExpanded = true; }
+
+        public string Section { get; set; }
+        public string Text { get; set; }
+        public string ResourceKey { get; set; }
+        public string CssClass { get; set; }
+        public bool IsExpanded { get; set; }
+        public bool IncludeRule { get; set; }
+
+        protected override void Render(HtmlTextWriter writer)
+        {
+            Control c = Parent;
+            while (c != null && !(c is PortalModuleBase)) c = c.Parent;
+            string text = Text;
+            if (!string.IsNullOrEmpty(ResourceKey) && c != null)
+            {
+                string localized = DotNetNuke.Services.Localization.Localization.GetString(ResourceKey, ((PortalModuleBase)c).LocalResourceFile);
+                if (localized != "") text = localized;
+            }
+            Control section = string.IsNullOrEmpty(Section) || NamingContainer == null ? null : NamingContainer.FindControl(Section);
+            string script = section == null ? "" : " onclick=\"var s=document.getElementById('" + section.ClientID + "');s.style.display=s.style.display=='none'?'':'none';\"";
+            writer.Write("<div class=\"" + (CssClass ?? "Head") + "\"" + script + ">" + text + "</div>");
+            if (IncludeRule) writer.Write("<hr />");
+            if (section != null && !IsExpanded) writer.Write("<script>document.getElementById('" + section.ClientID + "').style.display='none';</script>");
+        }
+    }
+
+    /// <summary>
+    /// A link picker: the type (U an address, T a page of the portal, F a file under the portal's
+    /// home folder, given by its path) and the value. Url gives the address, the page id or "FileID=n".
+    /// </summary>
+    public class UrlControl : WebControl, INamingContainer
+    {
+        private DropDownList type;
+        private TextBox text;
+        private DropDownList tabs;
+        private string url = "";
+
+        public string FileFilter { get; set; }
+        public bool ShowTabs { get; set; }
+        public bool ShowFiles { get; set; }
+        public bool ShowUrls { get; set; }
+        public bool ShowNone { get; set; }
+        public bool ShowTrack { get; set; }
+        public bool ShowLog { get; set; }
+        public bool ShowUpLoad { get; set; }
+        public bool Required { get; set; }
+        public int ModuleID { get; set; }
+
+        public string UrlType
+        {
+            get
+            {
+                EnsureChildControls();
+                return type.SelectedValue;
+            }
+            set
+            {
+                EnsureChildControls();
+                if (type.Items.FindByValue(value ?? "") != null) type.SelectedValue = value;
+            }
+        }
+
+        public string Url
+        {
+            get
+            {
+                EnsureChildControls();
+                switch (type.SelectedValue)
+                {
+                    case "T": return tabs.SelectedValue;
+                    case "F":
+                        DotNetNuke.Services.FileSystem.FileInfo file = text.Text.Trim() == "" ? null : new DotNetNuke.Services.FileSystem.FileController().GetFile(text.Text.Trim(), PortalController.GetCurrentPortalSettings().PortalId);
+                        return file == null ? text.Text.Trim() : "FileID=" + file.FileId;
+                    case "N": return "";
+                    default: return text.Text.Trim();
+                }
+            }
+            set
+            {
+                EnsureChildControls();
+                url = value ?? "";
+                int tabId;
+                if (url.StartsWith("FileID=", StringComparison.OrdinalIgnoreCase))
+                {
+                    DotNetNuke.Services.FileSystem.FileInfo file = new DotNetNuke.Services.FileSystem.FileController().GetFileById(int.Parse(url.Substring(7)), PortalController.GetCurrentPortalSettings().PortalId);
+                    type.SelectedValue = "F";
+                    text.Text = file == null ? "" : file.Folder + file.FileName;
+                }
+                else if (int.TryParse(url, out tabId) && tabs.Items.FindByValue(url) != null) { type.SelectedValue = "T"; tabs.SelectedValue = url; }
+                else { type.SelectedValue = url == "" ? "N" : "U"; text.Text = url; }
+            }
+        }
+
+        protected override void CreateChildControls()
+        {
+            type = new DropDownList { ID = "cboUrlType" };
+            type.Items.Add(new ListItem("None", "N"));
+            type.Items.Add(new ListItem("URL", "U"));
+            type.Items.Add(new ListItem("Page", "T"));
+            type.Items.Add(new ListItem("File", "F"));
+            type.SelectedValue = "U";
+            text = new TextBox { ID = "txtUrl" };
+            tabs = new DropDownList { ID = "cboTabs" };
+            foreach (DotNetNuke.Entities.Tabs.TabInfo tab in DotNetNuke.Entities.Tabs.TabController.GetPortalTabs(PortalController.GetCurrentPortalSettings().PortalId, -1, false, "", true, false, false, true, false))
+                tabs.Items.Add(new ListItem(tab.TabName, tab.TabID.ToString()));
+            Controls.Add(type);
+            Controls.Add(text);
+            Controls.Add(tabs);
+        }
+
+        protected override void Render(HtmlTextWriter writer)
+        {
+            writer.Write("<span class=\"dnnUrlControl\">");
+            RenderChildren(writer);
+            writer.Write("</span>");
+        }
+    }
+
+    /// <summary>Two lists: the available items and the assigned ones (ListItems).</summary>
+    public class DualListControl : WebControl
+    {
+        public System.Collections.ArrayList Available { get; set; }
+        public System.Collections.ArrayList Assigned { get; set; }
+        public string DataTextField { get; set; }
+        public string DataValueField { get; set; }
+
+        protected override void Render(HtmlTextWriter writer)
+        {
+            foreach (System.Collections.ArrayList list in new[] { Available, Assigned })
+            {
+                writer.Write("<ul class=\"dnnDualList\">");
+                foreach (ListItem item in list ?? new System.Collections.ArrayList()) writer.Write("<li>" + HttpUtility.HtmlEncode(item.Text) + "</li>");
+                writer.Write("</ul>");
+            }
+        }
+    }
+
     /// <summary>The rich text editor: here a multi-line text box of HTML.</summary>
     public class TextEditor : TextBox
     {
@@ -249,6 +399,134 @@ namespace DotNetNuke.UI.UserControls
         public string ChooseMode { get; set; }
         public string DefaultMode { get; set; }
         public bool ChooseRender { get; set; }
+    }
+}
+
+namespace DotNetNuke.Security.Permissions.Controls
+{
+    /// <summary>
+    /// A grid of permissions (columns) by role (rows: All Users, Unauthenticated Users and the portal's
+    /// roles) with a check box each; a subclass says which permissions there are and which are given,
+    /// and UpdatePermissions hands each box's state to UpdatePermission.
+    /// </summary>
+    public abstract class PermissionsGrid : Control, INamingContainer
+    {
+        private readonly System.Collections.Generic.List<KeyValuePair> boxes = new System.Collections.Generic.List<KeyValuePair>();
+
+        private class KeyValuePair
+        {
+            public DotNetNuke.Security.Permissions.PermissionInfo Permission;
+            public DotNetNuke.Security.Roles.RoleInfo Role;
+            public CheckBox Box;
+        }
+
+        public int PortalId { get { return PortalController.GetCurrentPortalSettings().PortalId; } }
+
+        public virtual void GenerateDataGrid() { }
+
+        protected abstract bool GetEnabled(DotNetNuke.Security.Permissions.PermissionInfo objPerm, DotNetNuke.Security.Roles.RoleInfo role, int column);
+        protected abstract bool GetEnabled(DotNetNuke.Security.Permissions.PermissionInfo objPerm, UserInfo user, int column);
+        protected abstract bool GetPermission(DotNetNuke.Security.Permissions.PermissionInfo objPerm, DotNetNuke.Security.Roles.RoleInfo role, int column);
+        protected abstract System.Collections.ArrayList GetPermissions();
+        protected abstract System.Collections.ArrayList GetUsers();
+        protected abstract void UpdatePermission(DotNetNuke.Security.Permissions.PermissionInfo permission, int roleId, string roleName, bool allowAccess);
+
+        protected override void CreateChildControls()
+        {
+            GenerateDataGrid();
+            System.Collections.ArrayList roles = new System.Collections.ArrayList
+            {
+                new DotNetNuke.Security.Roles.RoleInfo { RoleID = -1, RoleName = "All Users" },
+                new DotNetNuke.Security.Roles.RoleInfo { RoleID = -3, RoleName = "Unauthenticated Users" }
+            };
+            roles.AddRange(new DotNetNuke.Security.Roles.RoleController().GetPortalRoles(PortalId));
+            System.Collections.ArrayList permissions = GetPermissions();
+            Table table = new Table { CssClass = "dnnPermissionsGrid" };
+            TableRow header = new TableRow();
+            header.Cells.Add(new TableHeaderCell());
+            foreach (DotNetNuke.Security.Permissions.PermissionInfo p in permissions) header.Cells.Add(new TableHeaderCell { Text = HttpUtility.HtmlEncode(p.PermissionName) });
+            table.Rows.Add(header);
+            foreach (DotNetNuke.Security.Roles.RoleInfo role in roles)
+            {
+                TableRow row = new TableRow();
+                row.Cells.Add(new TableCell { Text = HttpUtility.HtmlEncode(role.RoleName) });
+                for (int column = 0; column < permissions.Count; column++)
+                {
+                    DotNetNuke.Security.Permissions.PermissionInfo p = (DotNetNuke.Security.Permissions.PermissionInfo)permissions[column];
+                    CheckBox box = new CheckBox { ID = "chk" + (role.RoleID < 0 ? "m" + -role.RoleID : role.RoleID.ToString()) + "_" + column };
+                    box.Checked = GetPermission(p, role, column);
+                    box.Enabled = GetEnabled(p, role, column);
+                    TableCell cell = new TableCell();
+                    cell.Controls.Add(box);
+                    row.Cells.Add(cell);
+                    boxes.Add(new KeyValuePair { Permission = p, Role = role, Box = box });
+                }
+                table.Rows.Add(row);
+            }
+            Controls.Add(table);
+        }
+
+        protected override void OnLoad(EventArgs e)
+        {
+            base.OnLoad(e);
+            EnsureChildControls();
+        }
+
+        /// <summary>Hands each box's state to UpdatePermission.</summary>
+        public void UpdatePermissions()
+        {
+            EnsureChildControls();
+            foreach (KeyValuePair b in boxes) UpdatePermission(b.Permission, b.Role.RoleID, b.Role.RoleName, b.Box.Checked);
+        }
+    }
+}
+
+namespace DotNetNuke.UI.WebControls
+{
+    /// <summary>A challenge the visitor types back: the code is shown as text and kept in view state.</summary>
+    public class CaptchaControl : WebControl, INamingContainer, IPostBackDataHandler
+    {
+        private string entered;
+
+        public string Text { get; set; }
+        public int CaptchaLength { get; set; }
+
+        private string Code
+        {
+            get { return (string)ViewState["Code"]; }
+            set { ViewState["Code"] = value; }
+        }
+
+        /// <summary>True when the text typed in matches the code shown before the post.</summary>
+        public bool IsValid
+        {
+            get { return Code != null && entered != null && string.Equals(entered.Trim(), Code, StringComparison.OrdinalIgnoreCase); }
+        }
+
+        protected override void OnInit(EventArgs e)
+        {
+            base.OnInit(e);
+            Page.RegisterRequiresPostBack(this);
+        }
+
+        public bool LoadPostData(string postDataKey, System.Collections.Specialized.NameValueCollection postCollection)
+        {
+            entered = postCollection[UniqueID];
+            return false;
+        }
+
+        public void RaisePostDataChangedEvent() { }
+
+        protected override void OnPreRender(EventArgs e)
+        {
+            base.OnPreRender(e);
+            Code = new Random().Next(10000, 99999).ToString();
+        }
+
+        protected override void Render(HtmlTextWriter writer)
+        {
+            writer.Write("<span class=\"dnnCaptcha\"><span class=\"dnnCaptchaCode\">" + Code + "</span> " + Text + " <input type=\"text\" name=\"" + UniqueID + "\" /></span>");
+        }
     }
 }
 

@@ -1,9 +1,11 @@
 // Stand-in for Microsoft.ApplicationBlocks.Data.SqlHelper: runs the parts' SQL on MariaDB through
 // MySqlConnector. A procedure name with values becomes CALL name(?, ?, ...) with the values in order;
-// CommandType.Text runs the SQL as given, with its SqlParameters passed by name.
+// CommandType.Text runs the SQL as given, with its SqlParameters passed by name. SQL Server's constructs in
+// SQL text are made MariaDB's (TransactSql).
 using System;
 using System.Data;
 using System.Data.SqlClient;
+using System.Text.RegularExpressions;
 using MySqlConnector;
 
 namespace Microsoft.ApplicationBlocks.Data
@@ -14,7 +16,7 @@ namespace Microsoft.ApplicationBlocks.Data
 
         private static MySqlCommand Command(MySqlConnection connection, CommandType commandType, string commandText, SqlParameter[] parameters)
         {
-            MySqlCommand command = new MySqlCommand(commandText, connection);
+            MySqlCommand command = new MySqlCommand(commandType == CommandType.Text ? TransactSql.ToMariaDb(commandText) : commandText, connection);
             command.CommandType = CommandType.Text;
             if (commandType == CommandType.StoredProcedure)
                 command.CommandText = "CALL " + commandText + "(" + string.Join(", ", Array.ConvertAll(parameters ?? new SqlParameter[0], p => "@" + p.ParameterName.TrimStart('@'))) + ")";
@@ -29,9 +31,31 @@ namespace Microsoft.ApplicationBlocks.Data
             string[] marks = new string[values.Length];
             for (int i = 0; i < marks.Length; i++) marks[i] = "?";
             MySqlCommand command = new MySqlCommand("CALL " + spName + "(" + string.Join(", ", marks) + ")", connection);
-            foreach (object value in values)
+            string[] names = ParameterNames(connection, spName);
+            for (int i = 0; i < values.Length; i++)
+            {
+                object value = values[i];
+                // a procedure's SQL parameter carries SQL text that the procedure runs: it is SQL Server's, made MariaDB's here
+                if (value is string && i < names.Length && names[i].Equals("SQL", StringComparison.OrdinalIgnoreCase)) value = TransactSql.ToMariaDb((string)value);
                 command.Parameters.Add(new MySqlParameter { Value = value ?? DBNull.Value });
+            }
             return command;
+        }
+
+        private static readonly System.Collections.Concurrent.ConcurrentDictionary<string, string[]> parameterNames = new System.Collections.Concurrent.ConcurrentDictionary<string, string[]>(StringComparer.OrdinalIgnoreCase);
+
+        /// <summary>The names of a procedure's parameters in order (parameter discovery), without the p_ prefix.</summary>
+        private static string[] ParameterNames(MySqlConnection connection, string spName)
+        {
+            return parameterNames.GetOrAdd(connection.Database + "." + spName, key =>
+            {
+                var names = new System.Collections.Generic.List<string>();
+                MySqlCommand query = new MySqlCommand("SELECT PARAMETER_NAME FROM information_schema.PARAMETERS WHERE SPECIFIC_SCHEMA = DATABASE() AND SPECIFIC_NAME = @name AND ORDINAL_POSITION > 0 ORDER BY ORDINAL_POSITION", connection);
+                query.Parameters.AddWithValue("@name", spName.Substring(spName.LastIndexOf('.') + 1));
+                using (MySqlDataReader r = query.ExecuteReader())
+                    while (r.Read()) names.Add(Regex.Replace(r.GetString(0), "^p_", "", RegexOptions.IgnoreCase));
+                return names.ToArray();
+            });
         }
 
         private static MySqlConnection Open(string connectionString)

@@ -166,13 +166,13 @@ Public Class BlogPost
         Dim objSearchConditions As New SearchCondition
         objSearchConditions.CreatedByUserID = _userInfo.UserID
 
-        objSearchConditions.ApprovedType = DNNArticle.ApprovedDisplayType.All
-        objSearchConditions.featuredType = DNNArticle.FeaturedDisplayType.All
-        objSearchConditions.activeType = DNNArticle.DisplayType.All
+        objSearchConditions.ApprovedType = ApprovedDisplayType.All
+        objSearchConditions.featuredType = FeaturedDisplayType.All
+        objSearchConditions.activeType = DisplayType.All
         objSearchConditions.modules = blogid.ToString()
 
-        Dim articles As List(Of DNNArticle.DNNArticleInfo) = objArticleController.GetPageArticlesBySQL(objSearchConditions, "publishdate desc", numberOfPosts, -1, False, 1, numberOfPosts)
-        Dim articleinfo As DNNArticle.DNNArticleInfo
+        Dim articles As List(Of DNNArticleInfo) = objArticleController.GetPageArticlesBySQL(objSearchConditions, "publishdate desc", numberOfPosts, -1, False, 1, numberOfPosts)
+        Dim articleinfo As DNNArticleInfo
         Dim myPosts() As Post
         If articles.Count > 0 Then
             ReDim myPosts(articles.Count - 1)
@@ -372,7 +372,7 @@ Public Class BlogPost
         tmpList = catlogctrl.GetByModules(Integer.Parse(blogid), False, True)
 
         Dim displaycategories As New ArrayList
-        For Each objCategory As DNNArticle.CategoryInfo In tmpList
+        For Each objCategory As CategoryInfo In tmpList
             If objCategory.AddRoles = "" Or IsInRoles(objCategory.AddRoles) Then
                 displaycategories.Add(objCategory)
             End If
@@ -381,7 +381,7 @@ Public Class BlogPost
         ReDim myReturn(displaycategories.Count - 1)
         Dim index As Integer
         For index = 0 To displaycategories.Count - 1
-            Dim obj As DNNArticle.CategoryInfo
+            Dim obj As CategoryInfo
             obj = displaycategories(index)
             With myReturn(index)
                 .description = obj.ItemID.ToString() + " " + obj.Title.Replace(".", " ")
@@ -756,15 +756,15 @@ Public Class BlogPost
         Dim newcategories As New CategoryController
         Dim categoryList As ArrayList = newcategories.GetByModules(objArticleInfo.ModuleId, False, True)
         Dim tmpCategories As New Hashtable
-        For Each objcategory As DNNArticle.CategoryInfo In categoryList
+        For Each objcategory As CategoryInfo In categoryList
             tmpCategories.Add(objcategory.ItemID, objcategory.ItemID.ToString() + " " + objcategory.Title.Replace(".", " "))
         Next
 
         Dim articleCategories As New ArticleAssignedCategoriesController
-        Dim catInArray As List(Of DNNArticle.CategoryInfo) = articleCategories.GetArticleCategoriesByArticleID(articleid)
+        Dim catInArray As List(Of CategoryInfo) = articleCategories.GetArticleCategoriesByArticleID(articleid)
         Dim myReturn(catInArray.Count - 1) As String
         Dim index As Integer = 0
-        For Each cat As DNNArticle.CategoryInfo In catInArray
+        For Each cat As CategoryInfo In catInArray
             myReturn(index) = CType(tmpCategories(cat.ItemID), String)
             index += 1
         Next
@@ -773,7 +773,7 @@ Public Class BlogPost
 
     Private Sub UpdateCategories(ByVal categories As String(), ByVal articleid As Integer)
         Dim objArticleAssignedCategoriesController As New ArticleAssignedCategoriesController
-        Dim curCategories As List(Of DNNArticle.CategoryInfo) = objArticleAssignedCategoriesController.GetArticleCategoriesByArticleID(articleid)
+        Dim curCategories As List(Of CategoryInfo) = objArticleAssignedCategoriesController.GetArticleCategoriesByArticleID(articleid)
         Dim newCategories As New List(Of Integer)
 
         Dim cat As String
@@ -782,7 +782,7 @@ Public Class BlogPost
             newCategories.Add(Integer.Parse(itemid_name(0)))
         Next
 
-        Dim catInfo As DNNArticle.CategoryInfo
+        Dim catInfo As CategoryInfo
         Dim oldcatId As Integer
         For Each catInfo In curCategories
             Dim find As Boolean = False

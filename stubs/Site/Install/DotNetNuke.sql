@@ -116,7 +116,10 @@ CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}ModulePermission (
   ModulePermissionID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
   ModuleID INT NOT NULL,
   PermissionKey NVARCHAR(20) NOT NULL,
-  RoleID INT NOT NULL
+  RoleID INT NOT NULL,
+  PermissionID INT NULL,
+  UserID INT NULL,
+  AllowAccess BOOLEAN NOT NULL DEFAULT 1
 )
 GO
 CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}Schedule (
@@ -163,4 +166,36 @@ CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}EventLog (
   LogCreateDate DATETIME NOT NULL,
   LogProperties LONGTEXT NULL
 )
+GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}Folders (
+  FolderID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  PortalID INT NOT NULL,
+  FolderPath NVARCHAR(300) NOT NULL,
+  StorageLocation INT NOT NULL DEFAULT 0
+)
+GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}Files (
+  FileId INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  PortalId INT NOT NULL,
+  FileName NVARCHAR(100) NOT NULL,
+  Extension NVARCHAR(100) NULL,
+  Size INT NOT NULL DEFAULT 0,
+  Width INT NULL,
+  Height INT NULL,
+  ContentType NVARCHAR(200) NULL,
+  Folder NVARCHAR(300) NULL,
+  FolderID INT NOT NULL
+)
+GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}Permission (
+  PermissionID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  PermissionCode NVARCHAR(50) NOT NULL,
+  ModuleDefID INT NOT NULL,
+  PermissionKey NVARCHAR(50) NOT NULL,
+  PermissionName NVARCHAR(50) NOT NULL
+)
+GO
+CREATE PROCEDURE IF NOT EXISTS {databaseOwner}{objectQualifier}GetRolesByUser(p_UserId INT, p_PortalId INT)
+  SELECT r.RoleName, r.RoleID FROM {databaseOwner}{objectQualifier}UserRoles ur JOIN {databaseOwner}{objectQualifier}Roles r ON r.RoleID = ur.RoleID
+  WHERE ur.UserID = p_UserId AND (r.PortalID = p_PortalId OR p_PortalId = -1)
 GO
