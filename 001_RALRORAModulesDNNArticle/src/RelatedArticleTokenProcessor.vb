@@ -1,4 +1,3 @@
-Imports System.IO.StringWriter
 Imports System.IO.Path
 Imports DotNetNuke.Common.Utilities
 Imports DotNetNuke.Common.Utilities.Null

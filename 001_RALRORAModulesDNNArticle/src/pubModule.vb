@@ -1,6 +1,4 @@
-Imports Microsoft.VisualBasic
 Imports System
-Imports System.Web
 Imports System.IO
 
 Imports DotNetNuke

@@ -192,6 +192,21 @@ namespace DotNetNuke.Common.Utilities
             return type.IsValueType ? Activator.CreateInstance(type) : null;
         }
 
+        /// <summary>The value, or the null value of the field's type when the value is DBNull.</summary>
+        public static object SetNull(object objValue, object objField)
+        {
+            if (objValue != DBNull.Value) return objValue;
+            if (objField is int) return NullInteger;
+            if (objField is short) return NullShort;
+            if (objField is DateTime) return NullDate;
+            if (objField is string || objField == null) return NullString;
+            if (objField is bool) return NullBoolean;
+            if (objField is double) return NullDouble;
+            if (objField is decimal) return NullDecimal;
+            if (objField is Guid) return NullGuid;
+            return null;
+        }
+
         public static object GetNull(object field, object dbNull)
         {
             return IsNull(field) ? dbNull : field;

@@ -437,6 +437,14 @@ namespace DotNetNuke.Security.Roles
             return names.ToArray();
         }
 
+        /// <summary>The users of a role of the portal.</summary>
+        public ArrayList GetUsersByRoleName(int portalId, string roleName)
+        {
+            return DotNetNuke.Common.Utilities.CBO.FillCollection(Db.Reader(
+                "SELECT u.UserID, u.PortalID, u.Username, u.FirstName, u.LastName, u.DisplayName, u.Email, u.Password, u.IsSuperUser FROM {q}Users u JOIN {q}UserRoles ur ON ur.UserID = u.UserID JOIN {q}Roles r ON r.RoleID = ur.RoleID WHERE r.PortalID = ? AND r.RoleName = ?",
+                portalId, roleName), typeof(UserInfo));
+        }
+
         public RoleInfo GetRoleByName(int portalId, string roleName)
         {
             return DotNetNuke.Common.Utilities.CBO.FillObject<RoleInfo>(Db.Reader("SELECT * FROM {q}Roles WHERE PortalID = ? AND RoleName = ?", portalId, roleName));
