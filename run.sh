@@ -53,8 +53,9 @@ db_start() {
     mariadb-install-db --datadir="$DATA" --user=root --auth-root-authentication-method=normal >/dev/null
   fi
   if ! mariadb-admin --socket="$DATA/mysqld.sock" -uroot ping >/dev/null 2>&1; then
+    # table names match whatever their case, as on SQL Server (the parts write them in several cases)
     mariadbd --datadir="$DATA" --socket="$DATA/mysqld.sock" --port=$DB_PORT --bind-address=127.0.0.1 \
-      --user=root --pid-file="$DATA/mysqld.pid" --log-error="$DATA/error.log" --sql-mode="" >/dev/null 2>&1 &
+      --user=root --pid-file="$DATA/mysqld.pid" --log-error="$DATA/error.log" --sql-mode="" --lower-case-table-names=1 >/dev/null 2>&1 &
     i=0
     until mariadb-admin --socket="$DATA/mysqld.sock" -uroot ping >/dev/null 2>&1; do
       i=$((i + 1)); [ $i -lt 60 ] || { cat "$DATA/error.log"; exit 1; }; sleep 1

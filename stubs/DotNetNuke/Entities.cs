@@ -116,6 +116,9 @@ namespace DotNetNuke.Entities.Portals
             TabController tc = new TabController();
             HomeTabId = tc.GetHomeTabId(PortalId);
             ActiveTab = tc.GetTab(tabId, PortalId, false) ?? tc.GetTab(HomeTabId, PortalId, false);
+            // a page without a skin or container of its own shows the portal's default ones
+            if (ActiveTab != null && string.IsNullOrEmpty(ActiveTab.SkinSrc)) ActiveTab.SkinSrc = "[G]Skins/Default/Default.ascx";
+            if (ActiveTab != null && string.IsNullOrEmpty(ActiveTab.ContainerSrc)) ActiveTab.ContainerSrc = "[G]Containers/Default/Container.ascx";
             if (ActiveTab != null) ActiveTab.Modules = new ModuleController().GetPortalTabModules(PortalId, ActiveTab.TabID);
         }
     }
