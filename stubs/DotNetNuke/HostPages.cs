@@ -23,10 +23,54 @@ using DotNetNuke.UI.Skins;
 
 namespace DotNetNuke.Framework
 {
-    /// <summary>Base of the host's pages: the portal of the request.</summary>
+    /// <summary>
+    /// Base of the host's pages: the portal of the request. Before the page renders, each control with a
+    /// "resourcekey" attribute gets its text (key.Text), tooltip (key.ToolTip) or validator message
+    /// (key.ErrorMessage) from the resource file of the user control it sits in.
+    /// </summary>
     public class PageBase : Page
     {
         public PortalSettings PortalSettings { get { return PortalController.GetCurrentPortalSettings(); } }
+
+        protected override void Render(HtmlTextWriter writer)
+        {
+            LocalizeControls(this);
+            base.Render(writer);
+        }
+
+        private static void LocalizeControls(Control control)
+        {
+            foreach (Control c in control.Controls)
+            {
+                WebControl wc = c as WebControl;
+                string key = wc == null ? null : wc.Attributes["resourcekey"];
+                if (!string.IsNullOrEmpty(key))
+                {
+                    wc.Attributes.Remove("resourcekey");
+                    string file = ResourceFile(c);
+                    string text = DotNetNuke.Services.Localization.Localization.GetString(key + ".Text", file);
+                    System.Reflection.PropertyInfo p = c.GetType().GetProperty("Text");
+                    if (text != "" && p != null && p.CanWrite && p.PropertyType == typeof(string)) p.SetValue(c, text, null);
+                    string tip = DotNetNuke.Services.Localization.Localization.GetString(key + ".ToolTip", file);
+                    if (tip != "") wc.ToolTip = tip;
+                    BaseValidator validator = c as BaseValidator;
+                    string message = DotNetNuke.Services.Localization.Localization.GetString(key + ".ErrorMessage", file);
+                    if (validator != null && message != "") validator.ErrorMessage = message;
+                }
+                LocalizeControls(c);
+            }
+        }
+
+        /// <summary>The resource file of the module control or user control a control sits in.</summary>
+        private static string ResourceFile(Control c)
+        {
+            while (c != null && !(c is UserControl)) c = c.Parent;
+            if (c == null) return null;
+            DotNetNuke.Entities.Modules.PortalModuleBase module = c as DotNetNuke.Entities.Modules.PortalModuleBase;
+            if (module != null) return module.LocalResourceFile;
+            UserControl uc = (UserControl)c;
+            return uc.TemplateSourceDirectory + "/App_LocalResources/" + System.IO.Path.GetFileName(uc.AppRelativeVirtualPath);
+        }
     }
 
     /// <summary>DNN's page class (Default.aspx): style sheets, description and keywords in the head.</summary>
