@@ -33,6 +33,7 @@ build() {
   mkdir -p "$SITE/bin" "$SITE/DesktopModules"
   # Windows finds DesktopModules whatever its case; the parts also write it "desktopmodules"
   ln -s DesktopModules "$SITE/desktopmodules"
+  ln -s DesktopModules "$SITE/DeskTopModules"
   for d in "$ROOT"/stubs/*/bin/Release "$ROOT"/*/src/bin/Release; do
     [ -d "$d" ] && cp "$d"/*.dll "$d"/*.exe "$SITE/bin/" 2>/dev/null || true
   done
@@ -44,6 +45,10 @@ build() {
     (cd "$src" && find . -type f ! -name '*.cs' ! -name '*.vb' ! -name '*.csproj' ! -name '*.vbproj' \
         ! -name 'package*.json' ! -path './bin/*' ! -path './obj/*' ! -path './node_modules/*' ! -path './Resources/JS/*' \
         -exec sh -c 'mkdir -p "$0/$(dirname "$1")" && cp "$1" "$0/$1"' "$SITE/DesktopModules/$folder" {} \;)
+    # the parts also write their folder in lower case (001 also as DnnArticle)
+    lower=$(echo "$folder" | tr 'A-Z' 'a-z')
+    [ "$lower" = "$folder" ] || ln -s "$folder" "$SITE/DesktopModules/$lower"
+    [ "$folder" != DNNArticle ] || ln -s DNNArticle "$SITE/DesktopModules/DnnArticle"
   done
 }
 

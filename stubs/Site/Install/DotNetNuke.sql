@@ -199,3 +199,12 @@ CREATE PROCEDURE IF NOT EXISTS {databaseOwner}{objectQualifier}GetRolesByUser(p_
   SELECT r.RoleName, r.RoleID FROM {databaseOwner}{objectQualifier}UserRoles ur JOIN {databaseOwner}{objectQualifier}Roles r ON r.RoleID = ur.RoleID
   WHERE ur.UserID = p_UserId AND (r.PortalID = p_PortalId OR p_PortalId = -1)
 GO
+-- DNN's record of its installed versions; the stand-in records none (it is no DNN release and serves no jQuery of its own)
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}Version (
+  VersionId INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Major INT NOT NULL,
+  Minor INT NOT NULL,
+  Build INT NOT NULL,
+  CreatedDate DATETIME NOT NULL
+)
+GO

@@ -1,0 +1,11 @@
+<%@ Control Language="C#" AutoEventWireup="false" Inherits="RALRORA.Modules.DNNArticle.IntegerValue" %>
+<%@ Register TagPrefix="dnn" Namespace="DotNetNuke.UI.UserControls" Assembly="DotNetNuke" %>
+<table>
+  <tr>
+  <td id="tdlb" runat="server">
+    <dnn:LabelControl id="lbTitle" runat="server" />
+    <asp:TextBox id="txtValue" runat="server" />
+    <asp:RangeValidator id="rv" runat="server" ControlToValidate="txtValue" Display="Dynamic" ErrorMessage="*" Type="Integer" />
+    <asp:RequiredFieldValidator id="rq" runat="server" ControlToValidate="txtValue" Display="Dynamic" ErrorMessage="*" />
+  </td></tr>
+</table>
