@@ -165,7 +165,7 @@ Public Class CommentTokenProcessor
     Private Function GetProviders() As List(Of String)
         Dim lst As New List(Of String)
         Dim strFile As String
-        strFile = HttpContext.Current.Server.MapPath("~\desktopmodules\DnnArticle\Components\TokenProcessor\manifests\CommentTokenProviders.xml")
+        strFile = HttpContext.Current.Server.MapPath("~/desktopmodules/DnnArticle/Components/TokenProcessor/manifests/CommentTokenProviders.xml")
         If System.IO.File.Exists(strFile) Then
             Dim sr As StreamReader = System.IO.File.OpenText(strFile)
             Dim contents As String = sr.ReadToEnd()

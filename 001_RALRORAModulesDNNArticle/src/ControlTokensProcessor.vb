@@ -34,7 +34,7 @@ Public Class ControlTokensProcessor
     Private Function GetProviders() As Hashtable
         Dim ht As New Hashtable
         Dim strFile As String
-        strFile = HttpContext.Current.Server.MapPath("~\desktopmodules\DnnArticle\Components\TokenProcessor\manifests\ControlTokenProviders.xml")
+        strFile = HttpContext.Current.Server.MapPath("~/desktopmodules/DnnArticle/Components/TokenProcessor/manifests/ControlTokenProviders.xml")
         If System.IO.File.Exists(strFile) Then
             Dim sr As StreamReader = System.IO.File.OpenText(strFile)
             Dim contents As String = sr.ReadToEnd()

@@ -7,7 +7,7 @@ Public Class StringTokenProcessor
     Private Shared sharedins As StringTokenProcessor = Nothing
     Private Function GetProviders() As List(Of String)
         Dim temp As New List(Of String)
-        Dim XMLPath As String = System.Web.HttpContext.Current.Server.MapPath("~\desktopmodules\DnnArticle\Components\TokenProcessor\manifests\StringTokenProviders.xml")
+        Dim XMLPath As String = System.Web.HttpContext.Current.Server.MapPath("~/desktopmodules/DnnArticle/Components/TokenProcessor/manifests/StringTokenProviders.xml")
         If File.Exists(XMLPath) = True Then
             Dim sr As StreamReader = File.OpenText(XMLPath)
             Dim str As String = sr.ReadToEnd()

@@ -270,7 +270,7 @@ Public Class ctlAttachedFile
                         Dim fielname As String = ""
                         Dim Message As String
                         fielname = Now.Ticks.ToString & Path.GetFileName(FileCtl.PostedFile.FileName)
-                        Message = UploadFile(savepath & "\", CStr(Me.Settings("UploadFileDefaultPath")), FileCtl.PostedFile, fielname)
+                        Message = UploadFile(savepath & "/", CStr(Me.Settings("UploadFileDefaultPath")), FileCtl.PostedFile, fielname)
                         objDNNArticleFileInfo.URL = CStr(Me.Settings("UploadFileDefaultPath")) & fielname
                         SaveToS3(objDNNArticleFileInfo, Me.PortalID, PortalSettings.HomeDirectory, _ParentModule.UserId, _wrapper)
                     End If

@@ -202,6 +202,12 @@ namespace DotNetNuke.Framework
             return Activator.CreateInstance(type);
         }
 
+        /// <summary>An instance of the type named (looked up in the site's assemblies).</summary>
+        public static object CreateObject(string typeName, string cacheKey, bool useCache)
+        {
+            return CreateObject(typeName, cacheKey);
+        }
+
         public static object CreateObject(string typeName, string cacheKey)
         {
             return Activator.CreateInstance(System.Web.Compilation.BuildManager.GetType(typeName, true, true));
