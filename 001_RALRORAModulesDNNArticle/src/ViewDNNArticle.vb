@@ -45,7 +45,7 @@ Public MustInherit Class ViewDNNArticle
           ReturnURL = ""
         End If
       End If
-      Me.ltscript.Text = " <script type='text/javascript' src='" & ResolveUrl("~/desktopmodules/dnnarticle/virtualpaginate.js") & "' />"
+      Me.ltscript.Text = " <script type='text/javascript' src='" & ResolveUrl("~/desktopmodules/dnnarticle/virtualpaginate.js") & "'></script>"
       DisplayArticle()
     Catch exc As Exception
       'Module failed to load

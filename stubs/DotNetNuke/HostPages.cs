@@ -177,6 +177,8 @@ namespace DotNetNuke.Framework
         {
             int mid;
             ModuleInfo module = int.TryParse(Request.QueryString["mid"] ?? Request.QueryString["moduleid"], out mid) ? new ModuleController().GetModule(mid, ps.ActiveTab.TabID) : null;
+            // a module's control asked for on another page (an edit link from a view page) shows the module of its own page
+            if (module == null && mid > 0) module = new ModuleController().GetModule(mid, -1);
             ModuleControlInfo control = module == null ? null : ModuleControlInfo.GetModuleControlByControlKey(key, module.ModuleDefID);
             if (control == null)
             {
