@@ -100,7 +100,7 @@ Public Class RssBuilder
 
         sb.Append("<?xml version=""1.0"" ?>" + vbCrLf)
         sb.Append("<rss version=""2.0""")
-        sb.Append(" xmlns:atom=""http://www.w3.org/2005/Atom"">" + vbCrLf)
+        sb.Append(" xmlns:atom=""http://www.w3.org/2005/Atom"" xmlns:dc=""http://purl.org/dc/elements/1.1/"">" + vbCrLf)
 
         sb.Append(WriteElement("channel", 1))
         sb.Append("<atom:link href=""http://dallas.example.com/rss.xml"" rel=""self"" type=""application/rss+xml"" />")
