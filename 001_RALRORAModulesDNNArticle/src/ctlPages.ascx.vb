@@ -57,6 +57,7 @@ Partial Public Class ctlPages
         If Not (objDNNArticlePage Is Nothing) Then
             objDNNArticlePage.Content = txtPage.Text
             objDNNArticlePage.Title = txtPageTitle.Text
+            objDNNArticlePageController.UpdateDNNArticlePage(objDNNArticlePage)
 
             If txtPageOrder.Text <> "" Then
                 objDNNArticlePage.Page = Integer.Parse(txtPageOrder.Text)

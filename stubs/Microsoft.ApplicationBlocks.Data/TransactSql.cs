@@ -20,11 +20,38 @@ namespace Microsoft.ApplicationBlocks.Data
             sql = Regex.Replace(sql, @"from\s+(dbo\.)?sysobjects\s+where\s+id\s*=\s*object_id\(\s*N?'([^']*)'\s*\)\s+and\s+OBJECTPROPERTY\(\s*id\s*,\s*N?'IsTable'\s*\)\s*=\s*1",
                 "from information_schema.tables where table_schema = database() and table_name = '$2'", I);
             sql = Regex.Replace(sql, @"SERVERPROPERTY\(\s*'productversion'\s*\)", "VERSION()", I);
-            sql = Regex.Replace(sql, @"(?<![\w@'])N'", "'");
-            sql = Regex.Replace(sql, @"\bgetdate\(\s*\)", "NOW()", I);
-            sql = Regex.Replace(sql, @"(?<=[\s=(,<>])(\d+)(?=[A-Za-z_])", "$1 ");
+            sql = OutsideQuotes(sql, part =>
+            {
+                part = Regex.Replace(part, @"(?<![\w@])N$", "");
+                part = Regex.Replace(part, @"\bgetdate\(\s*\)", "NOW()", I);
+                return Regex.Replace(part, @"(?<=[\s=(,<>])(\d+)(?=[A-Za-z_])", "$1 ");
+            });
             sql = Functions(sql);
             return Top(sql);
+        }
+
+        /// <summary>Changes the text between string literals ('...'); the literals stay as they are.</summary>
+        private static string OutsideQuotes(string sql, Func<string, string> change)
+        {
+            StringBuilder result = new StringBuilder();
+            int i = 0;
+            while (i < sql.Length)
+            {
+                int quote = sql.IndexOf('\'', i);
+                if (quote < 0) { result.Append(change(sql.Substring(i))); break; }
+                result.Append(change(sql.Substring(i, quote - i)));
+                int end = quote + 1;
+                while (true)
+                {
+                    end = sql.IndexOf('\'', end);
+                    if (end < 0) { end = sql.Length - 1; break; }
+                    if (end + 1 < sql.Length && sql[end + 1] == '\'') { end += 2; continue; }
+                    break;
+                }
+                result.Append(sql, quote, end - quote + 1);
+                i = end + 1;
+            }
+            return result.ToString();
         }
 
         /// <summary>CHARINDEX(a, b) becomes LOCATE(a, b), DATEDIFF(day, a, b) DATEDIFF(b, a); a '+' between strings in their arguments becomes CONCAT.</summary>

@@ -1,7 +1,7 @@
 -- The DNN stand-in's seed data: one portal, its roles, the seeded users (see README) and the home page.
 SET SESSION sql_mode = CONCAT(@@sql_mode, ',NO_AUTO_VALUE_ON_ZERO')
 GO
-INSERT INTO {databaseOwner}{objectQualifier}HostSettings (SettingName, SettingValue) VALUES ('GUID', '{HostGuid}')
+INSERT INTO {databaseOwner}{objectQualifier}HostSettings (SettingName, SettingValue) VALUES ('GUID', '{HostGuid}'), ('FileExtensions', 'jpg,jpeg,jpe,gif,bmp,png,txt,pdf,doc,docx,xls,xlsx,zip,xml,css,htm,html')
 GO
 INSERT INTO {databaseOwner}{objectQualifier}Roles (RoleID, PortalID, RoleName, Description) VALUES
   (0, 0, 'Administrators', 'Portal administrators'),
