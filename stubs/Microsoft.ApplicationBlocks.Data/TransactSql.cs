@@ -125,7 +125,11 @@ namespace Microsoft.ApplicationBlocks.Data
                     else if (c == '(') depth++;
                     else if (c == ')' && --depth < 0) { end = i; break; }
                 }
-                sql = sql.Substring(0, m.Index) + "select " + rest.Substring(0, end) + " LIMIT " + m.Groups[1].Value + " " + rest.Substring(end);
+                // without an ORDER BY, SQL Server's TOP takes the rows in the order of the select's ROW_NUMBER() OVER (ORDER BY ...)
+                string select = rest.Substring(0, end);
+                Match rowNumber = Regex.Match(select, @"ROW_NUMBER\(\)\s*OVER\s*\([^)]*\)\s*as\s+(\w+)", I);
+                if (rowNumber.Success && !Regex.IsMatch(Regex.Replace(select, @"\([^()]*\)", ""), @"\border\s+by\b", I)) select += " ORDER BY " + rowNumber.Groups[1].Value;
+                sql = sql.Substring(0, m.Index) + "select " + select + " LIMIT " + m.Groups[1].Value + " " + rest.Substring(end);
                 m = Regex.Match(sql, @"\bselect\s+top\s+(\d+)\s+", I);
             }
             return sql;
