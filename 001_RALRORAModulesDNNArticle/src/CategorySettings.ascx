@@ -92,13 +92,13 @@
     </div>
     <div class="dnnFormItem">
 <dnn:LabelControl id="lbCategoryViewOrder" runat="server" />
-<asp:DropDownList id="cboCategoryViewField" runat="server" />
-<asp:DropDownList id="cboCategoryOrder" runat="server" />
+<asp:DropDownList id="cboCategoryViewField" runat="server"><asp:ListItem Value="ViewOrder">View order</asp:ListItem><asp:ListItem Value="Title">Title</asp:ListItem><asp:ListItem Value="CreatedDate">Created date</asp:ListItem></asp:DropDownList>
+<asp:DropDownList id="cboCategoryOrder" runat="server"><asp:ListItem Value="ASC">Ascending</asp:ListItem><asp:ListItem Value="DESC">Descending</asp:ListItem></asp:DropDownList>
     </div>
     <div class="dnnFormItem">
 <dnn:LabelControl id="lbOrderField" runat="server" />
-<asp:DropDownList id="cboOrderField" runat="server" />
-<asp:DropDownList id="cboOrder" runat="server" />
+<asp:DropDownList id="cboOrderField" runat="server"><asp:ListItem Value="PublishDate">Publish date</asp:ListItem><asp:ListItem Value="Title">Title</asp:ListItem><asp:ListItem Value="ViewOrder">View order</asp:ListItem><asp:ListItem Value="CreatedDate">Created date</asp:ListItem></asp:DropDownList>
+<asp:DropDownList id="cboOrder" runat="server"><asp:ListItem Value="DESC">Descending</asp:ListItem><asp:ListItem Value="ASC">Ascending</asp:ListItem></asp:DropDownList>
     </div>
     <div class="dnnFormItem">
 <dnn:LabelControl id="lbPopularonDemand" runat="server" />

@@ -37,7 +37,8 @@ namespace DotNetNuke.Services.Localization
     public class Localization
     {
         public const string LocalResourceDirectory = "App_LocalResources";
-        public const string SharedResourceFile = "~/App_GlobalResources/SharedResources.resx";
+        // DNN keeps it in App_GlobalResources, which ASP.NET would compile (and hangs doing so on Mono): the stand-in keeps it in Resources
+        public const string SharedResourceFile = "~/Resources/SharedResources.resx";
 
         /// <summary>The languages enabled on the site (en-US is the portal's default).</summary>
         public static readonly string[] EnabledLocales = { "en-US", "de-DE" };
