@@ -163,10 +163,12 @@ Public Class ControlTokensProcessor
             ' through to the provider lookup.
             If para = "CTLRATING" And Not ctlView Is Nothing Then
                 Dim ctlRating As ctlRating = ctlView.LoadControl(DotNetNuke.Common.Globals.ResolveUrl("~/desktopmodules/dnnarticle/ctlRating.ascx"))
+                ctlRating.ID = "ctlRating"
                 ctlView.SetRating(ctlRating)
                 pl.Controls.Add(ctlRating)
             ElseIf para = "CTLCOMMENT" And Not ctlView Is Nothing Then
                 Dim ctlComent As ctlComment = ctlView.LoadControl(DotNetNuke.Common.Globals.ResolveUrl("~/desktopmodules/dnnarticle/ctlComment.ascx"))
+                ctlComent.ID = "ctlComment"
                 ctlView.SetComment(ctlComent)
                 pl.Controls.Add(ctlComent)
             Else

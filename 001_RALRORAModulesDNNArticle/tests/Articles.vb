@@ -31,6 +31,29 @@ Public Module Articles
         SiteClient.Sql("DELETE FROM ModuleSettings WHERE ModuleID = @p0 AND SettingName = @p1", moduleId, name)
     End Sub
 
+    ''' <summary>A module's settings as they are, to be put back with RestoreSettings.</summary>
+    Public Function SaveSettings(ByVal moduleId As Integer) As List(Of String())
+        Dim saved As New List(Of String())
+        Using c As New MySqlConnector.MySqlConnection(SiteClient.ConnectionString)
+            c.Open()
+            Dim cmd As New MySqlConnector.MySqlCommand("SELECT SettingName, SettingValue FROM ModuleSettings WHERE ModuleID = @m", c)
+            cmd.Parameters.AddWithValue("@m", moduleId)
+            Using r As MySqlConnector.MySqlDataReader = cmd.ExecuteReader()
+                While r.Read()
+                    saved.Add({r.GetString(0), If(r.IsDBNull(1), Nothing, r.GetString(1))})
+                End While
+            End Using
+        End Using
+        Return saved
+    End Function
+
+    Public Sub RestoreSettings(ByVal moduleId As Integer, ByVal saved As List(Of String()))
+        SiteClient.Sql("DELETE FROM ModuleSettings WHERE ModuleID = @p0", moduleId)
+        For Each s As String() In saved
+            Setting(moduleId, s(0), s(1))
+        Next
+    End Sub
+
     ''' <summary>A category of the article module (the category editor is another screen's job).</summary>
     Public Function NewCategory(ByVal title As String, Optional ByVal viewRoles As String = Nothing) As Integer
         Return CInt(SiteClient.Sql("CALL RALRORA_DNNArticleCategoryAdd(@p0, '', @p1, @p1, 0, NOW(), '1', NULL, 0, NULL, 0, 0, NULL, @p2, NULL, NULL)", List(1), title, viewRoles))

@@ -14,6 +14,7 @@ Public Class EditTests
         Dim catA As String = Unique("News"), catB As String = Unique("Sport")
         NewCategory(catA) : NewCategory(catB)
         Dim fieldId As Integer = CInt(SiteClient.Sql("CALL RALRORA_ExtraFieldAdd(@p0, '<MyTextBoxType><Tag>Color</Tag><Title>Color</Title></MyTextBoxType>', 'TextBox', 1)", List(1)))
+        Dim saved As List(Of String()) = SaveSettings(List(1))
         Setting(List(1), "TagEnter", "2")
         Setting(List(1), "AllowVersion", "True")
         Setting(List(1), "AllowExtraField", "True")
@@ -81,6 +82,7 @@ Public Class EditTests
             Assert.Contains("The title is required.", host.Html)
             Assert.Equal(count, CLng(SiteClient.Sql("SELECT COUNT(*) FROM RALRORA_DNNArticle")))
         Finally
+            RestoreSettings(List(1), saved)
             SiteClient.Sql("DELETE FROM RALRORA_ExtraField WHERE ItemID = @p0", fieldId)
         End Try
     End Sub

@@ -23,6 +23,7 @@ Public Class ViewTests
         Dim hiddenId As Integer = AddArticle(host, hidden, {catA})
         SiteClient.Sql("UPDATE RALRORA_DNNArticle SET ViewRoles = 'Administrators;' WHERE ItemID = @p0", hiddenId)
         AddArticle(host, other, {catB})
+        Dim saved As List(Of String()) = SaveSettings(List(1))
         Setting(List(1), "template", "<div class=""item"">ITEM[[TITLE]]</div>")
         Setting(List(1), "TemplateTypeSetting", "2")
         Setting(List(1), "PageSize", "2")
@@ -51,9 +52,7 @@ Public Class ViewTests
             Dim feedTitles As List(Of String) = feed.SelectNodes("/rss/channel/item/title").Cast(Of XmlNode)().Select(Function(n) n.InnerText).ToList()
             Assert.Equal(titles.OrderBy(Function(t) t), feedTitles.OrderBy(Function(t) t))
         Finally
-            For Each s As String In {"template", "TemplateTypeSetting", "PageSize", "EnablePage", "CheckPermission"}
-                ClearSetting(List(1), s)
-            Next
+            RestoreSettings(List(1), saved)
         End Try
     End Sub
 
@@ -73,6 +72,7 @@ Public Class ViewTests
         SiteClient.Sql("CALL RALRORA_AddDNNArticlePage(@p0, '<p>Second page text</p>', 1, 'Part two')", id)
         SiteClient.Sql("CALL RALRORA_AddDNNArticleFile(@p0, 'notes.txt', 'Reading notes', 1, NULL)", id)
         SiteClient.Sql("CALL RALRORA_AddRelatedDNNArticle(@p0, @p1)", id, olderId)
+        Dim saved As List(Of String()) = SaveSettings(List(1))
         SiteClient.Sql("UPDATE RALRORA_DNNArticle SET ExtraFields = '<ArrayOfExtraFieldInfo><ExtraFieldInfo><Type>TextBox</Type><MyTextBox><Tag>Mood</Tag><Title>Mood</Title><Text>cheerful</Text></MyTextBox></ExtraFieldInfo></ArrayOfExtraFieldInfo>' WHERE ItemID = @p0", id)
         Setting(List(1), "ViewTemplate", "<h2>VIEW[[TITLE]]</h2>[PRINTICON]<div>[PAGECONTENT]</div>[MOOD]" &
             "[PREVARTICLE:0,PublishDate DESC]PREV[[TITLE]][/PREVARTICLE][NEXTARTICLE:0,PublishDate DESC]NEXT[[TITLE]][/NEXTARTICLE]<div>[ATTACHMENT]</div><div>[RELATEDARTICLES]</div>")
@@ -97,9 +97,7 @@ Public Class ViewTests
             Assert.Contains("PREV[" & newer & "]", host.Html)
             Assert.Contains("NEXT[" & older & "]", host.Html)
         Finally
-            For Each s As String In {"ViewTemplate", "ViewTemplateTypeSetting", "PaginationTemplate"}
-                ClearSetting(List(1), s)
-            Next
+            RestoreSettings(List(1), saved)
         End Try
     End Sub
 

@@ -132,6 +132,7 @@ namespace DotNetNuke.Framework
                     if (!module.IsDeleted && ModuleController.CanView(module, user)) new Pane(ContentPane).InjectModule(module);
             }
             else if (ctl == "Module") ShowSettings(ps, user);
+            else if (ctl == "Login") Response.Redirect(DotNetNuke.Common.Globals.ApplicationPath + "/Login.aspx?ReturnUrl=" + HttpUtility.UrlEncode(Request.QueryString["returnurl"] ?? Request.RawUrl), true);
             else ShowControl(ps, user, ctl);
         }
 
