@@ -8,7 +8,7 @@
 <%@ Register TagPrefix="dnnarticle" TagName="ctlPages" Src="ctlPages.ascx" %>
 <%@ Register TagPrefix="dnnarticle" TagName="ctlRelatedArticles" Src="ctlRelatedArticles.ascx" %>
 <asp:Panel id="EditPanel" runat="server">
-<asp:Menu id="mnEdit" runat="server" Orientation="Horizontal" CssClass="DNNArticleEditMenu">
+<asp:Menu id="mnEdit" runat="server" Orientation="Horizontal" RenderingMode="Table" CssClass="DNNArticleEditMenu">
   <Items>
     <asp:MenuItem Text="Article" Value="0" Selected="true" />
     <asp:MenuItem Text="Pages" Value="1" />
@@ -96,7 +96,7 @@
       <td><asp:DataList id="lstPages" runat="server"><ItemTemplate><asp:Label id="lblPageTitle" runat="server" Text='<%# Eval("Title") %>' /> <asp:Label id="lblPageContent" runat="server" Text='<%# Eval("Content") %>' /></ItemTemplate></asp:DataList></td></tr>
   </table>
 </asp:Panel>
-<asp:Menu id="Menu1" runat="server" Orientation="Horizontal" CssClass="DNNArticleEditMenu">
+<asp:Menu id="Menu1" runat="server" Orientation="Horizontal" RenderingMode="Table" CssClass="DNNArticleEditMenu">
   <Items>
     <asp:MenuItem Text="Article" Value="0" Selected="true" />
     <asp:MenuItem Text="Pages" Value="1" />

@@ -6,7 +6,7 @@
     <asp:LinkButton id="cmdAddPage" runat="server" CssClass="CommandButton" CausesValidation="false" />
     <asp:LinkButton id="cmdSavePage" runat="server" CssClass="CommandButton" ValidationGroup="Pages" />
     <asp:LinkButton id="cmdDeletePage" runat="server" CssClass="CommandButton" CausesValidation="false" />
-    <asp:Menu id="mnPage" runat="server" Orientation="Horizontal" />
+    <asp:Menu id="mnPage" runat="server" Orientation="Horizontal" RenderingMode="Table" />
   </td></tr>
 </table>
 <table id="tbPage" runat="server">

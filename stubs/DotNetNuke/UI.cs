@@ -271,7 +271,13 @@ namespace DotNetNuke.UI.UserControls
             string script = section == null ? "" : " onclick=\"var s=document.getElementById('" + section.ClientID + "');s.style.display=s.style.display=='none'?'':'none';\"";
             writer.Write("<div class=\"" + (CssClass ?? "Head") + "\"" + script + ">" + text + "</div>");
             if (IncludeRule) writer.Write("<hr />");
-            if (section != null && !IsExpanded) writer.Write("<script>document.getElementById('" + section.ClientID + "').style.display='none';</script>");
+        }
+
+        protected override void OnPreRender(EventArgs e)
+        {
+            base.OnPreRender(e);
+            Control section = string.IsNullOrEmpty(Section) || NamingContainer == null ? null : NamingContainer.FindControl(Section);
+            if (section != null && !IsExpanded) Page.ClientScript.RegisterStartupScript(GetType(), section.ClientID, "document.getElementById('" + section.ClientID + "').style.display='none';", true);
         }
     }
 
