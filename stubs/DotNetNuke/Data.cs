@@ -20,15 +20,13 @@ namespace DotNetNuke.Common.Utilities
 
         public static string GetDataBaseOwner()
         {
-            DotNetNuke.Framework.Providers.ProviderConfiguration config = DotNetNuke.Framework.Providers.ProviderConfiguration.GetProviderConfiguration("data");
-            string owner = ((DotNetNuke.Framework.Providers.Provider)config.Providers[config.DefaultProvider]).Attributes["databaseOwner"] ?? "";
+            string owner = DotNetNuke.Framework.Providers.ProviderConfiguration.GetProviderConfiguration("data").DefaultProviderObject.Attributes["databaseOwner"] ?? "";
             return owner != "" && !owner.EndsWith(".") ? owner + "." : owner;
         }
 
         public static string GetObjectQualifer()
         {
-            DotNetNuke.Framework.Providers.ProviderConfiguration config = DotNetNuke.Framework.Providers.ProviderConfiguration.GetProviderConfiguration("data");
-            string qualifier = ((DotNetNuke.Framework.Providers.Provider)config.Providers[config.DefaultProvider]).Attributes["objectQualifier"] ?? "";
+            string qualifier = DotNetNuke.Framework.Providers.ProviderConfiguration.GetProviderConfiguration("data").DefaultProviderObject.Attributes["objectQualifier"] ?? "";
             return qualifier != "" && !qualifier.EndsWith("_") ? qualifier + "_" : qualifier;
         }
     }
@@ -49,8 +47,9 @@ namespace DotNetNuke.Framework.Providers
         public string DefaultProviderName;
         public Hashtable Providers = new Hashtable();
 
-        /// <summary>The name of the default provider (the key of Providers).</summary>
+        /// <summary>The name of the default provider (its entry in Providers), as in DNN.</summary>
         public string DefaultProvider { get { return DefaultProviderName; } }
+        public Provider DefaultProviderObject { get { return (Provider)Providers[DefaultProviderName]; } }
 
         public static ProviderConfiguration GetProviderConfiguration(string providerType)
         {
@@ -194,8 +193,7 @@ namespace DotNetNuke.Framework
         /// </summary>
         public static object CreateObject(string providerType, string objectNamespace, string objectAssemblyName)
         {
-            DotNetNuke.Framework.Providers.ProviderConfiguration config = DotNetNuke.Framework.Providers.ProviderConfiguration.GetProviderConfiguration(providerType);
-            DotNetNuke.Framework.Providers.Provider provider = (DotNetNuke.Framework.Providers.Provider)config.Providers[config.DefaultProvider];
+            DotNetNuke.Framework.Providers.Provider provider = DotNetNuke.Framework.Providers.ProviderConfiguration.GetProviderConfiguration(providerType).DefaultProviderObject;
             string typeName = objectNamespace + "." + provider.Name;
             Type type = objectAssemblyName != "" ? Type.GetType(typeName + ", " + objectAssemblyName, false) : null;
             if (type == null) type = System.Web.Compilation.BuildManager.GetType(typeName, true, true);

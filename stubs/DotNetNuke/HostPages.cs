@@ -1,6 +1,6 @@
 // Stand-in for DNN's host pages: Default.aspx shows a page's modules or one module control by its
 // key, and the module settings page; Login.aspx signs a seeded user in; Host.aspx (hosts only)
-// runs a scheduled task, indexes search and exports or imports a module's content.
+// runs a scheduled task, indexes search, exports or imports a module's content and upgrades a module again.
 using System;
 using System.Collections;
 using System.Data;
@@ -99,9 +99,10 @@ namespace DotNetNuke.Framework
             base.OnPreRender(e);
             if (Header == null) return;
             if (!string.IsNullOrEmpty(Description)) Header.Controls.Add(new HtmlMeta { Name = "description", Content = Description });
-            if (!string.IsNullOrEmpty(KeyWords)) Header.Controls.Add(new HtmlMeta { Name = "keywords", Content = KeyWords });
+            if (!string.IsNullOrEmpty(KeyWords) && KeyWords.Trim(',', ' ') != "") Header.Controls.Add(new HtmlMeta { Name = "keywords", Content = KeyWords.Trim(',', ' ') });
         }
     }
+
 
     /// <summary>Base of the modules' own user controls: the portal of the request.</summary>
     public class UserControlBase : UserControl
@@ -117,6 +118,7 @@ namespace DotNetNuke.Framework
         private ModuleSettingsBase settingsControl;
         private TextBox settingsTitle;
         private ModuleInfo settingsModule;
+        private System.Collections.Generic.List<System.Tuple<DotNetNuke.Security.Permissions.PermissionInfo, DotNetNuke.Security.Roles.RoleInfo, CheckBox>> permissionBoxes;
 
         protected override void OnInit(EventArgs e)
         {
@@ -124,12 +126,23 @@ namespace DotNetNuke.Framework
             PortalSettings ps = PortalController.GetCurrentPortalSettings();
             UserInfo user = UserController.GetCurrentUserInfo();
             Title = ps.ActiveTab.TabName;
+            Description = ps.ActiveTab.Description;
+            KeyWords = ps.ActiveTab.KeyWords;
             Menu.Text = BuildMenu(ps, user);
+            if (!DotNetNuke.Security.Permissions.TabPermissionController.CanViewPage(ps.ActiveTab, user)) { Deny(user); return; }
+            // the skin objects registered by the modules (controls of no definition) show above the content
+            foreach (ModuleControlInfo skinObject in ModuleControlController.GetModuleControls(-1))
+                if (skinObject.ControlType == SecurityAccessLevel.SkinObject)
+                {
+                    Control c = LoadControl("~/" + skinObject.ControlSrc.TrimStart('~', '/'));
+                    c.ID = "dnn" + skinObject.ControlKey;
+                    Form.Controls.AddAt(Form.Controls.IndexOf(ContentPane), c);
+                }
             string ctl = Request.QueryString["ctl"];
             if (string.IsNullOrEmpty(ctl))
             {
                 foreach (ModuleInfo module in ps.ActiveTab.Modules)
-                    if (!module.IsDeleted && ModuleController.CanView(module, user)) new Pane(ContentPane).InjectModule(module);
+                    if (!module.IsDeleted && ModuleController.CanView(module, user) && Allowed(module.ModuleControl, module, user)) new Pane(ContentPane).InjectModule(module);
             }
             else if (ctl == "Module") ShowSettings(ps, user);
             else if (ctl == "Login") Response.Redirect(DotNetNuke.Common.Globals.ApplicationPath + "/Login.aspx?ReturnUrl=" + HttpUtility.UrlEncode(Request.QueryString["returnurl"] ?? Request.RawUrl), true);
@@ -203,6 +216,22 @@ namespace DotNetNuke.Framework
             settingsTitle = new TextBox { ID = "ModuleTitle" };
             ContentPane.Controls.Add(settingsTitle);
             if (!IsPostBack) settingsTitle.Text = settingsModule.ModuleTitle;
+            // the module's rights by role: view and edit, and the permissions of its definition
+            permissionBoxes = new System.Collections.Generic.List<System.Tuple<DotNetNuke.Security.Permissions.PermissionInfo, DotNetNuke.Security.Roles.RoleInfo, CheckBox>>();
+            foreach (DotNetNuke.Security.Permissions.PermissionInfo permission in new DotNetNuke.Security.Permissions.PermissionController().GetPermissionsByModuleDefID(settingsModule.ModuleDefID))
+            {
+                ContentPane.Controls.Add(new LiteralControl("<div class=\"dnnPermission\"><label>" + HttpUtility.HtmlEncode(permission.PermissionName) + "</label> "));
+                foreach (DotNetNuke.Security.Roles.RoleInfo role in new DotNetNuke.Security.Roles.RoleController().GetPortalRoles(ps.PortalId))
+                {
+                    CheckBox box = new CheckBox { ID = "Permission" + permission.PermissionKey + "_" + role.RoleID, Text = role.RoleName };
+                    if (!IsPostBack)
+                        foreach (DotNetNuke.Security.Permissions.ModulePermissionInfo granted in settingsModule.ModulePermissions)
+                            if (granted.PermissionKey == permission.PermissionKey && granted.UserID < 0 && granted.AllowAccess && granted.RoleID == role.RoleID) box.Checked = true;
+                    ContentPane.Controls.Add(box);
+                    permissionBoxes.Add(System.Tuple.Create(permission, role, box));
+                }
+                ContentPane.Controls.Add(new LiteralControl("</div>"));
+            }
             ModuleControlInfo control = ModuleControlInfo.GetModuleControlByControlKey("Settings", settingsModule.ModuleDefID);
             if (control != null)
             {
@@ -220,12 +249,20 @@ namespace DotNetNuke.Framework
         protected override void OnLoad(EventArgs e)
         {
             base.OnLoad(e);
-            if (settingsControl != null) settingsControl.LoadSettings();
+            if (settingsControl != null && !IsPostBack) settingsControl.LoadSettings();
         }
 
         private void UpdateSettings(object sender, EventArgs e)
         {
             settingsModule.ModuleTitle = settingsTitle.Text;
+            DotNetNuke.Security.Permissions.ModulePermissionCollection granted = new DotNetNuke.Security.Permissions.ModulePermissionCollection();
+            foreach (DotNetNuke.Security.Permissions.ModulePermissionInfo p in settingsModule.ModulePermissions)
+                if (p.UserID >= 0 || !permissionBoxes.Exists(b => b.Item1.PermissionKey == p.PermissionKey)) granted.Add(p);
+            foreach (System.Tuple<DotNetNuke.Security.Permissions.PermissionInfo, DotNetNuke.Security.Roles.RoleInfo, CheckBox> box in permissionBoxes)
+                if (box.Item3.Checked)
+                    granted.Add(new DotNetNuke.Security.Permissions.ModulePermissionInfo { ModuleID = settingsModule.ModuleID, PermissionID = box.Item1.PermissionID, PermissionCode = box.Item1.PermissionCode,
+                        PermissionKey = box.Item1.PermissionKey, PermissionName = box.Item1.PermissionName, RoleID = box.Item2.RoleID, RoleName = box.Item2.RoleName, AllowAccess = true });
+            settingsModule.ModulePermissions = granted;
             new ModuleController().UpdateModule(settingsModule);
             if (settingsControl != null) settingsControl.UpdateSettings();
             Response.Redirect(DotNetNuke.Common.Globals.NavigateURL(settingsModule.TabID), true);
@@ -268,6 +305,7 @@ namespace DotNetNuke.Framework
         protected DropDownList ddlModules;
         protected TextBox txtContent;
         protected Label lblMessage;
+        protected Repeater rptUpgrade;
 
         protected override void OnInit(EventArgs e)
         {
@@ -284,6 +322,25 @@ namespace DotNetNuke.Framework
             BindSearch();
             foreach (ModuleInfo m in new ModuleController().GetAllTabsModules(0, false))
                 if (Portable(m) != null) ddlModules.Items.Add(new ListItem(m.ModuleTitle + " (" + m.ModuleID + ")", m.ModuleID.ToString()));
+            DataTable upgradeable = Db.Table("SELECT DesktopModuleID, ModuleName, Version, BusinessControllerClass FROM {q}DesktopModules ORDER BY ModuleName");
+            foreach (DataRow row in upgradeable.Select())
+                if (Upgradeable(row["BusinessControllerClass"] as string) == null) row.Delete();
+            upgradeable.AcceptChanges();
+            rptUpgrade.DataSource = upgradeable;
+            rptUpgrade.DataBind();
+        }
+
+        private static IUpgradeable Upgradeable(string type)
+        {
+            try { return string.IsNullOrEmpty(type) ? null : Activator.CreateInstance(BuildManager.GetType(type, true, true)) as IUpgradeable; } catch (Exception) { return null; }
+        }
+
+        /// <summary>Upgrades a module again, as DNN does when its package is installed anew: its IUpgradeable is called with its version.</summary>
+        protected void rptUpgrade_ItemCommand(object source, RepeaterCommandEventArgs e)
+        {
+            DataTable module = Db.Table("SELECT ModuleName, Version, BusinessControllerClass FROM {q}DesktopModules WHERE DesktopModuleID = ?", int.Parse((string)e.CommandArgument));
+            string result = Upgradeable(module.Rows[0]["BusinessControllerClass"] as string).UpgradeModule((string)module.Rows[0]["Version"]);
+            lblMessage.Text = "Upgraded " + HttpUtility.HtmlEncode((string)module.Rows[0]["ModuleName"]) + ": " + HttpUtility.HtmlEncode(result);
         }
 
         private void BindSearch()

@@ -28,6 +28,32 @@ namespace DotNetNuke.UI.Skins
 {
     public class Skin
     {
+        private readonly System.Collections.Generic.Dictionary<int, ActionEventHandler> actionHandlers = new System.Collections.Generic.Dictionary<int, ActionEventHandler>();
+
+        /// <summary>The skin of the page the control is on (one per request).</summary>
+        public static Skin GetParentSkin(Control control)
+        {
+            HttpContext ctx = HttpContext.Current;
+            Skin skin = (Skin)ctx.Items["DotNetNuke.UI.Skins.Skin"];
+            if (skin == null) ctx.Items["DotNetNuke.UI.Skins.Skin"] = skin = new Skin();
+            return skin;
+        }
+
+        /// <summary>A module's handler of the actions of its menu that use the action event.</summary>
+        public void RegisterModuleActionEvent(int moduleId, ActionEventHandler e)
+        {
+            ActionEventHandler current;
+            actionHandlers.TryGetValue(moduleId, out current);
+            if (current == null || Array.IndexOf(current.GetInvocationList(), e) < 0) actionHandlers[moduleId] = (ActionEventHandler)Delegate.Combine(current, e);
+        }
+
+        /// <summary>Calls the handlers the module registered with the chosen action.</summary>
+        public void ProcessModuleAction(object sender, ModuleInfo module, ModuleAction action)
+        {
+            ActionEventHandler handler;
+            if (actionHandlers.TryGetValue(module.ModuleID, out handler)) handler(sender, new ActionEventArgs(action, module));
+        }
+
         public static void AddModuleMessage(Control control, string message, ModuleMessage.ModuleMessageType moduleMessageType)
         {
             AddModuleMessage(control, "", message, moduleMessageType);
@@ -109,6 +135,14 @@ namespace DotNetNuke.UI.Skins
             container.ID = "ctr" + module.ModuleID;
             container.ModuleConfiguration = module;
             PaneControl.Controls.Add(container);
+            // as DNN does, the page links the module.css of the module's folder
+            string css = "~/DesktopModules/" + module.DesktopModule.FolderName + "/module.css";
+            if (page.Header != null && page.Header.FindControl("css" + module.DesktopModuleID) == null && File.Exists(page.Server.MapPath(css)))
+            {
+                HtmlLink link = new HtmlLink { ID = "css" + module.DesktopModuleID, Href = page.ResolveUrl(css) };
+                link.Attributes["rel"] = "stylesheet";
+                page.Header.Controls.Add(link);
+            }
             Control ctrl;
             try
             {
@@ -161,8 +195,41 @@ namespace DotNetNuke.UI.Containers
     }
 
     /// <summary>The action menu of a container: the module's actions the user may use, and its Settings.</summary>
-    public class ActionsMenu : Control
+    public class ActionsMenu : Control, IPostBackEventHandler
     {
+        /// <summary>An action that uses the action event was chosen: the module's registered handlers get it.</summary>
+        public void RaisePostBackEvent(string eventArgument)
+        {
+            Control c = Parent;
+            while (c != null && !(c is Container)) c = c.Parent;
+            Container container = (Container)c;
+            IActionable actionable = container == null ? null : container.ModuleControl as IActionable;
+            if (actionable == null) return;
+            UserInfo user = UserController.GetCurrentUserInfo();
+            ModuleAction action = Find(Actions(actionable), eventArgument);
+            if (action != null && Allowed(action, ModuleController.CanEdit(container.ModuleConfiguration, user), user))
+                DotNetNuke.UI.Skins.Skin.GetParentSkin(this).ProcessModuleAction(this, container.ModuleConfiguration, action);
+        }
+
+        private ModuleActionCollection actions;
+
+        /// <summary>The module's actions, asked for once per request so that their ids stay those the menu showed.</summary>
+        private ModuleActionCollection Actions(IActionable actionable)
+        {
+            return actions ?? (actions = actionable.ModuleActions);
+        }
+
+        private static ModuleAction Find(ModuleActionCollection actions, string id)
+        {
+            foreach (ModuleAction action in actions)
+            {
+                if (action.ID.ToString() == id) return action;
+                ModuleAction child = Find(action.Actions, id);
+                if (child != null) return child;
+            }
+            return null;
+        }
+
         protected override void Render(HtmlTextWriter writer)
         {
             Control c = Parent;
@@ -175,7 +242,7 @@ namespace DotNetNuke.UI.Containers
             bool canEdit = ModuleController.CanEdit(module, user);
             IActionable actionable = container.ModuleControl as IActionable;
             if (actionable != null)
-                foreach (ModuleAction action in actionable.ModuleActions) Write(html, action, canEdit, user);
+                foreach (ModuleAction action in Actions(actionable)) Write(html, action, canEdit, user);
             if (canEdit)
                 html.Append("<a class=\"dnnAction\" href=\"" + HttpUtility.HtmlAttributeEncode(DotNetNuke.Common.Globals.NavigateURL(module.TabID, "Module", "ModuleId=" + module.ModuleID)) + "\">Settings</a> ");
             if (html.Length > 0) writer.Write("<div class=\"dnnActions\">" + html + "</div>");
@@ -193,10 +260,12 @@ namespace DotNetNuke.UI.Containers
             }
         }
 
-        private static void Write(StringBuilder html, ModuleAction action, bool canEdit, UserInfo user)
+        private void Write(StringBuilder html, ModuleAction action, bool canEdit, UserInfo user)
         {
             if (!Allowed(action, canEdit, user)) return;
-            if (!string.IsNullOrEmpty(action.Url))
+            if (string.IsNullOrEmpty(action.Url) && action.UseActionEvent)
+                html.Append("<a class=\"dnnAction\" href=\"" + HttpUtility.HtmlAttributeEncode(Page.ClientScript.GetPostBackClientHyperlink(this, action.ID.ToString())) + "\">" + HttpUtility.HtmlEncode(action.Title) + "</a> ");
+            else if (!string.IsNullOrEmpty(action.Url))
                 html.Append("<a class=\"dnnAction\" href=\"" + HttpUtility.HtmlAttributeEncode(action.Url) + "\"" + (action.NewWindow ? " target=\"_blank\"" : "") + ">" + HttpUtility.HtmlEncode(action.Title) + "</a> ");
             else
                 html.Append("<span class=\"dnnAction\">" + HttpUtility.HtmlEncode(action.Title) + "</span> ");
@@ -234,50 +303,6 @@ namespace DotNetNuke.UI.UserControls
                 if (target != null) AssociatedControlID = ControlName;
             }
             base.Render(writer);
-        }
-    }
-
-    /// <summary>The help icon beside a field label: here its help text as a tooltip.</summary>
-    public class HelpButtonControl : Label
-    {
-        public string HelpKey { get; set; }
-        public string ResourceKey { get; set; }
-        public string HelpText { get { return ToolTip; } set { ToolTip = value; } }
-    }
-
-    /// <summary>A section's heading; a click on it shows or hides the section (the control named by Section).</summary>
-    public class SectionHeadControl : Control
-    {
-        public SectionHeadControl() { IsExpanded = true; }
-
-        public string Section { get; set; }
-        public string Text { get; set; }
-        public string ResourceKey { get; set; }
-        public string CssClass { get; set; }
-        public bool IsExpanded { get; set; }
-        public bool IncludeRule { get; set; }
-
-        protected override void Render(HtmlTextWriter writer)
-        {
-            Control c = Parent;
-            while (c != null && !(c is PortalModuleBase)) c = c.Parent;
-            string text = Text;
-            if (!string.IsNullOrEmpty(ResourceKey) && c != null)
-            {
-                string localized = DotNetNuke.Services.Localization.Localization.GetString(ResourceKey, ((PortalModuleBase)c).LocalResourceFile);
-                if (localized != "") text = localized;
-            }
-            Control section = string.IsNullOrEmpty(Section) || NamingContainer == null ? null : NamingContainer.FindControl(Section);
-            string script = section == null ? "" : " onclick=\"var s=document.getElementById('" + section.ClientID + "');s.style.display=s.style.display=='none'?'':'none';\"";
-            writer.Write("<div class=\"" + (CssClass ?? "Head") + "\"" + script + ">" + text + "</div>");
-            if (IncludeRule) writer.Write("<hr />");
-        }
-
-        protected override void OnPreRender(EventArgs e)
-        {
-            base.OnPreRender(e);
-            Control section = string.IsNullOrEmpty(Section) || NamingContainer == null ? null : NamingContainer.FindControl(Section);
-            if (section != null && !IsExpanded) Page.ClientScript.RegisterStartupScript(GetType(), section.ClientID, "document.getElementById('" + section.ClientID + "').style.display='none';", true);
         }
     }
 
@@ -536,8 +561,38 @@ namespace DotNetNuke.UI.WebControls
     }
 }
 
+namespace DotNetNuke.UI.WebControls
+{
+    /// <summary>DNN's paging bar: page links of the current page's address with CurrentPage=N.</summary>
+    public class PagingControl : WebControl
+    {
+        public int CurrentPage { get; set; } = 1;
+        public int PageSize { get; set; } = 10;
+        public int TotalRecords { get; set; }
+        public int TabID { get; set; }
+        public string QuerystringParams { get; set; }
+
+        protected override void Render(HtmlTextWriter writer)
+        {
+            int pages = PageSize > 0 ? (TotalRecords + PageSize - 1) / PageSize : 0;
+            writer.Write("<div class=\"PagingTable\">");
+            for (int i = 1; i <= pages; i++)
+                writer.Write(i == CurrentPage ? "<span>" + i + "</span> " : "<a href=\"" + HttpUtility.HtmlAttributeEncode(DotNetNuke.Common.Globals.NavigateURL(TabID, "", QuerystringParams, "CurrentPage=" + i)) + "\">" + i + "</a> ");
+            writer.Write("</div>");
+        }
+    }
+}
+
 namespace DotNetNuke.Framework
 {
+    /// <summary>DNN's AJAX helpers: the site renders whole pages (no partial rendering), so AJAX counts as not installed.</summary>
+    public class AJAX
+    {
+        public static bool IsInstalled() { return false; }
+        public static void RegisterScriptManager() { }
+        public static Control WrapUpdatePanelControl(Control objControl, bool includeProgress) { return objControl; }
+    }
+
     /// <summary>The host's jQuery registration. The stand-in installs no jQuery of its own, so its version is empty.</summary>
     public class jQuery
     {
@@ -563,6 +618,249 @@ namespace DotNetNuke.UI.Containers
             while (c != null && !(c is Container)) c = c.Parent;
             if (c != null && ((Container)c).ModuleConfiguration != null)
                 writer.Write("<h2 class=\"Head\">" + HttpUtility.HtmlEncode(((Container)c).ModuleConfiguration.ModuleTitle) + "</h2>");
+        }
+    }
+}
+
+namespace DotNetNuke.UI.UserControls
+{
+    /// <summary>
+    /// The heading of a section of a form (its text from ResourceKey in the module's resources, else Text);
+    /// with Section set a click on it shows or hides that control, and IsExpanded false hides it at first.
+    /// </summary>
+    public class SectionHeadControl : Control
+    {
+        public SectionHeadControl() { IsExpanded = true; }
+
+        public string Text { get; set; }
+        public string ResourceKey { get; set; }
+        public string Section { get; set; }
+        public string CssClass { get; set; }
+        public bool IncludeRule { get; set; }
+        public bool IsExpanded { get; set; }
+
+        private Control SectionControl
+        {
+            get { return string.IsNullOrEmpty(Section) || NamingContainer == null ? null : NamingContainer.FindControl(Section); }
+        }
+
+        protected override void OnPreRender(EventArgs e)
+        {
+            base.OnPreRender(e);
+            Control section = SectionControl;
+            if (section != null && !IsExpanded) Page.ClientScript.RegisterStartupScript(GetType(), section.ClientID, "document.getElementById('" + section.ClientID + "').style.display='none';", true);
+        }
+
+        protected override void Render(HtmlTextWriter writer)
+        {
+            string text = Text;
+            if (!string.IsNullOrEmpty(ResourceKey))
+            {
+                Control c = Parent;
+                while (c != null && !(c is PortalModuleBase)) c = c.Parent;
+                string localized = DotNetNuke.Services.Localization.Localization.GetString(ResourceKey, c == null ? null : ((PortalModuleBase)c).LocalResourceFile);
+                if (!string.IsNullOrEmpty(localized)) text = localized;
+            }
+            Control section = SectionControl;
+            string script = section == null ? "" : " onclick=\"var s=document.getElementById('" + section.ClientID + "');s.style.display=s.style.display=='none'?'':'none';\"";
+            writer.Write("<h3 class=\"" + (CssClass ?? "Head") + "\"" + script + ">" + HttpUtility.HtmlEncode(text) + "</h3>");
+            if (IncludeRule) writer.Write("<hr />");
+        }
+    }
+
+    /// <summary>A help mark: its text (by HelpKey or ResourceKey from the module's resources) shows on hover.</summary>
+    public class HelpButtonControl : Control
+    {
+        public string HelpKey { get; set; }
+        public string ResourceKey { get; set; }
+        public string ControlName { get; set; }
+        public string HelpText { get; set; }
+
+        protected override void Render(HtmlTextWriter writer)
+        {
+            Control c = Parent;
+            while (c != null && !(c is PortalModuleBase)) c = c.Parent;
+            string text = HelpText;
+            if (string.IsNullOrEmpty(text))
+                text = DotNetNuke.Services.Localization.Localization.GetString(string.IsNullOrEmpty(HelpKey) ? ResourceKey + ".Help" : HelpKey, c == null ? null : ((PortalModuleBase)c).LocalResourceFile);
+            if (!string.IsNullOrEmpty(text)) writer.Write("<span class=\"dnnHelp\" title=\"" + HttpUtility.HtmlAttributeEncode(text) + "\">?</span>");
+        }
+    }
+}
+
+namespace DotNetNuke.UI.WebControls
+{
+    using System.Collections.Specialized;
+    using System.ComponentModel;
+    using System.Reflection;
+
+    public enum LabelMode { Top }
+
+    /// <summary>Where a property editor puts a property's label.</summary>
+    [AttributeUsage(AttributeTargets.Property)]
+    public class LabelModeAttribute : Attribute
+    {
+        public LabelModeAttribute(LabelMode mode) { Mode = mode; }
+        public LabelMode Mode { get; private set; }
+    }
+
+    /// <summary>A link button whose text comes from the module's resources by ResourceKey.</summary>
+    public class CommandButton : LinkButton
+    {
+        public string ResourceKey { get; set; }
+        public string ImageUrl { get; set; }
+        public bool DisplayLink { get; set; }
+        public bool DisplayIcon { get; set; }
+
+        protected override void Render(HtmlTextWriter writer)
+        {
+            if (!string.IsNullOrEmpty(ResourceKey))
+            {
+                Control c = Parent;
+                while (c != null && !(c is PortalModuleBase)) c = c.Parent;
+                string text = DotNetNuke.Services.Localization.Localization.GetString(ResourceKey, c == null ? null : ((PortalModuleBase)c).LocalResourceFile);
+                if (text != "") Text = text;
+            }
+            if (string.IsNullOrEmpty(Text)) Text = ID;
+            base.Render(writer);
+        }
+    }
+
+    public class PropertyEditorEventArgs : EventArgs
+    {
+        public PropertyEditorEventArgs(string name, object newValue, object oldValue) { Name = name; Value = newValue; OldValue = oldValue; }
+        public string Name { get; private set; }
+        public object Value { get; private set; }
+        public object OldValue { get; private set; }
+    }
+
+    public delegate void PropertyChangedEventHandler(object sender, PropertyEditorEventArgs e);
+
+    /// <summary>Base of the editors of one property: a text field unless a subclass renders otherwise.</summary>
+    public abstract class EditControl : WebControl, IPostBackDataHandler
+    {
+        public string Name { get; set; }
+        public object Value { get; set; }
+        public object OldValue { get; set; }
+        public string LocalResourceFile { get; set; }
+        public event PropertyChangedEventHandler ValueChanged;
+
+        protected virtual string StringValue
+        {
+            get { return Convert.ToString(Value); }
+            set { Value = value; }
+        }
+
+        public virtual bool LoadPostData(string postDataKey, NameValueCollection postCollection)
+        {
+            string posted = postCollection[postDataKey];
+            if (posted == null || posted == StringValue) return false;
+            OldValue = Value;
+            StringValue = posted;
+            return true;
+        }
+
+        public virtual void RaisePostDataChangedEvent()
+        {
+            OnValueChanged(new PropertyEditorEventArgs(Name, Value, OldValue));
+        }
+
+        protected virtual void OnValueChanged(PropertyEditorEventArgs e)
+        {
+            if (ValueChanged != null) ValueChanged(this, e);
+        }
+
+        protected override void OnPreRender(EventArgs e)
+        {
+            base.OnPreRender(e);
+            if (Page != null) Page.RegisterRequiresPostBack(this);
+        }
+
+        protected override void Render(HtmlTextWriter writer)
+        {
+            writer.Write("<input type=\"text\" name=\"" + UniqueID + "\" id=\"" + ClientID + "\" value=\"" + HttpUtility.HtmlAttributeEncode(StringValue) + "\" />");
+        }
+    }
+
+    /// <summary>
+    /// Edits the public properties of an object (DataSource): a text field, check box or list per
+    /// property, or the editor its Editor attribute names. Changed values are written back to the
+    /// object when the form is posted, before the page's click events.
+    /// </summary>
+    public class PropertyEditorControl : WebControl, INamingContainer
+    {
+        public object DataSource { get; set; }
+        public string LocalResourceFile { get; set; }
+
+        public PropertyEditorControl() : base(HtmlTextWriterTag.Div) { }
+
+        public override void DataBind()
+        {
+            Controls.Clear();
+            ChildControlsCreated = true;
+            if (DataSource == null) return;
+            foreach (PropertyInfo property in DataSource.GetType().GetProperties(BindingFlags.Public | BindingFlags.Instance))
+            {
+                if (!property.CanRead || !property.CanWrite || property.GetIndexParameters().Length > 0) continue;
+                BrowsableAttribute browsable = (BrowsableAttribute)Attribute.GetCustomAttribute(property, typeof(BrowsableAttribute));
+                if (browsable != null && !browsable.Browsable) continue;
+                Control editor = CreateEditor(property);
+                if (editor == null) continue;
+                string label = DotNetNuke.Services.Localization.Localization.GetString(property.Name + ".Text", LocalResourceFile ?? ParentResourceFile());
+                Controls.Add(new LiteralControl("<div class=\"dnnFormItem\"><label for=\"" + ClientID + "_" + property.Name + "\">" + HttpUtility.HtmlEncode(label == "" ? property.Name : label) + "</label> "));
+                Controls.Add(editor);
+                Controls.Add(new LiteralControl("</div>"));
+            }
+        }
+
+        private string ParentResourceFile()
+        {
+            Control c = Parent;
+            while (c != null && !(c is PortalModuleBase)) c = c.Parent;
+            return c == null ? null : ((PortalModuleBase)c).LocalResourceFile;
+        }
+
+        private Control CreateEditor(PropertyInfo property)
+        {
+            object source = DataSource;
+            object value = property.GetValue(source, null);
+            Type type = property.PropertyType;
+            EditorAttribute editorAttribute = (EditorAttribute)Attribute.GetCustomAttribute(property, typeof(EditorAttribute));
+            if (editorAttribute != null)
+            {
+                Type editorType = System.Web.Compilation.BuildManager.GetType(editorAttribute.EditorTypeName.Split(',')[0].Trim(), false, true);
+                if (editorType != null && typeof(EditControl).IsAssignableFrom(editorType))
+                {
+                    EditControl edit = (EditControl)Activator.CreateInstance(editorType);
+                    edit.ID = property.Name;
+                    edit.Name = property.Name;
+                    edit.Value = value;
+                    edit.LocalResourceFile = LocalResourceFile;
+                    edit.ValueChanged += (sender, e) => property.SetValue(source, e.Value, null);
+                    return edit;
+                }
+            }
+            if (type == typeof(bool))
+            {
+                CheckBox box = new CheckBox { ID = property.Name, Checked = (bool)value };
+                box.CheckedChanged += (sender, e) => property.SetValue(source, ((CheckBox)sender).Checked, null);
+                return box;
+            }
+            if (type.IsEnum)
+            {
+                DropDownList list = new DropDownList { ID = property.Name };
+                foreach (string name in Enum.GetNames(type)) list.Items.Add(name);
+                list.SelectedValue = value.ToString();
+                list.SelectedIndexChanged += (sender, e) => property.SetValue(source, Enum.Parse(type, ((DropDownList)sender).SelectedValue), null);
+                return list;
+            }
+            if (type == typeof(string) || type.IsPrimitive || type == typeof(decimal) || type == typeof(DateTime))
+            {
+                TextBox box = new TextBox { ID = property.Name, Text = Convert.ToString(value) };
+                box.TextChanged += (sender, e) => property.SetValue(source, Convert.ChangeType(((TextBox)sender).Text, type), null);
+                return box;
+            }
+            return null;
         }
     }
 }
