@@ -352,21 +352,6 @@ namespace DotNetNuke.Common.Utilities
         }
     }
 
-    /// <summary>The portal's folders and the types of files, as the modules ask for them.</summary>
-    public class FileSystemUtils
-    {
-        public static string GetContentType(string extension)
-        {
-            return MimeMapping.GetMimeMapping("f." + (extension ?? "").TrimStart('.'));
-        }
-
-        /// <summary>The portal's folders (the stand-in gives every user every folder).</summary>
-        public static ArrayList GetFoldersByUser(int portalId, bool includeSecure, bool includeDatabase, string permissions)
-        {
-            return new DotNetNuke.Services.FileSystem.FolderController().GetFoldersByPortal(portalId);
-        }
-    }
-
     /// <summary>Tracked links; the stand-in keeps no click log, so an update records nothing.</summary>
     public class UrlController
     {
@@ -398,5 +383,75 @@ namespace DotNetNuke.Common.Utilities
         public static void ClearModuleCache(int tabId) { }
         public static void ClearModulePermissionsCache(int tabId) { }
         public static void ClearTabPermissionsCache(int portalId) { }
+    }
+
+    /// <summary>Folders and files of a portal on disk, with their records in the host's tables.</summary>
+    public class FileSystemUtils
+    {
+        public static string GetContentType(string extension)
+        {
+            return MimeMapping.GetMimeMapping("f." + (extension ?? "").TrimStart('.'));
+        }
+
+        /// <summary>The portal's folders (the stand-in gives every user every folder).</summary>
+        public static ArrayList GetFoldersByUser(int portalId, bool includeSecure, bool includeDatabase, string permissions)
+        {
+            return new DotNetNuke.Services.FileSystem.FolderController().GetFoldersByPortal(portalId);
+        }
+
+        private static string Physical(string path) { return path.Replace('\\', '/'); }
+
+        /// <summary>Creates a folder under a parent folder (physical paths) and records it for the portal.</summary>
+        public static void AddFolder(DotNetNuke.Entities.Portals.PortalSettings portalSettings, string parentFolder, string newFolder)
+        {
+            string path = System.IO.Path.Combine(Physical(parentFolder), newFolder);
+            System.IO.Directory.CreateDirectory(path);
+            new DotNetNuke.Services.FileSystem.FolderController().AddFolder(portalSettings.PortalId, FolderPath(portalSettings.HomeDirectoryMapPath, path));
+        }
+
+        /// <summary>The portal-relative path of a folder ("" for the home folder, else ending in "/").</summary>
+        public static string FolderPath(string homeDirectoryMapPath, string physicalPath)
+        {
+            string home = Physical(homeDirectoryMapPath).TrimEnd('/') + "/";
+            string path = Physical(physicalPath).TrimEnd('/') + "/";
+            return path.StartsWith(home, StringComparison.OrdinalIgnoreCase) ? path.Substring(home.Length) : path;
+        }
+
+        /// <summary>
+        /// Saves a posted file into a folder (a physical path); with unzip, a .zip file's entries are also
+        /// written into the folder (the zip file stays). "" when it is saved, else why not.
+        /// </summary>
+        public static string UploadFile(string rootPath, HttpPostedFile objHtmlInputFile, bool unzip)
+        {
+            try
+            {
+                string folder = Physical(rootPath);
+                System.IO.Directory.CreateDirectory(folder);
+                string fileName = System.IO.Path.GetFileName(objHtmlInputFile.FileName.Replace('\\', '/'));
+                string path = System.IO.Path.Combine(folder, fileName);
+                objHtmlInputFile.SaveAs(path);
+                if (unzip && path.EndsWith(".zip", StringComparison.OrdinalIgnoreCase))
+                    using (System.IO.Compression.ZipArchive zip = System.IO.Compression.ZipFile.OpenRead(path))
+                        foreach (System.IO.Compression.ZipArchiveEntry entry in zip.Entries)
+                        {
+                            string target = System.IO.Path.GetFullPath(System.IO.Path.Combine(folder, entry.FullName));
+                            if (entry.Name == "" || !target.StartsWith(System.IO.Path.GetFullPath(folder), StringComparison.Ordinal)) continue;
+                            System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(target));
+                            System.IO.Compression.ZipFileExtensions.ExtractToFile(entry, target, true);
+                        }
+                DotNetNuke.Entities.Portals.PortalSettings ps = DotNetNuke.Entities.Portals.PortalController.GetCurrentPortalSettings();
+                new DotNetNuke.Services.FileSystem.FileController().AddFile(ps.PortalId, fileName, FolderPath(ps.HomeDirectoryMapPath, folder), objHtmlInputFile.ContentLength, objHtmlInputFile.ContentType);
+                return "";
+            }
+            catch (Exception ex)
+            {
+                return ex.Message;
+            }
+        }
+
+        public static string ReadFile(string filePath)
+        {
+            return System.IO.File.ReadAllText(Physical(filePath));
+        }
     }
 }

@@ -161,6 +161,14 @@ namespace DotNetNuke.Data
             return Db.Reader("SELECT PortalID FROM {q}Portals WHERE ? = ? ORDER BY PortalID LIMIT 1", portalAlias ?? "", DotNetNuke.Entities.Portals.PortalAliasController.CurrentAlias);
         }
 
+        /// <summary>The portal's instances of a module definition, as ModuleInfo rows.</summary>
+        public virtual IDataReader GetModuleByDefinition(int portalId, string friendlyName)
+        {
+            return Db.Reader("SELECT tm.TabModuleID, tm.TabID, m.ModuleID, m.PortalID, m.ModuleDefID, md.DesktopModuleID, tm.ModuleTitle, tm.PaneName, tm.ModuleOrder, (tm.IsDeleted OR m.IsDeleted) AS IsDeleted " +
+                "FROM {q}TabModules tm JOIN {q}Modules m ON m.ModuleID = tm.ModuleID JOIN {q}ModuleDefinitions md ON md.ModuleDefID = m.ModuleDefID WHERE m.PortalID = ? AND md.FriendlyName = ? ORDER BY tm.TabModuleID",
+                portalId, friendlyName);
+        }
+
         public virtual void DeleteSearchItems(int moduleId)
         {
             Db.Execute("DELETE FROM {q}SearchItem WHERE ModuleId = ?", moduleId);

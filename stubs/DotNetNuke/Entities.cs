@@ -69,13 +69,15 @@ namespace DotNetNuke.Entities.Portals
         public int AdministratorRoleId { get; set; }
         public string AdministratorRoleName { get; set; }
         public int RegisteredRoleId { get; set; }
+        public string RegisteredRoleName { get { return "Registered Users"; } }
+        public string LogoFile { get { return ""; } }
+        public string FooterText { get { return ""; } }
         public int HomeTabId { get; set; }
         public TabInfo ActiveTab { get; set; }
         public PortalAliasInfo PortalAlias { get; set; }
         public string DefaultLanguage { get { return "en-US"; } }
         public string Version { get { return Version5; } }
         public string Email { get { return "admin@localhost"; } }
-        public string FooterText { get { return "Copyright " + DateTime.Now.Year + " " + PortalName; } }
         /// <summary>The portal's disk quota in MB (0: no limit).</summary>
         public int HostSpace { get { return 0; } }
         public int SuperTabId { get { return -1; } }
@@ -212,6 +214,8 @@ namespace DotNetNuke.Entities.Tabs
         private ArrayList breadCrumbs;
         /// <summary>The page and its parents, the top one first (pages here have no parents).</summary>
         public ArrayList BreadCrumbs { get { return breadCrumbs ?? (breadCrumbs = new ArrayList { this }); } set { breadCrumbs = value; } }
+        /// <summary>The roles that administer the page: the portal's administrators.</summary>
+        public string AdministratorRoles { get { return "Administrators;"; } }
         public string SkinPath { get { return DotNetNuke.Common.Globals.ApplicationPath + "/Portals/_default/Skins/Default/"; } }
         public string ContainerPath { get { return DotNetNuke.Common.Globals.ApplicationPath + "/Portals/_default/Containers/Default/"; } }
         /// <summary>The page's modules; the page renders those whose IsDeleted is still false.</summary>
@@ -404,6 +408,7 @@ namespace DotNetNuke.Entities.Users
     public class UserRoleInfo : DotNetNuke.Security.Roles.RoleInfo
     {
         public int UserID { get; set; }
+        public string FullName { get; set; }
     }
 
     public class UserController
@@ -504,6 +509,20 @@ namespace DotNetNuke.Security.Roles
 
     public class RoleController
     {
+        public string[] GetRoleNames(int portalId)
+        {
+            List<string> names = new List<string>();
+            foreach (RoleInfo r in GetPortalRoles(portalId)) names.Add(r.RoleName);
+            return names.ToArray();
+        }
+
+        public ArrayList GetUsersByRoleName(int portalId, string roleName)
+        {
+            return DotNetNuke.Common.Utilities.CBO.FillCollection(Db.Reader(
+                "SELECT u.UserID, u.PortalID, u.Username, u.FirstName, u.LastName, u.DisplayName, u.Email, u.IsSuperUser FROM {q}Users u JOIN {q}UserRoles ur ON ur.UserID = u.UserID JOIN {q}Roles r ON r.RoleID = ur.RoleID WHERE r.PortalID = ? AND r.RoleName = ?",
+                portalId, roleName), typeof(UserInfo));
+        }
+
         public ArrayList GetPortalRoles(int portalId)
         {
             return DotNetNuke.Common.Utilities.CBO.FillCollection(Db.Reader("SELECT * FROM {q}Roles WHERE PortalID = ? ORDER BY RoleName", portalId), typeof(RoleInfo));
@@ -523,13 +542,6 @@ namespace DotNetNuke.Security.Roles
         }
 
         /// <summary>The users of a role of the portal.</summary>
-        public ArrayList GetUsersByRoleName(int portalId, string roleName)
-        {
-            return DotNetNuke.Common.Utilities.CBO.FillCollection(Db.Reader(
-                "SELECT u.UserID, u.PortalID, u.Username, u.FirstName, u.LastName, u.DisplayName, u.Email, u.Password, u.IsSuperUser FROM {q}Users u JOIN {q}UserRoles ur ON ur.UserID = u.UserID JOIN {q}Roles r ON r.RoleID = ur.RoleID WHERE r.PortalID = ? AND r.RoleName = ?",
-                portalId, roleName), typeof(UserInfo));
-        }
-
         public RoleInfo GetRoleByName(int portalId, string roleName)
         {
             return DotNetNuke.Common.Utilities.CBO.FillObject<RoleInfo>(Db.Reader("SELECT * FROM {q}Roles WHERE PortalID = ? AND RoleName = ?", portalId, roleName));
@@ -567,6 +579,18 @@ namespace DotNetNuke.Security
 
     public class PortalSecurity
     {
+        [Flags]
+        public enum FilterFlag { MultiLine = 1, NoMarkup = 2, NoScripting = 4, NoSQL = 8, NoAngleBrackets = 16 }
+
+        /// <summary>With NoScripting, script elements, event attributes and javascript: addresses are taken out.</summary>
+        public string InputFilter(string userInput, FilterFlag filterType)
+        {
+            if (userInput == null || (filterType & FilterFlag.NoScripting) == 0) return userInput;
+            string text = System.Text.RegularExpressions.Regex.Replace(userInput, @"<script[^>]*>.*?</script\s*>|<script[^>]*>", "", System.Text.RegularExpressions.RegexOptions.IgnoreCase | System.Text.RegularExpressions.RegexOptions.Singleline);
+            text = System.Text.RegularExpressions.Regex.Replace(text, @"\son\w+\s*=\s*(""[^""]*""|'[^']*'|[^\s>]+)", "", System.Text.RegularExpressions.RegexOptions.IgnoreCase);
+            return System.Text.RegularExpressions.Regex.Replace(text, "javascript:", "", System.Text.RegularExpressions.RegexOptions.IgnoreCase);
+        }
+
         /// <summary>True when the current user holds one of the roles in a ";role;role;" list.</summary>
         public static bool IsInRoles(string roles)
         {
@@ -665,6 +689,25 @@ namespace DotNetNuke.Security.Permissions
         public void DeletePermission(int permissionID)
         {
             Db.Execute("DELETE FROM {q}Permission WHERE PermissionID = ?", permissionID);
+        }
+    }
+
+    public class FolderPermissionInfo
+    {
+        public int PermissionID { get; set; }
+        public int FolderID { get; set; }
+        public string FolderPath { get; set; }
+        public int RoleID { get; set; }
+        public string RoleName { get; set; }
+        public bool AllowAccess { get; set; }
+    }
+
+    public class FolderPermissionController
+    {
+        public int AddFolderPermission(FolderPermissionInfo objFolderPermission)
+        {
+            return Db.Insert("INSERT INTO {q}FolderPermission (FolderID, PermissionID, RoleID, AllowAccess) VALUES (?, ?, ?, ?)",
+                objFolderPermission.FolderID, objFolderPermission.PermissionID, objFolderPermission.RoleID, objFolderPermission.AllowAccess);
         }
     }
 

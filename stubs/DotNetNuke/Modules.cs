@@ -192,7 +192,7 @@ namespace DotNetNuke.Entities.Modules
             get { ModuleControlInfo view = ModuleControlInfo.GetModuleControlByControlKey("", ModuleDefID); return view == null ? "" : view.ControlSrc; }
         }
 
-        /// <summary>The roles given EDIT on the module, as ";role;role;" (administrators always).</summary>
+        /// <summary>The roles that may edit the module (";role;role;"): the administrators and the roles given EDIT on it.</summary>
         public string AuthorizedEditRoles
         {
             get
@@ -255,6 +255,7 @@ namespace DotNetNuke.Entities.Modules
             return CBO.FillCollection(Db.Reader(Select + "WHERE m.PortalID = ? AND (? OR NOT (tm.IsDeleted OR m.IsDeleted)) ORDER BY tm.TabID, tm.ModuleOrder", portalId, allTabs), typeof(ModuleInfo));
         }
 
+        /// <summary>The portal's module instances, one per module (its first page).</summary>
         public ArrayList GetModulesByDefinition(int portalId, string friendlyName)
         {
             return CBO.FillCollection(Db.Reader(Select + "WHERE m.PortalID = ? AND md.FriendlyName = ? AND NOT (tm.IsDeleted OR m.IsDeleted) ORDER BY tm.TabModuleID", portalId, friendlyName), typeof(ModuleInfo));
@@ -449,6 +450,32 @@ namespace DotNetNuke.Entities.Modules
                 }
                 return settings;
             }
+        }
+
+        /// <summary>
+        /// Mono keeps a naming container's table of child IDs from its first lookup, so a child that a module
+        /// renames in its Page_Load is not found by the name it rendered with; such a child is looked up again
+        /// by walking the controls.
+        /// </summary>
+        protected override Control FindControl(string id, int pathOffset)
+        {
+            Control found = base.FindControl(id, pathOffset);
+            if (found != null || pathOffset >= id.Length) return found;
+            string rest = id.Substring(pathOffset);
+            int separator = rest.IndexOf(IdSeparator);
+            Control child = FindChild(this, separator < 0 ? rest : rest.Substring(0, separator));
+            return child == null || separator < 0 ? child : child.FindControl(rest.Substring(separator + 1));
+        }
+
+        private static Control FindChild(Control parent, string id)
+        {
+            foreach (Control c in parent.Controls)
+            {
+                if (c.ID == id) return c;
+                Control found = c is INamingContainer ? null : FindChild(c, id);
+                if (found != null) return found;
+            }
+            return null;
         }
 
         public int GetNextActionID()

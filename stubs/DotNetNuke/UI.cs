@@ -307,16 +307,11 @@ namespace DotNetNuke.UI.UserControls
     }
 
     /// <summary>
-    /// A link picker: the type (U an address, T a page of the portal, F a file under the portal's
-    /// home folder, given by its path) and the value. Url gives the address, the page id or "FileID=n".
+    /// The link picker (a page, a file or an address): here a text box of the address. A path of one of the
+    /// portal's files (relative to its home folder) is given as "FileID=n", as DNN stores file links.
     /// </summary>
-    public class UrlControl : WebControl, INamingContainer
+    public class UrlControl : TextBox
     {
-        private DropDownList type;
-        private TextBox text;
-        private DropDownList tabs;
-        private string url = "";
-
         public string FileFilter { get; set; }
         public bool ShowTabs { get; set; }
         public bool ShowFiles { get; set; }
@@ -328,73 +323,38 @@ namespace DotNetNuke.UI.UserControls
         public bool Required { get; set; }
         public int ModuleID { get; set; }
 
+        /// <summary>The kind of link: F a file, T a page, N none, U an address.</summary>
         public string UrlType
         {
             get
             {
-                EnsureChildControls();
-                return type.SelectedValue;
+                string url = Url;
+                int tabId;
+                return url == "" ? "N" : url.StartsWith("FileID=", StringComparison.OrdinalIgnoreCase) ? "F" : int.TryParse(url, out tabId) ? "T" : "U";
             }
-            set
-            {
-                EnsureChildControls();
-                if (type.Items.FindByValue(value ?? "") != null) type.SelectedValue = value;
-            }
+            set { }
         }
 
         public string Url
         {
             get
             {
-                EnsureChildControls();
-                switch (type.SelectedValue)
-                {
-                    case "T": return tabs.SelectedValue;
-                    case "F":
-                        DotNetNuke.Services.FileSystem.FileInfo file = text.Text.Trim() == "" ? null : new DotNetNuke.Services.FileSystem.FileController().GetFile(text.Text.Trim(), PortalController.GetCurrentPortalSettings().PortalId);
-                        return file == null ? text.Text.Trim() : "FileID=" + file.FileId;
-                    case "N": return "";
-                    default: return text.Text.Trim();
-                }
+                string text = (Text ?? "").Trim();
+                if (text == "" || text.Contains("://") || text.StartsWith("/") || text.StartsWith("~")) return text;
+                DotNetNuke.Services.FileSystem.FileInfo file = new DotNetNuke.Services.FileSystem.FileController().GetFile(text, PortalController.GetCurrentPortalSettings().PortalId);
+                return file == null ? text : "FileID=" + file.FileId;
             }
             set
             {
-                EnsureChildControls();
-                url = value ?? "";
-                int tabId;
-                if (url.StartsWith("FileID=", StringComparison.OrdinalIgnoreCase))
+                string url = value ?? "";
+                int fileId;
+                if (url.StartsWith("FileID=", StringComparison.OrdinalIgnoreCase) && int.TryParse(url.Substring(7), out fileId))
                 {
-                    DotNetNuke.Services.FileSystem.FileInfo file = new DotNetNuke.Services.FileSystem.FileController().GetFileById(int.Parse(url.Substring(7)), PortalController.GetCurrentPortalSettings().PortalId);
-                    type.SelectedValue = "F";
-                    text.Text = file == null ? "" : file.Folder + file.FileName;
+                    DotNetNuke.Services.FileSystem.FileInfo file = new DotNetNuke.Services.FileSystem.FileController().GetFileById(fileId, PortalController.GetCurrentPortalSettings().PortalId);
+                    Text = file == null ? url : file.Folder + file.FileName;
                 }
-                else if (int.TryParse(url, out tabId) && tabs.Items.FindByValue(url) != null) { type.SelectedValue = "T"; tabs.SelectedValue = url; }
-                else { type.SelectedValue = url == "" ? "N" : "U"; text.Text = url; }
+                else Text = url;
             }
-        }
-
-        protected override void CreateChildControls()
-        {
-            type = new DropDownList { ID = "cboUrlType" };
-            type.Items.Add(new ListItem("None", "N"));
-            type.Items.Add(new ListItem("URL", "U"));
-            type.Items.Add(new ListItem("Page", "T"));
-            type.Items.Add(new ListItem("File", "F"));
-            type.SelectedValue = "U";
-            text = new TextBox { ID = "txtUrl" };
-            tabs = new DropDownList { ID = "cboTabs" };
-            foreach (DotNetNuke.Entities.Tabs.TabInfo tab in DotNetNuke.Entities.Tabs.TabController.GetPortalTabs(PortalController.GetCurrentPortalSettings().PortalId, -1, false, "", true, false, false, true, false))
-                tabs.Items.Add(new ListItem(tab.TabName, tab.TabID.ToString()));
-            Controls.Add(type);
-            Controls.Add(text);
-            Controls.Add(tabs);
-        }
-
-        protected override void Render(HtmlTextWriter writer)
-        {
-            writer.Write("<span class=\"dnnUrlControl\">");
-            RenderChildren(writer);
-            writer.Write("</span>");
         }
     }
 
@@ -859,6 +819,167 @@ namespace DotNetNuke.UI.WebControls
                 TextBox box = new TextBox { ID = property.Name, Text = Convert.ToString(value) };
                 box.TextChanged += (sender, e) => property.SetValue(source, Convert.ChangeType(((TextBox)sender).Text, type), null);
                 return box;
+            }
+            return null;
+        }
+    }
+}
+
+namespace DotNetNuke.Framework
+{
+    /// <summary>Base of the site's pages: the page's culture, portal and resource file; it answers client API callbacks.</summary>
+    public class PageBase : Page
+    {
+        private string localResourceFile;
+
+        public System.Globalization.CultureInfo PageCulture { get { return System.Threading.Thread.CurrentThread.CurrentCulture; } }
+        public PortalSettings PortalSettings { get { return PortalController.GetCurrentPortalSettings(); } }
+
+        /// <summary>App_LocalResources/&lt;page file name&gt;.resx beside the page.</summary>
+        public string LocalResourceFile
+        {
+            get { return localResourceFile ?? (TemplateSourceDirectory + "/App_LocalResources/" + Path.GetFileName(Request.Path) + ".resx"); }
+            set { localResourceFile = value; }
+        }
+
+        protected override void OnLoadComplete(EventArgs e)
+        {
+            base.OnLoadComplete(e);
+            if (Request.Form["__DNNCAPISCI"] != null) DotNetNuke.UI.Utilities.ClientAPI.HandleClientAPICallbackEvent(this);
+        }
+
+        /// <summary>
+        /// Before the page renders, each control with a "resourcekey" attribute gets its text (key.Text),
+        /// tooltip (key.ToolTip) or validator message (key.ErrorMessage) from the resource file of the
+        /// user control it sits in.
+        /// </summary>
+        protected override void Render(HtmlTextWriter writer)
+        {
+            LocalizeControls(this);
+            base.Render(writer);
+        }
+
+        private static void LocalizeControls(Control control)
+        {
+            foreach (Control c in control.Controls)
+            {
+                WebControl wc = c as WebControl;
+                string key = wc == null ? null : wc.Attributes["resourcekey"];
+                if (!string.IsNullOrEmpty(key))
+                {
+                    wc.Attributes.Remove("resourcekey");
+                    string file = ResourceFile(c);
+                    string text = DotNetNuke.Services.Localization.Localization.GetString(key + ".Text", file);
+                    System.Reflection.PropertyInfo p = c.GetType().GetProperty("Text");
+                    if (text != "" && p != null && p.CanWrite && p.PropertyType == typeof(string)) p.SetValue(c, text, null);
+                    string tip = DotNetNuke.Services.Localization.Localization.GetString(key + ".ToolTip", file);
+                    if (tip != "") wc.ToolTip = tip;
+                    BaseValidator validator = c as BaseValidator;
+                    string message = DotNetNuke.Services.Localization.Localization.GetString(key + ".ErrorMessage", file);
+                    if (validator != null && message != "") validator.ErrorMessage = message;
+                }
+                LocalizeControls(c);
+            }
+        }
+
+        /// <summary>The resource file of the module control or user control a control sits in.</summary>
+        private static string ResourceFile(Control c)
+        {
+            while (c != null && !(c is UserControl)) c = c.Parent;
+            if (c == null) return null;
+            DotNetNuke.Entities.Modules.PortalModuleBase module = c as DotNetNuke.Entities.Modules.PortalModuleBase;
+            if (module != null) return module.LocalResourceFile;
+            UserControl uc = (UserControl)c;
+            return uc.TemplateSourceDirectory + "/App_LocalResources/" + System.IO.Path.GetFileName(uc.AppRelativeVirtualPath);
+        }
+    }
+}
+
+namespace DotNetNuke.UI.Utilities
+{
+    /// <summary>A control that answers calls from its page's script (dnn.xmlhttp.doCallBack).</summary>
+    public interface IClientAPICallbackEventHandler
+    {
+        string RaiseClientAPICallbackEvent(string eventArgument);
+    }
+
+    /// <summary>The same cache as DotNetNuke.Common.Utilities.DataCache.</summary>
+    public class DataCache
+    {
+        public static object GetCache(string cacheKey) { return DotNetNuke.Common.Utilities.DataCache.GetCache(cacheKey); }
+        public static void SetCache(string cacheKey, object objObject) { DotNetNuke.Common.Utilities.DataCache.SetCache(cacheKey, objObject); }
+        public static void RemoveCache(string cacheKey) { DotNetNuke.Common.Utilities.DataCache.RemoveCache(cacheKey); }
+    }
+
+    /// <summary>
+    /// DNN's client API: variables shared with the page's script (the hidden field __dnnVariable, read by
+    /// dnn.getVar and written by dnn.setVar in js/dnn.js), script blocks, and callbacks: the script posts
+    /// __DNNCAPISCI (the control's ID or client ID) and __DNNCAPISCP (the argument) to the page, and the
+    /// answer of the control's RaiseClientAPICallbackEvent is the response.
+    /// </summary>
+    public class ClientAPI
+    {
+        public enum ClientFunctionality { DHTML, XML, XSLT, Positioning, XMLJS, XMLHTTP, XMLHTTPJS, SingleCharDelimiters, UseExternalScripts, Motion }
+        public enum ClientNamespaceReferences { dnn, dnn_dom, dnn_dom_positioning, dnn_xml, dnn_xmlhttp, dnn_motion }
+
+        private const string VariableField = "__dnnVariable";
+
+        public static bool BrowserSupportsFunctionality(ClientFunctionality functionality) { return true; }
+
+        public static void RegisterClientReference(Page page, ClientNamespaceReferences reference)
+        {
+            page.ClientScript.RegisterClientScriptInclude(typeof(ClientAPI), "dnn", DotNetNuke.Common.Globals.ApplicationPath + "/js/dnn.js");
+        }
+
+        public static void RegisterClientScriptBlock(Page page, string key, string script)
+        {
+            if (!page.ClientScript.IsClientScriptBlockRegistered(typeof(ClientAPI), key)) page.ClientScript.RegisterClientScriptBlock(typeof(ClientAPI), key, script);
+        }
+
+        private static System.Collections.Generic.Dictionary<string, object> Variables(Page page)
+        {
+            System.Collections.Generic.Dictionary<string, object> vars = (System.Collections.Generic.Dictionary<string, object>)HttpContext.Current.Items[VariableField];
+            if (vars != null) return vars;
+            string posted = page.Request.Form[VariableField];
+            vars = string.IsNullOrEmpty(posted) ? new System.Collections.Generic.Dictionary<string, object>()
+                : new System.Web.Script.Serialization.JavaScriptSerializer().Deserialize<System.Collections.Generic.Dictionary<string, object>>(posted);
+            HttpContext.Current.Items[VariableField] = vars;
+            page.PreRenderComplete += (s, e) => page.ClientScript.RegisterHiddenField(VariableField, new System.Web.Script.Serialization.JavaScriptSerializer().Serialize(vars));
+            return vars;
+        }
+
+        public static void RegisterClientVariable(Page page, string name, string value, bool overwrite)
+        {
+            System.Collections.Generic.Dictionary<string, object> vars = Variables(page);
+            if (overwrite || !vars.ContainsKey(name)) vars[name] = value;
+        }
+
+        public static string GetClientVariable(Page page, string name)
+        {
+            object value;
+            return Variables(page).TryGetValue(name, out value) && value != null ? value.ToString() : "";
+        }
+
+        /// <summary>Answers a callback posted to the page, and ends the response.</summary>
+        public static void HandleClientAPICallbackEvent(Page page)
+        {
+            IClientAPICallbackEventHandler handler = null;
+            foreach (string id in page.Request.Form["__DNNCAPISCI"].Split(' '))
+                if (handler == null && id != "") handler = Find(page, id) as IClientAPICallbackEventHandler;
+            HttpResponse response = page.Response;
+            response.Clear();
+            if (handler == null) response.StatusCode = 404;
+            else response.Write(handler.RaiseClientAPICallbackEvent(page.Request.Form["__DNNCAPISCP"] ?? ""));
+            response.End();
+        }
+
+        private static Control Find(Control parent, string id)
+        {
+            foreach (Control c in parent.Controls)
+            {
+                if (c.ID == id || c.ClientID == id) return c;
+                Control found = Find(c, id);
+                if (found != null) return found;
             }
             return null;
         }

@@ -226,12 +226,19 @@ CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}Files (
   PortalId INT NOT NULL,
   FileName NVARCHAR(100) NOT NULL,
   Extension NVARCHAR(100) NULL,
+  FolderID INT NOT NULL,
   Size INT NOT NULL DEFAULT 0,
   Width INT NULL,
   Height INT NULL,
-  ContentType NVARCHAR(200) NULL,
-  Folder NVARCHAR(300) NULL,
-  FolderID INT NOT NULL
+  ContentType NVARCHAR(200) NULL
+)
+GO
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}FolderPermission (
+  FolderPermissionID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  FolderID INT NOT NULL,
+  PermissionID INT NOT NULL,
+  RoleID INT NOT NULL,
+  AllowAccess BOOLEAN NOT NULL DEFAULT 1
 )
 GO
 CREATE PROCEDURE IF NOT EXISTS {databaseOwner}{objectQualifier}GetRolesByUser(p_UserId INT, p_PortalId INT)

@@ -25,7 +25,9 @@ INSERT INTO {databaseOwner}{objectQualifier}Permission (PermissionCode, ModuleDe
   ('SYSTEM_MODULE_DEFINITION', -1, 'VIEW', 'View'),
   ('SYSTEM_MODULE_DEFINITION', -1, 'EDIT', 'Edit'),
   ('SYSTEM_TAB', -1, 'VIEW', 'View Tab'),
-  ('SYSTEM_TAB', -1, 'EDIT', 'Edit Tab')
+  ('SYSTEM_TAB', -1, 'EDIT', 'Edit Tab'),
+  ('SYSTEM_FOLDER', -1, 'READ', 'View Folder'),
+  ('SYSTEM_FOLDER', -1, 'WRITE', 'Write to Folder')
 GO
 INSERT INTO {databaseOwner}{objectQualifier}HostSettings (SettingName, SettingValue) VALUES ('SMTPServer', 'localhost'), ('SMTPAuthentication', '0')
 GO

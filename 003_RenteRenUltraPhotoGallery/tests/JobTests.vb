@@ -1,0 +1,283 @@
+Imports System.Drawing
+Imports System.IO
+Imports System.IO.Compression
+Imports System.Text.RegularExpressions
+Imports DnnSite.Tests
+Imports Xunit
+
+''' <summary>Each job of the gallery, through the running site as a user does it.</summary>
+Public Class JobTests
+
+    Private Shared Function Feed(name As String, ParamArray items As String()) As String
+        Dim xml As String = "<?xml version=""1.0""?><rss version=""2.0"" xmlns:media=""http://search.yahoo.com/mrss/""><channel><title>Feed</title><image><title>" & name & "</title><url></url></image>"
+        For Each item As String In items
+            File.WriteAllBytes(SitePath("Portals/0/" & item & ".png"), Png(40, 30, Color.Olive))
+            Dim address As String = SiteClient.BaseUrl & "/Portals/0/" & item & ".png"
+            xml &= "<item><title>" & item & "</title><media:content url=""" & address & """ /><media:thumbnail url=""" & address & """ width=""40"" height=""30"" /></item>"
+        Next
+        File.WriteAllText(SitePath("Portals/0/" & name & ".xml"), xml & "</channel></rss>")
+        Return SiteClient.BaseUrl & "/Portals/0/" & name & ".xml"
+    End Function
+
+    <Fact>
+    Public Sub Albums_CreateNestReorderEditDeleteAndImportAFeed()
+        Dim c As SiteClient = Host()
+        SiteClient.Sql("DELETE FROM Renteren_upg_album")
+        Dim a As Integer = NewAlbum(c, Unique("A"), New Dictionary(Of String, String) From {
+            {P("AddStdAlbum") & "txtThumbnailWidth", "80"}, {P("AddStdAlbum") & "txtThumbnailHeight", "60"},
+            {P("AddStdAlbum") & "chkNeedApproval", "on"}, {P("AddStdAlbum") & "ucRolePicker$rptRoles$ctl01$chkPermission", "on"}})
+        Dim b As Integer = NewAlbum(c, Unique("B"))
+        Dim sub1 As Integer = NewAlbum(c, Unique("C"), New Dictionary(Of String, String) From {{P("AddStdAlbum") & "lstParentAlbums", a.ToString()}}, "&Presentation=MediaLibrary")
+        Assert.Equal(80, Int("SELECT TnWidth FROM Renteren_upg_album WHERE ItemId = @p0", a))
+        Assert.Equal(1, Int("SELECT NeedApproval FROM Renteren_upg_album WHERE ItemId = @p0", a))
+        Assert.Equal("Administrators,Registered Users", Str("SELECT ComposeRoles FROM Renteren_upg_album WHERE ItemId = @p0", a))
+        Assert.Equal(a, Int("SELECT ParentId FROM Renteren_upg_album WHERE ItemId = @p0", sub1))
+        Assert.True(Directory.Exists(Path.Combine(AlbumFolder(sub1), "thumbs")))
+
+        c.Get(Url("Albums"))
+        Assert.True(c.Html.IndexOf(Str("SELECT Title FROM Renteren_upg_album WHERE ItemId = @p0", a)) < c.Html.IndexOf(Str("SELECT Title FROM Renteren_upg_album WHERE ItemId = @p0", b)))
+        c.Submit(Nothing, New Dictionary(Of String, String) From {{P("Albums") & "txtApplyDrag", "0/1"}})
+        Assert.True(Int("SELECT SortOrder FROM Renteren_upg_album WHERE ItemId = @p0", a) > Int("SELECT SortOrder FROM Renteren_upg_album WHERE ItemId = @p0", b))
+
+        c.Get(Url("EditStdAlbum", "&AlbumId=" & a))
+        c.PostMultipart(P("Edit_EditStdAlbum") & "btnUploadLogo", Nothing, P("Edit_EditStdAlbum") & "fileLogo", "logo.png", Png(200, 100, Color.Red))
+        Assert.Equal("logo.png", Str("SELECT Logo FROM Renteren_upg_album WHERE ItemId = @p0", a))
+        Assert.True(File.Exists(Path.Combine(AlbumFolder(a), "tn/logo.png")))
+        c.Submit(P("Edit_EditStdAlbum") & "btnSave", New Dictionary(Of String, String) From {{P("Edit_EditStdAlbum") & "txtTitle", "Renamed"}, {"__dnnVariable", "{""selectedItem"":""3""}"}})
+        Assert.Equal("Renamed", Str("SELECT Title FROM Renteren_upg_album WHERE ItemId = @p0", a))
+        Assert.Equal(3, Int("SELECT Owner FROM Renteren_upg_album WHERE ItemId = @p0", a))
+
+        c.Get(Url("Albums"))
+        Dim delete As Match = Regex.Match(c.Html, "<input[^>]*name=""([^""]*imgDelete)""[^>]*title=""" & b & """")
+        c.Submit(delete.Groups(1).Value)
+        Assert.Equal(0, Int("SELECT COUNT(*) FROM Renteren_upg_album WHERE ItemId = @p0", b))
+
+        c.Get(Url("AddRssAlbum"))
+        c.Submit(P("AddRSSAlbum") & "btnSave", New Dictionary(Of String, String) From {{P("AddRSSAlbum") & "txtRssUrl", Feed("FeedOne", "f1", "f2")}})
+        Dim feedAlbum As Integer = Int("SELECT ItemId FROM Renteren_upg_album WHERE Title = 'FeedOne'")
+        Assert.Equal(2, Int("SELECT COUNT(*) FROM Renteren_upg_photo WHERE AlbumId = @p0", feedAlbum))
+        c.Get(Url("EditRssAlbum", "&AlbumId=" & feedAlbum))
+        c.Submit(P("EditRssAlbum") & "btnSave", New Dictionary(Of String, String) From {{P("EditRssAlbum") & "txtRssUrl", Feed("FeedTwo", "g1", "g2", "g3")}})
+        Assert.Equal("g1,g2,g3", Str("SELECT GROUP_CONCAT(Title ORDER BY Title) FROM Renteren_upg_photo WHERE AlbumId = @p0", feedAlbum))
+        ClearItems()
+    End Sub
+
+    <Fact>
+    Public Sub Uploads_ClassicZipCapServerFileUrlHtmlAndCopyPaste()
+        Dim c As SiteClient = Host()
+        ClearItems()
+        Dim album As Integer = NewAlbum(c, Unique("Up"))
+        Assert.Equal("1 item(s) added.", Upload(c, album, "one.png", Png(640, 480, Color.Blue)))
+        Assert.True(File.Exists(Path.Combine(AlbumFolder(album), "thumbs/1.one.png")))
+        Dim zip As New MemoryStream()
+        Using z As New ZipArchive(zip, ZipArchiveMode.Create, True)
+            For Each name As String In {"z1.png", "z2.png"}
+                Using s As Stream = z.CreateEntry(name).Open()
+                    Dim bytes As Byte() = Png(50, 50, Color.Green)
+                    s.Write(bytes, 0, bytes.Length)
+                End Using
+            Next
+        End Using
+        Assert.Equal("2 item(s) added.", Upload(c, album, "pics.zip", zip.ToArray()))
+        Assert.Equal("one,z1,z2", Str("SELECT GROUP_CONCAT(Title ORDER BY Title) FROM Renteren_upg_photo WHERE AlbumId = @p0", album))
+        Assert.Contains("ctl=Activate", Upload(c, album, "four.png", Png(10, 10, Color.Black)))
+
+        ClearItems()
+        File.WriteAllBytes(SitePath("Portals/0/server.png"), Png(30, 30, Color.Gray))
+        c.Get(Url("ChooseFile"))
+        c.Submit(P("ChooseFile") & "btnRight", New Dictionary(Of String, String) From {{P("ChooseFile") & "lstFiles", Regex.Match(c.Html, "value=""([^""]*/server\.png)""").Groups(1).Value}})
+        c.Submit(P("ChooseFile") & "btnUpload", New Dictionary(Of String, String) From {{P("ChooseFile") & "cboParentAlbum", album.ToString()}})
+        Assert.Equal("1 item(s) added.", Alert(c.Html))
+        File.WriteAllBytes(SitePath("Portals/0/remote.png"), Png(30, 20, Color.Gray))
+        c.Get(Url("AddFromURL"))
+        c.Submit(P("AddFromURL") & "btnUpload", New Dictionary(Of String, String) From {{P("AddFromURL") & "cboParentAlbum", album.ToString()}, {"file", SiteClient.BaseUrl & "/Portals/0/remote.png"}})
+        Assert.Equal("1 item(s) added.", Alert(c.Html))
+        c.Get(Url("AddFromHTML"))
+        c.Submit(P("AddFromHTML") & "btnUpload", New Dictionary(Of String, String) From {{P("AddFromHTML") & "txtTitle", "Clip"}, {P("AddFromHTML") & "txtHtmlContent", "<embed src=""" & SiteClient.BaseUrl & "/clip.swf"" />"}})
+        Assert.Equal(2, Int("SELECT MediaType FROM Renteren_upg_photo WHERE Title = 'Clip'"))
+        Assert.Equal("Clip,remote,server", Str("SELECT GROUP_CONCAT(Title ORDER BY Title) FROM Renteren_upg_photo WHERE AlbumId = @p0", album))
+
+        ' the applet's uploads (jUpload.aspx) leave a blank description; the cap leaves room for two of them
+        SiteClient.Sql("DELETE FROM Renteren_upg_photo WHERE Title = 'Clip'")
+        SiteClient.Sql("UPDATE Renteren_upg_photo SET Description = ' '")
+        c.Get(Url("CopyAndPaste"))
+        c.Submit(P("CopyAndPaste") & "btnSave", New Dictionary(Of String, String) From {{"title1", "Pasted"}, {"description1", "Pasted text"}, {"tag1", "sea, sun"}})
+        Assert.Equal("2 images updated", Alert(c.Html))
+        Assert.Equal(2, Int("SELECT COUNT(*) FROM Renteren_upg_photo WHERE Title = 'Pasted'"))
+        Assert.Equal("sea,sun", Str("SELECT GROUP_CONCAT(DISTINCT t.Tag ORDER BY t.Tag) FROM Renteren_upg_tag t JOIN Renteren_upg_phototag pt ON pt.TagId = t.ItemId JOIN Renteren_upg_photo p ON p.ItemId = pt.PhotoId"))
+        ClearItems()
+    End Sub
+
+    <Fact>
+    Public Sub Manage_PagesFiltersReordersSavesThroughTheCallbackSynchronizesAndDeletes()
+        Dim c As SiteClient = Host()
+        ClearItems()
+        Dim album As Integer = NewAlbum(c, Unique("Man"))
+        Upload(c, album, "m1.png", Png(60, 40, Color.Red))
+        ' synchronizing picks up the files newer than the album's last change (its first item)
+        Threading.Thread.Sleep(1100)
+        File.WriteAllBytes(Path.Combine(AlbumFolder(album), "synced.png"), Png(60, 40, Color.Blue))
+        c.Get(Url("Manage", "&AlbumId=" & album))
+        c.Submit(P("Manage") & "imgSync")
+        Assert.Equal(1, Int("SELECT COUNT(*) FROM Renteren_upg_photo WHERE AlbumId = @p0 AND Src = 'synced.png'", album))
+        Upload(c, album, "m2.png", Png(60, 40, Color.Red))
+        c.Get(Url("Manage", "&AlbumId=" & album))
+        c.Submit(P("Manage") & "cboPageSize", New Dictionary(Of String, String) From {{P("Manage") & "cboPageSize", "2"}}, False)
+        Assert.Contains(">2</a>", c.Html)
+        Assert.Equal(2, Regex.Matches(c.Html, "name=""[^""]*imgDelete""").Count)
+        PostBack(c, P("Manage") & "ucNumericPagination", "1")
+        Assert.Equal(1, Regex.Matches(c.Html, "name=""[^""]*imgDelete""").Count)
+        c.Submit(P("Manage") & "cboMediaType", New Dictionary(Of String, String) From {{P("Manage") & "cboMediaType", "2"}}, False)
+        Assert.Equal(0, Regex.Matches(c.Html, "name=""[^""]*imgDelete""").Count)
+        c.Submit(P("Manage") & "cboMediaType", New Dictionary(Of String, String) From {{P("Manage") & "cboMediaType", "1"}, {P("Manage") & "cboPageSize", "10"}}, False)
+        Assert.Equal(3, Regex.Matches(c.Html, "name=""[^""]*imgDelete""").Count)
+
+        Dim first As Integer = Int("SELECT ItemId FROM Renteren_upg_photo WHERE AlbumId = @p0 ORDER BY SortOrder DESC LIMIT 1", album)
+        c.Submit(Nothing, New Dictionary(Of String, String) From {{P("Manage") & "txtApplyDrag", "0/2"}})
+        Assert.Equal(first, Int("SELECT ItemId FROM Renteren_upg_photo WHERE AlbumId = @p0 ORDER BY SortOrder LIMIT 1", album))
+
+        c.Post(Url("Manage", "&AlbumId=" & album), "application/x-www-form-urlencoded",
+               System.Text.Encoding.UTF8.GetBytes("__DNNCAPISCI=Manage&__DNNCAPISCP=" & Web.HttpUtility.UrlEncode("save|" & first & "|Harbour|At dawn|boats, sea")))
+        Assert.Equal("Harbour|At dawn", Str("SELECT CONCAT(Title, '|', Description) FROM Renteren_upg_photo WHERE ItemId = @p0", first))
+        Assert.Equal("boats,sea", Str("SELECT GROUP_CONCAT(t.Tag ORDER BY t.Tag) FROM Renteren_upg_tag t JOIN Renteren_upg_phototag pt ON pt.TagId = t.ItemId WHERE pt.PhotoId = @p0", first))
+
+        c.Get(Url("Manage", "&AlbumId=" & album))
+        c.Submit(Regex.Match(c.Html, "<input[^>]*name=""([^""]*imgDelete)""[^>]*title=""" & first & """").Groups(1).Value)
+        Assert.Equal(0, Int("SELECT COUNT(*) FROM Renteren_upg_photo WHERE ItemId = @p0", first))
+        ClearItems()
+    End Sub
+
+    <Fact>
+    Public Sub EditPhoto_TitleTagsLinkRotateLogoAndMove()
+        Dim c As SiteClient = Host()
+        ClearItems()
+        Dim album As Integer = NewAlbum(c, Unique("Ed"))
+        Dim other As Integer = NewAlbum(c, Unique("Ot"))
+        Upload(c, album, "wide.png", Png(80, 40, Color.Red))
+        Dim photo As Integer = Int("SELECT ItemId FROM Renteren_upg_photo WHERE AlbumId = @p0", album)
+        c.Get(Url("EditPhoto", "&PhotoId=" & photo))
+        c.Submit(P("EditPhoto") & "lnkRotateRight", Nothing, False)
+        Using img As Image = Image.FromFile(Path.Combine(AlbumFolder(album), "1.wide.png"))
+            Assert.Equal(40, img.Width)
+        End Using
+        c.Submit(P("EditPhoto") & "lnkAlbumLogo", Nothing, False)
+        Assert.Equal("1.wide.png", Str("SELECT Logo FROM Renteren_upg_album WHERE ItemId = @p0", album))
+        c.Submit(P("EditPhoto") & "btnSave", New Dictionary(Of String, String) From {
+            {P("EditPhoto") & "txtTitle", "Lighthouse"}, {P("EditPhoto") & "ctlTagPicker$txtTag", "coast, light"}, {P("EditPhoto") & "ctlLink", "http://example.test/more"}})
+        Assert.Equal("Lighthouse|http://example.test/more", Str("SELECT CONCAT(Title, '|', Link) FROM Renteren_upg_photo WHERE ItemId = @p0", photo))
+        Assert.Equal("coast,light", Str("SELECT GROUP_CONCAT(t.Tag ORDER BY t.Tag) FROM Renteren_upg_tag t JOIN Renteren_upg_phototag pt ON pt.TagId = t.ItemId WHERE pt.PhotoId = @p0", photo))
+        c.Get(Url(""))
+        Assert.Contains("Lighthouse", c.Html)
+        c.Get(Url("EditPhoto", "&PhotoId=" & photo))
+        c.Submit(P("EditPhoto") & "btnMove", New Dictionary(Of String, String) From {{P("EditPhoto") & "cboParentAlbum", other.ToString()}})
+        Assert.Equal(other, Int("SELECT AlbumId FROM Renteren_upg_photo WHERE ItemId = @p0", photo))
+        Assert.True(File.Exists(Path.Combine(AlbumFolder(other), "1.wide.png")))
+        ClearItems()
+    End Sub
+
+    <Fact>
+    Public Sub Approve_AnItemUploadedIntoAnAlbumWithApprovalWaitsAndIsApprovedOrRejected()
+        Dim c As SiteClient = Host()
+        ClearItems()
+        Dim album As Integer = NewAlbum(c, Unique("Ap"), New Dictionary(Of String, String) From {
+            {P("AddStdAlbum") & "chkNeedApproval", "on"}, {P("AddStdAlbum") & "ucRolePicker$rptRoles$ctl01$chkPermission", "on"}})
+        ' the member may edit the module (its Subscribers role), but only administrators approve in this album
+        SiteClient.Sql("INSERT INTO ModulePermission (ModuleID, PermissionKey, RoleID) VALUES (@p0, 'EDIT', 2)", ModuleId)
+        Try
+            Dim member As SiteClient = New SiteClient().Login("user", "user")
+            Upload(member, album, "a.png", Png(20, 20, Color.Red))
+            Upload(member, album, "b.png", Png(20, 20, Color.Blue))
+        Finally
+            SiteClient.Sql("DELETE FROM ModulePermission WHERE ModuleID = @p0 AND PermissionKey = 'EDIT' AND RoleID = 2", ModuleId)
+        End Try
+        Assert.Equal(2, Int("SELECT COUNT(*) FROM Renteren_upg_photo WHERE AlbumId = @p0 AND Approved = 0", album))
+        Dim a As Integer = Int("SELECT ItemId FROM Renteren_upg_photo WHERE Title = 'a'"), b As Integer = Int("SELECT ItemId FROM Renteren_upg_photo WHERE Title = 'b'")
+        c.Get(Url(""))
+        Assert.DoesNotContain(">a<", c.Html)
+        c.Get(Url("Approve"))
+        c.Submit(Regex.Match(c.Html, "<input[^>]*name=""([^""]*imgApprove)""[^>]*title=""" & a & """").Groups(1).Value)
+        Assert.Equal(1, Int("SELECT Approved FROM Renteren_upg_photo WHERE ItemId = @p0", a))
+        c.Submit(Regex.Match(c.Html, "<input[^>]*name=""([^""]*imgDelete)""[^>]*title=""" & b & """").Groups(1).Value)
+        Assert.Equal(0, Int("SELECT COUNT(*) FROM Renteren_upg_photo WHERE ItemId = @p0", b))
+        ClearItems()
+    End Sub
+
+    <Fact>
+    Public Sub Settings_AreSavedTheOwnersShareLinkIsShownAndTheWizardSavesPresentationSizeAndSource()
+        Dim c As SiteClient = Host()
+        Dim s As String = P("ModuleSettings")
+        Try
+            c.Get(Url("ModuleSettings"))
+            c.Submit(s & "btnUpdate", New Dictionary(Of String, String) From {
+                {s & "txtGalleryWidth", "640"}, {s & "txtGalleryHeight", "480"}, {s & "cboFirstSortingField", "Title"}, {s & "cboOrder", "Ascending"},
+                {s & "chkSupportVideos", Nothing}, {s & "chkSupportAudios", Nothing}, {s & "chkSupportFlashs", Nothing},
+                {s & "cboModuleUserQuota", "20"}, {s & "cboWatermarkPosition", "Center"}, {s & "Mode", "rdoPersonalGallery"}})
+            Dim setting As Func(Of String, String) = Function(name) Str("SELECT SettingValue FROM ModuleSettings WHERE ModuleID = @p0 AND SettingName = @p1", ModuleId, name)
+            Assert.Equal("640x480", setting("GalleryWidth") & "x" & setting("GalleryHeight"))
+            Assert.Equal("Title Ascending Center 20 1", String.Join(" ", setting("FirstSortingField"), setting("SortOrder"), setting("WatermarkPosition"), setting("UserQuota"), setting("GalleryMode")))
+            Assert.Equal("True False", setting("SupportImages") & " " & setting("SupportVideos"))
+
+            Dim member As SiteClient = New SiteClient().Login("user", "user")
+            member.Get(Url("SharePG"))
+            Assert.Contains("UserKey=3", member.Html)
+
+            c.Get(Url("WizardStep1"))
+            c.Submit(P("WizardStep1") & "rdoHtml", New Dictionary(Of String, String) From {{P("WizardStep1") & "Category", "rdoHtml"}}, False)
+            c.Submit(P("WizardStep1") & "btnNextStep", New Dictionary(Of String, String) From {{P("WizardStep1") & "rdoPresentations", "18"}})
+            Assert.Contains("ctl=WizardStep2", c.Url)
+            Assert.Equal("18 0", setting("PreferedPresentation") & " " & setting("GalleryMode"))
+            c.Submit(P("WizardStep2") & "btnNextStep", New Dictionary(Of String, String) From {{P("WizardStep2") & "txtGalleryWidth", "700"}, {P("WizardStep2") & "txtGalleryHeight", "500"}})
+            Assert.Equal("700x500", setting("GalleryWidth") & "x" & setting("GalleryHeight"))
+            c.Submit(P("WizardStep3") & "btnNextStep", New Dictionary(Of String, String) From {{P("WizardStep3") & "Source", "rbRssSubscription"}})
+            Assert.Contains("ctl=AddRssAlbum", c.Url)
+        Finally
+            SiteClient.Sql("DELETE FROM ModuleSettings WHERE ModuleID = @p0", ModuleId)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub About_ShowsNotActivatedAndActivationIsRefused()
+        Dim c As SiteClient = Host()
+        c.Get(Url("About"))
+        Assert.Contains("unactivated copy", c.Html)
+        c.Get(Url("Activate"))
+        c.Submit(P("Activate") & "cmdUpdate", New Dictionary(Of String, String) From {{P("Activate") & "txtSerialNo", ""}})
+        Assert.DoesNotContain("activate this product", c.Html)
+        c.Submit(P("Activate") & "cmdUpdate", New Dictionary(Of String, String) From {{P("Activate") & "txtSerialNo", "UMG-1234-5678"}})
+        Assert.Contains("Failed to activate this product!", c.Html)
+        c.Get(Url("About"))
+        Assert.Contains("unactivated copy", c.Html)
+    End Sub
+
+    <Fact>
+    Public Sub Gallery_EachPresentationShowsTheAlbumAndItsAppearanceIsUsed()
+        Dim c As SiteClient = Host()
+        ClearItems()
+        Dim album As Integer = NewAlbum(c, Unique("Show"))
+        Upload(c, album, "harbour.png", Png(80, 60, Color.Navy))
+        Upload(c, album, "meadow.png", Png(80, 60, Color.Green))
+        For Each name As String In {"Html Slideshow", "CloudCarousel", "HtmlImageStack", "MediaLibrary", "PhotoStack", "SmoothGallery", "TagGroupedGrid", "WidescreenTour2"}
+            c.Get(Url("", "&Presentation=" & Uri.EscapeDataString(name)))
+            Assert.True(c.Html.Contains("1.harbour.png") AndAlso c.Html.Contains("1.meadow.png"), name)
+        Next
+        Dim cache As String = SitePath("Portals/0/UltraPhotoGallery/" & ModuleId & "/Cache/")
+        For Each name As String In {"MacStyle", "RandomPosition", "SideNav", "ThreeDCarousel", "TiltViewer"}
+            c.Get(Url("", "&Presentation=" & name))
+            Assert.Contains("/Cache/" & name & ".xml", c.Html)
+            Assert.Contains("1.meadow.png", File.ReadAllText(Path.Combine(cache, name & ".xml")))
+        Next
+
+        c.Get(Url("Appearance", "&Presentation=CloudCarousel"))
+        c.Submit(P("Appearance") & "Presentation/CloudCarouselAppearance$cmdUpdate", New Dictionary(Of String, String) From {{P("Appearance") & "Presentation/CloudCarouselAppearance$autoRotate", "left"}}, False)
+        c.Get(Url("", "&Presentation=CloudCarousel"))
+        Assert.Contains("autoRotate:'left'", c.Html)
+        c.Get(Url("Appearance", "&Presentation=SideNav"))
+        c.Submit(P("Appearance") & "Presentation/SideNavAppearance$cmdUpdate", New Dictionary(Of String, String) From {{P("Appearance") & "Presentation/SideNavAppearance$transition", "slide"}}, False)
+        Assert.Contains("transition=""slide""", File.ReadAllText(SitePath("Portals/0/UltraPhotoGallery/" & ModuleId & "/SideNavCfg.xml")))
+        c.Get(Url("", "&Presentation=SideNav"))
+        Assert.Contains("configuration=/Portals/0/UltraPhotoGallery/" & ModuleId & "/SideNavCfg.xml", c.Html)
+        SiteClient.Sql("DELETE FROM ModuleSettings WHERE ModuleID = @p0", ModuleId)
+        ClearItems()
+    End Sub
+
+End Class
