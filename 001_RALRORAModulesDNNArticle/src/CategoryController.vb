@@ -60,8 +60,8 @@ Public Class CategoryController
         Dim res As ArrayList = CBO.FillCollection(DataProvider.Instance().GetCategoryByModules(moduleID, ViewOrder), GetType(CategoryInfo))
         Dim categories As New Hashtable
         Dim category As CategoryInfo
-        ' Without multi-language, the prefix is repeated Level + 1 times: Level 0 gives "...News"
-        ' and Level 2 gives ".........News". A negative Level runs no prefix pass.
+        ' The prefix is repeated Level + 1 times: Level 0 gives "...News" and Level 2 gives
+        ' ".........News" (with multi-language, before the translated title). A negative Level runs no prefix pass.
         If bIntend Then
             For Each category In res
                 If (category.Level < 0) Then
@@ -72,7 +72,7 @@ Public Class CategoryController
                 Dim i As Integer
                 For i = 0 To category.Level
                     If (btm) Then
-                        category.Title = "..." + category.GetTitle(currentLanguage)
+                        category.Title = "..." + If(i = 0, category.GetTitle(currentLanguage), category.Title)
                     Else
                         category.Title = "..." + category.Title
                     End If

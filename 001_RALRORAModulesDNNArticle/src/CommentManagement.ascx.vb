@@ -174,7 +174,7 @@ Public Class CommentManagement
         Dim replacedTemp As String = Temp.Replace("[CREATEDBYUSERNAME]", "[CREATEDBYUSER]")
         Dim objDNNArticleComment As DNNArticleCommentInfo = CType(DataItem, DNNArticleCommentInfo)
 
-        Dim myContent As String = commenttoken.GetCommentContent(objDNNArticleComment, Temp, Me.PortalSettings, TabId, UserInfo)
+        Dim myContent As String = commenttoken.GetCommentContent(objDNNArticleComment, replacedTemp, Me.PortalSettings, TabId, UserInfo)
         Return myContent
     End Function
 

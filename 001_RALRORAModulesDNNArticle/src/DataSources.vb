@@ -85,6 +85,17 @@ Public Class ViewArticleStatus
                         Return Null.NullInteger
                     End If
                 End If
+            Case ViewArticleType.showRecentByDefault
+                If request("ArticleID") IsNot Nothing Then
+                    If Settings("SavePassinid") IsNot Nothing AndAlso CType(Settings("SavePassinid"), Boolean) Then
+                        Me.CurrentItemID = CInt(request("ArticleID"))
+                    End If
+                    Return CInt(request("ArticleID"))
+                ElseIf Me.DefaultArticle IsNot Nothing Then
+                    Return Me.DefaultArticle.ItemId
+                Else
+                    Return Null.NullInteger
+                End If
         End Select
     End Function
 #Region "Session property"

@@ -20,7 +20,7 @@ Public Class ExtraFieldList
 
 #Region " Event Handlers "
 
-    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load, Me.Load
+    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             ' Users who can neither edit the module nor belong to the configured content roles are
             ' sent back to the module view; passing True ends the response, so the field list is

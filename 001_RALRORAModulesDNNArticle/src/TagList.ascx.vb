@@ -6,7 +6,7 @@ Imports DotNetNuke.Common.Utilities
 Imports DotNetNuke.Security
 Imports DotNetNuke.Services.Exceptions
 
-Class TagList
+Public Class TagList
     Inherits Entities.Modules.PortalModuleBase
 
     Protected WithEvents gv As GridView
