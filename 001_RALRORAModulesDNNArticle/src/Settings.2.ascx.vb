@@ -55,6 +55,7 @@ Partial Class Settings
             objModules.UpdateModuleSetting(ModuleId, "CommentEmailTemplate", txtCommentEmailTemplate.Text)
             objModules.UpdateModuleSetting(ModuleId, "CommentEmailSubject", txtCommentEmailSubject.Text)
             objModules.UpdateModuleSetting(ModuleId, "EnableCommentEmailAlert", chkEnalbeCommentEmailAlert.Checked.ToString())
+            objModules.UpdateModuleSetting(ModuleId, "EnableCommentEmailAlertToAuthor", chkEnalbeCommentEmailAlertToAuthor.Checked.ToString())
             objModules.UpdateModuleSetting(ModuleId, "ExpandComment", chkExpandComment.Checked.ToString())
 
             ' Role lists are stored as one string built from the checked boxes, with the

@@ -69,7 +69,7 @@ Public Module Articles
 
     ''' <summary>The name of the category tree's check box of a category on the edit screen.</summary>
     Public Function CategoryBox(ByVal html As String, ByVal category As String) As String
-        Return Regex.Match(html, "name=""(\w+_cs_\d+)"" type=""checkbox""[^>]*/><a[^>]*>" & Regex.Escape(category) & "</a>").Groups(1).Value
+        Return Regex.Match(html, "name=""(\w+_cs_[\d_]+)"" type=""checkbox""[^>]*/><a[^>]*>" & Regex.Escape(category) & "</a>").Groups(1).Value
     End Function
 
     ''' <summary>Adds an article on the edit screen with the fields given (names without the control prefix).</summary>
@@ -87,6 +87,22 @@ Public Module Articles
         End If
         site.Submit(p & "cmdUpdate", fields, False)
         Return ArticleId(title)
+    End Function
+
+    ''' <summary>The address of one of the article module's controls by its key.</summary>
+    Public Function ControlUrl(ByVal key As String, Optional ByVal more As String = "") As String
+        Return "/Default.aspx?tabid=" & List(0) & "&ctl=" & key & "&mid=" & List(1) & more
+    End Function
+
+    ''' <summary>A comment on an article (posting one is the comment widget's job).</summary>
+    Public Function NewComment(ByVal articleId As Integer, ByVal userId As Integer, ByVal text As String) As Integer
+        Return CInt(SiteClient.Sql("CALL RALRORA_DNNArticleCommentAdd(@p0, 'commenter', NOW(), @p1, @p1, 0, '127.0.0.1', 0, @p2, NULL, NULL)", articleId, text, userId))
+    End Function
+
+    ''' <summary>Gives a role (-1 all users) one of the module's MODULE_DNNArticle permissions; returns the grant's id.</summary>
+    Public Function Grant(ByVal key As String, ByVal roleId As Integer) As Integer
+        Dim permissionId As Integer = CInt(SiteClient.Sql("SELECT PermissionID FROM Permission WHERE PermissionCode = 'MODULE_DNNArticle' AND PermissionKey = @p0", key))
+        Return CInt(SiteClient.Sql("INSERT INTO ModulePermission (ModuleID, PermissionKey, RoleID, PermissionID, AllowAccess, UserID) VALUES (@p0, @p1, @p2, @p3, 1, -1); SELECT LAST_INSERT_ID()", List(1), key, roleId, permissionId))
     End Function
 
     ''' <summary>Posts the page back as a script link does: an event target and its argument.</summary>
