@@ -10,6 +10,6 @@ Public MustInherit Class AddNew
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         ' Every request is redirected at once, and the page renders nothing itself.
-        Page.Response.Redirect("~/DesktopModules/DBArticle/Tools/Register.aspx", True)
+        Page.Response.Redirect("~/DesktopModules/DNNArticle/Tools/Register.aspx", True)
     End Sub
 End Class

@@ -989,7 +989,7 @@ Public Class DNNArticleController
         Dim totalcount As Integer = Me.GetCountBySQL(-1, ModuleID.ToString, "", DisplayType.All, ApprovedDisplayType.All, -1, FeaturedDisplayType.All, -1, False, -1, Null.NullDate, Null.NullDate)
         Dim pagesize As Integer = 20000
         While idx < totalcount
-            Dim DNNArticles As List(Of DNNArticleInfo) = Me.GetPageArticlesBySQL(-1, ModuleID.ToString, "", "", -1, DisplayType.All, ApprovedDisplayType.All, -1, FeaturedDisplayType.All, -1, False, -1, Null.NullDate, Null.NullDate, idx, idx + pagesize)
+            Dim DNNArticles As List(Of DNNArticleInfo) = Me.GetPageArticlesBySQL(-1, ModuleID.ToString, "", "", -1, DisplayType.All, ApprovedDisplayType.All, -1, FeaturedDisplayType.All, -1, False, -1, Null.NullDate, Null.NullDate, idx + 1, idx + pagesize)
             For Each objDNNArticle As DNNArticleInfo In DNNArticles
                 sb.Append("<DNNArticle>")
                 sb.Append("<id>" & DotNetNuke.Common.Utilities.XmlUtils.XMLEncode(objDNNArticle.ItemId.ToString) & "</id>")

@@ -77,7 +77,7 @@ Partial Class ImportTemplateEditor
             Dim strTmp As String
             Dim objImportTemplate As ImportTemplate
             strTmp = ReadFromTextFile(ModulePath & "ImportTemplates/" & txtTemplateFile.Text)
-            objImportTemplate = LoadTemplate(strTmp)
+            objImportTemplate = ImportTemplate.LoadTemplate(strTmp)
 
             txtKeyWordofImportFile.Text = objImportTemplate.FileName
             txtRootName.Text = objImportTemplate.RootName
@@ -201,7 +201,7 @@ Partial Class ImportTemplateEditor
         Dim strTmp As String
         Dim objImportTemplate As ImportTemplate
         strTmp = ReadFromTextFile(ModulePath & "ImportTemplates/" & ListBox1.SelectedItem.Text)
-        objImportTemplate = LoadTemplate(strTmp)
+        objImportTemplate = ImportTemplate.LoadTemplate(strTmp)
 
         txtKeyWordofImportFile.Text = objImportTemplate.FileName
         txtRootName.Text = objImportTemplate.RootName

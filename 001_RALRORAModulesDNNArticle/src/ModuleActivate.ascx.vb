@@ -26,12 +26,24 @@ Partial Public Class ModuleActivate
 
     '自动激活
     Private Sub btnAutoActivate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAutoActivate.Click
-
+        ' The invoice number goes to the licence server; an empty one is refused without asking.
+        If txtInvoiceNumber.Text.Trim() = "" Then
+            ShowInfo(Global.RALRORA.Licensing.LicenseServer.InvoiceNotFound)
+            Exit Sub
+        End If
+        ShowInfo(Global.RALRORA.Licensing.LicenseServer.Activate("DNNArticle", txtInvoiceNumber.Text.Trim(), Request.Url.Host))
     End Sub
 
     '手动激活
     Private Sub btnMadeLicense_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnMadeLicense.Click
-
+        ' The activation code goes to the licence server, which answers with the licence code.
+        If txtActivateCode.Text.Trim() = "" Then
+            ShowInfo(Global.RALRORA.Licensing.LicenseServer.CodeNotValid)
+            Exit Sub
+        End If
+        Dim licenseCode As String = ""
+        ShowInfo(Global.RALRORA.Licensing.LicenseServer.MakeLicense("DNNArticle", txtActivateCode.Text.Trim(), licenseCode))
+        txtLicenseCode.Text = licenseCode
     End Sub
 
     ''' <summary>

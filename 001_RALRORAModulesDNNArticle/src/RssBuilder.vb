@@ -103,7 +103,7 @@ Public Class RssBuilder
         sb.Append(" xmlns:atom=""http://www.w3.org/2005/Atom"" xmlns:dc=""http://purl.org/dc/elements/1.1/"">" + vbCrLf)
 
         sb.Append(WriteElement("channel", 1))
-        sb.Append("<atom:link href=""http://dallas.example.com/rss.xml"" rel=""self"" type=""application/rss+xml"" />")
+        sb.Append("<atom:link href=""" & CleanXmlString(System.Web.HttpContext.Current.Request.Url.AbsoluteUri) & """ rel=""self"" type=""application/rss+xml"" />")
         sb.Append(WriteElement("title", ChannelTitle, 2))
         sb.Append(WriteElement("link", ChannelLink, 2))
         sb.Append(WriteElement("description", ChannelDescription, 2))

@@ -1,0 +1,27 @@
+<%@ Control Language="C#" AutoEventWireup="false" Inherits="RALRORA.Modules.DNNArticle.TemplateEditor" %>
+<%@ Register TagPrefix="dnn" Namespace="DotNetNuke.UI.UserControls" Assembly="DotNetNuke" %>
+<table>
+  <tr><td><asp:Label id="lbTemplateType" runat="server" CssClass="SubHead" resourcekey="lbTemplateType" /></td>
+    <td><asp:DropDownList id="cboTemplateType" runat="server" AutoPostBack="True">
+      <asp:ListItem Value="" Text="Templates" />
+      <asp:ListItem Value="ArticleListHeaderTemplate/" Text="Article list header" />
+      <asp:ListItem Value="ArticleListFooterTemplate/" Text="Article list footer" />
+      <asp:ListItem Value="CommentTemplate/" Text="Comment" />
+    </asp:DropDownList></td></tr>
+  <tr><td><asp:Label id="lbTemplateList" runat="server" CssClass="SubHead" resourcekey="lbTemplateList" /></td>
+    <td><asp:ListBox id="ListBox1" runat="server" Rows="8" AutoPostBack="True" /><br />
+      <asp:LinkButton id="cmdEdit" runat="server" CssClass="CommandButton" resourcekey="cmdEdit" />
+      <asp:LinkButton id="cmdAddNew" runat="server" CssClass="CommandButton" resourcekey="cmdAddNew" />
+      <asp:LinkButton id="cmdClone" runat="server" CssClass="CommandButton" resourcekey="cmdClone" />
+      <asp:LinkButton id="cmdDelete" runat="server" CssClass="CommandButton" resourcekey="cmdDelete" /></td></tr>
+</table>
+<asp:Panel id="pnEdit" runat="server">
+  <table id="tbEdit" runat="server">
+    <tr><td><asp:Label id="lbFileName" runat="server" CssClass="SubHead" resourcekey="lbFileName" /></td>
+      <td><asp:TextBox id="txtName" runat="server" Columns="50" /></td></tr>
+    <tr><td><asp:Label id="lbTemplate" runat="server" CssClass="SubHead" resourcekey="lbTemplate" /></td>
+      <td><dnn:TextEditor id="txtTemp" runat="server" Columns="80" Rows="20" /></td></tr>
+  </table>
+  <asp:LinkButton id="cmdUpdate" runat="server" CssClass="CommandButton" resourcekey="cmdUpdate" />
+  <asp:LinkButton id="cmdCancel" runat="server" CssClass="CommandButton" resourcekey="cmdCancel" CausesValidation="False" />
+</asp:Panel>
