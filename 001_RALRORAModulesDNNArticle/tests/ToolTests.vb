@@ -129,6 +129,38 @@ Public Class ToolTests
     End Sub
 
     <Fact>
+    Public Sub Editors_TheTemplateEditorIsForEditorsAndLayoutDesigners_NamesLeavingTheFolderOrOfAnotherKindAreNotWritten()
+        Dim user As SiteClient = New SiteClient().Login("user", "user")
+        Dim p As String = Prefix(List(1), "TemplateEditor")
+        user.Get(ControlUrl("TemplateEditor"))
+        Assert.DoesNotContain(p & "ListBox1", user.Html)
+        Dim saved As List(Of String()) = SaveSettings(List(1))
+        Setting(List(1), "LayoutDesignerRoles", "Subscribers;")
+        Try
+            user.Get(ControlUrl("TemplateEditor"))
+            Assert.Contains(p & "ListBox1", user.Html)
+        Finally
+            RestoreSettings(List(1), saved)
+        End Try
+        Dim host As SiteClient = New SiteClient().Login("host", "host")
+        Dim stem As String = Unique("Out").Replace(" ", "")
+        host.Get(ControlUrl("TemplateEditor"))
+        host.Submit(p & "cmdAddNew", Nothing, False)
+        host.Submit(p & "cmdUpdate", Fields(p & "txtName", "../" & stem & ".htm"), False)
+        Assert.False(File.Exists(Path.Combine(SiteClient.SiteDir, "DesktopModules/DNNArticle/" & stem & ".htm")))
+        Dim i As String = Prefix(List(1), "ImportTemplateEditor")
+        host.Get(ControlUrl("ImportTemplateEditor"))
+        host.Submit(i & "cmdAddNew", Nothing, False)
+        host.Submit(i & "cmdUpdate", Fields(i & "txtTemplateFile", stem & ".txt"), False)
+        Assert.False(File.Exists(Path.Combine(SiteClient.SiteDir, "DesktopModules/DNNArticle/ImportTemplates/" & stem & ".txt")))
+        Dim c As String = Prefix(List(1), "CSSEditor")
+        host.Get(ControlUrl("CSSEditor"))
+        host.Submit(c & "cmdAddNew", Nothing, False)
+        host.Submit(c & "cmdUpdate", Fields(c & "txtName", stem & ".txt"), False)
+        Assert.False(File.Exists(Path.Combine(SiteClient.SiteDir, "DesktopModules/DNNArticle/TemplateCSS/" & stem & ".txt")))
+    End Sub
+
+    <Fact>
     Public Sub ImportFromAnnouncements_ImportsAnExportFileOfAPortalFolderIntoTheCategory()
         Dim host As SiteClient = New SiteClient().Login("host", "host")
         Dim p As String = Prefix(List(1), "ImportFromCoreAnnouncements")
