@@ -34,7 +34,7 @@ Public Class ControlTokensProcessor
     Private Function GetProviders() As Hashtable
         Dim ht As New Hashtable
         Dim strFile As String
-        strFile = HttpContext.Current.Server.MapPath("~\desktopmodules\DnnArticle\Components\TokenProcessor\manifests\ControlTokenProviders.xml")
+        strFile = HttpContext.Current.Server.MapPath("~/desktopmodules/DnnArticle/Components/TokenProcessor/manifests/ControlTokenProviders.xml")
         If System.IO.File.Exists(strFile) Then
             Dim sr As StreamReader = System.IO.File.OpenText(strFile)
             Dim contents As String = sr.ReadToEnd()
@@ -163,10 +163,12 @@ Public Class ControlTokensProcessor
             ' through to the provider lookup.
             If para = "CTLRATING" And Not ctlView Is Nothing Then
                 Dim ctlRating As ctlRating = ctlView.LoadControl(DotNetNuke.Common.Globals.ResolveUrl("~/desktopmodules/dnnarticle/ctlRating.ascx"))
+                ctlRating.ID = "ctlRating"
                 ctlView.SetRating(ctlRating)
                 pl.Controls.Add(ctlRating)
             ElseIf para = "CTLCOMMENT" And Not ctlView Is Nothing Then
                 Dim ctlComent As ctlComment = ctlView.LoadControl(DotNetNuke.Common.Globals.ResolveUrl("~/desktopmodules/dnnarticle/ctlComment.ascx"))
+                ctlComent.ID = "ctlComment"
                 ctlView.SetComment(ctlComent)
                 pl.Controls.Add(ctlComent)
             Else

@@ -140,11 +140,25 @@ namespace DotNetNuke.Data
 
         public static DataProvider Instance() { return instance; }
 
-        /// <summary>Runs SQL with DNN's tokens replaced.</summary>
+        /// <summary>Runs SQL text with DNN's tokens replaced (SQL Server's constructs made MariaDB's); null when it fails.</summary>
         public virtual IDataReader ExecuteSQL(string sql)
         {
             sql = sql.Replace("{databaseOwner}", DotNetNuke.Common.Utilities.Config.GetDataBaseOwner()).Replace("{objectQualifier}", DotNetNuke.Common.Utilities.Config.GetObjectQualifer());
-            return Db.Reader(sql);
+            try { return Microsoft.ApplicationBlocks.Data.SqlHelper.ExecuteReader(DotNetNuke.Common.Utilities.Config.GetConnectionString(), CommandType.Text, sql); }
+            catch (MySqlException ex) { DotNetNuke.Services.Exceptions.Exceptions.LogException(ex); return null; }
+        }
+
+        /// <summary>Calls one of the host's procedures with the values in order.</summary>
+        public virtual IDataReader ExecuteReader(string procedureName, params object[] commandParameters)
+        {
+            return Microsoft.ApplicationBlocks.Data.SqlHelper.ExecuteReader(DotNetNuke.Common.Utilities.Config.GetConnectionString(),
+                DotNetNuke.Common.Utilities.Config.GetDataBaseOwner() + DotNetNuke.Common.Utilities.Config.GetObjectQualifer() + procedureName, commandParameters);
+        }
+
+        /// <summary>The portal (column PortalID) that answers to an alias: the stand-in's aliases are the addresses it is asked at.</summary>
+        public virtual IDataReader GetPortalByAlias(string portalAlias)
+        {
+            return Db.Reader("SELECT PortalID FROM {q}Portals WHERE ? = ? ORDER BY PortalID LIMIT 1", portalAlias ?? "", DotNetNuke.Entities.Portals.PortalAliasController.CurrentAlias);
         }
 
         /// <summary>The portal's instances of a module definition, as ModuleInfo rows.</summary>
@@ -192,6 +206,12 @@ namespace DotNetNuke.Framework
             Type type = objectAssemblyName != "" ? Type.GetType(typeName + ", " + objectAssemblyName, false) : null;
             if (type == null) type = System.Web.Compilation.BuildManager.GetType(typeName, true, true);
             return Activator.CreateInstance(type);
+        }
+
+        /// <summary>An instance of the type named (looked up in the site's assemblies).</summary>
+        public static object CreateObject(string typeName, string cacheKey, bool useCache)
+        {
+            return CreateObject(typeName, cacheKey);
         }
 
         public static object CreateObject(string typeName, string cacheKey)

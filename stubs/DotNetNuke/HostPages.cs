@@ -29,6 +29,21 @@ namespace DotNetNuke.Framework
         public string Description { get; set; }
         public string KeyWords { get; set; }
 
+        /// <summary>Adds a style sheet link to the head once per id; isFirst puts it before the others.</summary>
+        public void AddStyleSheet(string id, string href, bool isFirst)
+        {
+            if (Header == null || Header.FindControl(id) != null) return;
+            HtmlLink link = new HtmlLink { ID = id, Href = href };
+            link.Attributes["rel"] = "stylesheet";
+            link.Attributes["type"] = "text/css";
+            if (isFirst) Header.Controls.AddAt(0, link); else Header.Controls.Add(link);
+        }
+
+        public void AddStyleSheet(string id, string href)
+        {
+            AddStyleSheet(id, href, false);
+        }
+
         protected override void OnPreRender(EventArgs e)
         {
             base.OnPreRender(e);
@@ -36,6 +51,13 @@ namespace DotNetNuke.Framework
             if (!string.IsNullOrEmpty(Description)) Header.Controls.Add(new HtmlMeta { Name = "description", Content = Description });
             if (!string.IsNullOrEmpty(KeyWords) && KeyWords.Trim(',', ' ') != "") Header.Controls.Add(new HtmlMeta { Name = "keywords", Content = KeyWords.Trim(',', ' ') });
         }
+    }
+
+
+    /// <summary>Base of the modules' own user controls: the portal of the request.</summary>
+    public class UserControlBase : UserControl
+    {
+        public PortalSettings PortalSettings { get { return PortalController.GetCurrentPortalSettings(); } }
     }
 
     public class DefaultPage : CDefault
@@ -119,6 +141,8 @@ namespace DotNetNuke.Framework
         {
             int mid;
             ModuleInfo module = int.TryParse(Request.QueryString["mid"] ?? Request.QueryString["moduleid"], out mid) ? new ModuleController().GetModule(mid, ps.ActiveTab.TabID) : null;
+            // a module's control asked for on another page (an edit link from a view page) shows the module of its own page
+            if (module == null && mid > 0) module = new ModuleController().GetModule(mid, -1);
             ModuleControlInfo control = module == null ? null : ModuleControlInfo.GetModuleControlByControlKey(key, module.ModuleDefID);
             if (control == null)
             {

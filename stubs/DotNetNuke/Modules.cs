@@ -29,6 +29,12 @@ namespace DotNetNuke.Entities.Modules
 
     public interface IUpgradeable { string UpgradeModule(string version); }
 
+    /// <summary>An info class that fills itself from a data row (CBO calls Fill instead of setting properties).</summary>
+    public interface IHydratable
+    {
+        int KeyID { get; set; }
+        void Fill(IDataReader dr);
+    }
     public enum VisibilityState { Maximized, Minimized, None }
 
     public class DesktopModuleInfo
@@ -180,6 +186,12 @@ namespace DotNetNuke.Entities.Modules
 
         public string BusinessControllerClass { get { return DesktopModule.BusinessControllerClass; } }
 
+        /// <summary>The source of the definition's view control.</summary>
+        public string ControlSrc
+        {
+            get { ModuleControlInfo view = ModuleControlInfo.GetModuleControlByControlKey("", ModuleDefID); return view == null ? "" : view.ControlSrc; }
+        }
+
         /// <summary>The roles that may edit the module (";role;role;"): the administrators and the roles given EDIT on it.</summary>
         public string AuthorizedEditRoles
         {
@@ -224,6 +236,12 @@ namespace DotNetNuke.Entities.Modules
             return CBO.FillCollection(Db.Reader(Select + "WHERE tm.TabID = ? ORDER BY tm.PaneName, tm.ModuleOrder, tm.TabModuleID", tabId), typeof(ModuleInfo));
         }
 
+        /// <summary>Every module of the portal, one row per module.</summary>
+        public ArrayList GetModules(int portalId)
+        {
+            return CBO.FillCollection(Db.Reader(Select + "WHERE m.PortalID = ? AND tm.TabModuleID = (SELECT MIN(t2.TabModuleID) FROM {q}TabModules t2 WHERE t2.ModuleID = m.ModuleID) ORDER BY m.ModuleID", portalId), typeof(ModuleInfo));
+        }
+
         public Dictionary<int, ModuleInfo> GetTabModules(int tabId)
         {
             Dictionary<int, ModuleInfo> mods = new Dictionary<int, ModuleInfo>();
@@ -238,11 +256,6 @@ namespace DotNetNuke.Entities.Modules
         }
 
         /// <summary>The portal's module instances, one per module (its first page).</summary>
-        public ArrayList GetModules(int portalId)
-        {
-            return CBO.FillCollection(Db.Reader(Select + "WHERE m.PortalID = ? AND tm.TabModuleID = (SELECT MIN(t2.TabModuleID) FROM {q}TabModules t2 WHERE t2.ModuleID = m.ModuleID) ORDER BY m.ModuleID", portalId), typeof(ModuleInfo));
-        }
-
         public ArrayList GetModulesByDefinition(int portalId, string friendlyName)
         {
             return CBO.FillCollection(Db.Reader(Select + "WHERE m.PortalID = ? AND md.FriendlyName = ? AND NOT (tm.IsDeleted OR m.IsDeleted) ORDER BY tm.TabModuleID", portalId, friendlyName), typeof(ModuleInfo));
@@ -502,6 +515,52 @@ namespace DotNetNuke.Entities.Modules
 
         public virtual void LoadSettings() { }
         public virtual void UpdateSettings() { }
+    }
+}
+
+namespace DotNetNuke.Entities.Modules.Communications
+{
+    public class ModuleCommunicationEventArgs : EventArgs
+    {
+        public string Sender { get; set; }
+        public string Target { get; set; }
+        public string Text { get; set; }
+        public string Type { get; set; }
+        public object Value { get; set; }
+    }
+
+    public delegate void ModuleCommunicationEventHandler(object sender, ModuleCommunicationEventArgs e);
+
+    /// <summary>A module that sends messages to the other modules of the page.</summary>
+    public interface IModuleCommunicator { event ModuleCommunicationEventHandler ModuleCommunication; }
+
+    /// <summary>A module that receives the messages of the page's communicators.</summary>
+    public interface IModuleListener { void OnModuleCommunication(object s, ModuleCommunicationEventArgs e); }
+
+    /// <summary>Joins the module controls of one request: every communicator's messages reach every listener.</summary>
+    public class ModuleCommunicate
+    {
+        public static void LoadCommunicator(System.Web.UI.Control ctrl)
+        {
+            HttpContext ctx = HttpContext.Current;
+            if (ctx == null) return;
+            List<IModuleCommunicator> senders = (List<IModuleCommunicator>)ctx.Items["ModuleCommunicators"] ?? new List<IModuleCommunicator>();
+            List<IModuleListener> listeners = (List<IModuleListener>)ctx.Items["ModuleListeners"] ?? new List<IModuleListener>();
+            ctx.Items["ModuleCommunicators"] = senders;
+            ctx.Items["ModuleListeners"] = listeners;
+            IModuleCommunicator sender = ctrl as IModuleCommunicator;
+            IModuleListener listener = ctrl as IModuleListener;
+            if (sender != null)
+            {
+                foreach (IModuleListener l in listeners) sender.ModuleCommunication += l.OnModuleCommunication;
+                senders.Add(sender);
+            }
+            if (listener != null)
+            {
+                foreach (IModuleCommunicator c in senders) if (!ReferenceEquals(c, listener)) c.ModuleCommunication += listener.OnModuleCommunication;
+                listeners.Add(listener);
+            }
+        }
     }
 }
 

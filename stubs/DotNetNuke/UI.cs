@@ -158,6 +158,7 @@ namespace DotNetNuke.UI.Skins
             }
             container.ModuleControl = ctrl;
             container.ContentPane.Controls.Add(ctrl);
+            DotNetNuke.Entities.Modules.Communications.ModuleCommunicate.LoadCommunicator(ctrl);
             return container;
         }
 
@@ -305,10 +306,75 @@ namespace DotNetNuke.UI.UserControls
         }
     }
 
-    /// <summary>The link picker (a page, a file or an address): here a text box of the address.</summary>
+    /// <summary>
+    /// The link picker (a page, a file or an address): here a text box of the address. A path of one of the
+    /// portal's files (relative to its home folder) is given as "FileID=n", as DNN stores file links.
+    /// </summary>
     public class UrlControl : TextBox
     {
-        public string Url { get { return Text; } set { Text = value; } }
+        public string FileFilter { get; set; }
+        public bool ShowTabs { get; set; }
+        public bool ShowFiles { get; set; }
+        public bool ShowUrls { get; set; }
+        public bool ShowNone { get; set; }
+        public bool ShowTrack { get; set; }
+        public bool ShowLog { get; set; }
+        public bool ShowUpLoad { get; set; }
+        public bool Required { get; set; }
+        public int ModuleID { get; set; }
+
+        /// <summary>The kind of link: F a file, T a page, N none, U an address.</summary>
+        public string UrlType
+        {
+            get
+            {
+                string url = Url;
+                int tabId;
+                return url == "" ? "N" : url.StartsWith("FileID=", StringComparison.OrdinalIgnoreCase) ? "F" : int.TryParse(url, out tabId) ? "T" : "U";
+            }
+            set { }
+        }
+
+        public string Url
+        {
+            get
+            {
+                string text = (Text ?? "").Trim();
+                if (text == "" || text.Contains("://") || text.StartsWith("/") || text.StartsWith("~")) return text;
+                DotNetNuke.Services.FileSystem.FileInfo file = new DotNetNuke.Services.FileSystem.FileController().GetFile(text, PortalController.GetCurrentPortalSettings().PortalId);
+                return file == null ? text : "FileID=" + file.FileId;
+            }
+            set
+            {
+                string url = value ?? "";
+                int fileId;
+                if (url.StartsWith("FileID=", StringComparison.OrdinalIgnoreCase) && int.TryParse(url.Substring(7), out fileId))
+                {
+                    DotNetNuke.Services.FileSystem.FileInfo file = new DotNetNuke.Services.FileSystem.FileController().GetFileById(fileId, PortalController.GetCurrentPortalSettings().PortalId);
+                    Text = file == null ? url : file.Folder + file.FileName;
+                }
+                else Text = url;
+            }
+        }
+    }
+
+    /// <summary>Two lists: the available items and the assigned ones (ListItems).</summary>
+    public class DualListControl : WebControl
+    {
+        public System.Collections.ArrayList Available { get; set; }
+        public System.Collections.ArrayList Assigned { get; set; }
+        public string DataTextField { get; set; }
+        public string DataValueField { get; set; }
+
+        protected override void Render(HtmlTextWriter writer)
+        {
+            foreach (System.Collections.ArrayList list in new[] { Available, Assigned })
+            {
+                writer.Write("<ul class=\"dnnDualList\">");
+                foreach (ListItem item in list ?? new System.Collections.ArrayList()) writer.Write("<li>" + HttpUtility.HtmlEncode(item.Text) + "</li>");
+                writer.Write("</ul>");
+            }
+        }
     }
 
     /// <summary>The rich text editor: here a multi-line text box of HTML.</summary>
@@ -324,6 +390,134 @@ namespace DotNetNuke.UI.UserControls
         public string ChooseMode { get; set; }
         public string DefaultMode { get; set; }
         public bool ChooseRender { get; set; }
+    }
+}
+
+namespace DotNetNuke.Security.Permissions.Controls
+{
+    /// <summary>
+    /// A grid of permissions (columns) by role (rows: All Users, Unauthenticated Users and the portal's
+    /// roles) with a check box each; a subclass says which permissions there are and which are given,
+    /// and UpdatePermissions hands each box's state to UpdatePermission.
+    /// </summary>
+    public abstract class PermissionsGrid : Control, INamingContainer
+    {
+        private readonly System.Collections.Generic.List<KeyValuePair> boxes = new System.Collections.Generic.List<KeyValuePair>();
+
+        private class KeyValuePair
+        {
+            public DotNetNuke.Security.Permissions.PermissionInfo Permission;
+            public DotNetNuke.Security.Roles.RoleInfo Role;
+            public CheckBox Box;
+        }
+
+        public int PortalId { get { return PortalController.GetCurrentPortalSettings().PortalId; } }
+
+        public virtual void GenerateDataGrid() { }
+
+        protected abstract bool GetEnabled(DotNetNuke.Security.Permissions.PermissionInfo objPerm, DotNetNuke.Security.Roles.RoleInfo role, int column);
+        protected abstract bool GetEnabled(DotNetNuke.Security.Permissions.PermissionInfo objPerm, UserInfo user, int column);
+        protected abstract bool GetPermission(DotNetNuke.Security.Permissions.PermissionInfo objPerm, DotNetNuke.Security.Roles.RoleInfo role, int column);
+        protected abstract System.Collections.ArrayList GetPermissions();
+        protected abstract System.Collections.ArrayList GetUsers();
+        protected abstract void UpdatePermission(DotNetNuke.Security.Permissions.PermissionInfo permission, int roleId, string roleName, bool allowAccess);
+
+        protected override void CreateChildControls()
+        {
+            GenerateDataGrid();
+            System.Collections.ArrayList roles = new System.Collections.ArrayList
+            {
+                new DotNetNuke.Security.Roles.RoleInfo { RoleID = -1, RoleName = "All Users" },
+                new DotNetNuke.Security.Roles.RoleInfo { RoleID = -3, RoleName = "Unauthenticated Users" }
+            };
+            roles.AddRange(new DotNetNuke.Security.Roles.RoleController().GetPortalRoles(PortalId));
+            System.Collections.ArrayList permissions = GetPermissions();
+            Table table = new Table { CssClass = "dnnPermissionsGrid" };
+            TableRow header = new TableRow();
+            header.Cells.Add(new TableHeaderCell());
+            foreach (DotNetNuke.Security.Permissions.PermissionInfo p in permissions) header.Cells.Add(new TableHeaderCell { Text = HttpUtility.HtmlEncode(p.PermissionName) });
+            table.Rows.Add(header);
+            foreach (DotNetNuke.Security.Roles.RoleInfo role in roles)
+            {
+                TableRow row = new TableRow();
+                row.Cells.Add(new TableCell { Text = HttpUtility.HtmlEncode(role.RoleName) });
+                for (int column = 0; column < permissions.Count; column++)
+                {
+                    DotNetNuke.Security.Permissions.PermissionInfo p = (DotNetNuke.Security.Permissions.PermissionInfo)permissions[column];
+                    CheckBox box = new CheckBox { ID = "chk" + (role.RoleID < 0 ? "m" + -role.RoleID : role.RoleID.ToString()) + "_" + column };
+                    box.Checked = GetPermission(p, role, column);
+                    box.Enabled = GetEnabled(p, role, column);
+                    TableCell cell = new TableCell();
+                    cell.Controls.Add(box);
+                    row.Cells.Add(cell);
+                    boxes.Add(new KeyValuePair { Permission = p, Role = role, Box = box });
+                }
+                table.Rows.Add(row);
+            }
+            Controls.Add(table);
+        }
+
+        protected override void OnLoad(EventArgs e)
+        {
+            base.OnLoad(e);
+            EnsureChildControls();
+        }
+
+        /// <summary>Hands each box's state to UpdatePermission.</summary>
+        public void UpdatePermissions()
+        {
+            EnsureChildControls();
+            foreach (KeyValuePair b in boxes) UpdatePermission(b.Permission, b.Role.RoleID, b.Role.RoleName, b.Box.Checked);
+        }
+    }
+}
+
+namespace DotNetNuke.UI.WebControls
+{
+    /// <summary>A challenge the visitor types back: the code is shown as text and kept in view state.</summary>
+    public class CaptchaControl : WebControl, INamingContainer, IPostBackDataHandler
+    {
+        private string entered;
+
+        public string Text { get; set; }
+        public int CaptchaLength { get; set; }
+
+        private string Code
+        {
+            get { return (string)ViewState["Code"]; }
+            set { ViewState["Code"] = value; }
+        }
+
+        /// <summary>True when the text typed in matches the code shown before the post.</summary>
+        public bool IsValid
+        {
+            get { return Code != null && entered != null && string.Equals(entered.Trim(), Code, StringComparison.OrdinalIgnoreCase); }
+        }
+
+        protected override void OnInit(EventArgs e)
+        {
+            base.OnInit(e);
+            Page.RegisterRequiresPostBack(this);
+        }
+
+        public bool LoadPostData(string postDataKey, System.Collections.Specialized.NameValueCollection postCollection)
+        {
+            entered = postCollection[UniqueID];
+            return false;
+        }
+
+        public void RaisePostDataChangedEvent() { }
+
+        protected override void OnPreRender(EventArgs e)
+        {
+            base.OnPreRender(e);
+            Code = new Random().Next(10000, 99999).ToString();
+        }
+
+        protected override void Render(HtmlTextWriter writer)
+        {
+            writer.Write("<span class=\"dnnCaptcha\"><span class=\"dnnCaptchaCode\">" + Code + "</span> " + Text + " <input type=\"text\" name=\"" + UniqueID + "\" /></span>");
+        }
     }
 }
 
@@ -390,25 +584,47 @@ namespace DotNetNuke.UI.Containers
 
 namespace DotNetNuke.UI.UserControls
 {
-    /// <summary>The heading of a section of a form.</summary>
+    /// <summary>
+    /// The heading of a section of a form (its text from ResourceKey in the module's resources, else Text);
+    /// with Section set a click on it shows or hides that control, and IsExpanded false hides it at first.
+    /// </summary>
     public class SectionHeadControl : Control
     {
+        public SectionHeadControl() { IsExpanded = true; }
+
         public string Text { get; set; }
         public string ResourceKey { get; set; }
         public string Section { get; set; }
+        public string CssClass { get; set; }
         public bool IncludeRule { get; set; }
         public bool IsExpanded { get; set; }
+
+        private Control SectionControl
+        {
+            get { return string.IsNullOrEmpty(Section) || NamingContainer == null ? null : NamingContainer.FindControl(Section); }
+        }
+
+        protected override void OnPreRender(EventArgs e)
+        {
+            base.OnPreRender(e);
+            Control section = SectionControl;
+            if (section != null && !IsExpanded) Page.ClientScript.RegisterStartupScript(GetType(), section.ClientID, "document.getElementById('" + section.ClientID + "').style.display='none';", true);
+        }
 
         protected override void Render(HtmlTextWriter writer)
         {
             string text = Text;
-            if (string.IsNullOrEmpty(text) && !string.IsNullOrEmpty(ResourceKey))
+            if (!string.IsNullOrEmpty(ResourceKey))
             {
                 Control c = Parent;
                 while (c != null && !(c is PortalModuleBase)) c = c.Parent;
-                text = DotNetNuke.Services.Localization.Localization.GetString(ResourceKey, c == null ? null : ((PortalModuleBase)c).LocalResourceFile);
+                string localized = DotNetNuke.Services.Localization.Localization.GetString(ResourceKey, c == null ? null : ((PortalModuleBase)c).LocalResourceFile);
+                if (!string.IsNullOrEmpty(localized)) text = localized;
             }
-            writer.Write("<h3 class=\"Head\">" + HttpUtility.HtmlEncode(text) + "</h3>");
+            Control section = SectionControl;
+            string script = section == null ? "" : " onclick=\"var s=document.getElementById('" + section.ClientID + "');s.style.display=s.style.display=='none'?'':'none';\"";
+            writer.Write("<h3 class=\"" + (CssClass ?? "Head") + "\"" + script + ">" + HttpUtility.HtmlEncode(text) + "</h3>");
+            if (IncludeRule) writer.Write("<hr />");
         }
     }
 
@@ -630,6 +846,51 @@ namespace DotNetNuke.Framework
         {
             base.OnLoadComplete(e);
             if (Request.Form["__DNNCAPISCI"] != null) DotNetNuke.UI.Utilities.ClientAPI.HandleClientAPICallbackEvent(this);
+        }
+
+        /// <summary>
+        /// Before the page renders, each control with a "resourcekey" attribute gets its text (key.Text),
+        /// tooltip (key.ToolTip) or validator message (key.ErrorMessage) from the resource file of the
+        /// user control it sits in.
+        /// </summary>
+        protected override void Render(HtmlTextWriter writer)
+        {
+            LocalizeControls(this);
+            base.Render(writer);
+        }
+
+        private static void LocalizeControls(Control control)
+        {
+            foreach (Control c in control.Controls)
+            {
+                WebControl wc = c as WebControl;
+                string key = wc == null ? null : wc.Attributes["resourcekey"];
+                if (!string.IsNullOrEmpty(key))
+                {
+                    wc.Attributes.Remove("resourcekey");
+                    string file = ResourceFile(c);
+                    string text = DotNetNuke.Services.Localization.Localization.GetString(key + ".Text", file);
+                    System.Reflection.PropertyInfo p = c.GetType().GetProperty("Text");
+                    if (text != "" && p != null && p.CanWrite && p.PropertyType == typeof(string)) p.SetValue(c, text, null);
+                    string tip = DotNetNuke.Services.Localization.Localization.GetString(key + ".ToolTip", file);
+                    if (tip != "") wc.ToolTip = tip;
+                    BaseValidator validator = c as BaseValidator;
+                    string message = DotNetNuke.Services.Localization.Localization.GetString(key + ".ErrorMessage", file);
+                    if (validator != null && message != "") validator.ErrorMessage = message;
+                }
+                LocalizeControls(c);
+            }
+        }
+
+        /// <summary>The resource file of the module control or user control a control sits in.</summary>
+        private static string ResourceFile(Control c)
+        {
+            while (c != null && !(c is UserControl)) c = c.Parent;
+            if (c == null) return null;
+            DotNetNuke.Entities.Modules.PortalModuleBase module = c as DotNetNuke.Entities.Modules.PortalModuleBase;
+            if (module != null) return module.LocalResourceFile;
+            UserControl uc = (UserControl)c;
+            return uc.TemplateSourceDirectory + "/App_LocalResources/" + System.IO.Path.GetFileName(uc.AppRelativeVirtualPath);
         }
     }
 }

@@ -217,15 +217,19 @@ GO
 CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}Folders (
   FolderID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
   PortalID INT NOT NULL,
-  FolderPath NVARCHAR(300) NOT NULL
+  FolderPath NVARCHAR(300) NOT NULL,
+  StorageLocation INT NOT NULL DEFAULT 0
 )
 GO
 CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}Files (
   FileId INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
   PortalId INT NOT NULL,
   FileName NVARCHAR(100) NOT NULL,
+  Extension NVARCHAR(100) NULL,
   FolderID INT NOT NULL,
   Size INT NOT NULL DEFAULT 0,
+  Width INT NULL,
+  Height INT NULL,
   ContentType NVARCHAR(200) NULL
 )
 GO
@@ -235,5 +239,18 @@ CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}FolderPermission (
   PermissionID INT NOT NULL,
   RoleID INT NOT NULL,
   AllowAccess BOOLEAN NOT NULL DEFAULT 1
+)
+GO
+CREATE PROCEDURE IF NOT EXISTS {databaseOwner}{objectQualifier}GetRolesByUser(p_UserId INT, p_PortalId INT)
+  SELECT r.RoleName, r.RoleID FROM {databaseOwner}{objectQualifier}UserRoles ur JOIN {databaseOwner}{objectQualifier}Roles r ON r.RoleID = ur.RoleID
+  WHERE ur.UserID = p_UserId AND (r.PortalID = p_PortalId OR p_PortalId = -1)
+GO
+-- DNN's record of its installed versions; the stand-in records none (it is no DNN release and serves no jQuery of its own)
+CREATE TABLE IF NOT EXISTS {databaseOwner}{objectQualifier}Version (
+  VersionId INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Major INT NOT NULL,
+  Minor INT NOT NULL,
+  Build INT NOT NULL,
+  CreatedDate DATETIME NOT NULL
 )
 GO
