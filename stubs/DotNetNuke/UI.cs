@@ -473,6 +473,7 @@ namespace DotNetNuke.UI.WebControls
         public object Value { get; set; }
         public object OldValue { get; set; }
         public string LocalResourceFile { get; set; }
+        public object[] CustomAttributes { get; set; }
         public event PropertyChangedEventHandler ValueChanged;
 
         protected virtual string StringValue
@@ -566,6 +567,7 @@ namespace DotNetNuke.UI.WebControls
                     edit.Name = property.Name;
                     edit.Value = value;
                     edit.LocalResourceFile = LocalResourceFile;
+                    edit.CustomAttributes = property.GetCustomAttributes(true);
                     edit.ValueChanged += (sender, e) => property.SetValue(source, e.Value, null);
                     return edit;
                 }

@@ -172,7 +172,9 @@ namespace Pelviza.DNN.Services.Filtering
         public FilterInfo() { Name = ""; Expression = new FilterExpression(); Modules = new List<FilterModuleInfo>(); }
 
         public string Name { get; set; }
+        [System.ComponentModel.Editor("Pelviza.DNN.UI.WebControls.EditControls.PropertyEditorEditControl, Pelviza.DNN", typeof(DotNetNuke.UI.WebControls.EditControl))]
         public FilterExpression Expression { get; set; }
+        [System.ComponentModel.Editor("Pelviza.DNN.UI.WebControls.EditControls.ListEditControl, Pelviza.DNN", typeof(DotNetNuke.UI.WebControls.EditControl))]
         public List<FilterModuleInfo> Modules { get; set; }
     }
 
@@ -181,6 +183,7 @@ namespace Pelviza.DNN.Services.Filtering
     public class FilterExpression
     {
         public FilterExpression() { TransformList = new List<TransformInfo>(); }
+        [System.ComponentModel.Editor("Pelviza.DNN.UI.WebControls.EditControls.ListEditControl, Pelviza.DNN", typeof(DotNetNuke.UI.WebControls.EditControl))]
         public List<TransformInfo> TransformList { get; set; }
     }
 
@@ -213,6 +216,7 @@ namespace Pelviza.DNN.Services.Filtering
     {
         public FilterModuleInfo() { FriendlyName = ""; Keys = new List<FilterKeyInfo>(); }
         public string FriendlyName { get; set; }
+        [System.ComponentModel.Editor("Pelviza.DNN.UI.WebControls.EditControls.ListEditControl, Pelviza.DNN", typeof(DotNetNuke.UI.WebControls.EditControl))]
         public List<FilterKeyInfo> Keys { get; set; }
     }
 
@@ -222,6 +226,7 @@ namespace Pelviza.DNN.Services.Filtering
     {
         public FilterKeyInfo() { Key = ""; WebControls = new List<FilterControlInfo>(); }
         public string Key { get; set; }
+        [System.ComponentModel.Editor("Pelviza.DNN.UI.WebControls.EditControls.ListEditControl, Pelviza.DNN", typeof(DotNetNuke.UI.WebControls.EditControl))]
         public List<FilterControlInfo> WebControls { get; set; }
     }
 
@@ -240,6 +245,7 @@ namespace Pelviza.DNN.Services.Filtering
     {
         public TokenSourceInfo() { Tokens = new SerializableDictionary<string, string>(); }
 
+        [System.ComponentModel.Editor("Pelviza.DNN.UI.WebControls.EditControls.DictionaryEditControl, Pelviza.DNN", typeof(DotNetNuke.UI.WebControls.EditControl))]
         public SerializableDictionary<string, string> Tokens { get; set; }
 
         public void SetTokens(AdvancedTokenReplace tokenReplace)

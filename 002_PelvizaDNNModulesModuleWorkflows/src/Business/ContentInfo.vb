@@ -739,7 +739,7 @@ Namespace Business
                 If _moduleController.GetScope = Pelviza.DNN.Settings.SettingsScope.PortalSettings Then
                     Pelviza.DNN.Settings.SettingsController.SetModuleSettings(Of SerializableDictionary(Of Integer, ContentInfo))(_moduleController.GetScope, NukeHelper.PortalId, _contentList, True, _moduleController.GetCacheKey)
                 Else
-                    Pelviza.DNN.Settings.SettingsController.SetModuleSettings(Of SerializableDictionary(Of Integer, ContentInfo))(_moduleController.GetScope, _scopeId, _contentList)
+                    Pelviza.DNN.Settings.SettingsController.SetModuleSettings(Of SerializableDictionary(Of Integer, ContentInfo))(_moduleController.GetScope, _scopeId, _contentList, True, _moduleController.GetCacheKey)
                 End If
             End If
         End Sub

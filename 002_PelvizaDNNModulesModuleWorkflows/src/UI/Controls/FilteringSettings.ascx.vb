@@ -8,7 +8,7 @@ Partial Public Class FilteringSettings
     Public ReadOnly Property EditFiltering() As ModuleWorkflows.Settings.FilteringSettings
         Get
             If ViewState("FilteringSettings") Is Nothing Then
-                Dim hostSettings As ModuleWorkflows.Settings.WorkflowSettings = Pelviza.DNN.Settings.SettingsController.GetModuleSettings(Of ModuleWorkflows.Settings.WorkflowSettings)(Pelviza.DNN.Settings.SettingsScope.HostSettings, Pelviza.DNN.Services.NukeHelper.PortalId)
+                Dim hostSettings As ModuleWorkflows.Settings.WorkflowSettings = Pelviza.DNN.Settings.SettingsController.GetModuleSettings(Of ModuleWorkflows.Settings.WorkflowSettings)(Pelviza.DNN.Settings.SettingsScope.PortalSettings, Pelviza.DNN.Services.NukeHelper.PortalId)
 
                 ViewState("FilteringSettings") = hostSettings.FilteringSettings
             End If
@@ -26,10 +26,10 @@ Partial Public Class FilteringSettings
 
     Private Sub cmdSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdSave.Click
 
-        Dim hostSettings As ModuleWorkflows.Settings.WorkflowSettings = Pelviza.DNN.Settings.SettingsController.GetModuleSettings(Of ModuleWorkflows.Settings.WorkflowSettings)(Pelviza.DNN.Settings.SettingsScope.HostSettings, Pelviza.DNN.Services.NukeHelper.PortalId)
+        Dim hostSettings As ModuleWorkflows.Settings.WorkflowSettings = Pelviza.DNN.Settings.SettingsController.GetModuleSettings(Of ModuleWorkflows.Settings.WorkflowSettings)(Pelviza.DNN.Settings.SettingsScope.PortalSettings, Pelviza.DNN.Services.NukeHelper.PortalId)
         hostSettings.FilteringSettings = CType(Me.peFiltering.DataSource, ModuleWorkflows.Settings.FilteringSettings)
 
-        Pelviza.DNN.Settings.SettingsController.SetModuleSettings(Of ModuleWorkflows.Settings.WorkflowSettings)(Pelviza.DNN.Settings.SettingsScope.HostSettings, Me.PortalId, hostSettings)
+        Pelviza.DNN.Settings.SettingsController.SetModuleSettings(Of ModuleWorkflows.Settings.WorkflowSettings)(Pelviza.DNN.Settings.SettingsScope.PortalSettings, Me.PortalId, hostSettings)
 
         DotNetNuke.UI.Skins.Skin.AddModuleMessage(Me, DotNetNuke.Services.Localization.Localization.GetString("CONFIG_Updated.Text"), DotNetNuke.UI.Skins.Controls.ModuleMessage.ModuleMessageType.GreenSuccess)
 

@@ -70,7 +70,7 @@ Namespace UI.Controls
                     Me.WorkflowSettings.ModerationSettings.AllEditorCanModifiy = chkAllEditorCanModifiy.Checked
                     Me.WorkflowSettings.ModerationSettings.ApplyWorkflowPermission = chkApplyWorkflowPermission.Checked
 
-                    Pelviza.DNN.Settings.SettingsController.SetModuleSettings(Of ModuleWorkflows.Settings.WorkflowSettings)(Pelviza.DNN.Settings.SettingsScope.HostSettings, Me.PortalId, Me.WorkflowSettings)
+                    Pelviza.DNN.Settings.SettingsController.SetModuleSettings(Of ModuleWorkflows.Settings.WorkflowSettings)(Pelviza.DNN.Settings.SettingsScope.PortalSettings, Me.PortalId, Me.WorkflowSettings)
 
                     Me.WrapperSettings.CategoriesModuleId = ctlCategoryModule.SelectedModule.ModuleId
                     Me.WrapperSettings.AllowFallBack = chkAllowFallBack.Checked

@@ -1,0 +1,4 @@
+<%@ Control Language="C#" AutoEventWireup="true" Inherits="DotNetNuke.Modules.Blog.ViewBlog" %>
+<asp:Literal id="litContent" runat="server" />
+<asp:HyperLink id="lnkEdit" runat="server" Text="Edit the entry" />
+<asp:HyperLink id="lnkNew" runat="server" Text="New entry" />
