@@ -1,6 +1,7 @@
 // Stand-in for the vendor's DNN services (assembly Pelviza.DNN, namespace Pelviza.DNN.Services): shortcuts
 // to DNN's portal, modules and data configuration (NukeHelper), the token replacement of objects'
-// properties in texts (AdvancedTokenReplace), the page context (DnnContext) and the post-back filters
+// properties in texts (AdvancedTokenReplace; the application's template processors fill a module's own tokens
+// first), the page context (DnnContext) and the post-back filters
 // (Filtering) that escape posted values.
 using System;
 using System.Collections;
@@ -90,6 +91,8 @@ namespace Pelviza.DNN.Services
         public string ReplaceAllTokens(string source)
         {
             if (string.IsNullOrEmpty(source)) return source;
+            if (module != null)
+                foreach (Pelviza.DNN.Layout.ITemplateProcessor processor in TemplateProcessors) source = processor.ProcessTemplate(source, module.ModuleID);
             string result = Token.Replace(source, m =>
             {
                 string name = m.Groups[1].Value, property = m.Groups[2].Value, format = m.Groups[3].Value;
@@ -108,6 +111,27 @@ namespace Pelviza.DNN.Services
             DotNetNuke.Services.Tokens.TokenReplace dnn = new DotNetNuke.Services.Tokens.TokenReplace(DotNetNuke.Services.Tokens.Scope.DefaultSettings,
                 CultureInfo.CurrentCulture.Name, PortalController.GetCurrentPortalSettings(), DotNetNuke.Entities.Users.UserController.GetCurrentUserInfo(), module == null ? -1 : module.ModuleID);
             return dnn.ReplaceEnvironmentTokens(result);
+        }
+
+        private static List<Pelviza.DNN.Layout.ITemplateProcessor> templateProcessors;
+
+        /// <summary>The template processors of the application (its classes that implement ITemplateProcessor), which fill a module's own tokens first.</summary>
+        private static List<Pelviza.DNN.Layout.ITemplateProcessor> TemplateProcessors
+        {
+            get
+            {
+                if (templateProcessors != null) return templateProcessors;
+                List<Pelviza.DNN.Layout.ITemplateProcessor> found = new List<Pelviza.DNN.Layout.ITemplateProcessor>();
+                foreach (Assembly a in AppDomain.CurrentDomain.GetAssemblies())
+                {
+                    Type[] types;
+                    try { types = a.GetTypes(); } catch (ReflectionTypeLoadException ex) { types = ex.Types; }
+                    foreach (Type t in types)
+                        if (t != null && t.IsClass && !t.IsAbstract && typeof(Pelviza.DNN.Layout.ITemplateProcessor).IsAssignableFrom(t) && t.GetConstructor(Type.EmptyTypes) != null)
+                            found.Add((Pelviza.DNN.Layout.ITemplateProcessor)Activator.CreateInstance(t));
+                }
+                return templateProcessors = found;
+            }
         }
 
         private static bool TryGetValue(object source, string property, out object value)

@@ -193,6 +193,10 @@ Namespace UI.Controls
                         ' WrapperContent setting; a module with items contributes each of its
                         ' contents.
                         If Not ModuleFlow.HasItems Then
+                            ' The current module's own content is not one of its related contents.
+                            If module1.ModuleID = ModuleID Then
+                                Continue For
+                            End If
                             Dim moduleSetting As WrapperSettings = SettingsController.GetModuleSettings(Of WrapperSettings)(SettingsScope.ModuleSettings, module1.ModuleID)
                             FillListContent(CurrentContent, ListRelatedContent, moduleSetting.WrapperContent, module1.ModuleID, module1.TabID, controller.GetQueryString, 5)
                         Else
