@@ -73,6 +73,7 @@ namespace DotNetNuke.Framework
                     if (!module.IsDeleted && ModuleController.CanView(module, user) && Allowed(module.ModuleControl, module, user)) new Pane(ContentPane).InjectModule(module);
             }
             else if (ctl == "Module") ShowSettings(ps, user);
+            else if (ctl == "NotAuthorized" || ctl == "NotAuthenticated") Deny(user);
             else ShowControl(ps, user, ctl);
         }
 

@@ -14,7 +14,9 @@ Namespace UI.Controls
     ''' module's control of the same key (SlaveModuleBase). It decides whether the module shows on
     ''' the page: a pending copy (draft, awaiting approval) shows instead of the published module to
     ''' those who work on it when the page asks for it (DisplayStatus), and a translation shows in
-    ''' its language instead of the module it translates.
+    ''' its language instead of the module it translates. A content list's view lists the contents
+    ''' of the wrapper modules (or, under the key ApproveContents, loads the list that approvers
+    ''' moderate), and its settings control edits the list's ContentSettings.
     ''' </summary>
     Public MustInherit Class ContentModuleBase
         Inherits WorkflowModuleBase
@@ -157,8 +159,109 @@ Namespace UI.Controls
                 Else
                     LoadSlaveModule()
                 End If
+            ElseIf FindControl("pnlContentList") IsNot Nothing AndAlso Request.QueryString("ctl") = ApproveContentsKey Then
+                FindControl("pnlContentList").Visible = False
+                Dim approve As Control = LoadControl("~/DesktopModules/" & Constants.Business.ConstModuleName & "/UI/Controls/ApproveContents.ascx")
+                approve.ID = ApproveContentsKey
+                Controls.Add(approve)
+            Else
+                AddClickHandler("cmdUpdateList", AddressOf UpdateListSettings)
+                AddClickHandler("cmdCancelList", Sub(sender As Object, args As EventArgs) Response.Redirect(DotNetNuke.Common.Globals.NavigateURL(), True))
+                Dim grid As GridView = TryCast(FindControl("grdContentList"), GridView)
+                If grid IsNot Nothing Then
+                    AddHandler grid.PageIndexChanging, Sub(sender As Object, args As GridViewPageEventArgs)
+                                                           grid.PageIndex = args.NewPageIndex
+                                                           BindContentList(grid)
+                                                       End Sub
+                End If
             End If
         End Sub
+
+#Region "Content list"
+
+        ''' <summary>The control key under which a content list shows the contents awaiting approval, for approvers to moderate.</summary>
+        Public Const ApproveContentsKey As String = "ApproveContents"
+
+        Private _ListSettings As ContentSettings
+
+        ''' <summary>The settings of a content list module: which contents it lists and how many a page.</summary>
+        Public ReadOnly Property ListSettings() As ContentSettings
+            Get
+                If _ListSettings Is Nothing Then
+                    _ListSettings = SettingsController.GetModuleSettings(Of ContentSettings)(SettingsScope.ModuleSettings, ModuleId)
+                End If
+                Return _ListSettings
+            End Get
+        End Property
+
+        Private Sub AddClickHandler(ByVal id As String, ByVal handler As EventHandler)
+            Dim button As IButtonControl = TryCast(FindControl(id), IButtonControl)
+            If button IsNot Nothing Then
+                AddHandler button.Click, handler
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' A content list (its markup holds grdContentList) lists the contents of the portal's wrapper
+        ''' modules with their status; its settings control (peListSettings) edits its ContentSettings.
+        ''' </summary>
+        Protected Overrides Sub OnLoad(ByVal e As EventArgs)
+            MyBase.OnLoad(e)
+            Dim grid As GridView = TryCast(FindControl("grdContentList"), GridView)
+            If grid IsNot Nothing AndAlso FindControl("pnlContentList").Visible AndAlso Not IsPostBack Then
+                BindContentList(grid)
+                Dim settingsLink As HyperLink = TryCast(FindControl("lnkListSettings"), HyperLink)
+                If settingsLink IsNot Nothing Then
+                    settingsLink.NavigateUrl = EditUrl("ListSettings")
+                    settingsLink.Visible = IsEditable
+                End If
+                Dim approveLink As HyperLink = TryCast(FindControl("lnkApproveContents"), HyperLink)
+                Dim workflowModule As ModuleInfo = New ModuleController().GetModuleByDefinition(PortalId, Constants.Business.ModuleWorkflowName)
+                If approveLink IsNot Nothing AndAlso workflowModule IsNot Nothing Then
+                    approveLink.NavigateUrl = DotNetNuke.Common.Globals.NavigateURL(workflowModule.TabID, ApproveContentsKey, "mid=" & workflowModule.ModuleID)
+                End If
+            End If
+            Dim editor As DotNetNuke.UI.WebControls.PropertyEditorControl = TryCast(FindControl("peListSettings"), DotNetNuke.UI.WebControls.PropertyEditorControl)
+            If editor IsNot Nothing Then
+                editor.DataSource = ListSettings
+                editor.DataBind()
+            End If
+        End Sub
+
+        ''' <summary>The contents of the wrapper modules, newest first: only the author's when the settings name one, at most MaxItems, PageSize a page.</summary>
+        Private Sub BindContentList(ByVal grid As GridView)
+            Dim contents As New List(Of ContentInfo)
+            Dim controller As New ContentController
+            For Each wrapper As ModuleInfo In WorkflowController.GetWrappedModules(PortalId)
+                Dim flow As Providers.IModuleFlow = ModuleFlowFactory.GetModuleFlowByModuleId(wrapper.ModuleID)
+                For Each content As ContentInfo In controller.GetContentList(wrapper.ModuleID)
+                    ' The one content of a module without items is in the state of its module.
+                    Dim moduleStatus As Integer = If(flow.HasItems, 0, HistoryController.GetLastAction(WorkflowTarget.Modules, wrapper.ModuleID).StatusID)
+                    If moduleStatus <> 0 Then
+                        content.Status = CType(moduleStatus, StatusType)
+                    End If
+                    If ListSettings.Author = DotNetNuke.Common.Utilities.Null.NullInteger OrElse content.AuthorID = ListSettings.Author Then
+                        content.Url = DotNetNuke.Common.Globals.NavigateURL(wrapper.TabID, "", If(content.Status = StatusType.Published, "", Constants.Http.DisplayStatus & "=" & content.Status.ToString))
+                        contents.Add(content)
+                    End If
+                Next
+            Next
+            contents.Sort(Function(x, y) y.LastUpdate.CompareTo(x.LastUpdate))
+            If ListSettings.MaxItems > 0 AndAlso contents.Count > ListSettings.MaxItems Then
+                contents.RemoveRange(ListSettings.MaxItems, contents.Count - ListSettings.MaxItems)
+            End If
+            grid.AllowPaging = ListSettings.PageSize > 0
+            grid.PageSize = Math.Max(ListSettings.PageSize, 1)
+            grid.DataSource = contents
+            grid.DataBind()
+        End Sub
+
+        Private Sub UpdateListSettings(ByVal sender As Object, ByVal e As EventArgs)
+            SettingsController.SetModuleSettings(Of ContentSettings)(SettingsScope.ModuleSettings, ModuleId, ListSettings)
+            Response.Redirect(DotNetNuke.Common.Globals.NavigateURL(), True)
+        End Sub
+
+#End Region
 
         ''' <summary>True for the wrapper's view control (registered under the wrapper's default key and copied under the others).</summary>
         Private Function IsWrapperView() As Boolean
