@@ -156,7 +156,7 @@ namespace DotNetNuke.Modules.Blog
                 DotNetNuke.Entities.Users.UserInfo owner = DotNetNuke.Entities.Users.UserController.GetUser(PortalId, blog.UserID, false);
                 html.Append("<li>" + HttpUtility.HtmlEncode(blog.Title) + " (" + HttpUtility.HtmlEncode(owner == null ? "" : owner.Username) + ")</li>");
             }
-            litBlogs.Text = html.Append("</ul>").ToString();
+            litBlogs.Text = html.Append(html.Length == "<ul class=\"blogList\">".Length ? "<li>No blog yet.</li></ul>" : "</ul>").ToString();
             pnlNewBlog.Visible = UserId >= 0 && new BlogController().GetBlogByUser(PortalId, UserId) == null;
             pnlCategories.Visible = IsEditable;
             StringBuilder categories = new StringBuilder("<ul class=\"blogCategories\">");
@@ -206,7 +206,7 @@ namespace DotNetNuke.Modules.Blog
                 foreach (EntryInfo e2 in new EntryController().GetEntries(PortalId))
                     if (e2.Published || (mine != null && mine.BlogID == e2.BlogID))
                         html.Append("<li><a href=\"" + HttpUtility.HtmlAttributeEncode(DotNetNuke.Common.Globals.NavigateURL(TabId, "", "EntryID=" + e2.EntryID)) + "\">" + HttpUtility.HtmlEncode(e2.Title) + "</a></li>");
-                html.Append("</ul>");
+                html.Append(html.ToString().EndsWith("<ul class=\"blogEntries\">") ? "<li>No entry yet.</li></ul>" : "</ul>");
                 lnkEdit.Visible = false;
             }
             litContent.Text = html.ToString();
