@@ -1,4 +1,5 @@
 Imports System.Text.RegularExpressions
+Imports System.Web
 Imports DnnSite.Tests
 Imports Xunit
 
@@ -153,6 +154,257 @@ Public Class JobTests
         Assert.Contains("<p>Page text, changed</p>", New SiteClient().Get(PageUrl(page(0))))
         Assert.Equal(0, Int("SELECT COUNT(*) FROM Tabs WHERE TabID = @p0", draftTab))
         Assert.Equal(0, Int("SELECT COUNT(*) FROM MwLinkTabs WHERE TabIdorigin = @p0", page(0)))
+    End Sub
+
+    <Fact>
+    Public Sub GeneralSettings_RefuseAMalformedEmail_SavedSettingsTakeEffectOnTheNextStep()
+        GiveRights()
+        Dim page As Integer() = NewHtmlModule("General", "<p>General text</p>")
+        Dim host As SiteClient = New SiteClient().Login("host", "host")
+        Wrap(host, page(1))
+        Dim saved As Object = SiteClient.Sql("SELECT SettingValue FROM PortalSettings WHERE PortalID = 0 AND SettingName = 'WorkflowSettings'")
+        Try
+            host.Get("/Default.aspx?tabid=" & Console(0) & "&mid=" & Console(1) & "&ctl=GeneralSettings")
+            Dim p As String = "ctr" & Console(1) & "$GeneralSettings$"
+            host.Submit(p & "cmdUpdate", New Dictionary(Of String, String) From {{p & "txtEmail", "desk@example.com;desk@"}}, False)
+            Assert.Contains("An e-mail address is not valid.", host.Html)
+            host.Submit(p & "cmdUpdate", New Dictionary(Of String, String) From {
+                {p & "txtEmail", "desk@example.com;news@example.org"}, {p & "rblNotificationType", "None"}, {p & "chkCanApproveMyChanges", Nothing},
+                {p & "ctlCategoryModule$cboModules", BlogList(1).ToString}}, False)
+            Assert.Contains("<NotificationEmails>desk@example.com;news@example.org</NotificationEmails>", Convert.ToString(SiteClient.Sql("SELECT SettingValue FROM PortalSettings WHERE PortalID = 0 AND SettingName = 'WorkflowSettings'")))
+            Assert.Contains("<CategoriesModuleId>" & BlogList(1) & "</CategoriesModuleId>", Convert.ToString(SiteClient.Sql("SELECT SettingValue FROM ModuleSettings WHERE ModuleID = @p0 AND SettingName = 'WrapperSettings'", Console(1))))
+
+            Dim admin As SiteClient = New SiteClient().Login("admin", "admin")
+            admin.Get(PageUrl(page(0)))
+            TakeStep(admin, page(1), "cmdChange")
+            Dim draft As Integer = DraftOf(page(1))
+            Dim mails As HashSet(Of String) = MailFiles()
+            admin.Get(PageUrl(page(0), "Draft"))
+            TakeStep(admin, draft, "cmdSubmit")
+            Assert.Empty(MailedTo(mails))
+            Assert.Contains("Awaiting approval", admin.Html)
+            Assert.DoesNotContain(Toolbar(draft) & "cmdApprove", admin.Html)
+        Finally
+            SiteClient.Sql("DELETE FROM PortalSettings WHERE PortalID = 0 AND SettingName = 'WorkflowSettings'")
+            If saved IsNot Nothing Then SiteClient.Sql("INSERT INTO PortalSettings (PortalID, SettingName, SettingValue) VALUES (0, 'WorkflowSettings', @p0)", saved)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub FilteringSettings_ASavedPostBackFilterEscapesAPostedValue_ResetDropsWhatIsNotSaved()
+        GiveRights()
+        Dim page As Integer() = NewHtmlModule("Filtered", "<p>Filtered</p>")
+        Dim host As SiteClient = New SiteClient().Login("host", "host")
+        Wrap(host, page(1))
+        host.Get("/Default.aspx?tabid=" & Console(0) & "&mid=" & Console(1) & "&ctl=Edit")
+        Dim screen As String = "ctr" & Console(1) & "$FilteringSettings$"
+        Dim p As String = screen & "peFiltering$PostBackFilters$"
+        Dim filters As Func(Of Integer) = Function() Regex.Matches(host.Html, "name=""" & Regex.Escape(p) & "item\d+\$Name""").Count
+        Dim f As String = p & "item" & filters() & "$"
+        host.Submit(p & "add", Nothing, False)
+        host.Submit(f & "Expression$properties$TransformList$add", New Dictionary(Of String, String) From {{f & "Name", "No tags"}}, False)
+        host.Submit(f & "Modules$add", New Dictionary(Of String, String) From {
+            {f & "Expression$properties$TransformList$item0$Pattern", "<"}, {f & "Expression$properties$TransformList$item0$Replacement", "&lt;"}}, False)
+        host.Submit(f & "Modules$item0$Keys$add", New Dictionary(Of String, String) From {{f & "Modules$item0$FriendlyName", "Text/HTML"}}, False)
+        host.Submit(f & "Modules$item0$Keys$item0$WebControls$add", New Dictionary(Of String, String) From {{f & "Modules$item0$Keys$item0$Key", "Edit"}}, False)
+        host.Submit(screen & "cmdSave", New Dictionary(Of String, String) From {
+            {f & "Modules$item0$Keys$item0$WebControls$item0$ControlId", "ctr" & page(1) & "$ModuleWrapper$EditHtml$txtDesktopHTML"}}, False)
+        Dim saved As Integer = filters()
+        host.Submit(p & "add", Nothing, False)
+        Assert.Equal(saved + 1, filters())
+        host.Submit(screen & "cmdReset", Nothing, False)
+        Assert.Equal(saved, filters())
+
+        EditText(host, page(0), page(1), "<b>bold</b> text")
+        Assert.Equal("&lt;b>bold&lt;/b> text", SiteClient.Sql("SELECT DesktopHtml FROM HtmlText WHERE ModuleID = @p0", page(1)))
+    End Sub
+
+    <Fact>
+    Public Sub CategoryPermissions_ACategoryGivenToARole_TheWrapperOffersItOnlyToThatRole()
+        GiveRights()
+        Dim name As String = "Restricted " & Guid.NewGuid().ToString("N").Substring(0, 6)
+        Dim category As Integer = NewCategory(name)
+        Dim host As SiteClient = New SiteClient().Login("host", "host")
+        UseBlogCategories(host)
+        Dim page As Integer() = NewHtmlModule("Categories", "<p>Categorised</p>")
+        Wrap(host, page(1))
+        SetWrapper(host, page, "chkIsCategoriesEnabled")
+
+        host.Get("/Default.aspx?tabid=" & Console(0) & "&mid=" & Console(1) & "&ctl=CatPerm")
+        Dim p As String = "ctr" & Console(1) & "$EditCategoriesPermissions$"
+        host.Submit(p & "ddlSelectCategories", New Dictionary(Of String, String) From {{p & "ddlSelectCategories", category.ToString}}, False)
+        Dim box As Match = Regex.Match(host.Html, "name=""([^""]*chkRoles\$(\d+))""[^>]*/><label[^>]*>Administrators<")
+        host.Submit(p & "lnkUpdate", New Dictionary(Of String, String) From {{box.Groups(1).Value, box.Groups(2).Value}}, False)
+
+        Dim edit As String = "/Default.aspx?tabid=" & page(0) & "&ctl=Edit&mid=" & page(1)
+        Assert.Contains(">" & name & "</option>", New SiteClient().Login("admin", "admin").Get(edit))
+        Dim user As SiteClient = New SiteClient().Login("user", "user")
+        Assert.Contains("$ctlCatSelect$lbCategories", user.Get(edit))
+        Assert.DoesNotContain(">" & name & "</option>", user.Html)
+    End Sub
+
+    <Fact>
+    Public Sub RelatedContents_TwoPicked_TheFooterListsThemThenAContentOfItsCategory_ItsEditButtonOpensThePicker()
+        GiveRights()
+        Dim category As Integer = NewCategory("Related " & Guid.NewGuid().ToString("N").Substring(0, 6))
+        Dim host As SiteClient = New SiteClient().Login("host", "host")
+        UseBlogCategories(host)
+        Dim main As Integer() = NewHtmlModule("Main", "<p>Main</p>"), first As Integer() = NewHtmlModule("First", "<p>1</p>")
+        Dim second As Integer() = NewHtmlModule("Second", "<p>2</p>"), sameCategory As Integer() = NewHtmlModule("Same category", "<p>3</p>")
+        For Each page As Integer() In {main, first, second, sameCategory}
+            Wrap(host, page(1))
+            SetWrapper(host, page, "chkIsCategoriesEnabled", "chkCanLinkContent")
+        Next
+        Dim edit As String = "/Default.aspx?tabid=" & main(0) & "&ctl=Edit&mid=" & main(1)
+        ChooseCategory(host, edit, main(1), category)
+        ChooseCategory(host, "/Default.aspx?tabid=" & sameCategory(0) & "&ctl=Edit&mid=" & sameCategory(1), sameCategory(1), category)
+
+        host.Get(edit)
+        host.Submit("ctr" & main(1) & "$ModuleWrapper$ctlWrapperFooter$ctlViewRelatedContent$cmdRelatedContent", Nothing, False)
+        Assert.Contains("ctl=EditRelatedContents", host.Url)
+        Assert.Contains("RelatedMid=" & main(1), host.Url)
+        PickRelated(host, host.Url, main(1), first(1), second(1))
+
+        Dim html As String = New SiteClient().Get(PageUrl(main(0)))
+        Dim related As String = html.Substring(html.IndexOf("mwRelated"))
+        Assert.Equal(New String() {"First", "Second", "Same category"}, Regex.Matches(related.Substring(0, related.IndexOf("</ul>")), ">([^<]+)</a>").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub ReactOnBlog_AnApprovedEntryWithTheArticlesCategoriesAndRelated_ALinkingComment_ThenTheEntrysEdit()
+        GiveRights()
+        Dim name As String = "Blogging " & Guid.NewGuid().ToString("N").Substring(0, 6)
+        Dim category As Integer = NewCategory(name)
+        Dim host As SiteClient = New SiteClient().Login("host", "host")
+        UseBlogCategories(host)
+        Dim admin As SiteClient = New SiteClient().Login("admin", "admin")
+        HaveBlog(admin, "Admin's blog")
+        Dim user As SiteClient = New SiteClient().Login("user", "user")
+        HaveBlog(user, "User's blog")
+        Dim linked As Integer() = NewHtmlModule("Linked", "<p>Linked</p>")
+        Wrap(host, linked(1))
+        Dim view As Integer() = NewModule("View Blog", "Blog")
+        admin.Get("/Default.aspx?tabid=" & view(0) & "&ctl=Edit_Entry&mid=" & view(1))
+        Dim e As String = "ctr" & view(1) & "$EditEntry$"
+        admin.Submit(e & "cmdUpdate", New Dictionary(Of String, String) From {{e & "txtTitle", name}, {e & "txtEntry", "<p>The article</p>"}, {e & "chkPublished", "on"}}, False)
+        Dim article As Integer = Int("SELECT MAX(EntryID) FROM Blog_Entries WHERE Title = @p0", name)
+
+        Wrap(host, view(1))
+        host.Get("/Default.aspx?tabid=" & view(0) & "&ctl=Module&ModuleId=" & view(1))
+        Const s As String = "ModuleSettings$"
+        host.Submit(s & "chkCanReactOnBlog", New Dictionary(Of String, String) From {{s & "chkCanReactOnBlog", "on"}}, False)
+        host.Submit(s & "ddlTabModuleBlog", New Dictionary(Of String, String) From {{s & "ddlTabModuleBlog", BlogList(0).ToString}}, False)
+        host.Submit(s & "ddlTabModuleViewBlog", New Dictionary(Of String, String) From {{s & "ddlTabModuleViewBlog", view(0).ToString}}, False)
+        host.Submit("cmdUpdate", New Dictionary(Of String, String) From {{s & "ddlModuleBlog", BlogList(1).ToString}, {s & "ddlModuleViewBlog", view(1).ToString},
+            {s & "chkIsCategoriesEnabled", "on"}, {s & "chkCanLinkContent", "on"}}, False)
+        ChooseCategory(admin, "/Default.aspx?tabid=" & view(0) & "&ctl=Edit_Entry&mid=" & view(1) & "&EntryID=" & article, view(1), category)
+        PickRelated(admin, "/Default.aspx?tabid=" & view(0) & "&ctl=EditRelatedContents&mid=" & view(1) & "&RelatedMid=" & view(1) & "&RelatedContentId=" & article, view(1), linked(1))
+
+        user.Get(PageUrl(view(0)) & "&EntryID=" & article)
+        user.Submit("ctr" & view(1) & "$ModuleWrapper$ctlWrapperFooter$ctlReactOnBlog$lnkReactOnBlog", Nothing, False)
+        Dim reaction As Integer = Int("SELECT e.EntryID FROM Blog_Entries e JOIN Blog_Blogs b ON b.BlogID = e.BlogID JOIN Users u ON u.UserID = b.UserID WHERE u.Username = 'user' AND e.Title = @p0 AND e.Published = 1", name)
+        Assert.Contains("ctl=Edit_Entry", user.Url)
+        Assert.Contains("EntryID=" & reaction, user.Url)
+        Assert.Contains("value=""" & name & """", user.Html)
+        Assert.Matches("lbCategoriesChoisies""[^>]*>\s*<option value=""" & category & """>" & name & "<", user.Html)
+        Assert.Equal(1, Int("SELECT COUNT(*) FROM Blog_Comments WHERE EntryID = @p0 AND Comment LIKE @p1", article, "%EntryID=" & reaction & """>%"))
+        Assert.Contains(">Linked</a>", user.Get(PageUrl(view(0)) & "&EntryID=" & reaction))
+    End Sub
+
+    <Fact>
+    Public Sub PageModerateList_MarksADraftCopyAndAPageAwaitingApproval_AndLeadsToTheCopy()
+        GiveRights()
+        Dim drafted As Integer() = NewHtmlModule("Drafted page", "<p>Drafted</p>"), submitted As Integer() = NewHtmlModule("Submitted page", "<p>Submitted</p>")
+        Dim host As SiteClient = New SiteClient().Login("host", "host")
+        For Each page As Integer() In {drafted, submitted}
+            host.Get(PageUrl(page(0)))
+            host.Submit("dnnPAGEWORKFLOW$ctlModeration$cmdChange", Nothing, False)
+        Next
+        Dim draftCopy As Integer = Int("SELECT TabIdcopy FROM MwLinkTabs WHERE TabIdorigin = @p0", drafted(0))
+        host.Get(PageUrl(Int("SELECT TabIdcopy FROM MwLinkTabs WHERE TabIdorigin = @p0", submitted(0))))
+        host.Submit("dnnPAGEWORKFLOW$ctlModeration$cmdSubmit", Nothing, False)
+
+        host.Get("/Default.aspx?tabid=" & Console(0) & "&mid=" & Console(1) & "&ctl=PageModerateList")
+        Dim node As Func(Of Integer, Match) = Function(tab) Regex.Match(host.Html, "__doPostBack\(&#39;([^&]*)&#39;,&#39;([^&]*)&#39;\)""[^>]*><font color = (#\w+)>" & Regex.Escape(Convert.ToString(SiteClient.Sql("SELECT TabName FROM Tabs WHERE TabID = @p0", tab))) & "<")
+        Assert.Equal("#2488af", node(drafted(0)).Groups(3).Value)
+        Assert.Equal("#d76e40", node(submitted(0)).Groups(3).Value)
+        Dim draftNode As Match = node(drafted(0))
+        PostBack(host, draftNode.Groups(1).Value, draftNode.Groups(2).Value)
+        host.Submit("ctr" & Console(1) & "$PageModerateList$cmdView")
+        Assert.Contains("tabid=" & draftCopy, host.Url)
+    End Sub
+
+    <Fact>
+    Public Sub ApproveContents_ApprovesOneRejectsOneWithAComment_TheyThatMayNotApproveAreNotAuthorized()
+        GiveRights()
+        Dim user As SiteClient = New SiteClient().Login("user", "user")
+        Dim host As SiteClient = New SiteClient().Login("host", "host")
+        Dim drafts As New List(Of Integer)
+        For Each title As String In {"To approve", "To reject"}
+            Dim page As Integer() = NewHtmlModule(title, "<p>" & title & "</p>")
+            Wrap(host, page(1))
+            user.Get(PageUrl(page(0)))
+            TakeStep(user, page(1), "cmdChange")
+            drafts.Add(DraftOf(page(1)))
+            user.Get(PageUrl(page(0), "Draft"))
+            TakeStep(user, drafts.Last(), "cmdSubmit")
+        Next
+        Dim screen As String = "/Default.aspx?tabid=" & Console(0) & "&ctl=ApproveContents&mid=" & Console(1)
+        user.Get(screen)
+        Assert.Contains("ctl=NotAuthorized", user.Url)
+
+        Dim admin As SiteClient = New SiteClient().Login("admin", "admin")
+        admin.Get(screen)
+        Dim p As String = "ctr" & Console(1) & "$ContentList$ApproveContents$"
+        Dim box As Func(Of Integer, String) = Function(draft) Regex.Match(admin.Html, "name=""([^""]*\$chkContent)""[^<]*<input[^>]*ctlModuleId""[^>]*value=""" & draft & """").Groups(1).Value
+        admin.Submit(p & "ctlModeration$cmdApprove", New Dictionary(Of String, String) From {{box(drafts(0)), "on"}}, False)
+        Assert.Equal("1,2,3", History(drafts(0)))
+        Assert.Equal("", box(drafts(0)))
+        admin.Submit(p & "ctlModeration$cmdReject", New Dictionary(Of String, String) From {{box(drafts(1)), "on"}, {p & "ctlModeration$txtComment", "Not this time"}}, False)
+        Assert.Equal("1,2,1", History(drafts(1)))
+        Assert.Equal(1, Int("SELECT COUNT(*) FROM MwComments WHERE TargetType = 1 AND Comment = 'Not this time'"))
+        Assert.Equal("", box(drafts(1)))
+    End Sub
+
+    <Fact>
+    Public Sub ContentList_ListsTheWrappedContentsWithTheirStatus_ItsSettingsSave()
+        GiveRights()
+        Dim page As Integer() = NewHtmlModule("Listed", "<p>Listed</p>")
+        Wrap(New SiteClient().Login("host", "host"), page(1))
+        Dim user As SiteClient = New SiteClient().Login("user", "user")
+        user.Get(PageUrl(page(0)))
+        TakeStep(user, page(1), "cmdChange")
+        user.Get(PageUrl(page(0), "Draft"))
+        TakeStep(user, DraftOf(page(1)), "cmdSubmit")
+
+        Dim list As Integer() = SiteClient.PageOf("Pelviza.ModuleWorkflows.ContentList")
+        Dim host As SiteClient = New SiteClient().Login("host", "host")
+        Try
+            host.Get(PageUrl(list(0)))
+            Assert.Matches(">Listed</a></td><td>Awaiting approval</td><td>1.1</td>", host.Html)
+            Assert.Matches(">Listed</a></td><td>Published</td><td>1.0</td>", host.Html)
+            host.Get(HttpUtility.HtmlDecode(Regex.Match(host.Html, "href=""([^""]*)"">Settings of the list<").Groups(1).Value))
+            Dim p As String = "ctr" & list(1) & "$ListSettings$"
+            host.Submit(p & "cmdUpdateList", New Dictionary(Of String, String) From {{p & "peListSettings$MaxItems", "1"}}, False)
+            Assert.Single(Regex.Matches(host.Html, "<tr>\s*<td><a ").Cast(Of Match))
+            Assert.Matches(">Listed</a></td><td>Awaiting approval</td>", host.Html)
+        Finally
+            SiteClient.Sql("DELETE FROM ModuleSettings WHERE ModuleID = @p0 AND SettingName = 'ContentSettings'", list(1))
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TemplateTokens_ContentN_ShowTheWrappersRelatedContents()
+        GiveRights()
+        Dim page As Integer() = NewHtmlModule("Tokens", "<p>See [Content0:Title] and [Content1:Title].</p>")
+        Dim first As Integer() = NewHtmlModule("First token", "<p>1</p>"), second As Integer() = NewHtmlModule("Second token", "<p>2</p>")
+        Dim host As SiteClient = New SiteClient().Login("host", "host")
+        For Each wrapped As Integer() In {page, first, second}
+            Wrap(host, wrapped(1))
+        Next
+        SetWrapper(host, page, "chkApplyTokenReplace")
+        PickRelated(host, "/Default.aspx?tabid=" & page(0) & "&ctl=EditRelatedContents&mid=" & page(1), page(1), second(1), first(1))
+        Assert.Contains("<p>See Second token and First token.</p>", New SiteClient().Get(PageUrl(page(0))))
     End Sub
 
 End Class

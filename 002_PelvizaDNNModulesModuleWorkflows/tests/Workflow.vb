@@ -47,12 +47,72 @@ Friend Module Workflow
 
     ''' <summary>A page of its own holding a DNN HTML module with the text; gives the page and the module.</summary>
     Public Function NewHtmlModule(ByVal title As String, ByVal text As String) As Integer()
+        Dim page As Integer() = NewModule("Text/HTML", title)
+        SiteClient.Sql("INSERT INTO HtmlText (ModuleID, DesktopHtml, CreatedByUser, CreatedDate) VALUES (@p0, @p1, 1, NOW())", page(1), text)
+        Return page
+    End Function
+
+    ''' <summary>A page of its own holding a new module of a definition; gives the page and the module.</summary>
+    Public Function NewModule(ByVal definition As String, ByVal title As String) As Integer()
         Dim tab As Integer = Int("INSERT INTO Tabs (PortalID, TabName, TabOrder) VALUES (0, @p0, 100); SELECT LAST_INSERT_ID()", title & " " & Guid.NewGuid().ToString("N").Substring(0, 6))
-        Dim moduleId As Integer = Int("INSERT INTO Modules (ModuleDefID, PortalID) SELECT ModuleDefID, 0 FROM ModuleDefinitions WHERE FriendlyName = 'Text/HTML'; SELECT LAST_INSERT_ID()")
+        Dim moduleId As Integer = Int("INSERT INTO Modules (ModuleDefID, PortalID) SELECT ModuleDefID, 0 FROM ModuleDefinitions WHERE FriendlyName = @p0; SELECT LAST_INSERT_ID()", definition)
         SiteClient.Sql("INSERT INTO TabModules (TabID, ModuleID, ModuleTitle, PaneName, ModuleOrder) VALUES (@p0, @p1, @p2, 'ContentPane', 1)", tab, moduleId, title)
-        SiteClient.Sql("INSERT INTO HtmlText (ModuleID, DesktopHtml, CreatedByUser, CreatedDate) VALUES (@p0, @p1, 1, NOW())", moduleId, text)
         Return New Integer() {tab, moduleId}
     End Function
+
+    ''' <summary>Turns flags of a wrapper's settings on (or off, with Nothing), on its settings page.</summary>
+    Public Sub SetWrapper(ByVal host As SiteClient, ByVal page As Integer(), ByVal ParamArray flags As String())
+        host.Get("/Default.aspx?tabid=" & page(0) & "&ctl=Module&ModuleId=" & page(1))
+        host.Submit("cmdUpdate", flags.ToDictionary(Function(f) "ModuleSettings$" & f, Function(f) "on"), False)
+    End Sub
+
+    ''' <summary>The blog list's page and module, where categories are added and blogs created.</summary>
+    Public ReadOnly BlogList As Integer() = SiteClient.PageOf("Blog List")
+
+    ''' <summary>A new category of the blog module (the categories module of the tests), by its name; gives its id.</summary>
+    Public Function NewCategory(ByVal name As String) As Integer
+        Dim host As SiteClient = New SiteClient().Login("host", "host")
+        host.Get(PageUrl(BlogList(0)))
+        Dim p As String = "ctr" & BlogList(1) & "$BlogList$"
+        host.Submit(p & "cmdAddCategory", New Dictionary(Of String, String) From {{p & "txtCategory", name}}, False)
+        Return Int("SELECT MAX(CatID) FROM Blog_Categories WHERE Category = @p0", name)
+    End Function
+
+    ''' <summary>The signed-in user has a blog (made on the blog list when he has none).</summary>
+    Public Sub HaveBlog(ByVal c As SiteClient, ByVal title As String)
+        c.Get(PageUrl(BlogList(0)))
+        Dim p As String = "ctr" & BlogList(1) & "$BlogList$"
+        If c.Html.Contains(p & "cmdCreate") Then
+            c.Submit(p & "cmdCreate", New Dictionary(Of String, String) From {{p & "txtTitle", title}}, False)
+        End If
+    End Sub
+
+    ''' <summary>The console's categories module is the blog's (wrappers without one of their own take it), set on its general settings.</summary>
+    Public Sub UseBlogCategories(ByVal host As SiteClient)
+        host.Get("/Default.aspx?tabid=" & Console(0) & "&mid=" & Console(1) & "&ctl=GeneralSettings")
+        Dim p As String = "ctr" & Console(1) & "$GeneralSettings$"
+        host.Submit(p & "cmdUpdate", New Dictionary(Of String, String) From {{p & "ctlCategoryModule$cboModules", BlogList(1).ToString}}, False)
+    End Sub
+
+    ''' <summary>The footer of a wrapper's edit control (key and query of its items) gives the content a category.</summary>
+    Public Sub ChooseCategory(ByVal c As SiteClient, ByVal editUrl As String, ByVal moduleId As Integer, ByVal category As Integer)
+        c.Get(editUrl)
+        Dim p As String = "ctr" & moduleId & "$ModuleWrapper$ctlWrapperFooter$ctlCatSelect$"
+        c.Submit(p & "btnAjouterCategorie", New Dictionary(Of String, String) From {{p & "lbCategories", category.ToString}})
+        c.Submit(p & "lnkSaveCategories", Nothing, False)
+    End Sub
+
+    ''' <summary>Picks related contents (modules' contents, in order) on the related-contents control at the address, and saves.</summary>
+    Public Sub PickRelated(ByVal c As SiteClient, ByVal address As String, ByVal moduleId As Integer, ByVal ParamArray related As Integer())
+        c.Get(address)
+        Dim p As String = "ctr" & moduleId & "$EditRelatedContents$ctlContents$"
+        For Each other As Integer In related
+            c.Submit(p & "ctlModuleSelector$cboModules", New Dictionary(Of String, String) From {{p & "ctlModuleSelector$cboModules", other.ToString}}, False)
+            Dim value As String = Regex.Match(c.Html, "<option value=""(" & other & ";[^""]*)""").Groups(1).Value
+            c.Submit(p & "ctlSelectedContents$cmdAdd", New Dictionary(Of String, String) From {{p & "ctlSelectedContents$lstAvailable", value}})
+        Next
+        c.Submit("ctr" & moduleId & "$EditRelatedContents$cmdSave", Nothing, False)
+    End Sub
 
     Public Function PageUrl(ByVal tab As Integer, Optional ByVal displayStatus As String = Nothing) As String
         Return "/Default.aspx?tabid=" & tab & If(displayStatus Is Nothing, "", "&DisplayStatus=" & displayStatus)
