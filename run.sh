@@ -33,6 +33,7 @@ build() {
   mkdir -p "$SITE/bin" "$SITE/DesktopModules"
   # Windows finds DesktopModules whatever its case; the parts also write it "desktopmodules"
   ln -s DesktopModules "$SITE/desktopmodules"
+  ln -s DesktopModules "$SITE/DeskTopModules"
   for d in "$ROOT"/stubs/*/bin/Release "$ROOT"/*/src/bin/Release; do
     [ -d "$d" ] && cp "$d"/*.dll "$d"/*.exe "$SITE/bin/" 2>/dev/null || true
   done
@@ -44,6 +45,10 @@ build() {
     (cd "$src" && find . -type f ! -name '*.cs' ! -name '*.vb' ! -name '*.csproj' ! -name '*.vbproj' \
         ! -name 'package*.json' ! -path './bin/*' ! -path './obj/*' ! -path './node_modules/*' ! -path './Resources/JS/*' \
         -exec sh -c 'mkdir -p "$0/$(dirname "$1")" && cp "$1" "$0/$1"' "$SITE/DesktopModules/$folder" {} \;)
+    # the parts also write their folder in lower case (001 also as DnnArticle)
+    lower=$(echo "$folder" | tr 'A-Z' 'a-z')
+    [ "$lower" = "$folder" ] || ln -s "$folder" "$SITE/DesktopModules/$lower"
+    [ "$folder" != DNNArticle ] || ln -s DNNArticle "$SITE/DesktopModules/DnnArticle"
   done
 }
 
@@ -53,8 +58,9 @@ db_start() {
     mariadb-install-db --datadir="$DATA" --user=root --auth-root-authentication-method=normal >/dev/null
   fi
   if ! mariadb-admin --socket="$DATA/mysqld.sock" -uroot ping >/dev/null 2>&1; then
+    # table names match whatever their case, as on SQL Server (the parts write them in several cases)
     mariadbd --datadir="$DATA" --socket="$DATA/mysqld.sock" --port=$DB_PORT --bind-address=127.0.0.1 \
-      --user=root --pid-file="$DATA/mysqld.pid" --log-error="$DATA/error.log" --sql-mode="" >/dev/null 2>&1 &
+      --user=root --pid-file="$DATA/mysqld.pid" --log-error="$DATA/error.log" --sql-mode="" --lower-case-table-names=1 >/dev/null 2>&1 &
     i=0
     until mariadb-admin --socket="$DATA/mysqld.sock" -uroot ping >/dev/null 2>&1; do
       i=$((i + 1)); [ $i -lt 60 ] || { cat "$DATA/error.log"; exit 1; }; sleep 1
@@ -67,6 +73,7 @@ db_start() {
 }
 
 serve() {
+  sed -i "s#//127.0.0.1:[0-9]*/social/#//127.0.0.1:$1/social/#" "$SITE/web.config"
   cd "$SITE" && exec mono bin/WebServer.exe "$SITE" "$1"
 }
 

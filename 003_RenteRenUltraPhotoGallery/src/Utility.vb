@@ -246,6 +246,7 @@ Public Class Utility
                     Exit While
                 End If
             End While
+            httpResp.Close()
             msReturn.Position = 0
             retStream = msReturn
         Catch ex As Exception
@@ -443,7 +444,7 @@ Public Class Utility
             End If
         Else
             ' get user info
-            Dim myRoles() As String = New Security.Roles.RoleController().GetRolesByUser(userId, portalId)
+            Dim myRoles() As String = New DotNetNuke.Security.Roles.RoleController().GetRolesByUser(userId, portalId)
             For i As Integer = 0 To myRoles.Length - 1
                 If ("," & strRoles & ",").IndexOf("," & myRoles(i) & ",") >= 0 Then
                     Return True

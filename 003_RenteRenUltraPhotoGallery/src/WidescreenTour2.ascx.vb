@@ -105,8 +105,8 @@ Public MustInherit Class WidescreenTour2
 
     Default Public Overloads ReadOnly Property ModuleUserSetting(ByVal key As String) As String
         Get
-            If GalleryMode = RunMode.PersonalGallery Then Return Me($"{key}{UserId.ToString()}")
-            Return Me(key)
+            If GalleryMode = RunMode.PersonalGallery Then Return UPGSetting($"{key}{UserId.ToString()}")
+            Return UPGSetting(key)
         End Get
     End Property
 
@@ -148,7 +148,7 @@ Public MustInherit Class WidescreenTour2
 
             sb.Append($"captionStyle:'{ModuleUserSetting("WST2_CaptionStyle")}', ")
             sb.Append($"useHtml5:{UseHtml5.ToString().ToLower()}, ")
-            sb.Append($"logoWidth:{CInt(Me(UPGSettingKey_Int.AlbumLogoWidth)).ToString()}, logoHeight:{CInt(Me(UPGSettingKey_Int.AlbumLogoHeight)).ToString()}, ")
+            sb.Append($"logoWidth:{CInt(UPGSetting(UPGSettingKey_Int.AlbumLogoWidth)).ToString()}, logoHeight:{CInt(UPGSetting(UPGSettingKey_Int.AlbumLogoHeight)).ToString()}, ")
 
             Dim n As String = ModuleUserSetting("WST2_MenuWidth")
             If n <> "" Then sb.Append($"menuWidth:{n}, ")

@@ -107,10 +107,45 @@ namespace DotNetNuke.Common
             get { return DotNetNuke.Entities.Portals.PortalController.GetCurrentPortalSettings().HostSettings; }
         }
 
+        /// <summary>The site's address without the scheme: host, port and application path.</summary>
+        public static string GetDomainName(HttpRequest request)
+        {
+            return request.Url.Authority + ApplicationPath;
+        }
+
         /// <summary>The stand-in has no friendly URLs: the page's address is the path itself, resolved.</summary>
         public static string FriendlyUrl(DotNetNuke.Entities.Tabs.TabInfo tab, string path, string pageName)
         {
             return ResolveUrl(path);
+        }
+
+        public static string FriendlyUrl(DotNetNuke.Entities.Tabs.TabInfo tab, string path)
+        {
+            return ResolveUrl(path);
+        }
+
+        /// <summary>
+        /// The address of a link: a page id, "FileID=n" (the file under the portal's home folder) or an
+        /// address. The stand-in keeps no click log, so the link is given directly.
+        /// </summary>
+        public static string LinkClick(string link, int tabId, int moduleId, bool trackClicks)
+        {
+            int id;
+            if (string.IsNullOrEmpty(link)) return "";
+            if (int.TryParse(link, out id)) return NavigateURL(id);
+            if (link.StartsWith("FileID=", StringComparison.OrdinalIgnoreCase) && int.TryParse(link.Substring(7), out id))
+            {
+                DotNetNuke.Entities.Portals.PortalSettings ps = DotNetNuke.Entities.Portals.PortalController.GetCurrentPortalSettings();
+                DotNetNuke.Services.FileSystem.FileInfo file = new DotNetNuke.Services.FileSystem.FileController().GetFileById(id, ps.PortalId);
+                return file == null ? "" : ps.HomeDirectory + file.Folder + file.FileName;
+            }
+            return ResolveUrl(link);
+        }
+
+        /// <summary>The portal's pages; with noneSpecified a first entry "&lt;None Specified&gt;" (TabID -1).</summary>
+        public static ArrayList GetPortalTabs(int portalId, bool noneSpecified, bool hidden, bool deleted, bool url, bool checkAuthorised)
+        {
+            return new ArrayList(DotNetNuke.Entities.Tabs.TabController.GetPortalTabs(portalId, -1, noneSpecified, "<None Specified>", hidden, deleted, url, checkAuthorised, false));
         }
 
         /// <summary>The element of the given name in an XML content string (the root when it is that element).</summary>
@@ -120,6 +155,32 @@ namespace DotNetNuke.Common
             doc.LoadXml(content);
             return doc.DocumentElement.Name == contentType ? doc.DocumentElement : doc.DocumentElement.SelectSingleNode(contentType);
         }
+
+        /// <summary>The files of a portal folder whose extension is in the list ("xml" or "jpg,gif").</summary>
+        public static ArrayList GetFileList(int portalId, string strExtensions, bool noneSpecified, string folder)
+        {
+            ArrayList list = new ArrayList();
+            if (noneSpecified) list.Add(new FileItem("", "<None Specified>"));
+            DotNetNuke.Services.FileSystem.FolderInfo f = new DotNetNuke.Services.FileSystem.FolderController().GetFolder(portalId, folder, false);
+            if (f == null) return list;
+            string dir = System.IO.Path.Combine(new DotNetNuke.Entities.Portals.PortalController().GetPortal(portalId).HomeDirectoryMapPath, f.FolderPath);
+            string[] extensions = (strExtensions ?? "").ToLowerInvariant().Split(',');
+            foreach (string file in System.IO.Directory.GetFiles(dir))
+            {
+                string ext = System.IO.Path.GetExtension(file).TrimStart('.').ToLowerInvariant();
+                if (strExtensions == "" || Array.IndexOf(extensions, ext) >= 0)
+                    list.Add(new FileItem(System.IO.Path.GetFileName(file), System.IO.Path.GetFileName(file)));
+            }
+            return list;
+        }
+    }
+
+    public class FileItem
+    {
+        public FileItem(string value, string text) { Value = value; Text = text; }
+
+        public string Value { get; set; }
+        public string Text { get; set; }
     }
 }
 
@@ -163,6 +224,21 @@ namespace DotNetNuke.Common.Utilities
             return type.IsValueType ? Activator.CreateInstance(type) : null;
         }
 
+        /// <summary>The value, or the null value of the field's type when the value is DBNull.</summary>
+        public static object SetNull(object objValue, object objField)
+        {
+            if (objValue != DBNull.Value) return objValue;
+            if (objField is int) return NullInteger;
+            if (objField is short) return NullShort;
+            if (objField is DateTime) return NullDate;
+            if (objField is string || objField == null) return NullString;
+            if (objField is bool) return NullBoolean;
+            if (objField is double) return NullDouble;
+            if (objField is decimal) return NullDecimal;
+            if (objField is Guid) return NullGuid;
+            return null;
+        }
+
         public static object GetNull(object field, object dbNull)
         {
             return IsNull(field) ? dbNull : field;
@@ -198,9 +274,29 @@ namespace DotNetNuke.Common.Utilities
             return (T)FillObject(dr, typeof(T));
         }
 
+        /// <summary>The type's public properties.</summary>
+        public static ArrayList GetPropertyInfo(Type objType)
+        {
+            return new ArrayList(objType.GetProperties());
+        }
+
+        /// <summary>Sets each writable property to its null value.</summary>
+        public static object InitializeObject(object objObject, Type objType)
+        {
+            foreach (PropertyInfo p in objType.GetProperties(BindingFlags.Public | BindingFlags.Instance))
+                if (p.CanWrite && p.GetIndexParameters().Length == 0) p.SetValue(objObject, Null.SetNull(p.PropertyType), null);
+            return objObject;
+        }
+
         private static object CreateObject(IDataReader dr, Type objType)
         {
             object obj = Activator.CreateInstance(objType);
+            DotNetNuke.Entities.Modules.IHydratable hydratable = obj as DotNetNuke.Entities.Modules.IHydratable;
+            if (hydratable != null)
+            {
+                hydratable.Fill(dr);
+                return obj;
+            }
             foreach (PropertyInfo p in objType.GetProperties(BindingFlags.Public | BindingFlags.Instance))
             {
                 if (!p.CanWrite || p.GetIndexParameters().Length > 0) continue;
@@ -256,6 +352,12 @@ namespace DotNetNuke.Common.Utilities
         }
     }
 
+    /// <summary>Tracked links; the stand-in keeps no click log, so an update records nothing.</summary>
+    public class UrlController
+    {
+        public void UpdateUrl(int portalId, string url, string urlType, bool logActivity, bool trackClicks, int moduleId, bool newWindow) { }
+    }
+
     public class Calendar
     {
         /// <summary>A javascript: link that asks for a date and writes it into the field.</summary>
@@ -281,5 +383,75 @@ namespace DotNetNuke.Common.Utilities
         public static void ClearModuleCache(int tabId) { }
         public static void ClearModulePermissionsCache(int tabId) { }
         public static void ClearTabPermissionsCache(int portalId) { }
+    }
+
+    /// <summary>Folders and files of a portal on disk, with their records in the host's tables.</summary>
+    public class FileSystemUtils
+    {
+        public static string GetContentType(string extension)
+        {
+            return MimeMapping.GetMimeMapping("f." + (extension ?? "").TrimStart('.'));
+        }
+
+        /// <summary>The portal's folders (the stand-in gives every user every folder).</summary>
+        public static ArrayList GetFoldersByUser(int portalId, bool includeSecure, bool includeDatabase, string permissions)
+        {
+            return new DotNetNuke.Services.FileSystem.FolderController().GetFoldersByPortal(portalId);
+        }
+
+        private static string Physical(string path) { return path.Replace('\\', '/'); }
+
+        /// <summary>Creates a folder under a parent folder (physical paths) and records it for the portal.</summary>
+        public static void AddFolder(DotNetNuke.Entities.Portals.PortalSettings portalSettings, string parentFolder, string newFolder)
+        {
+            string path = System.IO.Path.Combine(Physical(parentFolder), newFolder);
+            System.IO.Directory.CreateDirectory(path);
+            new DotNetNuke.Services.FileSystem.FolderController().AddFolder(portalSettings.PortalId, FolderPath(portalSettings.HomeDirectoryMapPath, path));
+        }
+
+        /// <summary>The portal-relative path of a folder ("" for the home folder, else ending in "/").</summary>
+        public static string FolderPath(string homeDirectoryMapPath, string physicalPath)
+        {
+            string home = Physical(homeDirectoryMapPath).TrimEnd('/') + "/";
+            string path = Physical(physicalPath).TrimEnd('/') + "/";
+            return path.StartsWith(home, StringComparison.OrdinalIgnoreCase) ? path.Substring(home.Length) : path;
+        }
+
+        /// <summary>
+        /// Saves a posted file into a folder (a physical path); with unzip, a .zip file's entries are also
+        /// written into the folder (the zip file stays). "" when it is saved, else why not.
+        /// </summary>
+        public static string UploadFile(string rootPath, HttpPostedFile objHtmlInputFile, bool unzip)
+        {
+            try
+            {
+                string folder = Physical(rootPath);
+                System.IO.Directory.CreateDirectory(folder);
+                string fileName = System.IO.Path.GetFileName(objHtmlInputFile.FileName.Replace('\\', '/'));
+                string path = System.IO.Path.Combine(folder, fileName);
+                objHtmlInputFile.SaveAs(path);
+                if (unzip && path.EndsWith(".zip", StringComparison.OrdinalIgnoreCase))
+                    using (System.IO.Compression.ZipArchive zip = System.IO.Compression.ZipFile.OpenRead(path))
+                        foreach (System.IO.Compression.ZipArchiveEntry entry in zip.Entries)
+                        {
+                            string target = System.IO.Path.GetFullPath(System.IO.Path.Combine(folder, entry.FullName));
+                            if (entry.Name == "" || !target.StartsWith(System.IO.Path.GetFullPath(folder), StringComparison.Ordinal)) continue;
+                            System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(target));
+                            System.IO.Compression.ZipFileExtensions.ExtractToFile(entry, target, true);
+                        }
+                DotNetNuke.Entities.Portals.PortalSettings ps = DotNetNuke.Entities.Portals.PortalController.GetCurrentPortalSettings();
+                new DotNetNuke.Services.FileSystem.FileController().AddFile(ps.PortalId, fileName, FolderPath(ps.HomeDirectoryMapPath, folder), objHtmlInputFile.ContentLength, objHtmlInputFile.ContentType);
+                return "";
+            }
+            catch (Exception ex)
+            {
+                return ex.Message;
+            }
+        }
+
+        public static string ReadFile(string filePath)
+        {
+            return System.IO.File.ReadAllText(Physical(filePath));
+        }
     }
 }

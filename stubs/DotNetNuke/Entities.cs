@@ -19,6 +19,28 @@ namespace DotNetNuke.Entities.Portals
         public string HTTPAlias { get; set; }
     }
 
+    /// <summary>The portal's aliases by name; the stand-in's one portal answers to the address it is asked at.</summary>
+    public class PortalAliasCollection : System.Collections.Specialized.NameObjectCollectionBase
+    {
+        public PortalAliasInfo this[string key] { get { return (PortalAliasInfo)BaseGet(key); } set { BaseSet(key, value); } }
+        public void Add(string key, PortalAliasInfo value) { BaseAdd(key, value); }
+    }
+
+    public class PortalAliasController
+    {
+        public static string CurrentAlias
+        {
+            get { return HttpContext.Current != null ? HttpContext.Current.Request.Url.Authority + DotNetNuke.Common.Globals.ApplicationPath : "localhost"; }
+        }
+
+        public PortalAliasCollection GetPortalAliasByPortalID(int portalId)
+        {
+            PortalAliasCollection aliases = new PortalAliasCollection();
+            if (new PortalController().GetPortal(portalId) != null) aliases.Add(CurrentAlias, new PortalAliasInfo { PortalID = portalId, HTTPAlias = CurrentAlias });
+            return aliases;
+        }
+    }
+
     public class PortalInfo
     {
         public int PortalID { get; set; }
@@ -47,12 +69,19 @@ namespace DotNetNuke.Entities.Portals
         public int AdministratorRoleId { get; set; }
         public string AdministratorRoleName { get; set; }
         public int RegisteredRoleId { get; set; }
+        public string RegisteredRoleName { get { return "Registered Users"; } }
+        public string LogoFile { get { return ""; } }
+        public string FooterText { get { return ""; } }
         public int HomeTabId { get; set; }
         public TabInfo ActiveTab { get; set; }
         public PortalAliasInfo PortalAlias { get; set; }
         public string DefaultLanguage { get { return "en-US"; } }
         public string Version { get { return Version5; } }
         public string Email { get { return "admin@localhost"; } }
+        /// <summary>The portal's disk quota in MB (0: no limit).</summary>
+        public int HostSpace { get { return 0; } }
+        public int SuperTabId { get { return -1; } }
+        public static PortalSettings Current { get { return PortalController.GetCurrentPortalSettings(); } }
         public int TimeZoneOffset { get { return 0; } }
 
         /// <summary>The portal's pages (deleted ones left out), in menu order.</summary>
@@ -103,6 +132,9 @@ namespace DotNetNuke.Entities.Portals
             TabController tc = new TabController();
             HomeTabId = tc.GetHomeTabId(PortalId);
             ActiveTab = tc.GetTab(tabId, PortalId, false) ?? tc.GetTab(HomeTabId, PortalId, false);
+            // a page without a skin or container of its own shows the portal's default ones
+            if (ActiveTab != null && string.IsNullOrEmpty(ActiveTab.SkinSrc)) ActiveTab.SkinSrc = "[G]Skins/Default/Default.ascx";
+            if (ActiveTab != null && string.IsNullOrEmpty(ActiveTab.ContainerSrc)) ActiveTab.ContainerSrc = "[G]Containers/Default/Container.ascx";
             if (ActiveTab != null) ActiveTab.Modules = new ModuleController().GetPortalTabModules(PortalId, ActiveTab.TabID);
         }
     }
@@ -128,6 +160,16 @@ namespace DotNetNuke.Entities.Portals
         {
             foreach (PortalInfo p in GetPortals()) if (p.PortalID == portalId) return p;
             return null;
+        }
+
+        /// <summary>The bytes of the files under the portal's home folder.</summary>
+        public long GetPortalSpaceUsedBytes(int portalId)
+        {
+            string dir = GetPortal(portalId).HomeDirectoryMapPath;
+            long total = 0;
+            if (System.IO.Directory.Exists(dir))
+                foreach (string f in System.IO.Directory.GetFiles(dir, "*", System.IO.SearchOption.AllDirectories)) total += new System.IO.FileInfo(f).Length;
+            return total;
         }
 
         public static Dictionary<string, string> GetPortalSettingsDictionary(int portalId)
@@ -168,11 +210,16 @@ namespace DotNetNuke.Entities.Tabs
         public bool IsDeleted { get; set; }
         public string SkinSrc { get; set; }
         public string ContainerSrc { get; set; }
+        public int ParentId { get; set; }
+        private ArrayList breadCrumbs;
+        /// <summary>The page and its parents, the top one first (pages here have no parents).</summary>
+        public ArrayList BreadCrumbs { get { return breadCrumbs ?? (breadCrumbs = new ArrayList { this }); } set { breadCrumbs = value; } }
+        /// <summary>The roles that administer the page: the portal's administrators.</summary>
+        public string AdministratorRoles { get { return "Administrators;"; } }
         public string SkinPath { get { return DotNetNuke.Common.Globals.ApplicationPath + "/Portals/_default/Skins/Default/"; } }
         public string ContainerPath { get { return DotNetNuke.Common.Globals.ApplicationPath + "/Portals/_default/Containers/Default/"; } }
         /// <summary>The page's modules; the page renders those whose IsDeleted is still false.</summary>
         public ArrayList Modules { get; set; }
-        public int ParentId { get; set; }
         public int Level { get; set; }
         public string IconFile { get; set; }
         public bool DisableLink { get; set; }
@@ -292,12 +339,14 @@ namespace DotNetNuke.Entities.Tabs
 
 namespace DotNetNuke.Entities.Users
 {
+    [Serializable]
     public class UserProfile
     {
         public string FirstName { get; set; }
         public string LastName { get; set; }
         public string FullName { get { return (FirstName + " " + LastName).Trim(); } }
         public string PreferredLocale { get; set; }
+        public string Website { get; set; }
         public string GetPropertyValue(string name)
         {
             System.Reflection.PropertyInfo p = GetType().GetProperty(name);
@@ -305,6 +354,7 @@ namespace DotNetNuke.Entities.Users
         }
     }
 
+    [Serializable]
     public class UserMembership
     {
         public string Email { get; set; }
@@ -312,6 +362,7 @@ namespace DotNetNuke.Entities.Users
         public bool Approved { get; set; }
     }
 
+    [Serializable]
     public class UserInfo
     {
         private UserProfile profile;
@@ -357,6 +408,7 @@ namespace DotNetNuke.Entities.Users
     public class UserRoleInfo : DotNetNuke.Security.Roles.RoleInfo
     {
         public int UserID { get; set; }
+        public string FullName { get; set; }
     }
 
     public class UserController
@@ -376,6 +428,11 @@ namespace DotNetNuke.Entities.Users
                 ctx.Items["UserInfo"] = user;
             }
             return user;
+        }
+
+        public static UserInfo GetCachedUser(int portalId, string userName)
+        {
+            return GetUserByName(portalId, userName);
         }
 
         public static UserInfo GetUserByName(int portalId, string userName)
@@ -404,6 +461,11 @@ namespace DotNetNuke.Entities.Users
             return GetUsersByUserName(portalId, isHydrated, "%", pageIndex, pageSize, ref totalRecords);
         }
 
+        public static ArrayList GetUsers(int portalId, bool isHydrated)
+        {
+            return GetUsers(portalId);
+        }
+
         public static ArrayList GetUsers(int portalId)
         {
             int total = 0;
@@ -423,6 +485,15 @@ namespace DotNetNuke.Entities.Users
             UserInfo user = GetUserByName(0, userName);
             return user != null && user.Password == password;
         }
+
+        /// <summary>The user when the name and password match, else null with LOGIN_FAILURE.</summary>
+        public static UserInfo ValidateUser(int portalId, string userName, string password, string verificationCode, string portalName, string ip, ref DotNetNuke.Security.Membership.UserLoginStatus loginStatus)
+        {
+            UserInfo user = GetUserByName(portalId, userName);
+            if (user == null || user.Password != password) { loginStatus = DotNetNuke.Security.Membership.UserLoginStatus.LOGIN_FAILURE; return null; }
+            loginStatus = user.IsSuperUser ? DotNetNuke.Security.Membership.UserLoginStatus.LOGIN_SUPERUSER : DotNetNuke.Security.Membership.UserLoginStatus.LOGIN_SUCCESS;
+            return user;
+        }
     }
 }
 
@@ -438,6 +509,20 @@ namespace DotNetNuke.Security.Roles
 
     public class RoleController
     {
+        public string[] GetRoleNames(int portalId)
+        {
+            List<string> names = new List<string>();
+            foreach (RoleInfo r in GetPortalRoles(portalId)) names.Add(r.RoleName);
+            return names.ToArray();
+        }
+
+        public ArrayList GetUsersByRoleName(int portalId, string roleName)
+        {
+            return DotNetNuke.Common.Utilities.CBO.FillCollection(Db.Reader(
+                "SELECT u.UserID, u.PortalID, u.Username, u.FirstName, u.LastName, u.DisplayName, u.Email, u.IsSuperUser FROM {q}Users u JOIN {q}UserRoles ur ON ur.UserID = u.UserID JOIN {q}Roles r ON r.RoleID = ur.RoleID WHERE r.PortalID = ? AND r.RoleName = ?",
+                portalId, roleName), typeof(UserInfo));
+        }
+
         public ArrayList GetPortalRoles(int portalId)
         {
             return DotNetNuke.Common.Utilities.CBO.FillCollection(Db.Reader("SELECT * FROM {q}Roles WHERE PortalID = ? ORDER BY RoleName", portalId), typeof(RoleInfo));
@@ -456,6 +541,7 @@ namespace DotNetNuke.Security.Roles
             return names.ToArray();
         }
 
+        /// <summary>The users of a role of the portal.</summary>
         public RoleInfo GetRoleByName(int portalId, string roleName)
         {
             return DotNetNuke.Common.Utilities.CBO.FillObject<RoleInfo>(Db.Reader("SELECT * FROM {q}Roles WHERE PortalID = ? AND RoleName = ?", portalId, roleName));
@@ -493,6 +579,18 @@ namespace DotNetNuke.Security
 
     public class PortalSecurity
     {
+        [Flags]
+        public enum FilterFlag { MultiLine = 1, NoMarkup = 2, NoScripting = 4, NoSQL = 8, NoAngleBrackets = 16 }
+
+        /// <summary>With NoScripting, script elements, event attributes and javascript: addresses are taken out.</summary>
+        public string InputFilter(string userInput, FilterFlag filterType)
+        {
+            if (userInput == null || (filterType & FilterFlag.NoScripting) == 0) return userInput;
+            string text = System.Text.RegularExpressions.Regex.Replace(userInput, @"<script[^>]*>.*?</script\s*>|<script[^>]*>", "", System.Text.RegularExpressions.RegexOptions.IgnoreCase | System.Text.RegularExpressions.RegexOptions.Singleline);
+            text = System.Text.RegularExpressions.Regex.Replace(text, @"\son\w+\s*=\s*(""[^""]*""|'[^']*'|[^\s>]+)", "", System.Text.RegularExpressions.RegexOptions.IgnoreCase);
+            return System.Text.RegularExpressions.Regex.Replace(text, "javascript:", "", System.Text.RegularExpressions.RegexOptions.IgnoreCase);
+        }
+
         /// <summary>True when the current user holds one of the roles in a ";role;role;" list.</summary>
         public static bool IsInRoles(string roles)
         {
@@ -512,6 +610,11 @@ namespace DotNetNuke.Security
             return userInput;
         }
     }
+}
+
+namespace DotNetNuke.Security.Membership
+{
+    public enum UserLoginStatus { LOGIN_FAILURE = 0, LOGIN_SUCCESS = 1, LOGIN_SUPERUSER = 2, LOGIN_USERLOCKEDOUT = 3, LOGIN_USERNOTAPPROVED = 4 }
 }
 
 namespace DotNetNuke.Entities.Host
@@ -541,6 +644,7 @@ namespace DotNetNuke.Security.Permissions
     using DotNetNuke.Common.Utilities;
 
     /// <summary>A kind of permission: its code (SYSTEM_MODULE_DEFINITION, SYSTEM_TAB or a module's own), key and definition (-1: all).</summary>
+    [Serializable]
     public class PermissionInfo
     {
         public PermissionInfo() { PermissionID = -1; ModuleDefID = -1; }
@@ -588,7 +692,27 @@ namespace DotNetNuke.Security.Permissions
         }
     }
 
+    public class FolderPermissionInfo
+    {
+        public int PermissionID { get; set; }
+        public int FolderID { get; set; }
+        public string FolderPath { get; set; }
+        public int RoleID { get; set; }
+        public string RoleName { get; set; }
+        public bool AllowAccess { get; set; }
+    }
+
+    public class FolderPermissionController
+    {
+        public int AddFolderPermission(FolderPermissionInfo objFolderPermission)
+        {
+            return Db.Insert("INSERT INTO {q}FolderPermission (FolderID, PermissionID, RoleID, AllowAccess) VALUES (?, ?, ?, ?)",
+                objFolderPermission.FolderID, objFolderPermission.PermissionID, objFolderPermission.RoleID, objFolderPermission.AllowAccess);
+        }
+    }
+
     /// <summary>A right on a module, given to a role (UserID -1) or to one user (RoleID -1).</summary>
+    [Serializable]
     public class ModulePermissionInfo : PermissionInfo
     {
         public ModulePermissionInfo() { ModulePermissionID = -1; ModuleID = -1; RoleID = -1; UserID = -1; }
@@ -656,6 +780,21 @@ namespace DotNetNuke.Security.Permissions
                 if (p.UserID >= 0 ? p.UserID == user.UserID : user.IsInRole(p.RoleName)) return true;
             }
             return false;
+        }
+
+        /// <summary>The roles and users given a key on a module, as ";role;[userid];".</summary>
+        public string GetModulePermissionsByModuleID(DotNetNuke.Entities.Modules.ModuleInfo module, string permissionKey)
+        {
+            string roles = ";";
+            foreach (ModulePermissionInfo p in GetModulePermissionsCollectionByModuleID(module.ModuleID, module.TabID))
+            {
+                if (!p.AllowAccess || !string.Equals(p.PermissionKey, permissionKey, StringComparison.OrdinalIgnoreCase)) continue;
+                if (p.UserID > -1) roles += "[" + p.UserID + "];";
+                else if (p.RoleID == -1) roles += "All Users;";
+                else if (p.RoleID == -3) roles += "Unauthenticated Users;";
+                else if (!string.IsNullOrEmpty(p.RoleName)) roles += p.RoleName + ";";
+            }
+            return roles;
         }
 
         public int AddModulePermission(ModulePermissionInfo permission)

@@ -1,6 +1,6 @@
 // Stand-in for DNN's host pages: Default.aspx shows a page's modules or one module control by its
 // key, and the module settings page; Login.aspx signs a seeded user in; Host.aspx (hosts only)
-// runs a scheduled task, indexes search and exports or imports a module's content.
+// runs a scheduled task, indexes search, exports or imports a module's content and upgrades a module again.
 using System;
 using System.Collections;
 using System.Data;
@@ -24,10 +24,25 @@ using DotNetNuke.UI.Skins;
 namespace DotNetNuke.Framework
 {
     /// <summary>DNN's base of the site's default page: the title, description and keywords modules give it go into its head.</summary>
-    public class CDefault : Page
+    public class CDefault : PageBase
     {
         public string Description { get; set; }
         public string KeyWords { get; set; }
+
+        /// <summary>Adds a style sheet link to the head once per id; isFirst puts it before the others.</summary>
+        public void AddStyleSheet(string id, string href, bool isFirst)
+        {
+            if (Header == null || Header.FindControl(id) != null) return;
+            HtmlLink link = new HtmlLink { ID = id, Href = href };
+            link.Attributes["rel"] = "stylesheet";
+            link.Attributes["type"] = "text/css";
+            if (isFirst) Header.Controls.AddAt(0, link); else Header.Controls.Add(link);
+        }
+
+        public void AddStyleSheet(string id, string href)
+        {
+            AddStyleSheet(id, href, false);
+        }
 
         protected override void OnPreRender(EventArgs e)
         {
@@ -36,6 +51,13 @@ namespace DotNetNuke.Framework
             if (!string.IsNullOrEmpty(Description)) Header.Controls.Add(new HtmlMeta { Name = "description", Content = Description });
             if (!string.IsNullOrEmpty(KeyWords) && KeyWords.Trim(',', ' ') != "") Header.Controls.Add(new HtmlMeta { Name = "keywords", Content = KeyWords.Trim(',', ' ') });
         }
+    }
+
+
+    /// <summary>Base of the modules' own user controls: the portal of the request.</summary>
+    public class UserControlBase : UserControl
+    {
+        public PortalSettings PortalSettings { get { return PortalController.GetCurrentPortalSettings(); } }
     }
 
     public class DefaultPage : CDefault
@@ -74,6 +96,7 @@ namespace DotNetNuke.Framework
             }
             else if (ctl == "Module") ShowSettings(ps, user);
             else if (ctl == "NotAuthorized" || ctl == "NotAuthenticated") Deny(user);
+            else if (ctl == "Login") Response.Redirect(DotNetNuke.Common.Globals.ApplicationPath + "/Login.aspx?ReturnUrl=" + HttpUtility.UrlEncode(Request.QueryString["returnurl"] ?? Request.RawUrl), true);
             else ShowControl(ps, user, ctl);
         }
 
@@ -119,6 +142,8 @@ namespace DotNetNuke.Framework
         {
             int mid;
             ModuleInfo module = int.TryParse(Request.QueryString["mid"] ?? Request.QueryString["moduleid"], out mid) ? new ModuleController().GetModule(mid, ps.ActiveTab.TabID) : null;
+            // a module's control asked for on another page (an edit link from a view page) shows the module of its own page
+            if (module == null && mid > 0) module = new ModuleController().GetModule(mid, -1);
             ModuleControlInfo control = module == null ? null : ModuleControlInfo.GetModuleControlByControlKey(key, module.ModuleDefID);
             if (control == null)
             {
@@ -231,6 +256,7 @@ namespace DotNetNuke.Framework
         protected DropDownList ddlModules;
         protected TextBox txtContent;
         protected Label lblMessage;
+        protected Repeater rptUpgrade;
 
         protected override void OnInit(EventArgs e)
         {
@@ -247,6 +273,25 @@ namespace DotNetNuke.Framework
             BindSearch();
             foreach (ModuleInfo m in new ModuleController().GetAllTabsModules(0, false))
                 if (Portable(m) != null) ddlModules.Items.Add(new ListItem(m.ModuleTitle + " (" + m.ModuleID + ")", m.ModuleID.ToString()));
+            DataTable upgradeable = Db.Table("SELECT DesktopModuleID, ModuleName, Version, BusinessControllerClass FROM {q}DesktopModules ORDER BY ModuleName");
+            foreach (DataRow row in upgradeable.Select())
+                if (Upgradeable(row["BusinessControllerClass"] as string) == null) row.Delete();
+            upgradeable.AcceptChanges();
+            rptUpgrade.DataSource = upgradeable;
+            rptUpgrade.DataBind();
+        }
+
+        private static IUpgradeable Upgradeable(string type)
+        {
+            try { return string.IsNullOrEmpty(type) ? null : Activator.CreateInstance(BuildManager.GetType(type, true, true)) as IUpgradeable; } catch (Exception) { return null; }
+        }
+
+        /// <summary>Upgrades a module again, as DNN does when its package is installed anew: its IUpgradeable is called with its version.</summary>
+        protected void rptUpgrade_ItemCommand(object source, RepeaterCommandEventArgs e)
+        {
+            DataTable module = Db.Table("SELECT ModuleName, Version, BusinessControllerClass FROM {q}DesktopModules WHERE DesktopModuleID = ?", int.Parse((string)e.CommandArgument));
+            string result = Upgradeable(module.Rows[0]["BusinessControllerClass"] as string).UpgradeModule((string)module.Rows[0]["Version"]);
+            lblMessage.Text = "Upgraded " + HttpUtility.HtmlEncode((string)module.Rows[0]["ModuleName"]) + ": " + HttpUtility.HtmlEncode(result);
         }
 
         private void BindSearch()

@@ -1,7 +1,7 @@
 -- The DNN stand-in's seed data: one portal, its roles, the seeded users (see README) and the home page.
 SET SESSION sql_mode = CONCAT(@@sql_mode, ',NO_AUTO_VALUE_ON_ZERO')
 GO
-INSERT INTO {databaseOwner}{objectQualifier}HostSettings (SettingName, SettingValue) VALUES ('GUID', '{HostGuid}')
+INSERT INTO {databaseOwner}{objectQualifier}HostSettings (SettingName, SettingValue) VALUES ('GUID', '{HostGuid}'), ('FileExtensions', 'jpg,jpeg,jpe,gif,bmp,png,txt,pdf,doc,docx,xls,xlsx,zip,xml,css,htm,html')
 GO
 INSERT INTO {databaseOwner}{objectQualifier}Roles (RoleID, PortalID, RoleName, Description) VALUES
   (0, 0, 'Administrators', 'Portal administrators'),
@@ -25,7 +25,9 @@ INSERT INTO {databaseOwner}{objectQualifier}Permission (PermissionCode, ModuleDe
   ('SYSTEM_MODULE_DEFINITION', -1, 'VIEW', 'View'),
   ('SYSTEM_MODULE_DEFINITION', -1, 'EDIT', 'Edit'),
   ('SYSTEM_TAB', -1, 'VIEW', 'View Tab'),
-  ('SYSTEM_TAB', -1, 'EDIT', 'Edit Tab')
+  ('SYSTEM_TAB', -1, 'EDIT', 'Edit Tab'),
+  ('SYSTEM_FOLDER', -1, 'READ', 'View Folder'),
+  ('SYSTEM_FOLDER', -1, 'WRITE', 'Write to Folder')
 GO
 INSERT INTO {databaseOwner}{objectQualifier}HostSettings (SettingName, SettingValue) VALUES ('SMTPServer', 'localhost'), ('SMTPAuthentication', '0')
 GO
