@@ -339,10 +339,11 @@ Public Class JobTests
         GiveRights()
         Dim user As SiteClient = New SiteClient().Login("user", "user")
         Dim host As SiteClient = New SiteClient().Login("host", "host")
-        Dim drafts As New List(Of Integer)
+        Dim drafts As New List(Of Integer), origins As New List(Of Integer)
         For Each title As String In {"To approve", "To reject"}
             Dim page As Integer() = NewHtmlModule(title, "<p>" & title & "</p>")
             Wrap(host, page(1))
+            origins.Add(page(1))
             user.Get(PageUrl(page(0)))
             TakeStep(user, page(1), "cmdChange")
             drafts.Add(DraftOf(page(1)))
@@ -362,7 +363,7 @@ Public Class JobTests
         Assert.Equal("", box(drafts(0)))
         admin.Submit(p & "ctlModeration$cmdReject", New Dictionary(Of String, String) From {{box(drafts(1)), "on"}, {p & "ctlModeration$txtComment", "Not this time"}}, False)
         Assert.Equal("1,2,1", History(drafts(1)))
-        Assert.Equal(1, Int("SELECT COUNT(*) FROM MwComments WHERE TargetType = 1 AND Comment = 'Not this time'"))
+        Assert.Equal(1, Int("SELECT COUNT(*) FROM MwComments WHERE TargetType = 1 AND TargetId = @p0 AND Comment = 'Not this time'", origins(1)))
         Assert.Equal("", box(drafts(1)))
     End Sub
 

@@ -252,6 +252,7 @@ Namespace Providers
                 content.Title = entry.Title
                 content.ContentText = entry.Entry
                 content.CreatedDate = entry.AddedDate
+                content.LastUpdate = entry.AddedDate
                 content.Status = If(entry.Published, StatusType.Published, StatusType.Draft)
                 Dim owner As Blog.BlogInfo = New Blog.BlogController().GetBlog(entry.BlogID)
                 If owner IsNot Nothing Then
