@@ -69,6 +69,20 @@ namespace com.drew.imaging.jpg
 
     public static class JpegMetadataReader
     {
+        /// <summary>
+        /// MetadataExtractor adds the code pages of System.Text.Encoding.CodePages, whose build for .NET Framework
+        /// asks Windows for the default code page; on Mono that fails (and with it SharpZipLib, which asks for it
+        /// when a zip is read). Asked first, this keeps the platform's default code page.
+        /// </summary>
+        private class PlatformDefault : System.Text.EncodingProvider
+        {
+            private readonly System.Text.Encoding platform = System.Text.Encoding.GetEncoding(0);
+            public override System.Text.Encoding GetEncoding(int codepage) { return codepage == 0 ? platform : null; }
+            public override System.Text.Encoding GetEncoding(string name) { return null; }
+        }
+
+        static JpegMetadataReader() { System.Text.Encoding.RegisterProvider(new PlatformDefault()); }
+
         public static com.drew.metadata.Metadata ReadMetadata(Stream stream)
         {
             try { return new com.drew.metadata.Metadata(MetadataExtractor.Formats.Jpeg.JpegMetadataReader.ReadMetadata(stream)); }
