@@ -31,6 +31,15 @@ Public Module Gallery
         SiteClient.Sql("DELETE FROM Renteren_upg_photo")
     End Sub
 
+    Public Function MailFiles() As String()
+        Return If(Directory.Exists(SitePath("mail")), Directory.GetFiles(SitePath("mail")), New String() {})
+    End Function
+
+    ''' <summary>The mails written since the pickup folder held the files given.</summary>
+    Public Function NewMails(before As String()) As List(Of String)
+        Return MailFiles().Except(before).Select(Function(f) File.ReadAllText(f)).ToList()
+    End Function
+
     Public Function Int(sql As String, ParamArray values As Object()) As Integer
         Return Convert.ToInt32(SiteClient.Sql(sql, values))
     End Function

@@ -180,9 +180,11 @@ Public Class JobTests
         Dim c As SiteClient = Host()
         ClearItems()
         Dim album As Integer = NewAlbum(c, Unique("Ap"), New Dictionary(Of String, String) From {
-            {P("AddStdAlbum") & "chkNeedApproval", "on"}, {P("AddStdAlbum") & "ucRolePicker$rptRoles$ctl01$chkPermission", "on"}})
+            {P("AddStdAlbum") & "chkNeedApproval", "on"}, {P("AddStdAlbum") & "ucRolePicker$rptRoles$ctl01$chkPermission", "on"},
+            {P("AddStdAlbum") & "ucRolePicker2$rptRoles$ctl01$chkPermission", "on"}})
         ' the member may edit the module (its Subscribers role), but only administrators approve in this album
         SiteClient.Sql("INSERT INTO ModulePermission (ModuleID, PermissionKey, RoleID) VALUES (@p0, 'EDIT', 2)", ModuleId)
+        Dim mails As String() = MailFiles()
         Try
             Dim member As SiteClient = New SiteClient().Login("user", "user")
             Upload(member, album, "a.png", Png(20, 20, Color.Red))
@@ -191,6 +193,8 @@ Public Class JobTests
             SiteClient.Sql("DELETE FROM ModulePermission WHERE ModuleID = @p0 AND PermissionKey = 'EDIT' AND RoleID = 2", ModuleId)
         End Try
         Assert.Equal(2, Int("SELECT COUNT(*) FROM Renteren_upg_photo WHERE AlbumId = @p0 AND Approved = 0", album))
+        ' the album's moderators hear of each upload that waits for them
+        Assert.Equal(2, NewMails(mails).Where(Function(m) m.Contains("To: admin@localhost") AndAlso m.Contains("waiting for approval")).Count())
         Dim a As Integer = Int("SELECT ItemId FROM Renteren_upg_photo WHERE Title = 'a'"), b As Integer = Int("SELECT ItemId FROM Renteren_upg_photo WHERE Title = 'b'")
         c.Get(Url(""))
         Assert.DoesNotContain(">a<", c.Html)

@@ -33,15 +33,6 @@ Public Class SideModuleTests
         Return Tuple.Create("multipart/form-data; boundary=" & boundary, head.Concat(content).Concat(System.Text.Encoding.ASCII.GetBytes(vbCrLf & "--" & boundary & "--" & vbCrLf)).ToArray())
     End Function
 
-    Private Shared Function MailFiles() As String()
-        Return If(Directory.Exists(SitePath("mail")), Directory.GetFiles(SitePath("mail")), New String() {})
-    End Function
-
-    ''' <summary>The mails written since the pickup folder held the files given.</summary>
-    Private Shared Function NewMails(before As String()) As List(Of String)
-        Return MailFiles().Except(before).Select(Function(f) File.ReadAllText(f)).ToList()
-    End Function
-
     <Fact>
     Public Sub ContentList_ShowsPhotosCommentsAndAlbumsThroughACoreAndACustomTemplate()
         Dim c As SiteClient = Host()
