@@ -1,3 +1,4 @@
+// Stand-in for the Highslide JS lightbox (no registry serves it).
 // The lightbox the presentations call (hs.expand): the linked image, or HTML, over the page with its
 // caption; a click closes it.
 var hs = {

@@ -1,3 +1,4 @@
+// Stand-in for the Virtual Pagination script (no registry serves it).
 // Pages of a multi-page article: the elements of class "virtualpage" inside the container are shown one at a
 // time, with the page numbers written into the navigation element.
 function virtualpaginate(containerId, navId) {

@@ -1,3 +1,4 @@
+// Stand-in for the SmoothGallery plug-in (no registry serves it).
 // The gallery set the SmoothGallery presentation calls: its galleries (div.galleryElement) of images
 // (div.imageElement with img.full, h3 title and p text), one image shown at a time; timed ones change by themselves.
 function gallerySet(element, options) {

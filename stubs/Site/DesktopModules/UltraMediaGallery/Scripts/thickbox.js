@@ -1,3 +1,4 @@
+// Stand-in for the ThickBox lightbox (no registry serves it).
 // The lightbox the Flash presentations call (tb_show(caption, url)): the image over the page; a click closes it.
 function tb_show(caption, url) {
     var box = document.createElement('div');
