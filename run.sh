@@ -1,7 +1,7 @@
 #!/bin/sh
 # Builds, starts and tests the site.
 #   ./run.sh build   installs what is missing, builds everything and lays out the site in .site/
-#   ./run.sh start   builds, starts MariaDB and serves the site at http://127.0.0.1:8080/
+#   ./run.sh start   builds, starts MariaDB and serves the site at http://127.0.0.1:8080/ (keeps what the site wrote)
 #   ./run.sh test    builds, starts MariaDB and the site on a fresh database, runs every part's tests
 # DB_PORT, PORT and TEST_PORT (3307, 8080, 8081) let two checkouts run side by side.
 set -e
@@ -27,15 +27,17 @@ build() {
     [ -f "$p" ] && (cd "$(dirname "$p")" && npm ci --silent --no-audit --no-fund)
   done
   dotnet build "$ROOT/DNNModules.slnx" -c Release -nologo -v q -clp:ErrorsOnly
-  rm -rf "$SITE"
-  cp -r "$ROOT/stubs/Site" "$SITE"
-  sed -i "s/Port=3307;/Port=$DB_PORT;/" "$SITE/web.config"
+  # a start keeps what the running site wrote (uploads, licence file, mail, saved templates); a test begins afresh
+  [ "$1" != fresh ] || rm -rf "$SITE"
+  mkdir -p "$SITE"
+  cp -ru "$ROOT/stubs/Site/." "$SITE/"
+  sed -i "s/Port=[0-9]*;/Port=$DB_PORT;/" "$SITE/web.config"
   mkdir -p "$SITE/bin" "$SITE/DesktopModules"
   # Windows finds DesktopModules whatever its case; the parts also write it "desktopmodules"
-  ln -s DesktopModules "$SITE/desktopmodules"
-  ln -s DesktopModules "$SITE/DeskTopModules"
+  ln -sfn DesktopModules "$SITE/desktopmodules"
+  ln -sfn DesktopModules "$SITE/DeskTopModules"
   for d in "$ROOT"/stubs/*/bin/Release "$ROOT"/*/src/bin/Release; do
-    [ -d "$d" ] && cp "$d"/*.dll "$d"/*.exe "$SITE/bin/" 2>/dev/null || true
+    [ -d "$d" ] && cp -u "$d"/*.dll "$d"/*.exe "$SITE/bin/" 2>/dev/null || true
   done
   # each part's markup, resources, manifest, SQL and static files go to DesktopModules/<its folder>
   for src in "$ROOT"/*/src; do
@@ -44,11 +46,11 @@ build() {
     folder=$(sed -n 's:.*<foldername>\(.*\)</foldername>.*:\1:p' "$manifest" | head -1)
     (cd "$src" && find . -type f ! -name '*.cs' ! -name '*.vb' ! -name '*.csproj' ! -name '*.vbproj' \
         ! -name 'package*.json' ! -path './bin/*' ! -path './obj/*' ! -path './node_modules/*' ! -path './Resources/JS/*' \
-        -exec sh -c 'mkdir -p "$0/$(dirname "$1")" && cp "$1" "$0/$1"' "$SITE/DesktopModules/$folder" {} \;)
+        -exec sh -c 'mkdir -p "$0/$(dirname "$1")" && cp -u "$1" "$0/$1"' "$SITE/DesktopModules/$folder" {} \;)
     # the parts also write their folder in lower case (001 also as DnnArticle)
     lower=$(echo "$folder" | tr 'A-Z' 'a-z')
-    [ "$lower" = "$folder" ] || ln -s "$folder" "$SITE/DesktopModules/$lower"
-    [ "$folder" != DNNArticle ] || ln -s DNNArticle "$SITE/DesktopModules/DnnArticle"
+    [ "$lower" = "$folder" ] || ln -sfn "$folder" "$SITE/DesktopModules/$lower"
+    [ "$folder" != DNNArticle ] || ln -sfn DNNArticle "$SITE/DesktopModules/DnnArticle"
   done
 }
 
@@ -82,7 +84,7 @@ case "$1" in
   build) build ;;
   start) build; db_start ""; serve $PORT ;;
   test)
-    build
+    build fresh
     db_start "DROP DATABASE IF EXISTS dnn;"
     (serve $TEST_PORT > "$ROOT/.site-test.log" 2>&1 &)
     trap 'pkill -f "bin/WebServer.exe $SITE $TEST_PORT"; mariadb-admin --socket="$DATA/mysqld.sock" -uroot shutdown' EXIT

@@ -55,7 +55,7 @@ Public Class ToolTests
             host.Submit(p & "cmdClone", Nothing, False)
             host.Submit(p & "cmdUpdate", Nothing, False)
             Dim folder As String = Path.Combine(SiteClient.SiteDir, "DesktopModules/DNNArticle/Templates")
-            Assert.Equal("<div>EDITED[[TITLE]]</div>", File.ReadAllText(Path.Combine(folder, "(New)" & name)).Trim())
+            Assert.Equal("<div>EDITED[[TITLE]]</div>", File.ReadAllText(Path.Combine(folder, "(New)" & name)))
             Pick(host, p, "(New)" & name)
             host.Submit(p & "cmdDelete", Nothing, False)
             Pick(host, p, name)

@@ -161,6 +161,7 @@ Public Class JobTests
         c.Get("/DesktopModules/RalroRioPublish/ArticleDetail/Controls/RecommendArticleHandler.aspx?ArticleID=3")
         Assert.Equal(count + 1, Int("SELECT NumberOfRecommendations FROM PF_Publish_Article WHERE ArticleID = 3"))
         Assert.Contains("<h1>Museum night returns</h1>", c.Get("/DesktopModules/RalroRioPublish/ArticleDetail/ArticleDetailPrint.aspx?ArticleID=3&siteID=0"))
+        Assert.Equal("text/html; charset=utf-8", c.Headers("Content-Type"))
     End Sub
 
     <Fact>

@@ -248,7 +248,7 @@ namespace DotNetNuke.Framework
         }
     }
 
-    public class HostPage : Page
+    public class HostPage : PageBase
     {
         protected Repeater rptSchedule;
         protected Literal litHistory;

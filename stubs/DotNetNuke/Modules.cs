@@ -353,13 +353,15 @@ namespace DotNetNuke.Entities.Modules
                 UpdateTabModuleSetting(toModule.TabModuleID, e.Key.ToString(), e.Value.ToString());
         }
 
-        /// <summary>Whether the user may edit the module: host, administrators, or a role given EDIT on it.</summary>
+        /// <summary>Whether the user may edit the module: host, administrators, or a role given EDIT on it or on its page (the page's Edit right, to a role or the user).</summary>
         public static bool CanEdit(ModuleInfo module, UserInfo user)
         {
             if (user.IsSuperUser || user.IsInRole("Administrators")) return true;
             if (user.UserID < 0 || module == null) return false;
             return Convert.ToInt32(Db.Scalar("SELECT COUNT(*) FROM {q}ModulePermission p JOIN {q}UserRoles ur ON ur.RoleID = p.RoleID WHERE p.ModuleID = ? AND p.PermissionKey = 'EDIT' AND ur.UserID = ?",
-                module.ModuleID, user.UserID)) > 0 || HasUserPermission(module, user, "EDIT");
+                module.ModuleID, user.UserID)) > 0 || HasUserPermission(module, user, "EDIT")
+                || Convert.ToInt32(Db.Scalar("SELECT COUNT(*) FROM {q}TabPermission tp JOIN {q}Permission p ON p.PermissionID = tp.PermissionID WHERE tp.TabID = ? AND p.PermissionCode = 'SYSTEM_TAB' AND p.PermissionKey = 'EDIT' AND tp.AllowAccess = 1" +
+                    " AND (tp.UserID = ? OR tp.RoleID IN (SELECT RoleID FROM {q}UserRoles WHERE UserID = ?))", module.TabID, user.UserID, user.UserID)) > 0;
         }
 
         /// <summary>A right given to the user himself rather than to a role.</summary>

@@ -844,6 +844,12 @@ namespace DotNetNuke.Framework
             set { localResourceFile = value; }
         }
 
+        /// <summary>The markup is written without indentation: Mono writes a multi-line text box's text after a line break and the indent, which the browser would post back as part of the text.</summary>
+        protected override HtmlTextWriter CreateHtmlTextWriter(TextWriter tw)
+        {
+            return new HtmlTextWriter(tw, "");
+        }
+
         protected override void OnLoadComplete(EventArgs e)
         {
             base.OnLoadComplete(e);

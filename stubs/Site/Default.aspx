@@ -1,3 +1,4 @@
+<%-- Stand-in for DNN's default page: a page's modules, or one module control by its key, and the module settings page (code: stubs/DotNetNuke/HostPages.cs). --%>
 <%@ Page Language="C#" AutoEventWireup="true" Inherits="DotNetNuke.Framework.DefaultPage" %>
 <!DOCTYPE html>
 <html>

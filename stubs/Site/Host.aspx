@@ -1,3 +1,4 @@
+<%-- Stand-in for DNN's host pages: runs a scheduled task, indexes search, exports, imports and upgrades a module (code: stubs/DotNetNuke/HostPages.cs). --%>
 <%@ Page Language="C#" AutoEventWireup="true" Inherits="DotNetNuke.Framework.HostPage" %>
 <!DOCTYPE html>
 <html>

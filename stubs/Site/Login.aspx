@@ -1,3 +1,4 @@
+<%-- Stand-in for DNN's login page: signs a seeded user in (code: stubs/DotNetNuke/HostPages.cs). --%>
 <%@ Page Language="C#" AutoEventWireup="true" Inherits="DotNetNuke.Framework.LoginPage" %>
 <!DOCTYPE html>
 <html>

@@ -253,11 +253,15 @@ namespace DotNetNuke.WebServer
 
         public override void SendKnownResponseHeader(int index, string value)
         {
-            Response.Headers.Add(new KeyValuePair<string, string>(GetKnownResponseHeaderName(index), value));
+            SendUnknownResponseHeader(GetKnownResponseHeaderName(index), value);
         }
 
+        /// <summary>Mono sends a text's Content-Type without the charset the response is written in: it is added, as ASP.NET does.</summary>
         public override void SendUnknownResponseHeader(string name, string value)
         {
+            HttpContext context = HttpContext.Current;
+            if (string.Equals(name, "Content-Type", StringComparison.OrdinalIgnoreCase) && value.StartsWith("text/") && !value.Contains("charset=")
+                && context != null && !string.IsNullOrEmpty(context.Response.Charset)) value += "; charset=" + context.Response.Charset;
             Response.Headers.Add(new KeyValuePair<string, string>(name, value));
         }
 

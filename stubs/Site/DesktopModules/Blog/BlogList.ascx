@@ -1,3 +1,4 @@
+<%-- Stand-in for the DNN blog module's blog list (code: stubs/DotNetNuke.Modules.Blog). --%>
 <%@ Control Language="C#" AutoEventWireup="true" Inherits="DotNetNuke.Modules.Blog.BlogList" %>
 <asp:Literal id="litBlogs" runat="server" />
 <asp:Panel id="pnlNewBlog" runat="server">

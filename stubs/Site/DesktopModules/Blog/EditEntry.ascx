@@ -1,3 +1,4 @@
+<%-- Stand-in for the DNN blog module's entry editor (code: stubs/DotNetNuke.Modules.Blog). --%>
 <%@ Control Language="C#" AutoEventWireup="true" Inherits="DotNetNuke.Modules.Blog.EditEntry" %>
 <asp:Label id="lblMessage" runat="server" CssClass="NormalRed" />
 <asp:Panel id="pnlEntry" runat="server">

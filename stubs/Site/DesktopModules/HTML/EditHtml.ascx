@@ -1,3 +1,4 @@
+<%-- Stand-in for DNN's HTML module's editor (code: stubs/DotNetNuke/Html.cs). --%>
 <%@ Control Language="C#" AutoEventWireup="true" Inherits="DotNetNuke.Modules.HTML.EditHtml" %>
 <%@ Register TagPrefix="dnn" Namespace="DotNetNuke.UI.UserControls" Assembly="DotNetNuke" %>
 <div><label for="<%= txtDesktopHTML.ClientID %>">Text</label></div>
