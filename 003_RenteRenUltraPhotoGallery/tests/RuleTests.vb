@@ -22,10 +22,10 @@ Public Class RuleTests
         Assert.Contains("unactivated copy", c.Html)
         SiteClient.Sql("DELETE FROM Renteren_upg_photo WHERE Title = 'c1'")
         Assert.Equal("1 item(s) added.", Upload(c, b, "c5.png", Png(10, 10, Color.Red)))
-        ' before activation every presentation may be chosen (the edition filter applies only once activated)
+        ' before activation every presentation with a display control may be chosen (the edition filter applies only once activated)
         c.Get(Url("ModuleSettings"))
         Dim choices As MatchCollection = Regex.Matches(c.Html, "<input[^>]*name=""" & Regex.Escape(P("ModuleSettings")) & "rdo(Html)?Presentations""[^>]*>")
-        Assert.Equal(20, choices.Count)
+        Assert.Equal(16, choices.Count)
         Assert.DoesNotContain(choices.Cast(Of Match)(), Function(m) m.Value.Contains("disabled"))
         ClearItems()
     End Sub
