@@ -1,7 +1,7 @@
 <%@ Control Language="C#" AutoEventWireup="false" Inherits="RenteRen.UltraPhotoGallery.HtmlslideAppearance" %>
 <%@ Register TagPrefix="upg" TagName="ucColorPicker" Src="~/DesktopModules/UltraMediaGallery/ucColorPicker.ascx" %>
 <asp:RadioButtonList id="rdoTemplate" runat="server" />
-<asp:RadioButtonList id="rdoSlideshow_Mode" runat="server" AutoPostBack="true"><asp:ListItem Value="Image">Image</asp:ListItem><asp:ListItem Value="Freetext">Free text</asp:ListItem></asp:RadioButtonList>
+<asp:RadioButtonList id="rdoSlideshow_Mode" runat="server" AutoPostBack="true"><asp:ListItem Value="Image" Selected="True">Image</asp:ListItem><asp:ListItem Value="Freetext">Free text</asp:ListItem></asp:RadioButtonList>
 <asp:Panel id="pnlImageSlideshow" runat="server"></asp:Panel>
 <asp:Panel id="pnlFreetextSlideshow" runat="server"></asp:Panel>
 <asp:DropDownList id="rdoTransition_Image" runat="server" />
