@@ -53,8 +53,9 @@ namespace com.drew.metadata
             try { description = source.Description; }
             catch (Exception ex) { throw new MetadataException("The tag " + source.Name + " can't be described", ex); }
             if (description == null) throw new MetadataException("The tag " + source.Name + " has no description", null);
-            // a GPS latitude or longitude is read as the numbers between single separators (degrees, minutes, seconds)
-            if (source.DirectoryName == "GPS" && (source.Type == 2 || source.Type == 4)) description = description.Replace(" ", "");
+            // a GPS latitude or longitude is read as the numbers between single separators (degrees, minutes, seconds),
+            // unsigned as the old library gave them (MetadataExtractor signs them; the Ref tag tells the side)
+            if (source.DirectoryName == "GPS" && (source.Type == 2 || source.Type == 4)) description = description.Replace(" ", "").TrimStart('-');
             return description;
         }
     }
