@@ -552,9 +552,11 @@ Namespace Scheduling
                 End If
                 awsResponse = GetQuery().ObjectAdd(awsRequest)
                 awsResponse.DataStream.Close()
-                ' The stored URL is the object's public address in the path form, under the store
-                ' that web.config's S3Url names (S3 itself when unset), whatever IsSecure is set to.
-                Dim theNewFullUrl As String = If(System.Configuration.ConfigurationManager.AppSettings("S3Url"), "http://s3.amazonaws.com/") & Me.bucket & "/" & key
+                ' The stored URL always uses http and the virtual-host form, whatever IsSecure is
+                ' set to for the upload.
+                Dim theNewFullUrl As String = "http://" + Me.bucket + ".s3.amazonaws.com/" & key
+                ' A store that web.config's S3Url names gives the path form under it.
+                If System.Configuration.ConfigurationManager.AppSettings("S3Url") <> "" Then theNewFullUrl = System.Configuration.ConfigurationManager.AppSettings("S3Url") & Me.bucket & "/" & key
                 Me.logHandler.Log(filename & " -> " & theNewFullUrl & " OK")
                 res = theNewFullUrl
             Catch ex As Exception
