@@ -129,8 +129,8 @@ Public Module Gallery
         SiteClient.Sql("REPLACE INTO ModuleSettings (ModuleID, SettingName, SettingValue) VALUES (@p0, @p1, @p2)", moduleId, name, value)
     End Sub
 
-    ''' <summary>A JPEG of one color with an EXIF block (camera, taken date and, when latitude is given, a GPS position in whole degrees).</summary>
-    Public Function Jpeg(color As Color, taken As Date, Optional latitude As Integer = -1, Optional longitude As Integer = 0) As Byte()
+    ''' <summary>A JPEG of one color with an EXIF block (camera, taken date and, when latitude is given, a GPS position to the hundredth of a degree, south and west below zero).</summary>
+    Public Function Jpeg(color As Color, taken As Date, Optional latitude As Double = Double.NaN, Optional longitude As Double = 0) As Byte()
         Dim image As Byte()
         Using bmp As New Bitmap(64, 48), ms As New MemoryStream()
             Using g As Graphics = Graphics.FromImage(bmp)
@@ -140,21 +140,21 @@ Public Module Gallery
             image = ms.ToArray()
         End Using
         Dim ascii As Func(Of String, Byte()) = Function(t) System.Text.Encoding.ASCII.GetBytes(t & ChrW(0))
-        Dim degrees As Func(Of Integer, Byte()) = Function(n) BitConverter.GetBytes(n).Concat(New Byte() {1, 0, 0, 0, 0, 0, 0, 0, 1, 0, 0, 0, 0, 0, 0, 0, 1, 0, 0, 0}).ToArray()
+        Dim degrees As Func(Of Double, Byte()) = Function(n) BitConverter.GetBytes(CInt(If(Double.IsNaN(n), 0, Math.Abs(n) * 100))).Concat(New Byte() {100, 0, 0, 0, 0, 0, 0, 0, 1, 0, 0, 0, 0, 0, 0, 0, 1, 0, 0, 0}).ToArray()
         Dim exif As New List(Of Tuple(Of Integer, Integer, Integer, Byte())) From {Tuple.Create(&H9003, 2, 20, ascii(taken.ToString("yyyy:MM:dd HH:mm:ss")))}
         Dim gps As New List(Of Tuple(Of Integer, Integer, Integer, Byte())) From {
-            Tuple.Create(1, 2, 2, ascii("N")), Tuple.Create(2, 5, 3, degrees(latitude)), Tuple.Create(3, 2, 2, ascii("E")), Tuple.Create(4, 5, 3, degrees(longitude))}
+            Tuple.Create(1, 2, 2, ascii(If(latitude < 0, "S", "N"))), Tuple.Create(2, 5, 3, degrees(latitude)), Tuple.Create(3, 2, 2, ascii(If(longitude < 0, "W", "E"))), Tuple.Create(4, 5, 3, degrees(longitude))}
         Dim main As Func(Of Integer, Integer, List(Of Tuple(Of Integer, Integer, Integer, Byte()))) =
             Function(exifAt, gpsAt)
                 Dim entries As New List(Of Tuple(Of Integer, Integer, Integer, Byte())) From {
                     Tuple.Create(&H10F, 2, 9, ascii("TestMake")), Tuple.Create(&H110, 2, 10, ascii("TestModel")), Tuple.Create(&H8769, 4, 1, BitConverter.GetBytes(exifAt))}
-                If latitude >= 0 Then entries.Add(Tuple.Create(&H8825, 4, 1, BitConverter.GetBytes(gpsAt)))
+                If Not Double.IsNaN(latitude) Then entries.Add(Tuple.Create(&H8825, 4, 1, BitConverter.GetBytes(gpsAt)))
                 Return entries
             End Function
         Dim size0 As Integer = Ifd(main(0, 0), 8).Length
         Dim exifIfd As Byte() = Ifd(exif, 8 + size0)
         Dim tiff As Byte() = New Byte() {&H49, &H49, &H2A, 0, 8, 0, 0, 0}.Concat(Ifd(main(8 + size0, 8 + size0 + exifIfd.Length), 8)).Concat(exifIfd) _
-            .Concat(If(latitude >= 0, Ifd(gps, 8 + size0 + exifIfd.Length), New Byte() {})).ToArray()
+            .Concat(If(Not Double.IsNaN(latitude), Ifd(gps, 8 + size0 + exifIfd.Length), New Byte() {})).ToArray()
         Dim app1 As Byte() = System.Text.Encoding.ASCII.GetBytes("Exif" & ChrW(0) & ChrW(0)).Concat(tiff).ToArray()
         Return image.Take(2).Concat(New Byte() {&HFF, &HE1, CByte((app1.Length + 2) \ 256), CByte((app1.Length + 2) Mod 256)}).Concat(app1).Concat(image.Skip(2)).ToArray()
     End Function

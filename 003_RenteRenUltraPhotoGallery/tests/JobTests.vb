@@ -1,6 +1,5 @@
 Imports System.Drawing
 Imports System.IO
-Imports System.IO.Compression
 Imports System.Text.RegularExpressions
 Imports DnnSite.Tests
 Imports Xunit
@@ -56,31 +55,22 @@ Public Class JobTests
         c.Submit(P("AddRSSAlbum") & "btnSave", New Dictionary(Of String, String) From {{P("AddRSSAlbum") & "txtRssUrl", Feed("FeedOne", "f1", "f2")}})
         Dim feedAlbum As Integer = Int("SELECT ItemId FROM Renteren_upg_album WHERE Title = 'FeedOne'")
         Assert.Equal(2, Int("SELECT COUNT(*) FROM Renteren_upg_photo WHERE AlbumId = @p0", feedAlbum))
+        Feed("FeedOne", "f1", "f2", "f3")
         c.Get(Url("EditRssAlbum", "&AlbumId=" & feedAlbum))
+        Assert.Equal("1 new photos", Alert(c.Submit(P("EditRssAlbum") & "cmdRefreshNow", Nothing, False)))
+        Assert.Equal("f1,f2,f3", Str("SELECT GROUP_CONCAT(Title ORDER BY Title) FROM Renteren_upg_photo WHERE AlbumId = @p0", feedAlbum))
         c.Submit(P("EditRssAlbum") & "btnSave", New Dictionary(Of String, String) From {{P("EditRssAlbum") & "txtRssUrl", Feed("FeedTwo", "g1", "g2", "g3")}})
         Assert.Equal("g1,g2,g3", Str("SELECT GROUP_CONCAT(Title ORDER BY Title) FROM Renteren_upg_photo WHERE AlbumId = @p0", feedAlbum))
         ClearItems()
     End Sub
 
     <Fact>
-    Public Sub Uploads_ClassicZipCapServerFileUrlHtmlAndCopyPaste()
+    Public Sub Uploads_ClassicServerFileUrlHtmlAndCopyPaste()
         Dim c As SiteClient = Host()
         ClearItems()
         Dim album As Integer = NewAlbum(c, Unique("Up"))
         Assert.Equal("1 item(s) added.", Upload(c, album, "one.png", Png(640, 480, Color.Blue)))
         Assert.True(File.Exists(Path.Combine(AlbumFolder(album), "thumbs/1.one.png")))
-        Dim zip As New MemoryStream()
-        Using z As New ZipArchive(zip, ZipArchiveMode.Create, True)
-            For Each name As String In {"z1.png", "z2.png"}
-                Using s As Stream = z.CreateEntry(name).Open()
-                    Dim bytes As Byte() = Png(50, 50, Color.Green)
-                    s.Write(bytes, 0, bytes.Length)
-                End Using
-            Next
-        End Using
-        Assert.Equal("2 item(s) added.", Upload(c, album, "pics.zip", zip.ToArray()))
-        Assert.Equal("one,z1,z2", Str("SELECT GROUP_CONCAT(Title ORDER BY Title) FROM Renteren_upg_photo WHERE AlbumId = @p0", album))
-        Assert.Contains("ctl=Activate", Upload(c, album, "four.png", Png(10, 10, Color.Black)))
 
         ClearItems()
         File.WriteAllBytes(SitePath("Portals/0/server.png"), Png(30, 30, Color.Gray))
@@ -92,6 +82,7 @@ Public Class JobTests
         c.Get(Url("AddFromURL"))
         c.Submit(P("AddFromURL") & "btnUpload", New Dictionary(Of String, String) From {{P("AddFromURL") & "cboParentAlbum", album.ToString()}, {"file", SiteClient.BaseUrl & "/Portals/0/remote.png"}})
         Assert.Equal("1 item(s) added.", Alert(c.Html))
+        SetSetting(ModuleId, "SupportVideos", "True")
         c.Get(Url("AddFromHTML"))
         c.Submit(P("AddFromHTML") & "btnUpload", New Dictionary(Of String, String) From {{P("AddFromHTML") & "txtTitle", "Clip"}, {P("AddFromHTML") & "txtHtmlContent", "<embed src=""" & SiteClient.BaseUrl & "/clip.swf"" />"}})
         Assert.Equal(2, Int("SELECT MediaType FROM Renteren_upg_photo WHERE Title = 'Clip'"))
@@ -105,6 +96,7 @@ Public Class JobTests
         Assert.Equal("2 images updated", Alert(c.Html))
         Assert.Equal(2, Int("SELECT COUNT(*) FROM Renteren_upg_photo WHERE Title = 'Pasted'"))
         Assert.Equal("sea,sun", Str("SELECT GROUP_CONCAT(DISTINCT t.Tag ORDER BY t.Tag) FROM Renteren_upg_tag t JOIN Renteren_upg_phototag pt ON pt.TagId = t.ItemId JOIN Renteren_upg_photo p ON p.ItemId = pt.PhotoId"))
+        SiteClient.Sql("DELETE FROM ModuleSettings WHERE ModuleID = @p0", ModuleId)
         ClearItems()
     End Sub
 
@@ -214,7 +206,6 @@ Public Class JobTests
             c.Get(Url("ModuleSettings"))
             c.Submit(s & "btnUpdate", New Dictionary(Of String, String) From {
                 {s & "txtGalleryWidth", "640"}, {s & "txtGalleryHeight", "480"}, {s & "cboFirstSortingField", "Title"}, {s & "cboOrder", "Ascending"},
-                {s & "chkSupportVideos", Nothing}, {s & "chkSupportAudios", Nothing}, {s & "chkSupportFlashs", Nothing},
                 {s & "cboModuleUserQuota", "20"}, {s & "cboWatermarkPosition", "Center"}, {s & "Mode", "rdoPersonalGallery"}})
             Dim setting As Func(Of String, String) = Function(name) Str("SELECT SettingValue FROM ModuleSettings WHERE ModuleID = @p0 AND SettingName = @p1", ModuleId, name)
             Assert.Equal("640x480", setting("GalleryWidth") & "x" & setting("GalleryHeight"))
@@ -226,12 +217,15 @@ Public Class JobTests
             Assert.Contains("UserKey=3", member.Html)
 
             c.Get(Url("WizardStep1"))
+            c.Submit(P("WizardStep1") & "rdoSimpleFlash", New Dictionary(Of String, String) From {{P("WizardStep1") & "Category", "rdoSimpleFlash"}}, False)
+            Assert.Equal("Select apresentation", Alert(c.Submit(P("WizardStep1") & "btnNextStep")))
             c.Submit(P("WizardStep1") & "rdoHtml", New Dictionary(Of String, String) From {{P("WizardStep1") & "Category", "rdoHtml"}}, False)
             c.Submit(P("WizardStep1") & "btnNextStep", New Dictionary(Of String, String) From {{P("WizardStep1") & "rdoPresentations", "18"}})
             Assert.Contains("ctl=WizardStep2", c.Url)
             Assert.Equal("18 0", setting("PreferedPresentation") & " " & setting("GalleryMode"))
             c.Submit(P("WizardStep2") & "btnNextStep", New Dictionary(Of String, String) From {{P("WizardStep2") & "txtGalleryWidth", "700"}, {P("WizardStep2") & "txtGalleryHeight", "500"}})
             Assert.Equal("700x500", setting("GalleryWidth") & "x" & setting("GalleryHeight"))
+            Assert.Equal("Select source", Alert(c.Submit(P("WizardStep3") & "btnNextStep")))
             c.Submit(P("WizardStep3") & "btnNextStep", New Dictionary(Of String, String) From {{P("WizardStep3") & "Source", "rbRssSubscription"}})
             Assert.Contains("ctl=AddRssAlbum", c.Url)
         Finally

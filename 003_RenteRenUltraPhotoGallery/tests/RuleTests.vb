@@ -59,7 +59,7 @@ Public Class RuleTests
         Dim c As SiteClient = Host()
         ClearItems()
         Dim album As Integer = NewAlbum(c, Unique("Kinds"))
-        SiteClient.Sql("REPLACE INTO ModuleSettings (ModuleID, SettingName, SettingValue) VALUES (@p0, 'SupportVideos', 'False')", ModuleId)
+        SiteClient.Sql("REPLACE INTO ModuleSettings (ModuleID, SettingName, SettingValue) VALUES (@p0, 'SupportAudios', 'True')", ModuleId)
         Try
             c.Get(Url("AddFromHTML"))
             c.Submit(P("AddFromHTML") & "btnUpload", New Dictionary(Of String, String) From {{P("AddFromHTML") & "txtTitle", "Film"}, {P("AddFromHTML") & "txtHtmlContent", "<embed src=""film.swf"" />"}})
@@ -108,7 +108,7 @@ Public Class RuleTests
         fields = SiteClient.FormFields(c.Html)
         Assert.Equal(value("FirstSortingField"), fields(P("ModuleSettings") & "cboFirstSortingField"))
         Assert.Equal(value("SortOrder"), fields(P("ModuleSettings") & "cboOrder"))
-        Assert.Equal("on", fields(P("ModuleSettings") & "chkSupportVideos"))
+        Assert.Equal(value("SupportVideos") = "True", fields.ContainsKey(P("ModuleSettings") & "chkSupportVideos"))
         Assert.Equal(value("PreferedPresentation"), fields(P("ModuleSettings") & "rdoPresentations"))
     End Sub
 

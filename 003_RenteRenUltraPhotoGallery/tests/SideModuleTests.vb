@@ -72,11 +72,11 @@ Public Class SideModuleTests
     Public Sub Map_AMarkSavesAPositionThatTheNextLoadGivesAndItsSizeIsSaved()
         Dim c As SiteClient = Host()
         ClearItems()
-        Dim photo As Integer = NewItem(c, NewAlbum(c, Unique("Mp")), "geo.jpg", Jpeg(Color.Olive, #5/17/2024 10:20:00 AM#, 47, 8))
+        Dim photo As Integer = NewItem(c, NewAlbum(c, Unique("Mp")), "geo.jpg", Jpeg(Color.Olive, #5/17/2024 10:20:00 AM#, -33.5, -70.75))
         Dim page As Integer() = SidePage("Map")
         Dim address As String = PageUrl(page, "&PhotoId=" & photo)
         Try
-            Assert.StartsWith("47.0000000000|8.0000000000|/Portals/0/", Callback(c, address, "Map", "load|" & photo))
+            Assert.StartsWith("-33.5000000000|-70.7500000000|/Portals/0/", Callback(c, address, "Map", "load|" & photo))
             Callback(c, address, "Map", "mark|" & photo & "|10.5|-20.25")
             Assert.StartsWith("10.5000000000|-20.2500000000|", Callback(c, address, "Map", "load|" & photo))
 
