@@ -1,7 +1,5 @@
 Imports System.Reflection
 Imports System.Collections.Generic
-Imports Microsoft.VisualBasic
-Imports TabInfo = DotNetNuke.Entities.Tabs.TabInfo
 
 Imports DotNetNuke
 Imports DotNetNuke.Common
