@@ -20,7 +20,7 @@ Public Class ArticleListSettings
         Select1(ddlTemplate, template)
         Select1(ddlListContent, CStr(Settings("ListContent")))
         txtArticlesPerPage.Text = CStr(Settings("ArticlesPerPage"))
-        ctlNextButton.SetSelectedImagePath(CStr(Settings("SlideNextButton")))
+        ctlNextButton.SetSelectedImagePath(ResolveUrl(Convert.ToString(Settings("SlideNextButton"))))
         lnkImportExport.NavigateUrl = EditUrl("ImportExport")
     End Sub
 

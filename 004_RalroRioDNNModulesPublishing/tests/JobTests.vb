@@ -127,7 +127,10 @@ Public Class JobTests
             c.Submit("cmdUpdate", New Dictionary(Of String, String) From {{"ModuleSettings$ctlNextButton$hidden_filePath", chosen}}, asButton:=False)
             Assert.Equal("~/Portals/0/picker.png", SiteClient.Sql("SELECT SettingValue FROM ModuleSettings WHERE ModuleID = @p0 AND SettingName = 'SlideNextButton'", page(1)))
             c.Get(settings)
-            Assert.Equal("~/Portals/0/picker.png", SiteClient.FormFields(c.Html)("ModuleSettings$ctlNextButton$hidden_filePath"))
+            Assert.Equal(chosen, SiteClient.FormFields(c.Html)("ModuleSettings$ctlNextButton$hidden_filePath"))
+            c.Submit("cmdUpdate", asButton:=False)
+            Assert.Equal("~/Portals/0/picker.png", SiteClient.Sql("SELECT SettingValue FROM ModuleSettings WHERE ModuleID = @p0 AND SettingName = 'SlideNextButton'", page(1)))
+            c.Get(settings)
             c.Submit("ModuleSettings$ctlNextButton$btnRemove")
             Assert.Equal("", SiteClient.FormFields(c.Html)("ModuleSettings$ctlNextButton$hidden_filePath"))
             c.Submit("cmdUpdate", asButton:=False)
@@ -210,21 +213,21 @@ Public Class JobTests
         Dim tweet As String = "Harbour bridge reopens - " & SiteClient.BaseUrl & "/Default.aspx?tabid=" & DetailsTab & "&ArticleID=1"
         ' what the settings screen (the accounts' tokens) and the article editor (pending posts) store
         SiteClient.Sql("INSERT INTO PF_Publish_GlobalSettings (PortalID, SettingName, SettingValue) VALUES (0, 'FacebookAccessToken', 'fb-token'), (0, 'FacebookUserID', '1001'), (0, 'TwitterAccessToken', 'tw-token'), (0, 'TwitterAccessTokenSecret', 'tw-secret'), (0, 'TwitterApplicationID', 'app'), (0, 'TwitterApplicationSecret', 'app-secret')")
-        SiteClient.Sql("UPDATE PF_Publish_Article SET SNFacebookSubmitPending = 1, SNFacebookSubmittedTo = '1001|||fb-token|||PROFILE', SNFacebookSubmitByProfile = 1, SNHost = '127.0.0.1///article-1', SNFacebookText = 'Harbour bridge reopens', SNTwitterSubmitPending = 1, SNTwitterText = @p0 WHERE ArticleID = 1", tweet)
+        SiteClient.Sql("UPDATE PF_Publish_Article SET SNFacebookSubmitPending = 1, SNFacebookSubmittedTo = '1001|||fb-token|||PROFILE', SNFacebookSubmitByProfile = 1, SNHost = '127.0.0.1///article-1', SNFacebookText = 'Harbour bridge reopens', SNTwitterSubmitPending = 1, SNTwitterText = @p0 WHERE ArticleID <= 3", tweet)
         Try
             Dim c As SiteClient = HostPage()
             Dim run As String = LinkAfter(c.Html, "SocialNetworking.ScheduleSocialNetworking")
             c.Submit(run, asButton:=False)
             Dim lines As String() = File.ReadAllLines(posts).Skip(before).ToArray()
-            Assert.Equal(2, lines.Length)
+            Assert.Equal(6, lines.Length)
             Assert.Equal(New String() {"facebook", "1001", "Harbour bridge reopens", "article-1"}, lines(0).Split(ChrW(9)).Skip(1).ToArray())
             Assert.Equal(New String() {"twitter", "tw-token", tweet}, lines(1).Split(ChrW(9)).Skip(1).Take(3).ToArray())
-            Assert.Equal(0, Int("SELECT COUNT(*) FROM PF_Publish_Article WHERE ArticleID = 1 AND (SNFacebookSubmitPending OR SNTwitterSubmitPending OR NOT SNFacebookSubmitted OR NOT SNTwitterSubmitted)"))
+            Assert.Equal(0, Int("SELECT COUNT(*) FROM PF_Publish_Article WHERE ArticleID <= 3 AND (SNFacebookSubmitPending OR SNTwitterSubmitPending OR NOT SNFacebookSubmitted OR NOT SNTwitterSubmitted)"))
             c.Submit(run, asButton:=False)
-            Assert.Equal(before + 2, File.ReadAllLines(posts).Length)
+            Assert.Equal(before + 6, File.ReadAllLines(posts).Length)
         Finally
             SiteClient.Sql("DELETE FROM PF_Publish_GlobalSettings WHERE SettingName LIKE 'Facebook%' OR SettingName LIKE 'Twitter%'")
-            SiteClient.Sql("UPDATE PF_Publish_Article SET SNFacebookSubmitPending = 0, SNFacebookSubmitted = 0, SNTwitterSubmitPending = 0, SNTwitterSubmitted = 0 WHERE ArticleID = 1")
+            SiteClient.Sql("UPDATE PF_Publish_Article SET SNFacebookSubmitPending = 0, SNFacebookSubmitted = 0, SNTwitterSubmitPending = 0, SNTwitterSubmitted = 0 WHERE ArticleID <= 3")
         End Try
     End Sub
 

@@ -405,6 +405,7 @@ Namespace SocialNetworking
                 objResponseStream = request.GetResponse().GetResponseStream()
                 Dim objStreamReader As New StreamReader(objResponseStream)
                 result = objStreamReader.ReadToEnd()
+                objStreamReader.Close()
 
             Catch ex As Exception
 
