@@ -120,15 +120,17 @@ namespace Tormelio.DNN.Modules.LiveTabs.Tests
             Assert.Contains("jQuery('#LiveTabsWrapper" + page[1] + "').tabs({selected:1", html);
             Assert.Contains("jQuery.scrollTo('#LiveTabsWrapper" + page[1] + "'", html);
 
-            // the embedded scrollTo uses jQuery.Tween (jQuery 1.8) only where the embedded jQuery has it
+            // the embedded scrollTo scrolls the window (1.4 scrolled document.body in WebKit browsers) and uses
+            // jQuery.Tween (jQuery 1.8) only where the embedded jQuery has it
             string jquery = "", scrollTo = "";
             foreach (Match m in Regex.Matches(html, "<script src=\"([^\"]*WebResource.axd[^\"]*)\""))
             {
                 string script = client.Get(System.Web.HttpUtility.HtmlDecode(m.Groups[1].Value));
-                if (script.Contains("/*! jQuery v")) jquery = script;
+                if (Regex.IsMatch(script, @"jQuery (JavaScript Library )?v\d")) jquery = script;
                 if (script.Contains("scrollTo=")) scrollTo = script;
             }
             Assert.NotEqual("", jquery);
+            Assert.DoesNotContain("webkit", scrollTo);
             Assert.True(jquery.Contains("Tween") || !scrollTo.Contains("Tween"), "scrollTo needs a newer jQuery than the one embedded");
         }
     }
