@@ -578,13 +578,12 @@ namespace DalveTo.MiveVio
             {
                 if (dgDocument.CurrentPageIndex > 0)
                 {
-                    // Steps back one page when the current page no longer exists, as after
-                    // removing the only row on the last page. Example: 11 items at 10 per page on
-                    // index 1; after one is removed the count is 10, LastPage is 0, and the index
-                    // becomes 0.
+                    // Goes back to the last page when the current page no longer exists, as after
+                    // choosing a folder with fewer rows. Example: 25 items at 10 per page on index
+                    // 2; a folder with one item gives LastPage 0, and the index becomes 0.
                     if (dgDocument.CurrentPageIndex > LastPage(dgDocument))
                     {
-                        dgDocument.CurrentPageIndex = dgDocument.CurrentPageIndex - 1;
+                        dgDocument.CurrentPageIndex = LastPage(dgDocument);
                     }
                 }
 
