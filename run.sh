@@ -45,7 +45,7 @@ build() {
     [ -n "$manifest" ] || continue
     folder=$(sed -n 's:.*<foldername>\(.*\)</foldername>.*:\1:p' "$manifest" | head -1)
     (cd "$src" && find . -type f ! -name '*.cs' ! -name '*.vb' ! -name '*.csproj' ! -name '*.vbproj' \
-        ! -name 'package*.json' ! -path './bin/*' ! -path './obj/*' ! -path './node_modules/*' ! -path './Resources/JS/*' \
+        ! -name 'package*.json' ! -name .npmrc ! -path './bin/*' ! -path './obj/*' ! -path './node_modules/*' ! -path './Resources/JS/*' \
         -exec sh -c 'mkdir -p "$0/$(dirname "$1")" && cp -u "$1" "$0/$1"' "$SITE/DesktopModules/$folder" {} \;)
     # the parts also write their folder in lower case (001 also as DnnArticle)
     lower=$(echo "$folder" | tr 'A-Z' 'a-z')

@@ -89,7 +89,7 @@ namespace Tormelio.DNN.Modules.LiveTabs
                 }
             }
 
-            //jQuery UI 1.8.20 predates jQuery 1.8: it calls jQuery.curCSS (dropped for jQuery.css) and outerWidth(undefined), a setter since
+            //jQuery UI 1.8.20 predates jQuery 1.8: it calls jQuery.curCSS (dropped for jQuery.css) and outerWidth(undefined), which 1.8 takes as a setter
             this.Page.ClientScript.RegisterClientScriptBlock(typeof(string), "mJQueryUICompat", "<script type=\"text/javascript\">jQuery.curCSS = jQuery.css; jQuery.each(['Width', 'Height'], function (i, d) { var f = jQuery.fn['outer' + d]; jQuery.fn['outer' + d] = function (m) { return f.apply(this, m === undefined ? [] : arguments); }; });</script>");
 
             //Render jQuery Core - Required
