@@ -20,6 +20,8 @@ Namespace Global.DnnSite.Tests
         Public Property Status As Integer
         Public Property Headers As WebHeaderCollection
         Public Property Body As Byte()
+        ''' <summary>The User-Agent header sent, as a browser's (none when Nothing).</summary>
+        Public Property UserAgent As String
 
         Public Function Login(user As String, password As String) As SiteClient
             [Get]("/Login.aspx")
@@ -106,6 +108,7 @@ Namespace Global.DnnSite.Tests
                 req.Method = method
                 req.CookieContainer = cookies
                 req.AllowAutoRedirect = False
+                req.UserAgent = UserAgent
                 req.Timeout = 300000
                 If content IsNot Nothing Then
                     req.ContentType = contentType

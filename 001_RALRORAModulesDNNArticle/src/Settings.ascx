@@ -253,12 +253,12 @@
     <div class="dnnFormItem">
     <dnn:LabelControl id="lbCommentFromEmailAddress" runat="server" />
     <asp:TextBox id="txtCommentFromEmailAddress" runat="server" />
-    <asp:RegularExpressionValidator id="RegularExpressionValidator2" runat="server" ControlToValidate="txtCommentFromEmailAddress" Display="Dynamic" ErrorMessage="*" />
+    <asp:RegularExpressionValidator id="RegularExpressionValidator2" runat="server" ControlToValidate="txtCommentFromEmailAddress" ValidationExpression="[^@\s;,]+@[^@\s;,]+" Display="Dynamic" ErrorMessage="*" />
     </div>
     <div class="dnnFormItem">
     <dnn:LabelControl id="lbEmail" runat="server" />
     <asp:TextBox id="txtEmail" runat="server" />
-    <asp:RegularExpressionValidator id="RegularExpressionValidator1" runat="server" ControlToValidate="txtEmail" Display="Dynamic" ErrorMessage="*" />
+    <asp:RegularExpressionValidator id="RegularExpressionValidator1" runat="server" ControlToValidate="txtEmail" ValidationExpression="[^@\s;,]+@[^@\s;,]+(\s*[;,]\s*[^@\s;,]+@[^@\s;,]+)*" Display="Dynamic" ErrorMessage="*" />
     </div>
     <div class="dnnFormItem">
     <dnn:LabelControl id="lbEmailSubject" runat="server" />
@@ -319,7 +319,7 @@
     <div class="dnnFormItem">
     <dnn:LabelControl id="lbCommentEmailAddress" runat="server" />
     <asp:TextBox id="txtCommentEmailAddress" runat="server" />
-    <asp:RegularExpressionValidator id="valCommentEmailAddress" runat="server" ControlToValidate="txtCommentEmailAddress" Display="Dynamic" ErrorMessage="*" />
+    <asp:RegularExpressionValidator id="valCommentEmailAddress" runat="server" ControlToValidate="txtCommentEmailAddress" ValidationExpression="[^@\s;,]+@[^@\s;,]+" Display="Dynamic" ErrorMessage="*" />
     </div>
     <div class="dnnFormItem">
     <dnn:LabelControl id="lbEnableCommentEmailAlertToAuthor" runat="server" />
@@ -453,7 +453,7 @@
     </div>
     <div class="dnnFormItem">
     <dnn:LabelControl id="lbTemplateArticleID" runat="server" />
-    <asp:TextBox id="txtTemplateArticleID" runat="server" TextMode="MultiLine" Columns="60" Rows="4" />
+    <asp:TextBox id="txtTemplateArticleID" runat="server" />
     </div>
     <div class="dnnFormItem">
     <dnn:LabelControl id="lbDefaultContentTemplate" runat="server" />

@@ -56,12 +56,19 @@ Public Class WidgetTests
         Dim p As String = "ModuleSettings$"
         Dim saved As List(Of String()) = SaveSettings(List(1))
         Try
+            host.UserAgent = "Mozilla/5.0"
             host.Get("/Default.aspx?tabid=" & List(0) & "&ctl=Module&ModuleId=" & List(1))
+            ' a browser posts only what the e-mail validators take: the shown sender, a list of approvers, one address
+            For Each f As KeyValuePair(Of String, String) In New Dictionary(Of String, String) From {{"RegularExpressionValidator2", "admin@localhost"}, {"RegularExpressionValidator1", "editor@localhost; chief@localhost"}, {"valCommentEmailAddress", "moderator@localhost"}}
+                Assert.Equal(f.Value, Regex.Match(f.Value, Regex.Match(host.Html, f.Key & "\.validationexpression = ""(.*)"";").Groups(1).Value.Replace("\\", "\")).Value)
+            Next
             host.Submit("cmdUpdate", New Dictionary(Of String, String) From {
                 {p & "ctlTemplateSelector$txtTemplate", "<p>LISTED:[TITLE]</p>"}, {p & "txtPageSize", "1"}, {p & "chkEnablePage", "on"},
                 {p & "ctlViewTemplateSelector$txtTemplate", "<p>SHOWN:[TITLE]</p>[CTLCOMMENT]"}, {p & "cboTabs", Detail(0).ToString},
                 {p & "chkEnableComment", Nothing}, {p & "chkEmailAlert", "on"}}, False)
             Assert.Equal("1", CStr(SiteClient.Sql("SELECT SettingValue FROM ModuleSettings WHERE ModuleID = @p0 AND SettingName = 'PageSize'", List(1))))
+            ' the editor reads the saved template article id as a number
+            Assert.DoesNotContain("A critical error", host.Get(EditUrl()))
             Dim visitor As New SiteClient()
             visitor.Get("/Default.aspx?tabid=" & List(0) & "&smid=" & List(1) & "&ArticleCategory=" & catId)
             Assert.Single(Regex.Matches(visitor.Html, "LISTED:"))
