@@ -51,6 +51,12 @@ Public Class EditTests
             host.Get(EditUrl(id))
             host.PostMultipart(Nothing, New Dictionary(Of String, String) From {{"__EVENTTARGET", p & "myFiles$cmdAdd"}, {"__EVENTARGUMENT", ""}, {p & "myFiles$txtTitle", "Price list"}}, p & "myFiles$FileCtl", "prices.txt", Encoding.UTF8.GetBytes("prices"))
             Assert.Equal("Price list", CStr(SiteClient.Sql("SELECT Title FROM RALRORA_DNNArticleFile WHERE ArticleID = @p0", id)))
+            ' the hidden attachment downloads as the file alone
+            Dim viewer As New SiteClient() With {.UserAgent = "Mozilla/5.0"}
+            viewer.Login("host", "host").Get("/Default.aspx?tabid=" & Detail(0) & "&ArticleID=" & id)
+            viewer.Submit(Regex.Match(viewer.Html, "__doPostBack\(&#39;([^&]*)&#39;,&#39;&#39;\)""[^>]*>Price list<").Groups(1).Value, Nothing, False)
+            Assert.Equal("prices", Encoding.UTF8.GetString(viewer.Body))
+            Assert.Equal("6", viewer.Headers("Content-Length"))
             PostBack(host, p & "mnEdit", LinkArgument(host.Html, "Pages"))
             host.Submit(p & "myPage$cmdAddPage", Nothing, False)
             host.Submit(p & "myPage$cmdSavePage", New Dictionary(Of String, String) From {{p & "myPage$txtPageTitle", "Part two"}, {p & "myPage$txtPage", "<p>The second page</p>"}}, False)

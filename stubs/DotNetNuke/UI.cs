@@ -853,10 +853,12 @@ namespace DotNetNuke.Framework
         /// <summary>
         /// Before the page renders, each control with a "resourcekey" attribute gets its text (key.Text),
         /// tooltip (key.ToolTip) or validator message (key.ErrorMessage) from the resource file of the
-        /// user control it sits in.
+        /// user control it sits in. A response that a control ended (Response.End, Redirect) gets nothing more:
+        /// ASP.NET raises the end again after a catch (Exception) that took it; Mono may leave it pending.
         /// </summary>
         protected override void Render(HtmlTextWriter writer)
         {
+            if ((System.Threading.Thread.CurrentThread.ThreadState & System.Threading.ThreadState.AbortRequested) != 0) return;
             LocalizeControls(this);
             base.Render(writer);
         }
