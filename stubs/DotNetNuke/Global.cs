@@ -28,9 +28,14 @@ namespace DotNetNuke.Common
             }
         }
 
-        /// <summary>Pages and resources of the site are shown in the language of the "language" parameter.</summary>
+        /// <summary>
+        /// Pages and resources of the site are shown in the language of the "language" parameter. An end
+        /// (Response.End) that Mono left pending on the thread from an earlier request is not this request's
+        /// (PageBase.Render renders nothing after an end).
+        /// </summary>
         protected void Application_BeginRequest(object sender, EventArgs e)
         {
+            if ((System.Threading.Thread.CurrentThread.ThreadState & System.Threading.ThreadState.AbortRequested) != 0) System.Threading.Thread.ResetAbort();
             string language = Request.QueryString["language"];
             if (string.IsNullOrEmpty(language) || Array.IndexOf(DotNetNuke.Services.Localization.Localization.EnabledLocales, language) < 0) language = "en-US";
             System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo(language);
