@@ -48,6 +48,8 @@ Public Class FileSystemController
     End Property
     Public ReadOnly Property ServerPath() As String
         Get
+            ' an empty setting is the module's own folder, as the gallery's controls read it
+            If _serverPath = "" Then Return "UltraPhotoGallery\" & _moduleId.ToString
             Return _serverPath
         End Get
     End Property

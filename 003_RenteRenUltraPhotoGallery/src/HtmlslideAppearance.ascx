@@ -2,11 +2,8 @@
 <%@ Register TagPrefix="upg" TagName="ucColorPicker" Src="~/DesktopModules/UltraMediaGallery/ucColorPicker.ascx" %>
 <asp:RadioButtonList id="rdoTemplate" runat="server" />
 <asp:RadioButtonList id="rdoSlideshow_Mode" runat="server" AutoPostBack="true"><asp:ListItem Value="Image" Selected="True">Image</asp:ListItem><asp:ListItem Value="Freetext">Free text</asp:ListItem></asp:RadioButtonList>
-<asp:Panel id="pnlImageSlideshow" runat="server"></asp:Panel>
-<asp:Panel id="pnlFreetextSlideshow" runat="server"></asp:Panel>
-<asp:DropDownList id="rdoTransition_Image" runat="server" />
-<asp:DropDownList id="rdoTransition_Caption" runat="server" />
-<asp:DropDownList id="rdoTransition_Freetext" runat="server" />
+<asp:Panel id="pnlImageSlideshow" runat="server"><asp:DropDownList id="rdoTransition_Image" runat="server" /><asp:DropDownList id="rdoTransition_Caption" runat="server" /></asp:Panel>
+<asp:Panel id="pnlFreetextSlideshow" runat="server"><asp:DropDownList id="rdoTransition_Freetext" runat="server" /></asp:Panel>
 <asp:DropDownList id="rdoEasing" runat="server"><asp:ListItem Value="swing">Swing</asp:ListItem><asp:ListItem Value="linear">Linear</asp:ListItem></asp:DropDownList>
 <asp:DropDownList id="cboMaxSlides" runat="server"><asp:ListItem Value="0">All</asp:ListItem><asp:ListItem Value="5">5</asp:ListItem><asp:ListItem Value="10">10</asp:ListItem><asp:ListItem Value="20">20</asp:ListItem></asp:DropDownList>
 <asp:DropDownList id="cboChooseSlides" runat="server"><asp:ListItem Value="First">First</asp:ListItem><asp:ListItem Value="Random">Random</asp:ListItem></asp:DropDownList>

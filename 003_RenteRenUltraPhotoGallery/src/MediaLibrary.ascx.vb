@@ -246,7 +246,7 @@ Public MustInherit Class MediaLibrary
                 objElement.SetAttribute("htmlContent", objPhotoInfo.HtmlContent)
             End If
         End If
-        If GroupByTakenDate = "True" Then
+        If GroupByTakenDate = "takenDate" Then
             If (objPhotoInfo.TakenDate <> Nothing) Then
                 objElement.SetAttribute("takenDate", objPhotoInfo.TakenDate.ToShortDateString())
             Else
@@ -255,6 +255,7 @@ Public MustInherit Class MediaLibrary
         Else
             objElement.SetAttribute("takenDate", objPhotoInfo.CreatedDate.ToShortDateString())
         End If
+        objElement.SetAttribute("createdDate", objPhotoInfo.CreatedDate.ToShortDateString())
     End Sub
 
     Private Sub GetPhotosFromPath(ByVal nodes As XmlNodeList, ByVal lstPhotos As ArrayList)
@@ -277,6 +278,7 @@ Public MustInherit Class MediaLibrary
                 photo.Src = node.GetAttribute("src")
                 photo.TnSrc = node.GetAttribute("tnSrc")
                 photo.TakenDate = Utility.SafeToDate(node.GetAttribute("takenDate"))
+                photo.CreatedDate = Utility.SafeToDate(node.GetAttribute("createdDate"))
 
                 lstPhotos.Add(photo)
             Else

@@ -57,6 +57,8 @@ Public MustInherit Class MediaLibraryAppearance
         Else
             me("MediaLibrary_DefaultChoices") = lstDefaultChoices.SelectedValue
         End If
+        ' the library's cached XML carries the dates of the grouping chosen here
+        FileSystemControllerInstance.NofityChange()
         SimpleReturn()
     End Sub
 

@@ -269,6 +269,15 @@ Public Class JobTests
         c.Get(Url("Appearance", "&Presentation=Html%20Slideshow"))
         c.Submit(P("Appearance") & "HtmlslideAppearance$btnSave")
         Assert.Equal("Image Default", setting("Htmlslide_Transition_SlideshowMode") & " " & setting("Htmlslide_Template"))
+        ' free text: its template's style and player, slides without images (the image mode's style was shown above)
+        c.Get(Url("Appearance", "&Presentation=Html%20Slideshow"))
+        c.Submit(P("Appearance") & "HtmlslideAppearance$btnSave", New Dictionary(Of String, String) From {{P("Appearance") & "HtmlslideAppearance$rdoSlideshow_Mode", "Freetext"}})
+        Assert.Equal("Freetext Default fade", setting("Htmlslide_Transition_SlideshowMode") & " " & setting("Htmlslide_Template") & " " & setting("Htmlslide_Transition_Freetext"))
+        c.Get(Url("", "&Presentation=Html%20Slideshow"))
+        Assert.Contains("umgSlide.startText('" & ModuleId & "'", c.Html)
+        Assert.Contains("padding: 16px", c.Html)
+        Assert.Contains("<div class='title'>harbour</div>", c.Html)
+        Assert.DoesNotContain("<img class='image'", c.Html)
         c.Get(Url("Appearance", "&Presentation=TagGroupedGrid"))
         c.Submit(P("Appearance") & "TagGroupedGridAppearance$btnSave", New Dictionary(Of String, String) From {{P("Appearance") & "TagGroupedGridAppearance$cboNumberOfImages", "6"}})
         Assert.Equal("6", setting("TGG_NumberOfImages"))
@@ -280,6 +289,18 @@ Public Class JobTests
         Assert.Contains("<a title=""/images""", c.Html)
         c.Submit(Nothing, New Dictionary(Of String, String) From {{P("UltraPhotoGallery$MediaLibrary") & "txtMediaPath", "/images"}})
         Assert.Contains("Libcurrent'><a title=""/images""", c.Html)
+        ' grouped by month of the date chosen (a photo with no taken date counts its added date); the default choice opens Photos
+        SiteClient.Sql("UPDATE Renteren_upg_photo SET CreatedDate = '2026-10-03', TakenDate = IF(Title = 'harbour', '2025-05-01', NULL)")
+        For Each choice As String() In {New String() {"takenDate", "October, 2026 1|May, 2025 1"}, New String() {"createdDate", "October, 2026 2"}}
+            c.Get(Url("Appearance", "&Presentation=MediaLibrary"))
+            c.Submit(P("Appearance") & "MediaLibraryAppearance$btnSave", New Dictionary(Of String, String) From {
+                {P("Appearance") & "MediaLibraryAppearance$lstGroupMediaBy", "month"}, {P("Appearance") & "MediaLibraryAppearance$lstGroupDate", choice(0)},
+                {P("Appearance") & "MediaLibraryAppearance$lstDefaultChoices", "/images"}})
+            c.Get(Url("", "&Presentation=MediaLibrary"))
+            Assert.Contains("Libcurrent'><a title=""/images""", c.Html)
+            Dim headers = Regex.Matches(c.Html, "'Libsectionheader'>([^<]*)<span class='Libsubhead'>\((\d+) items").Cast(Of Match)()
+            Assert.Equal(choice(1), String.Join("|", headers.Select(Function(m) m.Groups(1).Value & " " & m.Groups(2).Value)))
+        Next
 
         c.Get(Url("Appearance", "&Presentation=CloudCarousel"))
         c.Submit(P("Appearance") & "Presentation/CloudCarouselAppearance$cmdUpdate", New Dictionary(Of String, String) From {{P("Appearance") & "Presentation/CloudCarouselAppearance$autoRotate", "left"}}, False)

@@ -1,6 +1,6 @@
 // The "Html Slideshow" player: shows the slides of a gallery one after another. Each slide is an image
 // (class "image", its address in src or largeurl) followed by its title, description, date and link; the
-// caption shows the current slide's title and description.
+// caption shows the current slide's title and description. In free text mode a slide has no image.
 var umgSlide = {
     transitions: {},
     start: function (moduleId, interval) {
@@ -29,5 +29,23 @@ var umgSlide = {
         if (images.length == 0) return;
         show(0);
         if (images.length > 1) setInterval(function () { index = (index + 1) % images.length; show(index); }, interval);
+    },
+    // free text mode: a slide is a title and the description, date and link after it, shown in turn
+    startText: function (moduleId, interval) {
+        var box = document.getElementById('UMGSlide' + moduleId);
+        if (!box) return;
+        var titles = box.getElementsByClassName('title'), index = 0;
+        var show = function (i) {
+            for (var j = 0; j < titles.length; j++)
+                for (var e = titles[j]; e && (e == titles[j] || e.className != 'title'); e = e.nextElementSibling) {
+                    if (e.className == 'umgid') continue;
+                    e.style.display = j == i ? 'block' : 'none';
+                    var t = umgSlide.transitions['freetext' + moduleId];
+                    if (j == i && t) { e.style.opacity = 0; setTimeout(t.bind(null, e, true), 0); }
+                }
+        };
+        if (titles.length == 0) return;
+        show(0);
+        if (titles.length > 1) setInterval(function () { index = (index + 1) % titles.length; show(index); }, interval);
     }
 };

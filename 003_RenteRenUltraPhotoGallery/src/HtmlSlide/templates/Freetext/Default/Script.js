@@ -1,0 +1,1 @@
+umgSlide.startText('[MODULEID]', 5000);
