@@ -34,13 +34,12 @@ var umgSlide = {
     startText: function (moduleId, interval) {
         var box = document.getElementById('UMGSlide' + moduleId);
         if (!box) return;
-        var titles = box.getElementsByClassName('title'), index = 0;
+        var titles = box.getElementsByClassName('title'), index = 0, t = umgSlide.transitions['freetext' + moduleId];
         var show = function (i) {
             for (var j = 0; j < titles.length; j++)
                 for (var e = titles[j]; e && (e == titles[j] || e.className != 'title'); e = e.nextElementSibling) {
                     if (e.className == 'umgid') continue;
                     e.style.display = j == i ? 'block' : 'none';
-                    var t = umgSlide.transitions['freetext' + moduleId];
                     if (j == i && t) { e.style.opacity = 0; setTimeout(t.bind(null, e, true), 0); }
                 }
         };
