@@ -297,11 +297,11 @@ Public MustInherit Class Htmlslide
             Dim l_TextColor As String = Me("Htmlslide_Transition_TextColor")
             Dim l_CaptionTitleColor As String = Me("Htmlslide_Transition_CaptionTitleColor")
             Dim l_TextSize As Integer = Utility.SafeToInt(Me("Htmlslide_Transition_TextSize"))
-            Dim CacheKey As String = "Template_Style_" & Me("Htmlslide_Transition_SlideshowMode") & "_" & Template & "_" & GalleryWidthEx.ToString() & "_" & GalleryHeightEx.ToString() & "_" & l_BgColor & "_" & l_TextColor & "_" & l_CaptionTitleColor & "_" & l_TextSize.ToString
+            Dim l_Mode As String = Me("Htmlslide_Transition_SlideshowMode")
+            If l_Mode = "" Then l_Mode = "image"
+            Dim CacheKey As String = "Template_Style_" & l_Mode & "_" & Template & "_" & GalleryWidthEx.ToString() & "_" & GalleryHeightEx.ToString() & "_" & l_BgColor & "_" & l_TextColor & "_" & l_CaptionTitleColor & "_" & l_TextSize.ToString
             Dim fileContent As String = DotNetNuke.UI.Utilities.DataCache.GetCache(CacheKey)
             If fileContent = "" Then
-                Dim l_Mode As String = Me("Htmlslide_Transition_SlideshowMode")
-                If l_Mode = "" Then l_Mode = "image"
                 Dim fileContentt As String = DotNetNuke.Common.Utilities.FileSystemUtils.ReadFile(Server.MapPath(ModulePath & "HtmlSlide/templates/" & l_Mode & "/" & Template & "/" & "Style.css"))
                 If fileContentt = "" Then
                     Return ""
