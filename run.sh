@@ -33,9 +33,10 @@ build() {
   cp -ru "$ROOT/stubs/Site/." "$SITE/"
   sed -i "s/Port=[0-9]*;/Port=$DB_PORT;/" "$SITE/web.config"
   mkdir -p "$SITE/bin" "$SITE/DesktopModules"
-  # Windows finds DesktopModules whatever its case; the parts also write it "desktopmodules"
+  # Windows finds DesktopModules whatever its case; the parts also write it "desktopmodules", "DeskTopModules", "Desktopmodules"
   ln -sfn DesktopModules "$SITE/desktopmodules"
   ln -sfn DesktopModules "$SITE/DeskTopModules"
+  ln -sfn DesktopModules "$SITE/Desktopmodules"
   for d in "$ROOT"/stubs/*/bin/Release "$ROOT"/*/src/bin/Release; do
     [ -d "$d" ] && cp -u "$d"/*.dll "$d"/*.exe "$SITE/bin/" 2>/dev/null || true
   done
@@ -76,7 +77,7 @@ db_start() {
 
 serve() {
   sed -i "s#//127.0.0.1:[0-9]*/social/#//127.0.0.1:$1/social/#" "$SITE/web.config"
-  sed -i "s#//127.0.0.1:[0-9]*/s3/#//127.0.0.1:$1/s3/#; s#//127.0.0.1:[0-9]*/paypal/#//127.0.0.1:$1/paypal/#" "$SITE/web.config"
+  sed -i "s#//127.0.0.1:[0-9]*/s3/#//127.0.0.1:$1/s3/#; s#//127.0.0.1:[0-9]*/paypal/#//127.0.0.1:$1/paypal/#; s#//127.0.0.1:[0-9]*/youtube/#//127.0.0.1:$1/youtube/#" "$SITE/web.config"
   cd "$SITE" && exec mono bin/WebServer.exe "$SITE" "$1"
 }
 

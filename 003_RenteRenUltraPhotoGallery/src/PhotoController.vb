@@ -388,6 +388,7 @@ Public Class PhotoController
         If objPhoto.ItemId <= 0 Then
             Return 0
         Else
+            If objPhoto.Description <> "" Then QuickUpdate(objPhoto)
             AlbumController.AlbumChanged(objAlbum)
             PostAdd(objFileSystemController, objAlbum, objPhoto, notifyModerators)
             Return objPhoto.ItemId

@@ -5,7 +5,6 @@
 <upg:ucColorPicker id="backColor" runat="server" />
 <asp:CheckBox id="chkUseReloadButton" runat="server" />
 <asp:TextBox id="txtLinkLabel" runat="server" />
-<table><tr id="trAmazonS3" runat="server"><td></td></tr></table>
-<asp:LinkButton id="lnkUpload" runat="server" Text="lnkUpload" />
+<table><tr id="trAmazonS3" runat="server" visible="false"><td><asp:LinkButton id="lnkUpload" runat="server" Text="lnkUpload" /></td></tr></table>
 <asp:Button id="btnSave" runat="server" Text="btnSave" />
 <asp:Button id="btnCancel" runat="server" Text="btnCancel" />

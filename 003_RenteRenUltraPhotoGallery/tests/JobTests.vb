@@ -316,4 +316,79 @@ Public Class JobTests
         ClearItems()
     End Sub
 
+    <Fact>
+    Public Sub MediaItems_GetTheirKindsThumbnailAnHtml5PlayerAndAThumbnailOfTheirOwnOnEdit()
+        Dim c As SiteClient = Host()
+        ClearItems()
+        SetSetting(ModuleId, "SupportVideos", "True")
+        SetSetting(ModuleId, "SupportAudios", "True")
+        Try
+            Dim album As Integer = NewAlbum(c, Unique("Media"))
+            c.Get(Url("AddFromHTML"))
+            c.Submit(P("AddFromHTML") & "btnUpload", New Dictionary(Of String, String) From {{P("AddFromHTML") & "txtTitle", "Embed"}, {P("AddFromHTML") & "txtHtmlContent", "<video src=""clip.webm""></video>"}, {P("AddFromHTML") & "cboParentAlbum", album.ToString()}})
+            Dim embed As Integer = Int("SELECT ItemId FROM Renteren_upg_photo WHERE Title = 'Embed'")
+            Dim tune As Integer = NewItem(c, album, "tune.mp3", New Byte(99) {})
+            NewItem(c, album, "film.mp4", New Byte(99) {})
+            Dim thumbnail As Func(Of Integer, String) = Function(item) "/Portals/0/" & Str("SELECT ServerPath FROM Renteren_upg_album WHERE ItemId = @p0", album).Replace("\", "/") & "/thumbs/" & Str("SELECT TnSrc FROM Renteren_upg_photo WHERE ItemId = @p0", item)
+            Dim fetched As New SiteClient()
+            For Each item As Integer In {embed, tune}
+                fetched.Get(thumbnail(item))
+                Assert.Equal("200 FF D8", fetched.Status & " " & fetched.Body(0).ToString("X2") & " " & fetched.Body(1).ToString("X2"))
+            Next
+            Dim before As Byte() = fetched.Body
+            c.Get(Url("EditPhoto", "&PhotoId=" & tune))
+            c.PostMultipart(P("EditPhoto") & "btnSave", Nothing, P("EditPhoto") & "fileThumbnail", "own.png", Png(50, 40, Color.Red))
+            Assert.Contains("ctl=Manage", c.Url)
+            fetched.Get(thumbnail(tune))
+            Assert.NotEqual(before, fetched.Body)
+            ' the players: HTML5 for every browser
+            For Each name As String In {"MediaLibrary", "TagGroupedGrid"}
+                c.Get(Url("", "&Presentation=" & name))
+                Assert.Matches("hsExpandMedia\(this, ""film"",""Video"",""[^""]*mp4"", -?\d+, -?\d+,true\)", c.Html)
+            Next
+        Finally
+            SiteClient.Sql("DELETE FROM ModuleSettings WHERE ModuleID = @p0", ModuleId)
+            ClearItems()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub YouTube_AWatchAddressOrAnEmbedAddsTheVideoWithItsDetailsAndAnUnknownIdIsRefused()
+        Dim c As SiteClient = Host()
+        ClearItems()
+        SetSetting(ModuleId, "SupportVideos", "True")
+        Dim id As String = "Yt" & Unique("") & "_x-"
+        Directory.CreateDirectory(SitePath("youtube"))
+        File.WriteAllLines(SitePath("youtube/" & id & ".txt"), {"Harbour at dawn", "Boats leave the harbour", "harbour, boats"})
+        File.WriteAllBytes(SitePath("youtube/" & id & ".jpg"), Jpeg(Color.Teal, Now))
+        Try
+            Dim album As Integer = NewAlbum(c, Unique("Yt"))
+            Dim fromUrl As Func(Of String, String) = Function(video)
+                                                        c.Get(Url("AddFromURL"))
+                                                        Return Alert(c.Submit(P("AddFromURL") & "btnUpload", New Dictionary(Of String, String) From {{P("AddFromURL") & "cboParentAlbum", album.ToString()}, {"file", "http://www.youtube.com/watch?v=" & video}}))
+                                                    End Function
+            Dim fromHtml As Func(Of String, String) = Function(video)
+                                                         c.Get(Url("AddFromHTML"))
+                                                         Return Alert(c.Submit(P("AddFromHTML") & "btnUpload", New Dictionary(Of String, String) From {{P("AddFromHTML") & "cboParentAlbum", album.ToString()}, {P("AddFromHTML") & "txtHtmlContent", "<iframe src=""http://www.youtube.com/embed/" & video & """></iframe>"}}))
+                                                     End Function
+            Assert.Equal("1 item(s) added.", fromUrl(id))
+            Assert.Equal("1 item(s) added.", fromHtml(id))
+            For Each item As Integer In {Int("SELECT MIN(ItemId) FROM Renteren_upg_photo"), Int("SELECT MAX(ItemId) FROM Renteren_upg_photo")}
+                Assert.Equal("Harbour at dawn|Boats leave the harbour|2|boats,harbour", Str("SELECT CONCAT(Title, '|', Description, '|', MediaType, '|', (SELECT GROUP_CONCAT(t.Tag ORDER BY t.Tag) FROM Renteren_upg_tag t JOIN Renteren_upg_phototag pt ON pt.TagId = t.ItemId WHERE pt.PhotoId = @p0)) FROM Renteren_upg_photo WHERE ItemId = @p0", item))
+                ' the embed, on one line: the gallery puts it into a script string
+                Assert.Matches("^<iframe [^\n]*www\.youtube\.com/embed/" & id & """[^\n]*</iframe>\z", Str("SELECT HtmlContent FROM Renteren_upg_photo WHERE ItemId = @p0", item))
+                Dim fetched As New SiteClient()
+                fetched.Get(Str("SELECT TnSrc FROM Renteren_upg_photo WHERE ItemId = @p0", item))
+                Assert.Equal(File.ReadAllBytes(SitePath("youtube/" & id & ".jpg")), fetched.Body)
+            Next
+            Assert.Contains("is not a supported file", fromUrl("Zz000000000"))
+            Assert.Equal("Html code not supported", fromHtml("Zz000000000"))
+            Assert.Equal(2, Int("SELECT COUNT(*) FROM Renteren_upg_photo"))
+        Finally
+            File.Delete(SitePath("youtube/" & id & ".txt"))
+            SiteClient.Sql("DELETE FROM ModuleSettings WHERE ModuleID = @p0", ModuleId)
+            ClearItems()
+        End Try
+    End Sub
+
 End Class

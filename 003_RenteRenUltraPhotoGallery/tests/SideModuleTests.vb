@@ -491,6 +491,26 @@ Public Class SideModuleTests
     End Sub
 
     <Fact>
+    Public Sub TiltViewer_TheUploadLinkShowsWithTheHostsS3SettingsAndPutsThePolicyFileIntoTheBucket()
+        Dim c As SiteClient = Host()
+        Dim s As String = P("Appearance") & "TiltViewerAppearance$"
+        Dim bucket As String = Unique("tilt")
+        c.Get(Url("Appearance", "&Presentation=TiltViewer"))
+        Assert.Contains(s & "btnSave", c.Html)
+        Assert.DoesNotContain(s & "lnkUpload", c.Html)
+        Directory.CreateDirectory(SitePath("s3/" & bucket))
+        SiteClient.Sql("REPLACE INTO HostSettings (SettingName, SettingValue) VALUES ('AWS_AccessKeyId_UMG', 'local-s3-access-key'), ('AWS_SecretAccessKey_UMG', 'local-s3-secret-key'), ('AWS_Bucket_UMG', @p0)", bucket)
+        Try
+            c.Get(Url("Appearance", "&Presentation=TiltViewer"))
+            c.Submit(s & "lnkUpload", Nothing, False)
+            Assert.Equal("File uploaded", Alert(c.Html))
+            Assert.Equal(File.ReadAllBytes(SitePath("DesktopModules/UltraMediaGallery/crossdomain.xml")), File.ReadAllBytes(SitePath("s3/" & bucket & "/crossdomain.xml")))
+        Finally
+            SiteClient.Sql("DELETE FROM HostSettings WHERE SettingName LIKE 'AWS\_%'")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Search_TheHostIndexHoldsOneItemPerAlbumAndPhotoAndTheSearchModuleFindsAKeyword()
         Dim c As SiteClient = Host()
         ClearItems()

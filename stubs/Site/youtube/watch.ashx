@@ -1,0 +1,2 @@
+<%-- Stand-in for YouTube's watch page (code: stubs/YouTube). --%>
+<%@ WebHandler Language="C#" Class="YouTube.Watch" %>
