@@ -92,4 +92,40 @@ Public Class EditTests
             SiteClient.Sql("DELETE FROM RALRORA_ExtraField WHERE ItemID = @p0", fieldId)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub Attachment_KeptInS3DownloadsFromTheStoreAndIsDeletedFromTheBucket()
+        Dim host As SiteClient = New SiteClient().Login("host", "host")
+        Dim p As String = Prefix(List(1), "EditDNNArticle")
+        Dim category As String = Unique("Files")
+        NewCategory(category)
+        Dim bucket As String = "art" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim store As String = IO.Path.Combine(SiteClient.SiteDir, "s3", bucket)
+        IO.Directory.CreateDirectory(store)
+        Dim saved As List(Of String()) = SaveSettings(List(1))
+        Setting(List(1), "EnableS3", "True")
+        Setting(List(1), "S3AccessKey", "local-s3-access-key")
+        Setting(List(1), "S3SecurityKey", "local-s3-secret-key")
+        Setting(List(1), "S3Bluk", bucket)
+        Try
+            Dim title As String = Unique("Stored")
+            Dim id As Integer = AddArticle(host, title, {category})
+            host.Get(EditUrl(id))
+            host.PostMultipart(Nothing, New Dictionary(Of String, String) From {{"__EVENTTARGET", p & "myFiles$cmdAdd"}, {"__EVENTARGUMENT", ""}, {p & "myFiles$txtTitle", "Stored list"}}, p & "myFiles$FileCtl", "stored.txt", Encoding.UTF8.GetBytes("stored bytes"))
+            Dim address As String = CStr(SiteClient.Sql("SELECT URL FROM RALRORA_DNNArticleFile WHERE ArticleID = @p0", id))
+            Assert.Matches("^http://s3\.amazonaws\.com/" & bucket & "/0/1/\d*stored\.txt$", address)
+            Dim key As String = address.Substring(("http://s3.amazonaws.com/" & bucket & "/").Length)
+            Assert.True(IO.File.Exists(IO.Path.Combine(store, key)))
+            Dim viewer As New SiteClient() With {.UserAgent = "Mozilla/5.0"}
+            viewer.Login("host", "host").Get("/Default.aspx?tabid=" & Detail(0) & "&ArticleID=" & id)
+            viewer.Submit(Regex.Match(viewer.Html, "__doPostBack\(&#39;([^&]*)&#39;,&#39;&#39;\)""[^>]*>Stored list<").Groups(1).Value, Nothing, False)
+            Assert.Equal(SiteClient.BaseUrl & "/s3/" & bucket & "/" & key, viewer.Url)
+            Assert.Equal("stored bytes", Encoding.UTF8.GetString(viewer.Body))
+            host.Get(EditUrl(id))
+            host.Submit(LinkTarget(host.Html, "cmdDeleteFile"), Nothing, False)
+            Assert.False(IO.File.Exists(IO.Path.Combine(store, key)))
+        Finally
+            RestoreSettings(List(1), saved)
+        End Try
+    End Sub
 End Class
