@@ -76,8 +76,8 @@ db_start() {
 }
 
 serve() {
-  sed -i "s#//127.0.0.1:[0-9]*/social/#//127.0.0.1:$1/social/#" "$SITE/web.config"
-  sed -i "s#//127.0.0.1:[0-9]*/s3/#//127.0.0.1:$1/s3/#; s#//127.0.0.1:[0-9]*/paypal/#//127.0.0.1:$1/paypal/#; s#//127.0.0.1:[0-9]*/youtube/#//127.0.0.1:$1/youtube/#" "$SITE/web.config"
+  # the stand-ins the site serves itself (S3, social networks, PayPal, YouTube) are addressed at its own port
+  sed -i "s#//127.0.0.1:[0-9]*/#//127.0.0.1:$1/#g" "$SITE/web.config"
   cd "$SITE" && exec mono bin/WebServer.exe "$SITE" "$1"
 }
 
