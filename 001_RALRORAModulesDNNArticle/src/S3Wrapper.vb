@@ -67,7 +67,8 @@ Public Class S3Wrapper
     Private svc As IThreeSharp
     Function GetURL(ByVal path As String) As String
         ' A store that web.config's S3Url names gives the path form under it.
-        If System.Configuration.ConfigurationManager.AppSettings("S3Url") <> "" Then Return path.Replace("http://s3.amazonaws.com/", System.Configuration.ConfigurationManager.AppSettings("S3Url"))
+        Dim store As String = System.Configuration.ConfigurationManager.AppSettings("S3Url")
+        If store <> "" Then Return path.Replace("http://s3.amazonaws.com/", store)
         Return path
     End Function
     Sub SaveFile(ByVal filename As String, ByVal newname As String)

@@ -556,7 +556,8 @@ Namespace Scheduling
                 ' set to for the upload.
                 Dim theNewFullUrl As String = "http://" + Me.bucket + ".s3.amazonaws.com/" & key
                 ' A store that web.config's S3Url names gives the path form under it.
-                If System.Configuration.ConfigurationManager.AppSettings("S3Url") <> "" Then theNewFullUrl = System.Configuration.ConfigurationManager.AppSettings("S3Url") & Me.bucket & "/" & key
+                Dim store As String = System.Configuration.ConfigurationManager.AppSettings("S3Url")
+                If store <> "" Then theNewFullUrl = store & Me.bucket & "/" & key
                 Me.logHandler.Log(filename & " -> " & theNewFullUrl & " OK")
                 res = theNewFullUrl
             Catch ex As Exception
