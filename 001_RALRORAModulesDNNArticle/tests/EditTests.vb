@@ -60,7 +60,7 @@ Public Class EditTests
             PostBack(host, p & "mnEdit", LinkArgument(host.Html, "Pages"))
             host.Submit(p & "myPage$cmdAddPage", Nothing, False)
             host.Submit(p & "myPage$cmdSavePage", New Dictionary(Of String, String) From {{p & "myPage$txtPageTitle", "Part two"}, {p & "myPage$txtPage", "<p>The second page</p>"}}, False)
-            Assert.Equal("<p>The second page</p>", CStr(SiteClient.Sql("SELECT Content FROM RALRORA_DNNArticlePage WHERE ArticleID = @p0 AND Title = 'Part two'", id)))
+            Assert.Equal("&lt;p&gt;The second page&lt;/p&gt;", CStr(SiteClient.Sql("SELECT Content FROM RALRORA_DNNArticlePage WHERE ArticleID = @p0 AND Title = 'Part two'", id)))
             PostBack(host, p & "mnEdit", LinkArgument(host.Html, "Related articles"))
             host.Submit(p & "myRelatedArticles$cmdSearch", New Dictionary(Of String, String) From {{p & "myRelatedArticles$txtKey", second}})
             host.Submit(LinkTarget(host.Html, "cmdAddRelated", second), Nothing, False)
@@ -91,6 +91,21 @@ Public Class EditTests
             RestoreSettings(List(1), saved)
             SiteClient.Sql("DELETE FROM RALRORA_ExtraField WHERE ItemID = @p0", fieldId)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub Editor_ShowsAnArticlesHtmlAsTypedAndASecondSaveKeepsIt()
+        Dim host As SiteClient = New SiteClient().Login("host", "host")
+        Dim p As String = Prefix(List(1), "EditDNNArticle")
+        Dim summary As String = "<p>It's a <b>summary</b> & more</p>", content As String = "<p>Tom's <i>content</i> & co</p>"
+        Dim id As Integer = AddArticle(host, Unique("Typed"), {}, New Dictionary(Of String, String) From {{"ctlSummary", summary}, {"txtContent", content}})
+        Dim stored As String = CStr(SiteClient.Sql("SELECT CONCAT(Description, '|', Content) FROM RALRORA_DNNArticle WHERE ItemID = @p0", id))
+        host.Get(EditUrl(id))
+        Dim fields As Dictionary(Of String, String) = SiteClient.FormFields(host.Html)
+        Assert.Equal(summary & "|" & content, fields(p & "ctlSummary") & "|" & fields(p & "txtContent"))
+        host.Submit(p & "cmdUpdate", Nothing, False)
+        Assert.Equal(stored, CStr(SiteClient.Sql("SELECT CONCAT(Description, '|', Content) FROM RALRORA_DNNArticle WHERE ItemID = @p0", id)))
+        Assert.Contains("<div class=""DNNArticleSummary"">" & summary & "</div>", New SiteClient().Get("/Default.aspx?tabid=" & Detail(0) & "&ArticleID=" & id))
     End Sub
 
     <Fact>

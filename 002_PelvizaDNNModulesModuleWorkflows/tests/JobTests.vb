@@ -204,7 +204,7 @@ Public Class JobTests
         host.Submit(p & "add", Nothing, False)
         host.Submit(f & "Expression$properties$TransformList$add", New Dictionary(Of String, String) From {{f & "Name", "No tags"}}, False)
         host.Submit(f & "Modules$add", New Dictionary(Of String, String) From {
-            {f & "Expression$properties$TransformList$item0$Pattern", "<"}, {f & "Expression$properties$TransformList$item0$Replacement", "&lt;"}}, False)
+            {f & "Expression$properties$TransformList$item0$Pattern", "&"}, {f & "Expression$properties$TransformList$item0$Replacement", "&amp;"}}, False)
         host.Submit(f & "Modules$item0$Keys$add", New Dictionary(Of String, String) From {{f & "Modules$item0$FriendlyName", "Text/HTML"}}, False)
         host.Submit(f & "Modules$item0$Keys$item0$WebControls$add", New Dictionary(Of String, String) From {{f & "Modules$item0$Keys$item0$Key", "Edit"}}, False)
         host.Submit(screen & "cmdSave", New Dictionary(Of String, String) From {
@@ -216,7 +216,7 @@ Public Class JobTests
         Assert.Equal(saved, filters())
 
         EditText(host, page(0), page(1), "<b>bold</b> text")
-        Assert.Equal("&lt;b>bold&lt;/b> text", SiteClient.Sql("SELECT DesktopHtml FROM HtmlText WHERE ModuleID = @p0", page(1)))
+        Assert.Equal("&lt;b&gt;bold&lt;/b&gt; text", System.Web.HttpUtility.HtmlDecode(CStr(SiteClient.Sql("SELECT DesktopHtml FROM HtmlText WHERE ModuleID = @p0", page(1)))))
     End Sub
 
     <Fact>

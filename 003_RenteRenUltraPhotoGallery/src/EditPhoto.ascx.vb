@@ -309,7 +309,7 @@ Partial Class EditPhoto
             If txtDescription.Visible Then
                 strDescription = txtDescription.Text
             Else
-                strDescription = ctlDescription.Text
+                strDescription = Server.HtmlDecode(ctlDescription.Text)
             End If
 
             objPhotoInfo.Description = strDescription

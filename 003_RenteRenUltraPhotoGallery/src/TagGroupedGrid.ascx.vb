@@ -368,7 +368,7 @@ Public MustInherit Class TagGroupedGrid
             Else
             End If
         Else
-            Return Utility.HandleHtmlTokens(objPhotoInfo.HtmlContent)
+            Return objPhotoInfo.HtmlContent
         End If
     End Function
 

@@ -154,9 +154,11 @@ Public Class JobTests
         End Using
         c.Submit(P("EditPhoto") & "lnkAlbumLogo", Nothing, False)
         Assert.Equal("1.wide.png", Str("SELECT Logo FROM Renteren_upg_album WHERE ItemId = @p0", album))
+        ' the description given in the HTML editor is stored as typed
+        c.Submit(P("EditPhoto") & "rdoHtml", New Dictionary(Of String, String) From {{P("EditPhoto") & "DescriptionMode", "rdoHtml"}}, False)
         c.Submit(P("EditPhoto") & "btnSave", New Dictionary(Of String, String) From {
-            {P("EditPhoto") & "txtTitle", "Lighthouse"}, {P("EditPhoto") & "ctlTagPicker$txtTag", "coast, light"}, {P("EditPhoto") & "ctlLink", "http://example.test/more"}})
-        Assert.Equal("Lighthouse|http://example.test/more", Str("SELECT CONCAT(Title, '|', Link) FROM Renteren_upg_photo WHERE ItemId = @p0", photo))
+            {P("EditPhoto") & "txtTitle", "Lighthouse"}, {P("EditPhoto") & "ctlTagPicker$txtTag", "coast, light"}, {P("EditPhoto") & "ctlLink", "http://example.test/more"}, {P("EditPhoto") & "ctlDescription", "It's & more"}})
+        Assert.Equal("Lighthouse|http://example.test/more|It's & more", Str("SELECT CONCAT(Title, '|', Link, '|', Description) FROM Renteren_upg_photo WHERE ItemId = @p0", photo))
         Assert.Equal("coast,light", Str("SELECT GROUP_CONCAT(t.Tag ORDER BY t.Tag) FROM Renteren_upg_tag t JOIN Renteren_upg_phototag pt ON pt.TagId = t.ItemId WHERE pt.PhotoId = @p0", photo))
         c.Get(Url(""))
         Assert.Contains("Lighthouse", c.Html)
@@ -346,6 +348,9 @@ Public Class JobTests
                 c.Get(Url("", "&Presentation=" & name))
                 Assert.Matches("hsExpandMedia\(this, ""film"",""Video"",""[^""]*mp4"", -?\d+, -?\d+,true\)", c.Html)
             Next
+            ' TagGroupedGrid's large list ("See more") plays an HTML item's own code
+            c.Submit(Regex.Match(c.Html, "__doPostBack\(&#39;([^&]*lnkSeeMore)&#39;").Groups(1).Value, Nothing, False)
+            Assert.Contains("<video src=""clip.webm""></video>", c.Html)
         Finally
             SiteClient.Sql("DELETE FROM ModuleSettings WHERE ModuleID = @p0", ModuleId)
             ClearItems()

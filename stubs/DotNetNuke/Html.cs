@@ -1,6 +1,6 @@
-// Stand-in for DNN's own HTML module (Text/HTML): one text per module, shown by its view, edited by its
-// edit control, with a settings control (tokens in the text replaced or not). Its controller and info
-// class keep DNN's names, which other modules reach by reflection.
+// Stand-in for DNN's own HTML module (Text/HTML): one text per module, stored as its editor gives it (encoded)
+// and shown decoded by its view, edited by its edit control, with a settings control (tokens in the text
+// replaced or not). Its controller and info class keep DNN's names, which other modules reach by reflection.
 using System;
 using System.Web;
 using System.Web.UI.WebControls;
@@ -58,7 +58,7 @@ namespace DotNetNuke.Modules.HTML
         protected void Page_Load(object sender, EventArgs e)
         {
             HtmlTextInfo text = new HtmlTextController().GetHtmlText(ModuleId);
-            string html = text == null ? "" : text.DeskTopHTML;
+            string html = text == null ? "" : HttpUtility.HtmlDecode(text.DeskTopHTML);
             if (Convert.ToString(Settings["ReplaceTokens"]) == "True") html = new DotNetNuke.Services.Tokens.TokenReplace().ReplaceEnvironmentTokens(html);
             lblContent.Text = html;
         }

@@ -386,6 +386,13 @@ namespace DotNetNuke.UI.UserControls
             Rows = 10;
         }
 
+        /// <summary>As DNN's: gives the editor's HTML encoded and takes it encoded; the text area posts and shows it as typed.</summary>
+        public new string Text
+        {
+            get { return HttpUtility.HtmlEncode(base.Text); }
+            set { base.Text = HttpUtility.HtmlDecode(value); }
+        }
+
         public string HtmlEncode(string text) { return HttpUtility.HtmlEncode(text); }
         public string ChooseMode { get; set; }
         public string DefaultMode { get; set; }
