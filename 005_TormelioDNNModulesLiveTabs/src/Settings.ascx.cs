@@ -41,7 +41,7 @@ namespace Tormelio.DNN.Modules.LiveTabs
                 // Strips the dots and dashes and compares the digits as a number: "05.01.00" gives
                 // 50100 and passes, while "04.09.05" gives 40905 and fails. Int32.Parse throws if
                 // any other character is left.
-                if (Int32.Parse(PortalSettings.Version.Replace(".", "").Replace("-", "")) >= 500)
+                if (Int32.Parse(PortalSettings.Version.Replace(".", "").Replace("-", "")) >= 50000)
                 {
                     cbUseDNNJquery.Visible = true;
                     lUseDNNJquery.Visible = true;
