@@ -628,8 +628,8 @@ namespace DalveTo.MiveVio
 				string sClientErrorMessage = "";
 				string sJavaScript = "";
 				sClientErrorMessage += "<script language='javascript'>";
-				sJavaScript = sJavaScript + "var oStatus = window.parent.document.getElementById('" + this.StatusBarId + "');";
-				sJavaScript += "oStatus.innerHTML = '<font color=\"red\">" + Localization.GetString( "errorAdd", this.LocalResourceFile ) + exc.Message.Replace( System.Environment.NewLine, "" ) + "</font>';";
+				sJavaScript = sJavaScript + "var oStatus = window.parent.document.getElementById('" + EscapeJs( this.StatusBarId ) + "');";
+				sJavaScript += "oStatus.innerHTML = '<font color=\"red\">" + Localization.GetString( "errorAdd", this.LocalResourceFile ) + EscapeJs( exc.Message.Replace( System.Environment.NewLine, "" ) ) + "</font>';";
 				sJavaScript += "alert('error - please see the status bar for details');";
 				sClientErrorMessage += sJavaScript + "</script>";
 				try
@@ -1182,7 +1182,7 @@ namespace DalveTo.MiveVio
 
 							htFoldersHierarchy.Add( sFolderPathZip, iFolderIdModifying );
 
-							objXSFileUploaderParameters.JavaScript += "window.parent.updateTreeNodeAfterInsertCallback('FOL|" + iFolderIdModifying + "','FOL|" + iFolderIdModifyingParent + "','" + objDirectoryInfo.Name + "');";
+							objXSFileUploaderParameters.JavaScript += "window.parent.updateTreeNodeAfterInsertCallback('FOL|" + iFolderIdModifying + "','FOL|" + iFolderIdModifyingParent + "','" + EscapeJs( objDirectoryInfo.Name ) + "');";
 						}
 					}
 				}
@@ -1347,6 +1347,34 @@ namespace DalveTo.MiveVio
 			{
 				return false;
 			}
+		}
+
+		/// <summary>
+		/// Escapes a value for use inside a quoted client script string
+		/// </summary>
+		private static string EscapeJs( string s )
+		{
+			if( s == null )
+			{
+				return "";
+			}
+			System.Text.StringBuilder sb = new System.Text.StringBuilder();
+			foreach( char c in s )
+			{
+				if( c == '\\' || c == '\'' || c == '"' )
+				{
+					sb.Append( '\\' ).Append( c );
+				}
+				else if( c < 32 || c == '<' || c == '>' || c == '&' || c == '\u2028' || c == '\u2029' )
+				{
+					sb.Append( "\\u" + ( (int)c ).ToString( "x4" ) );
+				}
+				else
+				{
+					sb.Append( c );
+				}
+			}
+			return sb.ToString();
 		}
 
 		#endregion
