@@ -263,7 +263,7 @@ namespace DalveTo.MiveVio
                                               + "&xsfid=" + iFolderId
                                               + "&xscl=" + sCurrentCulture
                                               + "&xssbid=" + this.StatusID
-                                              + "&xshfp=" + Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes(XSSecurity.PortalRootFolder))
+                                              + "&xshfp=" + Server.UrlEncode(Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes(XSSecurity.PortalRootFolder)))
                                               + "&xsadd=" + XSSecurity.SecureFiles.ToString()
                                               + "&xsuid=" + XSSecurity.UserId
                                               + "&xsun=" + XSSecurity.UserName
