@@ -193,7 +193,7 @@ Public MustInherit Class ArticleListBuilder
             Dim iViewTab As Integer
 
             ' A missing ViewTab falls back to the page showing this module.
-            If Not Settings("ViewTab") Is Nothing Then
+            If Not Settings("ViewTab") Is Nothing AndAlso CStr(Settings("ViewTab")) <> "" Then
                 iViewTab = CType(Settings("ViewTab"), Integer)
             Else
                 iViewTab = _ClientModule.TabId
