@@ -86,11 +86,13 @@ Public Class CategoryController
                 Next category
             End If
         End If
-        ' A child is attached only if its parent appeared earlier in res. A child that is not
+        ' A child is attached only if its parent is in res. A child that is not
         ' attached never reaches the result. Hashtable.Add throws on a repeated ItemID.
         Dim cat As CategoryInfo
         For Each cat In res
             categories.Add(cat.ItemID, cat)
+        Next cat
+        For Each cat In res
             If cat.ParentID > 0 Then
                 Dim pCategory As CategoryInfo = CType(categories.Item(cat.ParentID), CategoryInfo)
                 If Not pCategory Is Nothing Then
@@ -135,14 +137,11 @@ Public Class CategoryController
         Dim cat As CategoryInfo
         For Each cat In res
             categories.Add(cat.ItemID, cat)
-            ' The parent must already be in the table, that is, read earlier in res.
+        Next cat
+        ' Every category is in the table before parents are looked up.
+        For Each cat In res
             If cat.ParentID > 0 Then
                 Dim pCategory As CategoryInfo = CType(categories.Item(cat.ParentID), CategoryInfo)
-                If btm Then
-                    cat.Title = pCategory.GetTitle(currentLanguage) + "->" & cat.GetTitle(currentLanguage)
-                Else
-                    cat.Title = pCategory.Title + "->" & cat.Title
-                End If
                 pCategory.SubCategories.Add(cat)
             End If
         Next cat
@@ -151,6 +150,7 @@ Public Class CategoryController
 
         For Each c In res
             If c.ParentID < 0 Then
+                PrefixParentName(c, btm, currentLanguage)
                 AddToArr(categorys, c, CheckPermission)
             End If
         Next
@@ -166,6 +166,17 @@ Public Class CategoryController
         Dim c As CategoryInfo
         For Each c In o.SubCategories
             AddToArr(newarr, c, CheckPermission)
+        Next c
+    End Sub
+    Private Sub PrefixParentName(ByVal p As CategoryInfo, ByVal btm As Boolean, ByVal currentLanguage As String)
+        Dim c As CategoryInfo
+        For Each c In p.SubCategories
+            If btm Then
+                c.Title = p.GetTitle(currentLanguage) + "->" & c.GetTitle(currentLanguage)
+            Else
+                c.Title = p.Title + "->" & c.Title
+            End If
+            PrefixParentName(c, btm, currentLanguage)
         Next c
     End Sub
     ''' <summary>
@@ -221,7 +232,7 @@ Public Class CategoryController
             Next
             Return retfaqs
         Else
-            Dim faqs As ArrayList = GetByModules(moduleid, False, False, checkpermission)
+            Dim faqs As ArrayList = GetByModulesWithOrder(moduleid, False, False, checkpermission, ViewOrder)
             Dim retFAQCatalogs As New ArrayList
             Dim faqcatalog As CategoryInfo
             For Each faqcatalog In faqs
