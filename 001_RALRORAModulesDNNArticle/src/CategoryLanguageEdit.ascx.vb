@@ -114,10 +114,10 @@ Partial Public MustInherit Class CategoryLanguageEdit
                     objCategoryLanguageController.CategoryLanguageUpdate(objCategoryLanguageInfo)
 
                 End If
-            End If
 
-            ' Redirect back to the category editor
-            GoBack()
+                ' Redirect back to the category editor
+                GoBack()
+            End If
 
         Catch exc As Exception
             ProcessModuleLoadException(Me, exc)
