@@ -321,12 +321,12 @@ Partial Class ctlComment
                     Dim Userinfo As DotNetNuke.Entities.Users.UserInfo = userobj.GetUser(PortalID, UserID)
                     If Not (Userinfo Is Nothing) Then
                         txtYourName.Text = Userinfo.DisplayName
+                        txtEmail.Text = Userinfo.Email
+                        txtWebSite.Text = Userinfo.Profile.Website
                     End If
                     trName.Visible = False
                     trEmail.Visible = False
                     trWebsite.Visible = False
-                    txtEmail.Text = Userinfo.Email
-                    txtWebSite.Text = Userinfo.Profile.Website
                 End If
             End If
             'Process Comment List
@@ -427,7 +427,7 @@ Partial Class ctlComment
             tbComment.Visible = False
             btnComment.Visible = False
 
-            If IsAutoApprove Then
+            If Not NewComment.Hidden Then
                 lbMessage.Text = Localization.GetString("Thank.Text", Localization.GetResourceFile(Me, Myfilename))
             Else
                 lbMessage.Text = Localization.GetString("ThankApprove.Text", Localization.GetResourceFile(Me, Myfilename))

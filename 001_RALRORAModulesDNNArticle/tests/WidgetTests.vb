@@ -122,6 +122,12 @@ Public Class WidgetTests
             visitor.Submit(r.Replace("cmdRating", "cmdSubmit"), New Dictionary(Of String, String) From {{r.Replace("cmdRating", "Ratings"), "4"}}, False)
             Assert.Equal(4, CInt(SiteClient.Sql("SELECT VoteTotal FROM RALRORA_DNNArticle WHERE ItemID = @p0", id)))
             Assert.Contains("/images/4.gif", visitor.Get(url))
+            ' an editor's comment is shown at once, also without auto-approval, and the message says so
+            Setting(List(1), "AutoApproveComment", "False")
+            host.Get(url)
+            host.Submit(c & "btnComment", New Dictionary(Of String, String) From {{c & "txtTitle", "Reply"}, {c & "txtComment", "Thanks"}})
+            Assert.Contains("Thank you for your comment.", host.Html)
+            Assert.DoesNotContain("once it is approved", host.Html)
         Finally
             RestoreSettings(List(1), saved)
         End Try
