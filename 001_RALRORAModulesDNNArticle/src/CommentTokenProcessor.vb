@@ -83,6 +83,9 @@ Public Class CommentTokenProcess
         If strComment Is Nothing Then
             strComment = ""
         End If
+        ' Square brackets in the comment are written as character references so later token
+        ' steps do not read the comment text as tokens.
+        strComment = strComment.Replace("[", "&#91;").Replace("]", "&#93;")
         ' CRLF is replaced first so a pair gives one break, not two: "a" & vbCrLf & "b" becomes
         ' "a<br/>b".
         temp = temp.Replace("[COMMENT]", strComment.Replace(vbCrLf, "<br/>").Replace(Chr(13), "<br/>").Replace(Chr(10), "<br/>"))
