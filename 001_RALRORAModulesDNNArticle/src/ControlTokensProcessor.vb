@@ -126,6 +126,7 @@ Public Class ControlTokensProcessor
         If strpattern.EndsWith("|") = True Then
             strpattern = strpattern.Substring(0, strpattern.Length - 1)
         End If
+        If strpattern = "" Then strpattern = "(?!)"
         Dim objRegex As New Regex(strpattern)
 
         ' Matches are taken on the original template, and all text is sliced from it by index.
