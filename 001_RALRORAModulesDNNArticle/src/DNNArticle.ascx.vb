@@ -477,11 +477,13 @@ Partial Public Class DNNArticle
 #Region " Members "
 
     Public Sub OnModuleCommunication(ByVal s As Object, ByVal e As Communications.ModuleCommunicationEventArgs) Implements Communications.IModuleListener.OnModuleCommunication
-        Dim _CatalogID As Integer = CType(e.Target, Integer)
+        Dim _CatalogID As Integer
+        If Not Integer.TryParse(e.Target, _CatalogID) Then Return
         ' Only messages whose Target equals this module's ID are handled. Text containing "a:"
-        ' is left alone. Any other text must be an integer category ID for CInt.
+        ' is left alone. Any other text that is not an integer category ID is ignored.
         If _CatalogID = ModuleId AndAlso (e.Text.IndexOf("a:") < 0) Then
-            Dim Curcatalogid As Int32 = CInt(e.Text)
+            Dim Curcatalogid As Int32
+            If Not Integer.TryParse(e.Text, Curcatalogid) Then Return
             CurCatalog = Curcatalogid.ToString
             MyArticleList.InitPage()
         End If
