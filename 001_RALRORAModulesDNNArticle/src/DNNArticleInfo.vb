@@ -312,16 +312,16 @@ Public Class DNNArticleInfo
     End Property
 
     ''' <summary>
-    ''' The getter returns the stored value times 100, but the setter stores its input unscaled.
-    ''' A stored 0.85 reads back as 85, and copying Rating into another object's Rating makes it
-    ''' 8500.
+    ''' The getter returns the stored value times 100, and the setter divides its input by 100.
+    ''' A stored 0.85 reads back as 85, and copying Rating into another object's Rating keeps it
+    ''' 85.
     ''' </summary>
     Public Property Rating() As Double
         Get
             Return _Rating * 100
         End Get
         Set(ByVal value As Double)
-            _Rating = value
+            _Rating = value / 100
         End Set
     End Property
     Public Property Featured() As Boolean
@@ -634,7 +634,7 @@ Public Class DNNArticleInfo
         ApprovedByUser = Convert.ToInt32(Null.SetNull(dr("ApprovedByUser"), ApprovedByUser))
 
         ' The unscaled value is stored. Rating then returns it times 100.
-        Rating = Convert.ToDouble(Null.SetNull(dr("Rating"), Rating))
+        _Rating = Convert.ToDouble(Null.SetNull(dr("Rating"), _Rating))
         RelatedEntryID = Convert.ToInt32(Null.SetNull(dr("RelatedEntryID"), RelatedEntryID))
 
     End Sub
