@@ -127,7 +127,7 @@ Partial Public Class DNNArticleList
     ''' Bind the article list
     ''' </summary>
     Private Sub BindArticles()
-        Dim CatagoryID As Integer
+        Dim CatagoryID As Integer = Null.NullInteger
         If cboCategory.SelectedItem IsNot Nothing Then
             CatagoryID = Integer.Parse(cboCategory.SelectedValue)
         End If

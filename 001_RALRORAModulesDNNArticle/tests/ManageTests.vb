@@ -43,6 +43,14 @@ Public Class ManageTests
         Assert.Equal(0L, CLng(SiteClient.Sql("SELECT COUNT(*) FROM RALRORA_DNNArticle WHERE ItemID = @p0", firstId)))
         Assert.DoesNotContain(first, host.Html)
         Assert.Contains(second, host.Html)
+        ' a module without categories lists its articles
+        Dim tabId As Integer = CInt(SiteClient.Sql("INSERT INTO Tabs (PortalID, TabName, TabOrder) VALUES (0, @p0, 61); SELECT LAST_INSERT_ID()", Unique("Bare")))
+        Dim bare As Integer = CInt(SiteClient.Sql("INSERT INTO Modules (ModuleDefID, PortalID) SELECT ModuleDefID, 0 FROM ModuleDefinitions WHERE FriendlyName = 'DNNArticle'; SELECT LAST_INSERT_ID()"))
+        SiteClient.Sql("INSERT INTO TabModules (TabID, ModuleID, ModuleTitle, PaneName, ModuleOrder) VALUES (@p0, @p1, 'Bare articles', 'ContentPane', 1)", tabId, bare)
+        Dim e As String = Prefix(bare, "EditDNNArticle"), lone As String = Unique("Lone")
+        host.Get("/Default.aspx?tabid=" & tabId & "&ctl=Edit&mid=" & bare)
+        host.Submit(e & "cmdUpdate", New Dictionary(Of String, String) From {{e & "txtTitle", lone}, {e & "txtContent", "<p>Alone</p>"}}, False)
+        Assert.Contains(lone, host.Get("/Default.aspx?tabid=" & tabId & "&ctl=ArticleList&mid=" & bare))
     End Sub
 
     <Fact>
