@@ -43,9 +43,12 @@ Public MustInherit Class DNNArticleRSS
             End If
             Response.Write(BuildRSS(PortalId, TabId, ModuleId, Categoryid))
         Catch ex As Exception
-            ' On any failure, including a non-numeric tabid, moduleid or portalid, the body is
-            ' only the exception message.
-            Response.Write(ex.Message)
+            ' On any failure, including a non-numeric tabid, moduleid or portalid, the error is
+            ' logged and an error status is returned with an empty body.
+            DotNetNuke.Services.Exceptions.Exceptions.LogException(ex)
+            Response.Clear()
+            Response.ContentType = "text/plain"
+            Response.StatusCode = 500
         End Try
     End Sub
 
@@ -96,7 +99,7 @@ Public MustInherit Class DNNArticleRSS
 
             intRecords = 100
             ' CStr of a missing setting is an empty string, so the default of 100 holds. A
-            ' non-numeric setting throws here, and its message becomes the response body.
+            ' non-numeric setting throws here.
             If CStr(colmodSettings("RssDisplayNumber")) <> "" Then
                 intRecords = Integer.Parse(CStr(colmodSettings("RssDisplayNumber")))
             End If
