@@ -621,7 +621,7 @@ Partial Public Class EditDNNArticle
                 objDnnArticle.ApprovedDate = Date.Now
                 approue = True
 
-            Else
+            ElseIf Not chkApproved.Checked Then
                 objDnnArticle.ApprovedDate = Common.Utilities.Null.NullDate
             End If
 
@@ -678,7 +678,9 @@ Partial Public Class EditDNNArticle
                     Else
                         objDnnArticle.ExpireDate = Convert.ToDateTime(txtExpireDate.Text, System.Threading.Thread.CurrentThread.CurrentUICulture)
                     End If
-                Catch
+                Catch exc As Exception
+                    DotNetNuke.UI.Skins.Skin.AddModuleMessage(Me, exc.Message, DotNetNuke.UI.Skins.Controls.ModuleMessage.ModuleMessageType.RedError)
+                    Return False
                 End Try
 
             End If

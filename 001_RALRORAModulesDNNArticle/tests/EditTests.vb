@@ -99,12 +99,12 @@ Public Class EditTests
         Dim p As String = Prefix(List(1), "EditDNNArticle")
         Dim summary As String = "<p>It's a <b>summary</b> & more</p>", content As String = "<p>Tom's <i>content</i> & co</p>"
         Dim id As Integer = AddArticle(host, Unique("Typed"), {}, New Dictionary(Of String, String) From {{"ctlSummary", summary}, {"txtContent", content}})
-        Dim stored As String = CStr(SiteClient.Sql("SELECT CONCAT(Description, '|', Content) FROM RALRORA_DNNArticle WHERE ItemID = @p0", id))
+        Dim stored As String = CStr(SiteClient.Sql("SELECT CONCAT(Description, '|', Content, '|', IFNULL(ApprovedDate, 'none')) FROM RALRORA_DNNArticle WHERE ItemID = @p0", id))
         host.Get(EditUrl(id))
         Dim fields As Dictionary(Of String, String) = SiteClient.FormFields(host.Html)
         Assert.Equal(summary & "|" & content, fields(p & "ctlSummary") & "|" & fields(p & "txtContent"))
         host.Submit(p & "cmdUpdate", Nothing, False)
-        Assert.Equal(stored, CStr(SiteClient.Sql("SELECT CONCAT(Description, '|', Content) FROM RALRORA_DNNArticle WHERE ItemID = @p0", id)))
+        Assert.Equal(stored, CStr(SiteClient.Sql("SELECT CONCAT(Description, '|', Content, '|', IFNULL(ApprovedDate, 'none')) FROM RALRORA_DNNArticle WHERE ItemID = @p0", id)))
         Assert.Contains("<div class=""DNNArticleSummary"">" & summary & "</div>", New SiteClient().Get("/Default.aspx?tabid=" & Detail(0) & "&ArticleID=" & id))
     End Sub
 
