@@ -7,14 +7,12 @@ Imports System.IO
 #Region "ExtraFieldController"
 ''' <summary>
 ''' Loads and saves extra-field rows through DataProvider. Each read method closes its reader in
-''' Finally and swallows read exceptions, so a failed query yields Nothing or a shortened list
-''' instead of an error.
+''' Finally and passes read exceptions on to the caller.
 ''' </summary>
 Public Class ExtraFieldController
 
     ''' <summary>
-    ''' Returns Nothing when no row matches. If a read fails after the object is created, the partly
-    ''' filled object is returned.
+    ''' Returns Nothing when no row matches. A read error is passed on to the caller.
     ''' </summary>
     Public Function [Get](ByVal itemID As Integer, ByVal moduleId As Integer) As ExtraFieldInfo
         Dim dr As IDataReader = DataProvider.Instance.GetExtraField(itemID, moduleId)
@@ -38,6 +36,7 @@ Public Class ExtraFieldController
                 End If
             End If
         Catch ex As Exception
+            Throw
         Finally
             dr.Close()
         End Try
@@ -63,6 +62,7 @@ Public Class ExtraFieldController
                 lstExtraField.Add(objExtraField)
             End While
         Catch ex As Exception
+            Throw
         Finally
             dr.Close()
         End Try
@@ -89,6 +89,7 @@ Public Class ExtraFieldController
                 lstExtraField.Add(objExtraField)
             End While
         Catch ex As Exception
+            Throw
         Finally
             dr.Close()
         End Try
@@ -134,10 +135,11 @@ Public Class ExtraFieldInfo
     End Sub
 
     Public Sub New(ByVal itemID As Integer, ByVal moduleID As Integer, ByVal content As String, ByVal type As String, ByVal viewOrder As Integer)
+        Me.New()
         Me.ItemID = itemID
         Me.ModuleID = moduleID
-        Me.Content = content
         Me.Type = type
+        Me.Content = content
         Me.ViewOrder = viewOrder
     End Sub
 
