@@ -330,7 +330,9 @@ Public Class ExtraFieldEdit
             ' the list.
             If Not Null.IsNull(itemId) Then
                 Dim objExtraController As New ExtraFieldController
-                objExtraController.Delete(itemId)
+                If Not objExtraController.Get(itemId, ModuleId) Is Nothing Then
+                    objExtraController.Delete(itemId)
+                End If
             End If
             Response.Redirect(NavigateURL(TabId, "ExtraFieldList", New String() {"mid=" & ModuleId.ToString}), True)
         Catch exc As Exception
