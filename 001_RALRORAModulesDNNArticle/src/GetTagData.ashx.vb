@@ -26,7 +26,7 @@ Public Class GetTagData
                 str = str.Substring(startpos + 1, str.Length - startpos - 1)
             End If
         End If
-        Dim strs() As String = str.Split(st.ToCharArray)
+        Dim strs() As String = str.Split(If(st, "").ToCharArray)
         Dim strFinal As String = strs(strs.Length - 1)
         Dim objController As New TagController
         Dim models As List(Of TagInfo) = objController.GetTagByString(intModuleID, strFinal)
