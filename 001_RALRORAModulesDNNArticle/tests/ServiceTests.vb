@@ -72,7 +72,18 @@ Public Class ServiceTests
 
             Assert.Equal("1", Rpc("blogger.deletePost", S("key"), S(id), S("user"), S("user"), "<value><boolean>1</boolean></value>").SelectSingleNode("//params/param/value").InnerText)
             Assert.Equal(0L, CLng(SiteClient.Sql("SELECT COUNT(*) FROM RALRORA_DNNArticle WHERE ItemID = @p0", CInt(id))))
+
+            ' a draft (publish false) stays unapproved where articles are approved at once, until it is published
+            Setting(List(1), "AutoApprove", "True")
+            Dim draft As String = Rpc("metaWeblog.newPost", S(List(1).ToString), S("user"), S("user"), PostStruct(Unique("Draft"), "<p>Not yet</p>", entry), "<value><boolean>0</boolean></value>").SelectSingleNode("//params/param/value").InnerText
+            Assert.False(CBool(SiteClient.Sql("SELECT IsApproved FROM RALRORA_DNNArticle WHERE ItemID = @p0", CInt(draft))))
+            Rpc("metaWeblog.editPost", S(draft), S("user"), S("user"), PostStruct(Unique("Draft"), "<p>Still not</p>", entry), "<value><boolean>0</boolean></value>")
+            Assert.False(CBool(SiteClient.Sql("SELECT IsApproved FROM RALRORA_DNNArticle WHERE ItemID = @p0", CInt(draft))))
+            Rpc("metaWeblog.editPost", S(draft), S("user"), S("user"), PostStruct(Unique("Published"), "<p>Now</p>", entry), "<value><boolean>1</boolean></value>")
+            Assert.True(CBool(SiteClient.Sql("SELECT IsApproved FROM RALRORA_DNNArticle WHERE ItemID = @p0", CInt(draft))))
+            Rpc("blogger.deletePost", S("key"), S(draft), S("user"), S("user"), "<value><boolean>1</boolean></value>")
         Finally
+            ClearSetting(List(1), "AutoApprove")
             SiteClient.Sql("DELETE FROM ModulePermission WHERE ModulePermissionID = @p0", granted)
         End Try
     End Sub

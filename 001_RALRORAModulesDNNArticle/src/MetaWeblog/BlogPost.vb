@@ -61,7 +61,7 @@ Public Class BlogPost
     ''' -----------------------------------------------------------------------------
     Function getUsersBlogs(ByVal appKey As String, ByVal username As String, ByVal password As String) As BlogInfoStruct() Implements IBlogger.getUsersBlogs
         InitializeMethodCall(username, password)
-        Dim myArray As BlogInfoStruct()
+        Dim myArray As BlogInfoStruct() = New BlogInfoStruct() {}
         Try
 
             Dim objModuleController As New Entities.Modules.ModuleController()
@@ -173,7 +173,7 @@ Public Class BlogPost
 
         Dim articles As List(Of DNNArticleInfo) = objArticleController.GetPageArticlesBySQL(objSearchConditions, "publishdate desc", numberOfPosts, -1, False, 1, numberOfPosts)
         Dim articleinfo As DNNArticleInfo
-        Dim myPosts() As Post
+        Dim myPosts() As Post = New Post() {}
         If articles.Count > 0 Then
             ReDim myPosts(articles.Count - 1)
 
@@ -222,6 +222,9 @@ Public Class BlogPost
             Dim article As New DNNArticleInfo()
 
             article.ModuleId = Integer.Parse(blogId)
+            If Not CanAddToModule(article.ModuleId) Then
+                Throw New CookComputing.XmlRpc.XmlRpcFaultException(0, GetString("EditError", "There was an error editing this item."))
+            End If
             article.CreatedByUser = _userInfo.UserID
             article.CreatedDate = Now()
             article.Title = post.title
@@ -235,7 +238,7 @@ Public Class BlogPost
                 article.PublishDate = Now()
             End If
 
-            article.IsApproved = AutoApprove
+            article.IsApproved = publish AndAlso AutoApprove
             article.UpdateDate = Now()
             article.Content = GetContent(post)
             article.ItemId = objectcontroller.AddDNNArticle(article)
@@ -282,6 +285,9 @@ Public Class BlogPost
 
             Dim item As DNNArticleInfo = objectcontroller.GetDNNArticleByItemID(Integer.Parse(postid))
             If item IsNot Nothing Then
+                If Not CanModifyArticle(item) Then
+                    Throw New CookComputing.XmlRpc.XmlRpcFaultException(0, GetString("EditError", "There was an error editing this item."))
+                End If
                 item.Title = post.title
                 item.Description = GetDescription(post)
                 If Not Null.IsNull(post.pubDate) Then
@@ -290,7 +296,7 @@ Public Class BlogPost
                     item.PublishDate = post.dateCreated
                 End If
                 If Not item.IsApproved Then
-                    item.IsApproved = AutoApprove
+                    item.IsApproved = publish AndAlso AutoApprove
                 End If
                 item.UpdateDate = Now()
                 item.Content = GetContent(post)
@@ -336,6 +342,9 @@ Public Class BlogPost
             Dim objectcontroller As New DNNArticleController()
             Dim item As DNNArticleInfo = objectcontroller.GetDNNArticleByItemID(Integer.Parse(postid))
             If item IsNot Nothing Then
+                If Not CanModifyArticle(item) Then
+                    Throw New CookComputing.XmlRpc.XmlRpcFaultException(0, GetString("DeletePostError", "There was an error deleting this item."))
+                End If
                 objectcontroller.DeleteDNNArticle(item.ModuleId, item.ItemId)
                 retValue = True
             End If
@@ -432,14 +441,15 @@ Public Class BlogPost
                     Throw New CookComputing.XmlRpc.XmlRpcFaultException(0, GetString("SaveError", String.Format("File {0} refused. Uploading this type of file is not allowed.", fileName)))
                 End If
 
-                dnnFolderpath = "DNNArticle/Files/" & blogid.ToString() & "/WLWimages/"
+                dnnFolderpath = "DNNArticle/Files/" & Integer.Parse(blogid.ToString()).ToString() & "/WLWimages/"
                 dnnFilepath = dnnFolderpath & fileName
                 'Physical Mapping Path
                 filePath = _portalSettings.HomeDirectoryMapPath + dnnFilepath.Replace("/", "\")
-                Dim fileStream As New System.IO.FileStream(CreateFoldersForFilePath(filePath), IO.FileMode.Create)
-                Dim writer As New System.IO.BinaryWriter(fileStream)
-                writer.Write(mediaobject.bits)
-                fileStream.Close()
+                Using fileStream As New System.IO.FileStream(CreateFoldersForFilePath(filePath), IO.FileMode.Create)
+                    Dim writer As New System.IO.BinaryWriter(fileStream)
+                    writer.Write(mediaobject.bits)
+                    fileStream.Close()
+                End Using
             Catch exc As System.IO.IOException
                 Throw New CookComputing.XmlRpc.XmlRpcFaultException(0, GetString("ImageSaveError", "An error occurred while saving an image related to this post."))
             End Try
@@ -709,6 +719,17 @@ Public Class BlogPost
 
         End Try
     End Sub
+
+    Private Function CanAddToModule(ByVal moduleId As Integer) As Boolean
+        Dim objArticlePermission As DNNArticlePermission = DNNArticlePermissionController.CreateDNNArticlePermission(moduleId)
+        Return IsInRoles(objArticlePermission.GetAddPermissions()) Or IsInRoles(objArticlePermission.GetApprovePermissions()) Or IsInRoles(objArticlePermission.GetAuthorizedAuthorPermissions())
+    End Function
+
+    Private Function CanModifyArticle(ByVal article As DNNArticleInfo) As Boolean
+        If article.CreatedByUser = _userInfo.UserID AndAlso CanAddToModule(article.ModuleId) Then Return True
+        Dim objArticlePermission As DNNArticlePermission = DNNArticlePermissionController.CreateDNNArticlePermission(article.ModuleId)
+        Return IsInRoles(objArticlePermission.GetApprovePermissions())
+    End Function
 
     Private Function IsInRoles(ByVal roles As String) As Boolean
         Dim isinrole As String = False.ToString()
