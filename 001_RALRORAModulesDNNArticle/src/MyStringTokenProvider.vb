@@ -9,7 +9,7 @@ Public Class MyStringTokenProvider
 
     Private Function ProcessPublishDateIcon(obj As DNNArticleInfo, Template As String, HomeDirectory As String) As String
         Dim result As String = Template
-        Dim str As String = "<acronym class=""pubicon"" title=""" & obj.PublishDate.ToString() & """><span class=""pub-month"">" & obj.PublishDate.ToString("MMM") & "</span><span class=""pub-date""><span>" & obj.PublishDate.ToString("dd") & "</span></acronym>"
+        Dim str As String = "<acronym class=""pubicon"" title=""" & obj.PublishDate.ToString() & """><span class=""pub-month"">" & obj.PublishDate.ToString("MMM") & "</span><span class=""pub-date""><span>" & obj.PublishDate.ToString("dd") & "</span></span></acronym>"
         result = result.Replace("[PUBLISHDATEICON]", str)
         Return result
     End Function
@@ -21,10 +21,10 @@ Public Class MyStringTokenProvider
         For Each mh As Text.RegularExpressions.Match In ms
             Dim tmpary As String() = mh.Value.Replace("[GOOGLEMAP:", "").Replace("]", "").Split(",".ToCharArray)
             Dim GoogleLink As String = GetExtraValue(obj, tmpary(0))
-            If GoogleLink = "" Then
+            If GoogleLink = "" OrElse tmpary.Length < 4 Then
                 result = result.Replace(mh.Value, "")
             Else
-                Dim ReplaceStr As String = "<img src=""http://maps.google.com/maps/api/staticmap?size=" & tmpary(1) & "x" & tmpary(2) & "&sensor=true&zoom=" & tmpary(3) & "&markers=color:blue|" & GoogleLink & """ />"
+                Dim ReplaceStr As String = "<img src=""http://maps.google.com/maps/api/staticmap?size=" & tmpary(1) & "x" & tmpary(2) & "&sensor=true&zoom=" & tmpary(3) & "&markers=color:blue|" & System.Uri.EscapeDataString(GoogleLink) & """ />"
                 result = result.Replace(mh.Value, ReplaceStr)
             End If
         Next
