@@ -85,7 +85,7 @@ Public Class S3Wrapper
         ' bucket and the rest is the key.
         If path.IndexOf("://s3.amazonaws.com/") > 0 Then
             If Not _Wrapper Is Nothing Then
-                Dim filename As String = path.Replace("http://s3.amazonaws.com/", "")
+                Dim filename As String = path.Substring(path.IndexOf("://s3.amazonaws.com/") + "://s3.amazonaws.com/".Length)
                 Dim keys As String() = filename.Split("/".ToCharArray)
                 Dim key As String = ""
                 ' The first and last key segments are URL-encoded and middle segments are kept
