@@ -518,21 +518,23 @@ Public Class AttachmentTokenProcess
                 ' portal path is never sent to the browser.
                 If HideAttachedFileURL Then
 
-                    pubFile.DownloadFile(objfile, True)
+                    If Not pubFile.DownloadFile(objfile, True) Then Throw New FileNotFoundException()
                 Else
                     Dim lblOpen As New Literal
                     Dim strDownload As String
                     ' Click tracking is read from the article module's saved settings, not from
                     ' ViewSettings, so a view module cannot turn it on or off.
                     If TrackLinkClicks Then strDownload = DotNetNuke.Common.Globals.LinkClick(fileurl.Replace("\", ""), ctlModule.TabId, ctlModule.ModuleId, True) Else strDownload = HomeDirectory & fileurl.Replace("\", "")
-                    lblOpen.Text = "<script language=javascript>" & "window.open('" & strDownload & "');</script>"
+                    lblOpen.Text = "<script language=javascript>" & "window.open('" & strDownload.Replace("\", "\\").Replace("'", "\'").Replace("""", "\""").Replace("<", "\x3C").Replace(vbCr, "\r").Replace(vbLf, "\n") & "');</script>"
                     ' The script goes first in the module's controls, so the file opens in a new
                     ' window when the page re-renders after the postback.
                     ctlModule.Controls.AddAt(0, lblOpen)
                 End If
             End If
-        Catch ex As Exception
+        Catch ex As System.Threading.ThreadAbortException
 
+        Catch ex As Exception
+            DotNetNuke.Services.Exceptions.ProcessModuleLoadException(ctlModule, ex)
         End Try
     End Sub
     Function GetFile(ByVal FilePath As String, ByVal PortalId As Integer) As DotNetNuke.Services.FileSystem.FileInfo
