@@ -43,7 +43,7 @@ Public Class StringTokenProcessor
                 Dim myProvider As IStringToken = CType(Reflection.CreateObject(provider, provider, True), IStringToken)
                 result = myProvider.ProcessToken(obj, result, HomeDirectory)
             Catch ex As Exception
-
+                DotNetNuke.Services.Exceptions.Exceptions.LogException(ex)
             End Try
 
         Next
