@@ -85,7 +85,7 @@ Public Class TagTokenProcessor
         Else
             _ModuleID = TabID
         End If
-        Return DotNetNuke.Common.Globals.NavigateURL(_ModuleID, "", New String() {"tagid=" & tag.Itemid.ToString, "selectedmodule=" & SelectedModuleID, "reftabid=" & TabID.ToString, "tag=" & System.Web.HttpContext.Current.Server.UrlDecode(tag.Tag.Replace(".", "-").Replace(" ", "-").Replace("&", "").Replace("#", "Sharp"))})
+        Return DotNetNuke.Common.Globals.NavigateURL(_ModuleID, "", New String() {"tagid=" & tag.Itemid.ToString, "selectedmodule=" & SelectedModuleID, "reftabid=" & TabID.ToString, "tag=" & System.Web.HttpContext.Current.Server.UrlEncode(tag.Tag.Replace(".", "-").Replace(" ", "-").Replace("&", "").Replace("#", "Sharp"))})
     End Function
     Public ReadOnly Property SelectedModuleID() As Integer
         Get
