@@ -18,13 +18,18 @@ Public Class ThumbnailImage
         'Put user code to initialize the page here           
 
         Dim strPathName As String = Server.MapPath(HttpUtility.HtmlDecode(Request("FileName")))
+        If Not strPathName.StartsWith(Server.MapPath("~/Portals") & Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase) Then
+            Response.StatusCode = 404
+            Response.End()
+            Exit Sub
+        End If
         Dim intWidth As Int32 = 0
         Dim intHeight As Int32 = 0
 
         Dim strQuality As String
         Dim strCacheKey As String
 
-        If (Not Request("width") Is Nothing) Then
+        If (Not Request("width") Is Nothing) AndAlso IsNumeric(Request("width")) Then
             intWidth = CInt(Request("width"))
         End If
         If (Not Request("height") Is Nothing) AndAlso IsNumeric(Request("height")) Then
@@ -38,7 +43,7 @@ Public Class ThumbnailImage
 
         Dim objMemoryStream As System.IO.MemoryStream
         Dim imageArray As Byte()
-        Dim objGraphics As System.Drawing.Graphics
+        Dim objGraphics As System.Drawing.Graphics = Nothing
         strCacheKey = ""
         If strPathName.IndexOf("\Portals\") > 0 Then
             strCacheKey = strPathName.Substring(strPathName.LastIndexOf("\Portals\")) & intWidth.ToString() & "_" & intHeight.ToString() & "_" & strQuality.ToString()
@@ -48,10 +53,11 @@ Public Class ThumbnailImage
             imageArray = CType(DataCache.GetCache(strCacheKey), Byte())
             objMemoryStream = New System.IO.MemoryStream(imageArray)
         Else
-            Dim objBitmap As Bitmap
+            Dim objBitmap As Bitmap = Nothing
             Dim intOriginalWidth, intOriginalHeight, intOldImgWidth, intOldImgHeight, intNewImgWidth As Int32
             Dim imgExtension As String
             Dim objSourceImg As Image = System.Drawing.Bitmap.FromFile(strPathName)
+            Try
 
             Dim intNewImgHeight As Integer
 
@@ -114,9 +120,11 @@ Public Class ThumbnailImage
                 DataCache.SetCache(strCacheKey, imageArray)
             End If
 
-            objSourceImg.Dispose()
-            objGraphics.Dispose()
-            objBitmap.Dispose()
+            Finally
+                objSourceImg.Dispose()
+                If objGraphics IsNot Nothing Then objGraphics.Dispose()
+                If objBitmap IsNot Nothing Then objBitmap.Dispose()
+            End Try
         End If
 
         Response.ContentType = "image/jpeg"
