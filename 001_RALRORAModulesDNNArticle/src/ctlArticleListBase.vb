@@ -765,10 +765,11 @@ Public Class ctlArticleListBase
         MyPageNav.Navtype = Me.Navtype
 
         ' In nav type 2 the page comes from the query string, which is 1-based. CurrentPage=3
-        ' gives CurPage 2. A non-numeric value makes Integer.Parse throw.
+        ' gives CurPage 2. A missing, non-numeric or non-positive value gives the first page.
         If Me.Navtype = 2 Then
-            If Request("CurrentPage") <> "" Then
-                Me.CurPage = Integer.Parse(Request("CurrentPage")) - 1
+            Dim reqPage As Integer
+            If Integer.TryParse(Request("CurrentPage"), reqPage) AndAlso reqPage > 0 Then
+                Me.CurPage = reqPage - 1
             Else
                 Me.CurPage = 0
             End If
