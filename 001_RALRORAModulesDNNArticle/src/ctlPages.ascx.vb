@@ -59,8 +59,9 @@ Partial Public Class ctlPages
             objDNNArticlePage.Title = txtPageTitle.Text
             objDNNArticlePageController.UpdateDNNArticlePage(objDNNArticlePage)
 
-            If txtPageOrder.Text <> "" Then
-                objDNNArticlePage.Page = Integer.Parse(txtPageOrder.Text)
+            Dim pageOrder As Integer
+            If txtPageOrder.Text <> "" AndAlso Integer.TryParse(txtPageOrder.Text, pageOrder) Then
+                objDNNArticlePage.Page = pageOrder
             End If
 
             objDNNArticlePageController.UpdateDNNArticlePage(objDNNArticlePage)
