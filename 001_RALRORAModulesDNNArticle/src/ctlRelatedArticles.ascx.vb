@@ -58,7 +58,8 @@ Public Class ctlRelatedArticles
             Else
                 ' A numeric key is taken as an article item id and looked up directly, giving a
                 ' one-entry list.
-                If Not IsNumeric(txtKey.Text) Then
+                Dim keyId As Integer
+                If Not Integer.TryParse(txtKey.Text, keyId) Then
                     Dim d As New DNNArticleController
                     Dim dartlecurrent As DNNArticleInfo = d.GetDNNArticleByItemID(ItemID)
                     Dim search As New SearchCondition()
@@ -72,9 +73,9 @@ Public Class ctlRelatedArticles
                     lstAdd.DataBind()
                 Else
                     Dim d As New DNNArticleController
-                    Dim dartle As DNNArticleInfo = d.GetDNNArticleByItemID(Integer.Parse(txtKey.Text))
+                    Dim dartle As DNNArticleInfo = d.GetDNNArticleByItemID(keyId)
                     Dim List As New List(Of DNNArticleInfo)
-                    List.Add(dartle)
+                    If dartle IsNot Nothing Then List.Add(dartle)
                     lstAdd.DataSource = List
                     lstAdd.DataBind()
                 End If

@@ -65,6 +65,10 @@ Public Class EditTests
             host.Submit(p & "myRelatedArticles$cmdSearch", New Dictionary(Of String, String) From {{p & "myRelatedArticles$txtKey", second}})
             host.Submit(LinkTarget(host.Html, "cmdAddRelated", second), Nothing, False)
             Assert.Equal(1L, CLng(SiteClient.Sql("SELECT COUNT(*) FROM RALRORA_DNNArticleRelate WHERE ArticleId = @p0 AND RArticleId = @p1", id, ArticleId(second))))
+            ' an article number that no article has finds nothing to add
+            host.Submit(p & "myRelatedArticles$cmdSearch", New Dictionary(Of String, String) From {{p & "myRelatedArticles$txtKey", "999999"}})
+            Assert.Contains(second, host.Html)
+            Assert.DoesNotContain("cmdAddRelated", host.Html)
 
             ' a change keeps the old article as a version, and rollback restores it
             host.Get(EditUrl(id))
