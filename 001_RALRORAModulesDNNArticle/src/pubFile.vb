@@ -9,7 +9,7 @@ Public Module pubFile
 
 
     ''' <summary>
-    ''' Returns False when objFile is Nothing.
+    ''' Returns False when objFile is Nothing or its file cannot be read.
     ''' </summary>
     Public Function DownloadFile(ByVal objFile As DotNetNuke.Services.FileSystem.FileInfo, ByVal ForceDownload As Boolean) As Boolean
         Dim blnSuccess As Boolean = False
@@ -19,7 +19,7 @@ Public Module pubFile
 
             ' Only user agents containing "; MSIE " get the file name URL-encoded; all others
             ' receive it unchanged.
-            If HttpContext.Current.Request.UserAgent.IndexOf("; MSIE ") > 0 Then
+            If HttpContext.Current.Request.UserAgent IsNot Nothing AndAlso HttpContext.Current.Request.UserAgent.IndexOf("; MSIE ") > 0 Then
                 strFileName = HttpUtility.UrlEncode(strFileName)
             End If
 
@@ -44,13 +44,16 @@ Public Module pubFile
 
                 .ContentType = FileSystemUtils.GetContentType(objFile.Extension.Replace(".", ""))
 
-                ' This is Nothing for any storage location not handled in GetFileStream.
-                Dim objFileStream As Stream = GetFileStream(objFile)
+                Dim objFileStream As Stream = Nothing
 
                 Try
+                    ' This is Nothing for any storage location not handled in GetFileStream.
+                    objFileStream = GetFileStream(objFile)
                     WriteStream(HttpContext.Current.Response, objFileStream)
                 Catch exc As Exception
-                    .Write("Error : " & exc.Message)
+                    HttpContext.Current.Server.ScriptTimeout = intScriptTimeOut
+                    .ClearHeaders()
+                    Return False
                 Finally
                     If Not IsNothing(objFileStream) Then
                         objFileStream.Close()
@@ -92,7 +95,7 @@ Public Module pubFile
                 End If
             End While
         Catch exc As Exception
-            objResponse.Write("Error : " & exc.Message)
+            Throw
         Finally
             If Not IsNothing(objStream) Then
                 objStream.Close()
