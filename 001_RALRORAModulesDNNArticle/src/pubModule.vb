@@ -199,7 +199,7 @@ Public Module pubModule
         Dim mc As ModuleController = New ModuleController()
 
         Dim mid As Integer = -1
-        If cbomodule.SelectedValue IsNot Nothing Then
+        If Not String.IsNullOrEmpty(cbomodule.SelectedValue) Then
             mid = Int32.Parse(cbomodule.SelectedValue)
             Dim m As ModuleInfo = mc.GetModule(mid, Null.NullInteger)
             If m IsNot Nothing Then
@@ -1268,7 +1268,7 @@ Public Module pubModule
             JournalAPI = _assembly.CreateInstance("Active.Modules.Social.API.Journal")
             Dim AllowedUsers As String = String.Empty
             If Not String.IsNullOrEmpty(ReadRoles) AndAlso ReadRoles.Contains("|") Then
-                AllowedUsers = ReadRoles.Substring(0, ReadRoles.IndexOf("|") - 1)
+                AllowedUsers = ReadRoles.Substring(0, ReadRoles.IndexOf("|"))
             End If
             JournalAPI.AddProfileItem(New Guid(ActiveSocialReplyKey), UserId, URL, Subject, Summary, Body, SecurityOption, AllowedUsers)
         End If
