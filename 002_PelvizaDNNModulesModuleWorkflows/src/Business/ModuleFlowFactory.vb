@@ -22,6 +22,7 @@ Public Module ModuleFlowFactory
 
     Private _ModuleFlowsByDesktopModule As Dictionary(Of Integer, Providers.IModuleFlow)
     Private _ModuleFlowsByDefinition As Dictionary(Of Integer, Providers.IModuleFlow)
+    Private ReadOnly _InitLock As New Object
 
 #End Region
 
@@ -31,18 +32,22 @@ Public Module ModuleFlowFactory
         Get
             ' Either getter triggers InitModuleFlows, which fills both maps, so the first access
             ' loads everything.
-            If _ModuleFlowsByDesktopModule Is Nothing Then
-                InitModuleFlows()
-            End If
+            SyncLock _InitLock
+                If _ModuleFlowsByDesktopModule Is Nothing Then
+                    InitModuleFlows()
+                End If
+            End SyncLock
             Return _ModuleFlowsByDesktopModule
         End Get
     End Property
 
     Private ReadOnly Property ModuleFlowsByDefinition() As Dictionary(Of Integer, Providers.IModuleFlow)
         Get
-            If _ModuleFlowsByDefinition Is Nothing Then
-                InitModuleFlows()
-            End If
+            SyncLock _InitLock
+                If _ModuleFlowsByDefinition Is Nothing Then
+                    InitModuleFlows()
+                End If
+            End SyncLock
             Return _ModuleFlowsByDefinition
         End Get
     End Property
@@ -68,6 +73,7 @@ Public Module ModuleFlowFactory
     Public Function GetWrappedModuleDefIdByModuleId(ByVal moduleId As Integer) As Integer
         Dim objModCtl As New DotNetNuke.Entities.Modules.ModuleController
 
+        SyncLock _ModulesDefsByModuleId
         If Not _ModulesDefsByModuleId.ContainsKey(moduleId) Then
             Dim objModule As DotNetNuke.Entities.Modules.ModuleInfo = objModCtl.GetModule(moduleId, Null.NullInteger, False)
             ' A module that is not found is not cached and yields Null.NullInteger.
@@ -87,6 +93,7 @@ Public Module ModuleFlowFactory
             Return _ModulesDefsByModuleId(moduleId)
         End If
         Return Null.NullInteger
+        End SyncLock
 
     End Function
 
