@@ -21,6 +21,7 @@ Namespace Security
     Public Module WorkFlowPermissions
 
         Private _ModulePermissionsByKey As Dictionary(Of Integer, Dictionary(Of String, PermissionInfo))
+        Private ReadOnly _ModulePermissionsLock As New Object
 
         ''' <summary>
         ''' Lazily builds and caches, per module definition, a map from permission key to
@@ -29,6 +30,7 @@ Namespace Security
         ''' </summary>
         Public ReadOnly Property ModulePermissionsByKey(ByVal moduleDefId As Integer) As Dictionary(Of String, PermissionInfo)
             Get
+                SyncLock _ModulePermissionsLock
                 If _ModulePermissionsByKey Is Nothing Then
                     _ModulePermissionsByKey = New Dictionary(Of Integer, Dictionary(Of String, PermissionInfo))
                 End If
@@ -57,6 +59,7 @@ Namespace Security
                     Next
                 End If
                 Return _ModulePermissionsByKey(moduleDefId)
+                End SyncLock
             End Get
         End Property
 
@@ -244,10 +247,14 @@ Namespace Security
                        perm.PermissionCode <> "SYSTEM_FOLDER" AndAlso _
                        perm.PermissionCode <> "SYSTEM_TAB" Then
 
-                        ' Any exception in this block deletes the row, whether it comes from an
-                        ' unknown key or from UpdatePermission itself.
+                        ' Only an unknown key deletes the row; other exceptions are not caught here.
+                        Dim enm As WorkFlowPermission
                         Try
-                            Dim enm As WorkFlowPermission = PermissionEnumFromKey(perm.PermissionKey)
+                            enm = PermissionEnumFromKey(perm.PermissionKey)
+                        Catch ex As Exception
+                            permCtr.DeletePermission(perm.PermissionID)
+                            Continue For
+                        End Try
                             Dim perminfo As PermissionInfo = PermissionInfo(enm, moduleDefId)
                             perminfo.PermissionID = perm.PermissionID
                             ' The cached row itself is rewritten under the definition being
@@ -259,10 +266,6 @@ Namespace Security
                             ' Records which permissions already exist so the second pass only adds
                             ' the missing ones.
                             workflowPermissions.Add(enm, True)
-
-                        Catch ex As Exception
-                            permCtr.DeletePermission(perm.PermissionID)
-                        End Try
 
                     End If
                 Next
@@ -374,19 +377,19 @@ Namespace Security
             Dim ApprovePermission As PermissionInfo = PermissionInfo(WorkFlowPermission.Aprove, WorkflowController.ModuleWorkflowDefId)
             Dim ctlPermission As New ModulePermissionController
             Dim moduleWorkflowPermissions As ModulePermissionCollection = ctlPermission.GetModulePermissionsCollectionByModuleID(WorkflowModuleId, TabId)
-            Dim alreadySet As Boolean = False
-            Dim ApproveAlreadySet As Boolean = False
+            Dim alreadySet As New List(Of Integer)
+            Dim ApproveAlreadySet As New List(Of Integer)
             Dim wrappedModulePermissions As ModulePermissionCollection = ctlPermission.GetModulePermissionsCollectionByModuleID(ModuleId, TabId)
             For Each modPermission As ModulePermissionInfo In wrappedModulePermissions
                 ' Wrapped grants are matched by key here, while the workflow grants below are
                 ' matched by ID.
                 If CType(modPermission, PermissionInfo).PermissionKey = SubmitPermission.PermissionKey Then
-                    ' A single existing submit grant on the wrapped module stops submit from being
-                    ' copied for every role, not only for the matching one.
-                    alreadySet = True
+                    ' An existing submit grant on the wrapped module stops submit from being
+                    ' copied only for the matching role.
+                    alreadySet.Add(modPermission.RoleID)
                 End If
                 If CType(modPermission, PermissionInfo).PermissionKey = ApprovePermission.PermissionKey Then
-                    ApproveAlreadySet = True
+                    ApproveAlreadySet.Add(modPermission.RoleID)
                 End If
             Next
             For Each modPermission As ModulePermissionInfo In moduleWorkflowPermissions
@@ -407,7 +410,7 @@ Namespace Security
 
                         objPermission.RoleID = modPermission.RoleID
                         objPermission.RoleName = modPermission.RoleName
-                        If Not alreadySet Then
+                        If Not alreadySet.Contains(modPermission.RoleID) Then
                             ctlPermission.AddModulePermission(objPermission)
                         End If
                     ElseIf CType(modPermission, PermissionInfo).PermissionID = ApprovePermission.PermissionID Then
@@ -424,7 +427,7 @@ Namespace Security
 
                         objPermission2.RoleID = modPermission.RoleID
                         objPermission2.RoleName = modPermission.RoleName
-                        If Not ApproveAlreadySet Then
+                        If Not ApproveAlreadySet.Contains(modPermission.RoleID) Then
                             ctlPermission.AddModulePermission(objPermission2)
                         End If
 
