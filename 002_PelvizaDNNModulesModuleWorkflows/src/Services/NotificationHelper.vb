@@ -42,7 +42,7 @@ Namespace Services
 
         ''' <summary>
         ''' The result is keyed by message text, so the same text added twice keeps only one entry.
-        ''' It is empty when there are no targets or when every send was attempted.
+        ''' It is empty when there are no targets or when every send succeeded.
         ''' </summary>
         Public Function Notify(ByVal notifMessage As WorkflowAction, ByVal notifTargets As NotificationTarget, ByVal comments As CommentInfo, Optional ByVal author As UserInfo = Nothing, Optional ByVal contentInfo As ContentInfo = Nothing) As Dictionary(Of String, ModuleMessageType)
             Dim retMessages As New Dictionary(Of String, ModuleMessageType)
@@ -118,11 +118,14 @@ Namespace Services
                 Dim usersToNotify As Hashtable = GetUsersToNotify(notifTargets, author)
                 If usersToNotify.Count > 0 Then
                     For Each dicUsr As DictionaryEntry In usersToNotify
-                        Mail.SendMail(GetPortalSettings().Email, dicUsr.Key.ToString, "", "", _
+                        Dim sendResult As String = Mail.SendMail(GetPortalSettings().Email, dicUsr.Key.ToString, "", "", _
                                     MailPriority.Low, subject, _
                                     MailFormat.Html, New System.Text.UTF8Encoding, _
                          body, _
                          "", SMTPServer, SMTPAuthentication, adminusr, adminPW)
+                        If Not String.IsNullOrEmpty(sendResult) Then
+                            retMessages(sendResult) = ModuleMessageType.RedError
+                        End If
                     Next
                 Else
                     Dim tNoRecipient As String = Localization.GetString("NoRecipient.Message", LocalResourceFile)
