@@ -238,6 +238,7 @@ Public Class JobTests
 
         Dim edit As String = "/Default.aspx?tabid=" & page(0) & "&ctl=Edit&mid=" & page(1)
         Assert.Contains(">" & name & "</option>", New SiteClient().Login("admin", "admin").Get(edit))
+        ChooseCategory(New SiteClient().Login("admin", "admin"), edit, page(1), category)
         Dim user As SiteClient = New SiteClient().Login("user", "user")
         Assert.Contains("$ctlCatSelect$lbCategories", user.Get(edit))
         Assert.DoesNotContain(">" & name & "</option>", user.Html)

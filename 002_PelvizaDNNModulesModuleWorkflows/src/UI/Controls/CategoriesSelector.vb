@@ -145,8 +145,11 @@ Namespace UI.Controls
                     For Each oCategorie As CategoryInfo In ListCategoriesContent
                         ' Each existing category is moved out of the available list, so it appears
                         ' in only one of the two lists.
-                        lbCategoriesChoisies.Items.Add(lbCategories.Items.FindByValue(oCategorie.CategoryID.ToString))
-                        lbCategories.Items.Remove(lbCategories.Items.FindByValue(oCategorie.CategoryID.ToString))
+                        Dim oItem As System.Web.UI.WebControls.ListItem = lbCategories.Items.FindByValue(oCategorie.CategoryID.ToString)
+                        If oItem IsNot Nothing Then
+                            lbCategoriesChoisies.Items.Add(oItem)
+                            lbCategories.Items.Remove(oItem)
+                        End If
                     Next
                 End If
             End If
