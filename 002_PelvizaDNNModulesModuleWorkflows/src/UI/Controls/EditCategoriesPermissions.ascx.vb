@@ -41,8 +41,8 @@ Public Class EditCategoriesPermissions
 #Region "Événements"
 
     ''' <summary>
-    ''' Runs before Load binds the dropdown; a SelectedValue set on the still empty list is applied
-    ''' when it is bound.
+    ''' Runs before Load binds the dropdown; the dropdown selection for CatId is applied in Load
+    ''' once the list is bound.
     ''' </summary>
     Private Sub Page_Init1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
 
@@ -51,8 +51,6 @@ Public Class EditCategoriesPermissions
             ' CatId comes from the redirect in ddlSelectCategories_SelectedIndexChanged, so the
             ' grid shows the chosen category.
             dgCatPerm.CatID = Request.Params("CatId")
-
-            ddlSelectCategories.SelectedValue = Request.Params("CatId")
         End If
 
     End Sub
@@ -81,6 +79,10 @@ Public Class EditCategoriesPermissions
                     ddlSelectCategories.DataTextField = "Name"
                     ddlSelectCategories.DataValueField = "CategoryID"
                     ddlSelectCategories.DataBind()
+
+                    If Not Request.Params("CatId") Is Nothing AndAlso Not ddlSelectCategories.Items.FindByValue(Request.Params("CatId")) Is Nothing Then
+                        ddlSelectCategories.SelectedValue = Request.Params("CatId")
+                    End If
 
                     'Load the CatPerm tab grid
                     dgCatPerm.CatID = ddlSelectCategories.SelectedValue
