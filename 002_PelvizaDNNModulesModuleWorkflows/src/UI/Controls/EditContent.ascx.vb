@@ -302,14 +302,15 @@ Namespace UI.Controls
             Select Case GetEnum(Of ContentActionMode)(cboActions.SelectedValue)
 
                 Case ContentActionMode.AddWrappedModule
-                    ' The edit-mode row and the go-to-draft row are hidden in both wrapped-module
-                    ' actions. They are shown only for EditNewModule.
+                    ' The edit-mode row is hidden here and shown for EditWrappedModule. The
+                    ' go-to-draft row is hidden in both wrapped-module actions and shown only for
+                    ' EditNewModule.
                     trEdit.Visible = False
                     goToDraft.Visible = False
 
                 Case ContentActionMode.EditWrappedModule
 
-                    trEdit.Visible = False
+                    trEdit.Visible = True
                     goToDraft.Visible = False
 
                     Dim mySelector As SelectedModuleEventArgs = ctlModuleSelector.SelectedModule
@@ -318,6 +319,7 @@ Namespace UI.Controls
                     If mySelector.ModuleType = ModuleType.Existing And mySelector.ModuleId <> -1 Then
 
                         ctlEditContentMode.TargetModuleId = mySelector.ModuleId
+                        ctlEditContentMode.DataBind()
 
                         ctlLocalizationMode.SelectedModuleId = mySelector.ModuleId
                     End If
