@@ -769,6 +769,12 @@ namespace DotNetNuke.Security.Permissions
             return roles.ToString();
         }
 
+        /// <summary>Whether the current user may edit the module's content, as the host lets him into its edit controls.</summary>
+        public static bool CanEditModuleContent(ModuleInfo module)
+        {
+            return ModuleController.CanEdit(module, UserController.GetCurrentUserInfo());
+        }
+
         /// <summary>Whether the current user holds the permission on the module, through a role or as a user.</summary>
         public static bool HasModulePermission(ModulePermissionCollection modulePermissions, string permissionKey)
         {

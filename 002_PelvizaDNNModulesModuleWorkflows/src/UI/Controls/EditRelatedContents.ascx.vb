@@ -81,6 +81,10 @@ Partial Public Class EditRelatedContents
             Dim contentId As Integer = CType(Request("RelatedContentId"), Integer)
             Dim contentCtrl As New ContentController
 
+            If Not CanEditRelatedModule(moduleId) Then
+                Throw New UnauthorizedAccessException("Access denied")
+            End If
+
             Return contentCtrl.GetContent(moduleId, contentId)
         End If
 
@@ -97,10 +101,20 @@ Partial Public Class EditRelatedContents
             Dim contentId As Integer = CType(Request("RelatedContentId"), Integer)
             Dim contentCtrl As New ContentController
 
+            If Not CanEditRelatedModule(moduleId) Then
+                Throw New UnauthorizedAccessException("Access denied")
+            End If
+
             contentCtrl.UpdateContent(moduleId, content, ContentController.UpdateType.Settings)
         End If
 
     End Sub
+
+    Private Function CanEditRelatedModule(ByVal moduleId As Integer) As Boolean
+        Dim objModule As DotNetNuke.Entities.Modules.ModuleInfo = New DotNetNuke.Entities.Modules.ModuleController().GetModule(moduleId, Null.NullInteger)
+        Return objModule IsNot Nothing AndAlso objModule.PortalID = Me.PortalId _
+          AndAlso DotNetNuke.Security.Permissions.ModulePermissionController.CanEditModuleContent(objModule)
+    End Function
 
 
 End Class
