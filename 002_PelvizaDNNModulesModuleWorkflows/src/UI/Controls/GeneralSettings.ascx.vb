@@ -56,7 +56,7 @@ Namespace UI.Controls
                 If txtEmail.Text <> "" Then
                     Dim realMailAdress As Array = Split(txtEmail.Text, strseparator)
                     For Each s As String In realMailAdress
-                        If Not IsValidEmail(s) Then
+                        If s.Trim() <> "" AndAlso Not IsValidEmail(s.Trim()) Then
                             mailverif = False
                             Exit For
                         End If
