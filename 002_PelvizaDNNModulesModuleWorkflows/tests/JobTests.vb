@@ -287,7 +287,7 @@ Public Class JobTests
         Dim view As Integer() = NewModule("View Blog", "Blog")
         admin.Get("/Default.aspx?tabid=" & view(0) & "&ctl=Edit_Entry&mid=" & view(1))
         Dim e As String = "ctr" & view(1) & "$EditEntry$"
-        admin.Submit(e & "cmdUpdate", New Dictionary(Of String, String) From {{e & "txtTitle", name}, {e & "txtEntry", "<p>The article</p>"}, {e & "chkPublished", "on"}}, False)
+        admin.Submit(e & "cmdUpdate", New Dictionary(Of String, String) From {{e & "txtTitle", name}, {e & "txtEntry", "<p>" & String.Concat(Enumerable.Repeat("今日の記事です。", 40)) & "</p>"}, {e & "chkPublished", "on"}}, False)
         Dim article As Integer = Int("SELECT MAX(EntryID) FROM Blog_Entries WHERE Title = @p0", name)
 
         Wrap(host, view(1))

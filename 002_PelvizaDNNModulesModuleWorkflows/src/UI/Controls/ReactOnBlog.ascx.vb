@@ -103,7 +103,7 @@ Namespace UI.Controls
             ' The localized text may hold a [UserName] token, which is replaced below with the
             ' reader's login name.
             CommentMsg = DotNetNuke.Services.Localization.Localization.GetString("CommentMsg.message", LocalResourceFile)
-            CommentMsg = Replace(CommentMsg, "[UserName]", CurrentUser.Username) 'Create the message that will displayed as a link on CurrentArticle, on the blog article
+            CommentMsg = Replace(CommentMsg, "[UserName]", HttpUtility.HtmlEncode(CurrentUser.Username)) 'Create the message that will displayed as a link on CurrentArticle, on the blog article
             Dim urlRedir As String = GoToBlogArticle(Me.ModuleID, contentPar.ContentID, CommentMsg, contentChild, CurrentUser) 'Get the result on GoToBlogArticle
             ' Response.Redirect ends the request here, so nothing after this point runs.
             Me.Response.Redirect(urlRedir) 'Redirect the user on the new article (the answer article )
@@ -202,11 +202,11 @@ Namespace UI.Controls
                 ' When the cut falls inside a word, drop back to the last space of the kept part.
                 ' For example, "hello world foo" with limit 10 keeps 7 characters, "hello w"; the
                 ' next character is "o", so the result is "hello...".
-                If Message(TailleResume) <> " " Then
+                If Message(TailleResume) <> " " AndAlso RetMessage.LastIndexOf(" ") >= 0 Then
                     RetMessage = Microsoft.VisualBasic.Left(RetMessage, RetMessage.LastIndexOf(" "))
                 Else
-                    ' The next character is a space, so the cut already ends on a word boundary
-                    ' and the kept part stays as is.
+                    ' The next character is a space, or the kept part has no space to drop back
+                    ' to, so the kept part stays as is.
                     RetMessage = Microsoft.VisualBasic.Left(RetMessage, TailleResume)
                 End If
                 RetMessage = RetMessage & "..."
