@@ -141,17 +141,17 @@ Public MustInherit Class AddFromURL
                                         strResults &= strFailedMessage & "\n\n"
                                         Continue For
                                     End If
-                                    Dim objStream As System.IO.Stream = Utility.GetUrlStream(URL)
-                                    Dim objFS As New System.IO.FileStream(strSaveFileName, System.IO.FileMode.CreateNew)
-                                    Dim intBufLen As Integer = 256
-                                    Dim arrBuffer(intBufLen - 1) As [Byte]
-                                    Dim intCount As Integer = objStream.Read(arrBuffer, 0, intBufLen)
-                                    Do While intCount > 0
-                                        objFS.Write(arrBuffer, 0, intCount)
-                                        intCount = objStream.Read(arrBuffer, 0, intBufLen)
-                                    Loop
-                                    objStream.Close()
-                                    objFS.Close()
+                                    Using objStream As System.IO.Stream = Utility.GetUrlStream(URL)
+                                        Using objFS As New System.IO.FileStream(strSaveFileName, System.IO.FileMode.CreateNew)
+                                            Dim intBufLen As Integer = 256
+                                            Dim arrBuffer(intBufLen - 1) As [Byte]
+                                            Dim intCount As Integer = objStream.Read(arrBuffer, 0, intBufLen)
+                                            Do While intCount > 0
+                                                objFS.Write(arrBuffer, 0, intCount)
+                                                intCount = objStream.Read(arrBuffer, 0, intBufLen)
+                                            Loop
+                                        End Using
+                                    End Using
                                     Dim PhotoItemId As Integer = PhotoController.Add(_FSC, ParentAlbum, New System.IO.FileInfo(strSaveFileName), UserInfo)
                                     If PhotoItemId > 0 Then intAddCount += 1
 
