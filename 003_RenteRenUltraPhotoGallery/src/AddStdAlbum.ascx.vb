@@ -247,7 +247,7 @@ Public MustInherit Class AddStdAlbum
                 album.NeedApproval = False
             End If
             Dim selectedUser As Integer = SafeParse(ClientAPI.GetClientVariable(Page, "selectedItem"))
-            If selectedUser > 0 Then
+            If selectedUser > 0 AndAlso GalleryMode = RunMode.Normal Then
                 album.Owner = selectedUser
             Else
                 album.Owner = UserId
@@ -280,8 +280,9 @@ Public MustInherit Class AddStdAlbum
     End Sub
 
     Public Function RaiseClientAPICallbackEvent(ByVal eventArgument As String) As String Implements DotNetNuke.UI.Utilities.IClientAPICallbackEventHandler.RaiseClientAPICallbackEvent
-        Dim users As ArrayList = AlbumController.SearchUsers(PortalId, eventArgument)
         Dim strResult As String = ""
+        If GalleryMode <> RunMode.Normal Then Return strResult
+        Dim users As ArrayList = AlbumController.SearchUsers(PortalId, eventArgument)
 
         For i As Integer = 0 To users.Count - 1
             Dim user As DotNetNuke.Entities.Users.UserInfo = CType(users(i), DotNetNuke.Entities.Users.UserInfo)
