@@ -379,7 +379,7 @@ Public Class AlbumController
         ' This grants only callers whose role array is empty. The public overload always adds
         ' the user name, so through that overload this entry never grants.
         If permissionString.IndexOf(",Unauthenticated Users,") >= 0 Then
-            Return (roles.Length = 0)
+            If roles.Length = 0 Then Return True
         End If
 
         If roles Is Nothing Then
@@ -725,7 +725,7 @@ Public Class AlbumController
                     addCount += 1
                 End If
             Next
-            objAlbum.Title = strTitle
+            If strTitle <> "" Then objAlbum.Title = strTitle
             objAlbum.Logo = strLogo
             QuickUpdate(objAlbum)
             objFileSystemController.NofityChange()

@@ -61,6 +61,12 @@ Public Class JobTests
         Assert.Equal("f1,f2,f3", Str("SELECT GROUP_CONCAT(Title ORDER BY Title) FROM Renteren_upg_photo WHERE AlbumId = @p0", feedAlbum))
         c.Submit(P("EditRssAlbum") & "btnSave", New Dictionary(Of String, String) From {{P("EditRssAlbum") & "txtRssUrl", Feed("FeedTwo", "g1", "g2", "g3")}})
         Assert.Equal("g1,g2,g3", Str("SELECT GROUP_CONCAT(Title ORDER BY Title) FROM Renteren_upg_photo WHERE AlbumId = @p0", feedAlbum))
+        ' a feed without an image block names the album after its channel
+        Dim bare As String = Feed("Bare", "n1")
+        File.WriteAllText(SitePath("Portals/0/Bare.xml"), Regex.Replace(File.ReadAllText(SitePath("Portals/0/Bare.xml")), "<image>.*</image>", ""))
+        c.Get(Url("AddRssAlbum"))
+        c.Submit(P("AddRSSAlbum") & "btnSave", New Dictionary(Of String, String) From {{P("AddRSSAlbum") & "txtRssUrl", bare}})
+        Assert.Equal("Feed", Str("SELECT Title FROM Renteren_upg_album WHERE RssUrl = @p0", bare))
         ClearItems()
     End Sub
 
