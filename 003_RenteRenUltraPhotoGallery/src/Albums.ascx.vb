@@ -160,6 +160,7 @@ Public MustInherit Class Albums
         FileSystemControllerInstance.NofityChange()
     End Sub
     Private Sub ShowHideAddLink()
+        lnkAddNew.NavigateUrl = EditUrl("AddStdAlbum")
         Dim intAlbumCount As Integer = ListAlbum(ModuleId, -1, UserId).Count ' include private pictures
         ' only apply to the current user
         If PreferedPresentation(UserId).ProviderInstance.SupportMultipleAlbums = MultipleAlbumsSupport.Single Then
