@@ -226,11 +226,11 @@ Partial Class AmazonS3
                 response.DataStream.Close()
 
                 'Write to output
-                BindBuckets()
+                Dim listed As Boolean = BindBuckets()
                 ' BindBuckets selects the stored bucket, so the new one is selected afterwards.
                 GlbControlBase.MakeSelection(cboBuckets, strBucket)
                 txtBucket.Text = ""
-                lblMessage.Text = ""
+                If listed Then lblMessage.Text = ""
             End If
         Catch ex As Exception
             ' The request may fail after a response exists, so its stream is closed here too.
@@ -259,8 +259,7 @@ Partial Class AmazonS3
                 response.DataStream.Close()
 
                 'Write to output
-                BindBuckets()
-                lblMessage.Text = ""
+                If BindBuckets() Then lblMessage.Text = ""
             End If
         Catch ex As Exception
             If response IsNot Nothing AndAlso response.DataStream IsNot Nothing Then
