@@ -50,7 +50,7 @@ Public Class AspxPageBase
         ' customized: multilanguage
         If Me.LocalResourceFile.ToLower.EndsWith(".aspx.resx") Then
             Dim lang As String = Me.PageCulture.Name()
-            Dim ChangeTo As String = Me.LocalResourceFile.Substring(0, Me.LocalResourceFile.Length - 5) & lang & Me.LocalResourceFile.Substring(Me.LocalResourceFile.Length - 5)
+            Dim ChangeTo As String = Me.LocalResourceFile.Substring(0, Me.LocalResourceFile.Length - 5) & "." & lang & Me.LocalResourceFile.Substring(Me.LocalResourceFile.Length - 5)
             If File.Exists(Me.Server.MapPath(ChangeTo)) Then
                 Me.LocalResourceFile = ChangeTo
             End If
@@ -68,8 +68,8 @@ Public Class AspxPageBase
             Return url
         End If
 
-        Dim returlInfo As String = "http://" + Me.Request.ServerVariables("SERVER_NAME")
-        If Me.Request.ServerVariables("SERVER_PORT") <> "80" Then
+        Dim returlInfo As String = If(Me.Request.IsSecureConnection, "https://", "http://") + Me.Request.ServerVariables("SERVER_NAME")
+        If Me.Request.ServerVariables("SERVER_PORT") <> If(Me.Request.IsSecureConnection, "443", "80") Then
             returlInfo &= ":" & Me.Request.ServerVariables("SERVER_PORT")
         End If
 
