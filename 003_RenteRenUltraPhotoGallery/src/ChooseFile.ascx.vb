@@ -102,6 +102,8 @@ Partial Public MustInherit Class ChooseFile
         If intSubFolders <= 0 And intRootItemIndex >= 0 Then
             lstDirectories.Items.RemoveAt(intRootItemIndex)
         End If
+        If intRootItemIndex < 0 Then intSubFolders += 1
+        Return intSubFolders
     End Function
 
     Private Function HasMedias(ByVal folder As String) As Boolean
@@ -258,8 +260,9 @@ Partial Public MustInherit Class ChooseFile
                 Dim intValue As String = UserInfo.UserID.ToString
                 Dim strPhotoPath As String = Path.Combine(strDir, intValue & "." & System.IO.Path.GetFileName(lstSelections.Items(intNum).Value))
 
-                ' File.Copy does not overwrite. If the target exists it throws, the loop stops,
-                ' photos added before it stay added, and the selection list is not cleared.
+                ' File.Copy does not overwrite. A target that already exists was copied into
+                ' this album before, so that file is skipped.
+                If File.Exists(strPhotoPath) Then Continue For
                 File.Copy(Server.MapPath(lstSelections.Items(intNum).Value), strPhotoPath)
 
                 PhotoController.Add(fso, prntAlbum, New IO.FileInfo(strPhotoPath), UserInfo)
@@ -330,6 +333,7 @@ Partial Public MustInherit Class ChooseFile
             End If
         Catch exc As Exception
             ' failed to retrieve image file data
+            ProcessModuleLoadException(Me, exc)
         End Try
     End Sub
 
