@@ -175,6 +175,7 @@ Partial Public MustInherit Class ClassicUpload
                         'Add images from zip to gallery
                         Dim intAddedOK As Integer = 0 'Initialize count for added items
                         Dim s As New ICSharpCode.SharpZipLib.Zip.ZipInputStream(File.OpenRead(file_Zip))
+                        Try
                         Dim theEntry As ICSharpCode.SharpZipLib.Zip.ZipEntry
                         'Iterate through all of the items in the zip file
                         Do
@@ -191,7 +192,10 @@ Partial Public MustInherit Class ClassicUpload
                                 End If
                             End If
                         Loop Until theEntry Is Nothing
-                        s.Close()
+                        Finally
+                            s.Close()
+                            File.Delete(file_Zip) 'Delete zip file
+                        End Try
 
                         intCount += intAddedOK
                         'Check to see if notification is nescessary
@@ -200,8 +204,6 @@ Partial Public MustInherit Class ClassicUpload
                             blnNeedsApproval = True
                         End If
                         If blnNeedsApproval Then PhotoController.NotifyAlbumModerators(objParent.ItemId, intAddedOK)
-
-                        File.Delete(file_Zip) 'Delete zip file
                     Else
                         Dim filename As String = Path.Combine(strPath, UserInfo.UserID.ToString & "." & Path.GetFileName(postedFile.FileName))
                         postedFile.SaveAs(filename)
