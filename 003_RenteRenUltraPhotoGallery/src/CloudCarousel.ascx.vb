@@ -67,6 +67,15 @@ Public MustInherit Class CloudCarousel
         End Get
     End Property
 
+    Private Shared Function HtmlAttributeSafe(ByVal s As String) As String
+        Return System.Web.HttpUtility.HtmlEncode(s).Replace("'", "&#39;")
+    End Function
+
+    Private Shared Function JsStringSafe(ByVal s As String) As String
+        If s Is Nothing Then Return ""
+        Return s.Replace("\", "\\").Replace("""", "\""").Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n")
+    End Function
+
 #Region " Web Form Designer Generated Code "
 
     'NOTE: The following placeholder declaration is required by the Web Form Designer.
@@ -133,7 +142,7 @@ Public MustInherit Class CloudCarousel
                 Dim targetUrl As String = ""
                 If ClickEvent = "lightbox" Then
                     targetUrl = strImageUrl & "' onclick='return hs.expand(this, {slideshowGroup: " & _
-                    ModuleId.ToString & ", captionText:""" & objPhoto.Title & """})"
+                    ModuleId.ToString & ", captionText:""" & HtmlAttributeSafe(JsStringSafe(HtmlAttributeSafe(objPhoto.Title))) & """})"
                 ElseIf ClickEvent = "link" Then
                     targetUrl = strSafeLink
                 ElseIf ClickEvent = "rawfile" Then
@@ -146,7 +155,7 @@ Public MustInherit Class CloudCarousel
                 End If
                 If targetUrl = "" Then targetUrl = "javascript:void(0);"
                 str.Append("<a href='" & targetUrl & "'>")
-                str.Append("<img class='cloudcarousel' title='" & objPhoto.Title & "' alt='" & objPhoto.Description & "' " & _
+                str.Append("<img class='cloudcarousel' title='" & HtmlAttributeSafe(objPhoto.Title) & "' alt='" & HtmlAttributeSafe(objPhoto.Description) & "' " & _
                 "src='" & strThumbUrl & "' border='0' />")
                 str.Append("</a>")
                 str.Append(vbNewLine)
@@ -183,13 +192,13 @@ Public MustInherit Class CloudCarousel
             s = Me("CC_xPos")
             If s <> "" Then
                 str.Append("xPos:" & s & ", ")
-            Else : str.Append("xPos:" & (GalleryWidth / 2).ToString & ", ")
+            Else : str.Append("xPos:" & (GalleryWidth / 2).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", ")
             End If
 
             s = Me("CC_yPos")
             If s <> "" Then
                 str.Append("yPos:" & s & ", ")
-            Else : str.Append("yPos:" & (GalleryHeight / 2).ToString & ", ")
+            Else : str.Append("yPos:" & (GalleryHeight / 2).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", ")
             End If
 
             s = Me("CC_xRadius")
