@@ -106,9 +106,7 @@ Partial Class EditPhoto
 
 
         lnkPreview.Text = "<img border=0 src='" & strClickThrough & "'>"
-        If objPhotoInfo.MediaType <> MediaType.Photo Then
-            lnkPreview.NavigateUrl = strLink
-        End If
+        lnkPreview.NavigateUrl = strLink
     End Sub
 
     Private Sub BindDownload(ByVal objPhotoInfo As PhotoInfo, ByVal objAlbumInfo As AlbumInfo)
@@ -146,6 +144,10 @@ Partial Class EditPhoto
             If Not Page.IsPostBack Then
 
                 Dim objPhotoInfo As PhotoInfo = PhotoController.Get(PhotoId)
+                If objPhotoInfo Is Nothing Then
+                    RegisterClientError(Localize("NoSuchPhoto"))
+                    Exit Sub
+                End If
                 Dim objAlbumInfo As AlbumInfo = AlbumController.Get(objPhotoInfo.AlbumId)
 
                 If objPhotoInfo Is Nothing Or objAlbumInfo Is Nothing Then
@@ -157,7 +159,7 @@ Partial Class EditPhoto
                     Me.lblPhotoId.Text = objPhotoInfo.ItemId.ToString()
                 End If
 
-                lblTitle.Text = objPhotoInfo.Title
+                lblTitle.Text = Server.HtmlEncode(objPhotoInfo.Title)
                 txtTitle.Text = objPhotoInfo.Title
                 ctlLink.Url = objPhotoInfo.Link
                 txtDescription.Text = objPhotoInfo.Description
@@ -329,7 +331,7 @@ Partial Class EditPhoto
                     Dim MediaTypeFlag As String = ""
 
                     Dim strMediaType As String = CType([Enum].Parse(GetType(MediaType), objPhotoInfo.MediaType.ToString), MediaType).ToString
-                    If objPhotoInfo.Src <> "" Then
+                    If Path.GetExtension(objPhotoInfo.Src) <> "" Then
                         MediaTypeFlag = strImageResourcePath & "fileflag\" & Path.GetExtension(objPhotoInfo.Src).Substring(1) & ".png"
                     Else
                         MediaTypeFlag = strImageResourcePath & "fileflag\" & strMediaType & ".png"
@@ -479,6 +481,10 @@ Partial Class EditPhoto
 
         Dim objPhotoInfo As PhotoInfo = PhotoController.Get(PhotoId)
 
+        If objPhotoInfo Is Nothing Then
+            Exit Sub
+        End If
+
         If objPhotoInfo.AlbumId = intParentId Then
             Exit Sub
         End If
@@ -514,6 +520,10 @@ Partial Class EditPhoto
             Try
                 File.Move(PortalSettings.HomeDirectoryMapPath & objCurrentAlbum.ServerPath & "\" & strSrc, PortalSettings.HomeDirectoryMapPath & objNewAlbum.ServerPath & "\" & strSrc)
             Catch exc As Exception
+                If Not Utility.IsURL(strTn) Then
+                    File.Move(PortalSettings.HomeDirectoryMapPath & objNewAlbum.ServerPath & "\thumbs\" & strTn, PortalSettings.HomeDirectoryMapPath & objCurrentAlbum.ServerPath & "\thumbs\" & strTn)
+                End If
+                ProcessModuleLoadException(Me, exc)
                 Exit Sub
             End Try
         End If
