@@ -194,7 +194,7 @@ Public MustInherit Class EditStdAlbum
                 Dim album As AlbumInfo = AlbumController.Get(Me.AlbumId)
                 If album Is Nothing Then Return
                 If Me.PreferedPresentation(UserId).ProviderInstance.SupportMultipleAlbums = RenteRen.UltraPhotoGallery.MultipleAlbumsSupport.Nested Then
-                    BindParentAlbums(0, 0, 0)
+                    BindParentAlbums(0, album.ItemId, 0)
                     MakeSelection(lstParentAlbums, album.ParentId.ToString)
                 Else
                     Me.trParentAlbums.Visible = False
@@ -238,7 +238,7 @@ Public MustInherit Class EditStdAlbum
 
                 BindMp3(album)
 
-                Me.lblTitle.Text = album.Title
+                Me.lblTitle.Text = HttpUtility.HtmlEncode(album.Title)
                 Me.txtTitle.Text = album.Title
                 txtThumbnailWidth.Text = album.TnWidth.ToString
                 txtThumbnailHeight.Text = album.TnHeight.ToString
@@ -346,7 +346,15 @@ Public MustInherit Class EditStdAlbum
             Return
         End If
 
-        objAlbum.ServerPath = txtServerFolder.Text.Substring(basefolder.Length).Replace("/", "\")
+        Dim relPath As String = txtServerFolder.Text.Substring(basefolder.Length).Replace("/", "\")
+        For Each seg As String In relPath.Split("\"c)
+            Dim t As String = seg.Trim()
+            If t.Length >= 2 AndAlso t.Trim("."c) = "" Then
+                RegisterClientError_Ajax(Localize("InvalidServerPath"))
+                Return
+            End If
+        Next
+        objAlbum.ServerPath = relPath
         objAlbum.Description = txtDescription.Text
         objAlbum.AudioCaption = txtAudioCaption.Text
         objAlbum.Title = txtTitle.Text
@@ -363,7 +371,7 @@ Public MustInherit Class EditStdAlbum
         End If
 
         Dim iSelectedItem As Integer = Utility.SafeParse(ClientAPI.GetClientVariable(Me.Page, "selectedItem"))
-        If iSelectedItem > 0 Then
+        If iSelectedItem > 0 AndAlso Me.GalleryMode = RunMode.Normal Then
             objAlbum.Owner = iSelectedItem
         End If
         If chkAutoResizing.Checked = True Then
@@ -389,6 +397,10 @@ Public MustInherit Class EditStdAlbum
     End Sub
 
     Private Sub lnkDelete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkDelete.Click
+        Dim album As AlbumInfo = AlbumController.Get(AlbumId)
+        If album Is Nothing Then Return
+        If Not (Me.UserPermission > PermissionCode.Read Or album.Owner = Me.UserId) Then Return
+        If AlbumController.List(ModuleId, AlbumId).Count > 0 Then Return
         AlbumController.Delete(Me.FileSystemControllerInstance, AlbumId)
         Response.Redirect(Me.EditUrl("Albums"))
     End Sub
@@ -455,6 +467,7 @@ Public MustInherit Class EditStdAlbum
 
     'OK, making callback
     Public Function RaiseClientAPICallbackEvent(ByVal eventArgument As String) As String Implements DotNetNuke.UI.Utilities.IClientAPICallbackEventHandler.RaiseClientAPICallbackEvent
+        If Me.GalleryMode <> RunMode.Normal Then Return ""
         Dim objUsers As ArrayList = AlbumController.SearchUsers(PortalId, eventArgument)
         Dim result As String = ""
         Dim i As Integer
