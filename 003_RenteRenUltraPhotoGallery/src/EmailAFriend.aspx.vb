@@ -71,6 +71,12 @@ Public Class EmailAFriend
 
             Dim objPhotoInfo As PhotoInfo = PhotoController.Get(PhotoId)
 
+            If objPhotoInfo Is Nothing Then
+                Response.Write(Localization.GetString("InvalidInput", LocalResourceFile))
+
+                Return
+            End If
+
             Dim objAlbumInfo As AlbumInfo = AlbumController.Get(objPhotoInfo.AlbumId)
 
             If YourEmailAddress = "" Then
@@ -95,7 +101,8 @@ Public Class EmailAFriend
             Response.Write(Localization.GetString("MessageSent", LocalResourceFile))
         Catch exc As Exception
 
-            Response.Write(exc.ToString)
+            DotNetNuke.Services.Exceptions.Exceptions.LogException(exc)
+            Response.Write(Localization.GetString("InvalidInput", LocalResourceFile))
 
             Return
         End Try
@@ -169,7 +176,7 @@ Public Class EmailAFriend
             Dim strLinkURL As String = DotNetNuke.Common.Globals.NavigateURL(AlbumTabID, "", New String() {"AlbumId=" & objAlbumInfo.ItemId.ToString & "&PhotoId=" & objPhotoInfo.ItemId.ToString})
 
             If Not strLinkURL.StartsWith("http://") AndAlso Not strLinkURL.StartsWith("https://") Then
-                strLinkURL = "http://" & Utility.SafeToString(Request.QueryString("alias")) & strLinkURL
+                strLinkURL = "http://" & Request.Url.Authority & strLinkURL
             End If
 
             strLinkURL = HttpUtility.HtmlEncode(strLinkURL)
