@@ -212,7 +212,15 @@ Public Class [Exif]
         Dim reader As New ExifReader
 
         If Utility.IsURL(strPhotoSrc) Then
-            reader.Read(strPhotoSrc)
+            Dim photoUri As Uri = Nothing
+            Dim photo As PhotoInfo = PhotoController.Get(Utility.SafeParse(Request.QueryString("Id")))
+            If photo IsNot Nothing AndAlso photo.Src = strPhotoSrc Then
+                reader.Read(strPhotoSrc)
+            ElseIf Uri.TryCreate(strPhotoSrc, UriKind.Absolute, photoUri) AndAlso String.Equals(photoUri.Host, Request.Url.Host, StringComparison.OrdinalIgnoreCase) Then
+                reader.Read(Server.MapPath(photoUri.LocalPath))
+            Else
+                Exit Sub
+            End If
         Else
             Dim physicalImagePath As String = Server.MapPath(strPhotoSrc)
             reader.Read(physicalImagePath)
