@@ -124,14 +124,14 @@ Public Class ExifReader
 
             Case "Flash"
 
-                ' A description of the form Unknown ("n") is unwrapped and compared
-                ' numerically. For example, Unknown ("89") gives 89, which is at least 64, so
+                ' A description of the form Unknown ("n") is unwrapped and its lowest bit
+                ' tested. For example, Unknown ("89") gives 89, which is odd, so
                 ' "Fired"; Unknown ("16") gives "Not fired".
                 If strDescription.StartsWith("Unknown ") Then
                     strDescription = strDescription.Replace("Unknown (""", "")
                     strDescription = strDescription.Replace(""")", "")
 
-                    If Utility.SafeParse(strDescription) < 64 Then
+                    If Utility.SafeParse(strDescription) Mod 2 = 0 Then
                         strDescription = "Not fired"
                     Else
                         strDescription = "Fired"
