@@ -96,7 +96,7 @@ Partial Public Class Feed
         objXmlTextWriter.WriteElementString("copyright", CurrentPortalSettings.FooterText)
         objXmlTextWriter.WriteElementString("language", CurrentPortalSettings.DefaultLanguage)
         objXmlTextWriter.WriteElementString("webMaster", GetAuthor(CurrentPortalSettings.AdministratorId))
-        objXmlTextWriter.WriteElementString("pubDate", System.DateTime.Now.ToString("R"))
+        objXmlTextWriter.WriteElementString("pubDate", System.DateTime.UtcNow.ToString("R"))
         objXmlTextWriter.WriteElementString("generator", "Ultra Media Gallery")
         objXmlTextWriter.WriteStartElement("image")
         objXmlTextWriter.WriteElementString("title", CurrentPortalSettings.PortalName)
@@ -137,7 +137,7 @@ Partial Public Class Feed
                 objXmlTextWriter.WriteElementString("link", strLink)
                 objXmlTextWriter.WriteElementString("category", objAlbumInfo.Title)
                 objXmlTextWriter.WriteElementString("guid", objPhoto.ItemId.ToString())
-                objXmlTextWriter.WriteElementString("pubDate", objPhoto.CreatedDate.ToString("R"))
+                objXmlTextWriter.WriteElementString("pubDate", objPhoto.CreatedDate.ToUniversalTime().ToString("R"))
 
                 ' Add the thumbnails
                 objXmlTextWriter.WriteStartElement("media:content")
