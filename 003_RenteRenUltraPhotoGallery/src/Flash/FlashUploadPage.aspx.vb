@@ -116,7 +116,7 @@ Partial Public Class FlashUploadPage
 
                 Dim objAlbum As AlbumInfo = AlbumController.Get(intAlbumId)
 
-                If Not Editable(intModuleId) Then
+                If objAlbum Is Nothing OrElse Not Editable(objAlbum.ModuleId) Then
                     If Not AlbumController.HasPermission(objAlbum, objUser, PermissionType.Composing) Then
                         closeXmlWithError(objXmlTextWriter, "You don't have compose permission in selected album(userid=" & objUser.UserID.ToString() & ")")
                         Return
