@@ -233,23 +233,23 @@ Public MustInherit Class FreeContentList
         Dim _litText As New System.Web.UI.WebControls.Literal
         Dim objPhotoInfo As PhotoInfo
 
-        If (strItemTemplate.IndexOf("[IP]") > 0) Then
+        If (strItemTemplate.IndexOf("[IP]") >= 0) Then
             strItemTemplate = strItemTemplate.Replace("[IP]", objPhotoReviewInfo.UserIP)
         End If
-        If (strItemTemplate.IndexOf("[COMMENT]") > 0) Then
+        If (strItemTemplate.IndexOf("[COMMENT]") >= 0) Then
             strItemTemplate = strItemTemplate.Replace("[COMMENT]", System.Web.HttpUtility.HtmlEncode(objPhotoReviewInfo.Comment))
         End If
-        If (strItemTemplate.IndexOf("[POSTEDDATE]") > 0) Then
+        If (strItemTemplate.IndexOf("[POSTEDDATE]") >= 0) Then
             strItemTemplate = strItemTemplate.Replace("[POSTEDDATE]", Utility.FriendlyDateTime(objPhotoReviewInfo.CreatedDate))
         End If
-        If (strItemTemplate.IndexOf("[AUTHOR]") > 0) Then
+        If (strItemTemplate.IndexOf("[AUTHOR]") >= 0) Then
             If (objPhotoReviewInfo.UserId > 0) Then
                 strItemTemplate = strItemTemplate.Replace("[AUTHOR]", Utility.GetUserName(objPhotoReviewInfo.UserId, PortalId))
             Else
                 strItemTemplate = strItemTemplate.Replace("[AUTHOR]", Localize("AnonymousUser"))
             End If
         End If
-        If strItemTemplate.IndexOf("[AUTHORID]") > 0 Then
+        If strItemTemplate.IndexOf("[AUTHORID]") >= 0 Then
             strItemTemplate = strItemTemplate.Replace("[AUTHORID]", objPhotoReviewInfo.UserId.ToString())
         End If
 
@@ -274,7 +274,7 @@ Public MustInherit Class FreeContentList
         Dim strLogoTag As String
 
         'Parse Pagelink
-        If (strItemTemplate.IndexOf("[LINK]") > 0) Then
+        If (strItemTemplate.IndexOf("[LINK]") >= 0) Then
             strLogoTag = "AlbumId=" & objAlbumInfo.ItemId.ToString
             If userGalleryKey <> "" Then
                 strLogoTag &= "&" & userGalleryKey & "=" & objAlbumInfo.CreatedByUser.ToString
@@ -287,40 +287,40 @@ Public MustInherit Class FreeContentList
 
         'Parse logo
         strItemTemplate = strItemTemplate.Replace("[LOGOPATH]", strLogoPath)
-        If (strItemTemplate.IndexOf("[LOGO]") > 0) Then
+        If (strItemTemplate.IndexOf("[LOGO]") >= 0) Then
             If (objAlbumInfo.Logo = "") Then
                 strItemTemplate = strItemTemplate.Replace("[LOGO]", "")
             ElseIf (Utility.IsURL(objAlbumInfo.Logo)) Then
-                strItemTemplate = strItemTemplate.Replace("[LOGO]", "<img src='" & objAlbumInfo.Logo & "' border=0>")
+                strItemTemplate = strItemTemplate.Replace("[LOGO]", "<img src=""" & System.Web.HttpUtility.HtmlAttributeEncode(objAlbumInfo.Logo) & """ border=0>")
             Else
                 strItemTemplate = strItemTemplate.Replace("[LOGO]", "<img src='" & strLogoPath & objAlbumInfo.Logo & "' border=0>")
             End If
         End If
 
         strItemTemplate = strItemTemplate.Replace("[ALBUMID]", objAlbumInfo.ItemId.ToString)
-        If (strItemTemplate.IndexOf("[AUTHOR]") > 0) Then
+        If (strItemTemplate.IndexOf("[AUTHOR]") >= 0) Then
             Try
                 strItemTemplate = strItemTemplate.Replace("[AUTHOR]", Utility.GetUserName(objAlbumInfo.CreatedByUser, PortalId))
             Catch objException As Exception
                 strItemTemplate = strItemTemplate.Replace("[AUTHOR]", "")
             End Try
         End If
-        If (strItemTemplate.IndexOf("[OWNER]") > 0) Then
+        If (strItemTemplate.IndexOf("[OWNER]") >= 0) Then
             Try
                 strItemTemplate = strItemTemplate.Replace("[OWNER]", Utility.GetUserName(objAlbumInfo.Owner, PortalId))
             Catch objException As Exception
                 strItemTemplate = strItemTemplate.Replace("[OWNER]", "")
             End Try
         End If
-        If strItemTemplate.IndexOf("[AUTHORID]") > 0 Then
+        If strItemTemplate.IndexOf("[AUTHORID]") >= 0 Then
             strItemTemplate = strItemTemplate.Replace("[AUTHORID]", objAlbumInfo.CreatedByUser.ToString)
         End If
-        If strItemTemplate.IndexOf("[OWNERID]") > 0 Then
+        If strItemTemplate.IndexOf("[OWNERID]") >= 0 Then
             strItemTemplate = strItemTemplate.Replace("[OWNERID]", objAlbumInfo.Owner.ToString)
         End If
 
-        If strItemTemplate.IndexOf("[DESCRIPTION:") > 0 Then
-            While (strItemTemplate.IndexOf("[DESCRIPTION:") > 0)
+        If strItemTemplate.IndexOf("[DESCRIPTION:") >= 0 Then
+            While (strItemTemplate.IndexOf("[DESCRIPTION:") >= 0)
                 Dim strTitle As String
                 Dim intFoundLenth As Integer = "[DESCRIPTION:".Length
                 Dim intFoundPosition As Integer = strItemTemplate.IndexOf("[DESCRIPTION:")
@@ -357,8 +357,8 @@ Public MustInherit Class FreeContentList
         strTemplate = strTemplate.Replace("[DESCRIPTION]", System.Web.HttpUtility.HtmlEncode(objPhotoInfo.Description))
 
         'Process safe title
-        If (strTemplate.IndexOf("[SAFETITLE]") > 0) Then strTemplate = strTemplate.Replace("[SAFETITLE]", System.Web.HttpUtility.HtmlEncode(objPhotoInfo.Title.Replace("'", "")))
-        If (strTemplate.IndexOf("[SAFEDESCRIPTION]") > 0) Then strTemplate = strTemplate.Replace("[SAFEDESCRIPTION]", System.Web.HttpUtility.HtmlEncode(objPhotoInfo.Description.Replace("'", "")))
+        If (strTemplate.IndexOf("[SAFETITLE]") >= 0) Then strTemplate = strTemplate.Replace("[SAFETITLE]", System.Web.HttpUtility.HtmlEncode(objPhotoInfo.Title.Replace("'", "")))
+        If (strTemplate.IndexOf("[SAFEDESCRIPTION]") >= 0) Then strTemplate = strTemplate.Replace("[SAFEDESCRIPTION]", System.Web.HttpUtility.HtmlEncode(objPhotoInfo.Description.Replace("'", "")))
 
         'Parse logo link
         strLink = "AlbumId=" & objPhotoInfo.AlbumId.ToString & "&PhotoId=" & objPhotoInfo.ItemId.ToString
@@ -367,38 +367,38 @@ Public MustInherit Class FreeContentList
         End If
         strTemplate = strTemplate.Replace("[LINK]", NavigateURL(fromTab, "", strLink))
 
-        If (strTemplate.IndexOf("[LINKTO]") > 0) Then strTemplate = strTemplate.Replace("[LINKTO]", objPhotoInfo.SafeLink)
+        If (strTemplate.IndexOf("[LINKTO]") >= 0) Then strTemplate = strTemplate.Replace("[LINKTO]", objPhotoInfo.SafeLink)
 
         strTemplate = strTemplate.Replace("[CREATEDDATE]", Utility.FriendlyDateTime(objPhotoInfo.CreatedDate))
         strTemplate = strTemplate.Replace("[PHOTOID]", objPhotoInfo.ItemId.ToString)
-        If strTemplate.IndexOf("[AUTHOR]") > 0 Then
+        If strTemplate.IndexOf("[AUTHOR]") >= 0 Then
             Try
                 strTemplate = strTemplate.Replace("[AUTHOR]", Utility.GetUserName(objPhotoInfo.CreatedByUser, PortalId))
             Catch objException As Exception
                 strTemplate = strTemplate.Replace("[AUTHOR]", "")
             End Try
         End If
-        If strTemplate.IndexOf("[AUTHORID]") > 0 Then
+        If strTemplate.IndexOf("[AUTHORID]") >= 0 Then
             strTemplate = strTemplate.Replace("[AUTHORID]", objPhotoInfo.CreatedByUser.ToString)
         End If
         objAlbumInfo = AlbumController.Get(objPhotoInfo.AlbumId)
-        If strTemplate.IndexOf("[ALBUMTITLE]") > 0 Then
+        If strTemplate.IndexOf("[ALBUMTITLE]") >= 0 Then
             strTemplate = strTemplate.Replace("[ALBUMTITLE]", System.Web.HttpUtility.HtmlEncode(objAlbumInfo.Title))
         End If
-        If strTemplate.IndexOf("[ALBUMID]") > 0 Then
+        If strTemplate.IndexOf("[ALBUMID]") >= 0 Then
             strTemplate = strTemplate.Replace("[ALBUMID]", objAlbumInfo.ItemId.ToString)
         End If
-        If strTemplate.IndexOf("[ALBUMDESCRIPTION]") > 0 Then
+        If strTemplate.IndexOf("[ALBUMDESCRIPTION]") >= 0 Then
             strTemplate = strTemplate.Replace("[ALBUMDESCRIPTION]", System.Web.HttpUtility.HtmlEncode(objAlbumInfo.Description))
         End If
-        If strTemplate.IndexOf("[AVERAGERATING]") > 0 Then
+        If strTemplate.IndexOf("[AVERAGERATING]") >= 0 Then
             If objPhotoInfo.AverageRating > 0 Then
                 strTemplate = strTemplate.Replace("[AVERAGERATING]", objPhotoInfo.AverageRating.ToString)
             Else
                 strTemplate = strTemplate.Replace("[AVERAGERATING]", Localize("NotRated"))
             End If
         End If
-        If strTemplate.IndexOf("[TOTALRATINGS]") > 0 Then
+        If strTemplate.IndexOf("[TOTALRATINGS]") >= 0 Then
             strTemplate = strTemplate.Replace("[TOTALRATINGS]", objPhotoInfo.TotalRatings.ToString)
         End If
         If (strTemplate.IndexOf("[CREATEDDATE:") >= 0) Then
@@ -410,24 +410,24 @@ Public MustInherit Class FreeContentList
 
             End Try
         End If
-        If strTemplate.IndexOf("[TAKENDATE]") > 0 Then
+        If strTemplate.IndexOf("[TAKENDATE]") >= 0 Then
             strTemplate = strTemplate.Replace("[TAKENDATE]", objPhotoInfo.TakenDate.ToShortDateString)
         End If
-        If strTemplate.IndexOf("[TAKENTIME]") > 0 Then
+        If strTemplate.IndexOf("[TAKENTIME]") >= 0 Then
             strTemplate = strTemplate.Replace("[TAKENTIME]", objPhotoInfo.TakenDate.ToShortTimeString)
         End If
-        If strTemplate.IndexOf("[LATITUDE]") > 0 Or strTemplate.IndexOf("[LONGITUDE]") > 0 Then
+        If strTemplate.IndexOf("[LATITUDE]") >= 0 Or strTemplate.IndexOf("[LONGITUDE]") >= 0 Then
             strTemplate = strTemplate.Replace("[LATITUDE]", objPhotoInfo.GPSLatitude.ToString)
             strTemplate = strTemplate.Replace("[LONGITUDE]", objPhotoInfo.GPSLongitude.ToString)
         End If
-        If strTemplate.IndexOf("[TAKENDAYSAGO]") > 0 Then
+        If strTemplate.IndexOf("[TAKENDAYSAGO]") >= 0 Then
             If objPhotoInfo.TakenDate = Nothing Then
                 strTemplate = strTemplate.Replace("[TAKENDAYSAGO]", "-1")
             Else
                 strTemplate = strTemplate.Replace("[TAKENDAYSAGO]", DateDiff(DateInterval.Day, objPhotoInfo.TakenDate, Date.Now).ToString)
             End If
         End If
-        While (strTemplate.IndexOf("[DESCRIPTION:") > 0)
+        While (strTemplate.IndexOf("[DESCRIPTION:") >= 0)
             Dim intFoundLenth As Integer = "[DESCRIPTION:".Length
             Dim intFoundPosition As Integer = strTemplate.IndexOf("[DESCRIPTION:")
             Dim intEndPosition As Integer = strTemplate.IndexOf("]", intFoundPosition)
@@ -439,7 +439,7 @@ Public MustInherit Class FreeContentList
             End If
             strTemplate = strTemplate.Substring(0, intFoundPosition) & System.Web.HttpUtility.HtmlEncode(strItemDescription) & strTemplate.Substring(intEndPosition + 1)
         End While
-        If strTemplate.IndexOf("[TAGS]") > 0 Then
+        If strTemplate.IndexOf("[TAGS]") >= 0 Then
             Dim objModule As Entities.Modules.ModuleInfo = New Entities.Modules.ModuleController().GetModule(objAlbumInfo.ModuleId, -1)
             Dim strTags As String = ""
             Dim objTags As ArrayList = objPhotoInfo.Tags
@@ -466,7 +466,7 @@ Public MustInherit Class FreeContentList
     End Sub
 
     Public Shared Sub ProcessCustomThumbToken(ByRef strTemplate As String, ByVal objAlbumInfo As AlbumInfo, ByVal objPhotoInfo As PhotoInfo, ByVal portalSettings As DotNetNuke.Entities.Portals.PortalSettings, ByVal intLinkedModule As Integer)
-        If strTemplate.IndexOf("[CUSTOMTHUMB:") > 0 Then
+        If strTemplate.IndexOf("[CUSTOMTHUMB:") >= 0 Then
             Try
                 Dim strThumbnailFolder As String = strTemplate.Substring(strTemplate.IndexOf("[CUSTOMTHUMB:") + "[CUSTOMTHUMB:".Length)
                 strThumbnailFolder = strThumbnailFolder.Substring(0, strThumbnailFolder.IndexOf("]")).Trim

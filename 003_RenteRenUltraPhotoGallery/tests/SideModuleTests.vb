@@ -62,6 +62,10 @@ Public Class SideModuleTests
             c.Submit(s & "btnUpdate", Fields(s & "txtHtmlHeader", "<ul class=""mine"">", s & "txtHtmlBody", "<li>[TITLE] #[ALBUMID]</li>", s & "txtHtmlSeparator", "", s & "txtHtmlFooter", "</ul>"))
             c.Get(PageUrl(page))
             Assert.Matches("<ul class=""mine"">(<li>[^<]*</li>)*<li>" & title & " #" & album & "</li>", c.Html)
+            c.Get(SettingsUrl(page))
+            c.Submit(s & "btnUpdate", Fields(s & "txtHtmlBody", "[OWNERID]:[TITLE]|"))
+            c.Get(PageUrl(page))
+            Assert.Contains(Int("SELECT Owner FROM Renteren_upg_album WHERE ItemId = @p0", album) & ":" & title & "|", c.Html)
         Finally
             SiteClient.Sql("DELETE FROM ModuleSettings WHERE ModuleID = @p0", page(1))
             ClearItems()
