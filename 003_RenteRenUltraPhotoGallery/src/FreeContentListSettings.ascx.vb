@@ -193,7 +193,11 @@ Public MustInherit Partial Class FreeContentListSettings
         ' When switching to custom on postback, the selected core template files are copied
         ' into the text boxes as a starting point. Anything already typed is overwritten.
         If pnlCustomTemplates.Visible And Page.IsPostBack Then
-            Dim templateFolder As String = ModulePath & "DisplayTemplates/" & cboContentType.SelectedValue & "/" & cboCoreTemplates.SelectedValue & "/"
+            Dim ContentType As String = cboContentType.SelectedValue
+            If ContentType = "Medias" Or ContentType = "Videos" Or ContentType = "Audios" Or ContentType = "Flashs" Then
+                ContentType = "Photos"
+            End If
+            Dim templateFolder As String = ModulePath & "DisplayTemplates/" & ContentType & "/" & cboCoreTemplates.SelectedValue & "/"
 
             txtHtmlHeader.Text = Utility.ReadText(Server.MapPath(templateFolder & "Header.txt"))
             txtHtmlBody.Text = Utility.ReadText(Server.MapPath(templateFolder & "Body.txt"))
