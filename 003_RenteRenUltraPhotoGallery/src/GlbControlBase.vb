@@ -361,7 +361,7 @@ Public Class GlbControlBase
 		Return _lastAlbumPath
 	End Function
 
-	Public Sub FormatedFilePaths(ByVal objPhotoInfo As PhotoInfo, ByRef strLarge As String, ByRef strThumbnail As String, ByVal strRes As String)
+	Public Sub FormatedFilePaths(ByVal objPhotoInfo As PhotoInfo, ByRef strLarge As String, ByRef strThumbnail As String, ByRef strRes As String)
 		strLarge = objPhotoInfo.Src
 		strThumbnail = objPhotoInfo.TnSrc
 		strRes = objPhotoInfo.ResName
@@ -370,7 +370,7 @@ Public Class GlbControlBase
 		If strThumbnail = "" Then strThumbnail = strLarge
 		If Not Utility.IsURL(strThumbnail) Then strThumbnail = GetAlbumPath(objPhotoInfo.AlbumId) + "thumbs/" + strThumbnail
 		If Not strLarge = "" And Not Utility.IsURL(strLarge) Then strLarge = GetAlbumPath(objPhotoInfo.AlbumId) + strLarge
-		If Not strLarge = "" And Not Utility.IsURL(strRes) Then strRes = GetAlbumPath(objPhotoInfo.AlbumId) + "Downloads/" + strRes
+		If Not strRes = "" And Not Utility.IsURL(strRes) Then strRes = GetAlbumPath(objPhotoInfo.AlbumId) + "Downloads/" + strRes
 	End Sub
 
 	Public ReadOnly Property PreferedProfileProvider() As RenteRen.Profile.ProfileProvider
