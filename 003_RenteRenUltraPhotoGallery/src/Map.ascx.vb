@@ -61,7 +61,7 @@ Partial Public MustInherit Class Map
         Dim photoId As Integer = Utility.SafeParse(args(1))
         Dim photo As PhotoInfo = PhotoController.Get(photoId)
 
-        If mode = "mark" Then
+        If mode = "mark" AndAlso IsEditable Then
             Dim lati As Decimal = Utility.SafeToDecimal(args(2))
             Dim longi As Decimal = Utility.SafeToDecimal(args(3))
             photo.GPSLatitude = lati
@@ -75,7 +75,7 @@ Partial Public MustInherit Class Map
         FormatedFilePaths(photo, strPhotoPath, strTnPath, strDimPath)
 
         Dim ret As String = photo.GPSLatitude.ToString & "|" & photo.GPSLongitude.ToString & "|" & strTnPath & "|" _
-            & "<p class='SubSubHead'>" & photo.Title & "<p class='Normal'>" & Utility.GetUserName(photo.CreatedByUser, PortalId) _
+            & "<p class='SubSubHead'>" & HttpUtility.HtmlEncode(photo.Title) & "<p class='Normal'>" & Utility.GetUserName(photo.CreatedByUser, PortalId) _
             & "<br>" & photo.TakenDate.ToShortDateString & " " & photo.TakenDate.ToShortTimeString
 
         Return ret
