@@ -778,7 +778,7 @@ Public MustInherit Class ModuleSettings
 
     ''' <summary>
     ''' With no file, an empty file or an unsupported image type, the handler returns without a
-    ''' message. The old watermark is deleted before the new one is uploaded.
+    ''' message. An old watermark with another name is deleted after the new one is uploaded.
     ''' </summary>
     Private Sub btnUploadWatermark_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnUploadWatermark.Click
         If fileWatermark.PostedFile Is Nothing Then
@@ -794,9 +794,9 @@ Public MustInherit Class ModuleSettings
             Exit Sub
         End If
 
-        ' delete existing watermark.
+        ' delete existing watermark when the new file has the same name.
         Dim oldWatermark As String = Me(UPGSettingKey_String.WatermarkImage)
-        If oldWatermark <> "" Then
+        If oldWatermark <> "" AndAlso String.Compare(oldWatermark, fileName, True) = 0 Then
             Utility.DeleteFile(PortalSettings.HomeDirectoryMapPath & ServerPath & "\", Me(UPGSettingKey_String.WatermarkImage))
         End If
 
@@ -805,6 +805,9 @@ Public MustInherit Class ModuleSettings
         ' An empty error code means the upload succeeded, and only then is the new name stored
         ' and shown.
         If errorCode = "" Then
+            If oldWatermark <> "" AndAlso String.Compare(oldWatermark, fileName, True) <> 0 Then
+                Utility.DeleteFile(PortalSettings.HomeDirectoryMapPath & ServerPath & "\", oldWatermark)
+            End If
             Me(UPGSettingKey_String.WatermarkImage) = fileName
             Settings(UPGSettingKey_String.WatermarkImage.ToString()) = fileName
             BindWatermark(fileName)
