@@ -50,7 +50,7 @@ Public Class MyQuickSort
 	''' CreationTime is later than createdBefore, or high + 1 when none is.
 	''' </summary>
 	Public Shared Function GetNewFilesIndex(ByVal arr() As System.IO.FileInfo, ByVal createdBefore As Date) As Integer
-		If arr.Length = 0 Then Return 1
+		If arr.Length = 0 Then Return 0
 
 		Dim low As Integer = 0
 		Dim high As Integer = arr.Length - 1
@@ -74,7 +74,8 @@ Public Class MyQuickSort
 			End If
 		End While
 
-		Return low
+		If arr(low).CreationTime > createdBefore Then Return low
+		Return low + 1
 	End Function
 
 End Class
