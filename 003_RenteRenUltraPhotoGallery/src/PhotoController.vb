@@ -253,6 +253,10 @@ Public Class PhotoController
             Return objPhoto.ItemId
 
         Catch ex As Exception
+            If objPhoto.ItemId > 0 Then
+                DotNetNuke.Services.Exceptions.Exceptions.LogException(ex)
+                Return objPhoto.ItemId
+            End If
             Return 0
         End Try
     End Function
@@ -595,7 +599,7 @@ Public Class PhotoController
         End If
         If longitude <> Nothing Then
             objPhotoInfo.GPSLongitude = ParseCoordinate(longitude)
-            If longitudeRef <> "E" Then objPhotoInfo.GPSLongitude *= -1
+            If longitudeRef = "W" Then objPhotoInfo.GPSLongitude *= -1
         End If
     End Sub
 
