@@ -50,7 +50,7 @@ Public Class PhotoExif
 
         Dim hash As New Hashtable
         Dim exif As New ExifReader
-        If strSrcPath.ToLower.StartsWith("http://") Then
+        If strSrcPath.ToLower.StartsWith("http://") OrElse strSrcPath.ToLower.StartsWith("https://") Then
             exif.Read(strSrcPath)
         Else
             strServerPath = Server.MapPath(strSrcPath)
