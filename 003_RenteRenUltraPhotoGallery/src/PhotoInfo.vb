@@ -340,6 +340,7 @@ Public Class PhotoInfo
                 ' The id starts after the seven characters of "FileID=".
                 Dim fileId As Integer = Utility.SafeParse(_link.Substring(7))
                 Dim fileInfo As FileInfo = objFileController.GetFileById(fileId, objPortalSettings.PortalId)
+                If fileInfo Is Nothing Then Return ""
                 Dim href As String = objPortalSettings.HomeDirectory & fileInfo.Folder & fileInfo.FileName
                 Return href
             Else
@@ -412,8 +413,8 @@ Public Class PhotoInfo
             ' TagString here can load tags from the store.
             If value.Replace("\,", ",") = TagString Then Exit Property
             ' Escaped commas are hidden behind a marker so the split on "," keeps them inside
-            ' their segment. The marker turns back into "\,", so the stored tag keeps the
-            ' backslash.
+            ' their segment. The marker turns back into ",", so the stored tag holds a plain
+            ' comma.
             Dim temp As String = value.Replace("\,", "[SPACE]")
             Dim segments As String() = temp.Split(","c)
             _tags = New ArrayList()
@@ -421,13 +422,13 @@ Public Class PhotoInfo
                 Dim tagObj As New TagInfo()
                 Dim tagText As String
                 If segments(i).IndexOf("[SPACE]") >= 0 Then
-                    tagText = segments(i).Replace("[SPACE]", "\,")
+                    tagText = segments(i).Replace("[SPACE]", ",")
                 Else
                     tagText = segments(i)
                 End If
                 tagObj.Tag = tagText.Trim()
                 ' Tags shorter than two characters after trimming are dropped; duplicates are
-                ' kept. "red, a, b\,c" gives "red" and "b\,c". An empty value clears all tags.
+                ' kept. "red, a, b\,c" gives "red" and "b,c". An empty value clears all tags.
                 If tagObj.Tag.Length >= 2 Then _tags.Add(tagObj)
             Next
             ' Set even when the new list matches the old one in content.

@@ -266,6 +266,11 @@ Public Class JobTests
             c.Get(Url("", "&Presentation=" & Uri.EscapeDataString(name)))
             Assert.True(c.Html.Contains("1.harbour.png") AndAlso c.Html.Contains("1.meadow.png"), name)
         Next
+        ' an item whose link names a file that is gone still shows
+        SiteClient.Sql("UPDATE Renteren_upg_photo SET Link = 'FileID=999999' WHERE AlbumId = @p0", album)
+        c.Get(Url("", "&Presentation=SmoothGallery"))
+        Assert.Contains("1.harbour.png", c.Html)
+        SiteClient.Sql("UPDATE Renteren_upg_photo SET Link = '' WHERE AlbumId = @p0", album)
         Dim cache As String = SitePath("Portals/0/UltraPhotoGallery/" & ModuleId & "/Cache/")
         For Each name As String In {"MacStyle", "RandomPosition", "SideNav", "ThreeDCarousel", "TiltViewer"}
             c.Get(Url("", "&Presentation=" & name))
