@@ -30,8 +30,8 @@ Public MustInherit Class PhotoStack
                     End If
 
                     html.Append("<img src='" + strLogoURL + "' alt='' />")
-                    html.Append("<div class='ps_desc'><h2>" + album.Title + "</h2>")
-                    html.Append("<span>" + album.Description + "</span>")
+                    html.Append("<div class='ps_desc'><h2>" + System.Web.HttpUtility.HtmlEncode(album.Title) + "</h2>")
+                    html.Append("<span>" + System.Web.HttpUtility.HtmlEncode(album.Description) + "</span>")
                     html.Append("</div>")
                     html.Append("<div class='ps_images' style='display:none;'>")
                     Dim photos As ArrayList = ListPhotos(album.ItemId, 0, False)
