@@ -34,14 +34,14 @@ Namespace Presentation
                     backgroundName = IO.Path.GetFileName(background.PostedFile.FileName)
                     ' check image type
                     If IO.Path.GetExtension(backgroundName).ToLower = ".jpg" Or IO.Path.GetExtension(backgroundName).ToLower = ".jpeg" Or IO.Path.GetExtension(backgroundName).ToLower = ".png" Then
-                        ' The previous file is deleted before the upload. The attribute changes
+                        ' The previous file is deleted after a successful upload. The attribute changes
                         ' only when UploadFile returns an empty result.
                         Dim oldImagePath As String = GetAttribute("background")
-                        If (oldImagePath <> "") Then
-                            Utility.DeleteFile(UMGModuleRootMapped, IO.Path.GetFileName(oldImagePath))
-                        End If
                         Dim uploadResult As String = FileSystemUtils.UploadFile(UMGModuleRootMapped, background.PostedFile, False)
                         If uploadResult = "" Then
+                            If (oldImagePath <> "") AndAlso Not String.Equals(IO.Path.GetFileName(oldImagePath), backgroundName, StringComparison.OrdinalIgnoreCase) Then
+                                Utility.DeleteFile(UMGModuleRootMapped, IO.Path.GetFileName(oldImagePath))
+                            End If
                             SetAttribute("background", UMGModuleRoot & backgroundName)
                         End If
                     End If
