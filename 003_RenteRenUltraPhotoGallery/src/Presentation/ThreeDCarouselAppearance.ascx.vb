@@ -82,13 +82,13 @@ Public Class ThreeDCarouselAppearance
                 ' and the current logo is kept.
                 If Path.GetExtension(strFileName).ToLower = ".jpg" Or Path.GetExtension(strFileName).ToLower = ".jpeg" Or Path.GetExtension(strFileName).ToLower = ".png" Then
                     Dim LogoFileName As String = GetAttribute("logo")
-                    If LogoFileName <> "" Then
-                        ' The old image is removed before the new upload runs.
-                        Utility.DeleteFile(UMGModuleRootMapped, Path.GetFileName(LogoFileName))
-                    End If
 
                     Dim strError As String = FileSystemUtils.UploadFile(UMGModuleRootMapped, fileLogo.PostedFile, False)
                     If strError = "" Then
+                        ' The old image is removed after the new upload succeeds.
+                        If LogoFileName <> "" AndAlso Not String.Equals(Path.GetFileName(LogoFileName), strFileName, StringComparison.OrdinalIgnoreCase) Then
+                            Utility.DeleteFile(UMGModuleRootMapped, Path.GetFileName(LogoFileName))
+                        End If
                         ' Set only when UploadFile returns an empty error string. For example,
                         ' "logo.png" is stored as UMGModuleRoot & "logo.png".
                         SetAttribute("logo", UMGModuleRoot & strFileName)
@@ -103,12 +103,12 @@ Public Class ThreeDCarouselAppearance
                 ' Same rule as the logo. Both images share the module root folder.
                 If Path.GetExtension(strFileName).ToLower = ".jpg" Or Path.GetExtension(strFileName).ToLower = ".jpeg" Or Path.GetExtension(strFileName).ToLower = ".png" Then
                     Dim LogoFileName As String = GetAttribute("background")
-                    If LogoFileName <> "" Then
-                        Utility.DeleteFile(UMGModuleRootMapped, Path.GetFileName(LogoFileName))
-                    End If
 
                     Dim strError As String = FileSystemUtils.UploadFile(UMGModuleRootMapped, fileBackground.PostedFile, False)
                     If strError = "" Then
+                        If LogoFileName <> "" AndAlso Not String.Equals(Path.GetFileName(LogoFileName), strFileName, StringComparison.OrdinalIgnoreCase) Then
+                            Utility.DeleteFile(UMGModuleRootMapped, Path.GetFileName(LogoFileName))
+                        End If
                         SetAttribute("background", UMGModuleRoot & strFileName)
                     End If
 
