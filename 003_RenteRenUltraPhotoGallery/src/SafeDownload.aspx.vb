@@ -57,9 +57,9 @@ Public Class SafeDownload
             Dim DownloadId As String = Request.QueryString("DownloadId")
 
             If Src <> "" Then
-                Return "Save.aspx?alias=" & [Alias] & "&Src=" & Src
+                Return "Save.aspx?alias=" & HttpUtility.UrlEncode([Alias]) & "&Src=" & HttpUtility.UrlEncode(Src)
             ElseIf DownloadId <> "" Then
-                Return "Download.aspx?alias=" & [Alias] & "&DownloadId=" & DownloadId
+                Return "Download.aspx?alias=" & HttpUtility.UrlEncode([Alias]) & "&DownloadId=" & HttpUtility.UrlEncode(DownloadId)
             Else
                 Return ""
             End If
@@ -80,7 +80,7 @@ Public Class SafeDownload
             Exit Sub
         End If
         Me.lblContentType.Text = objArtifact.ResContentType
-        Me.lblDownloadName.Text = objArtifact.ResOriginalName
+        Me.lblDownloadName.Text = HttpUtility.HtmlEncode(objArtifact.ResOriginalName)
         Me.lblFileSize.Text = FormatFileSize(objArtifact.ResSize)
         Me.lblDownloadTimes.Text = objArtifact.ResDownloads.ToString
 
