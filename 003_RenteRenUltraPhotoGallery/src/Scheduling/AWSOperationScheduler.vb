@@ -107,20 +107,33 @@ Namespace Scheduling
                 Dim objects As ArrayList = Me.GetUploadItems()
 
                 ' process items in parallel
+                Dim results As New ArrayList
                 For i As Integer = 0 To objects.Count - 1
-                    ' Calls are not awaited. DoWork returns while uploads may still be running on
-                    ' thread-pool threads, so the counts and notes below describe items started,
-                    ' not items moved.
-                    uploadDelegate.BeginInvoke(CType(objects(i), UploadItem), Nothing, Nothing)
+                    ' Calls run on thread-pool threads and are awaited below, so an exception
+                    ' thrown by an upload is observed and counted.
+                    results.Add(uploadDelegate.BeginInvoke(CType(objects(i), UploadItem), Nothing, Nothing))
+                Next
+                Dim failedCount As Integer = 0
+                For Each ar As IAsyncResult In results
+                    Try
+                        uploadDelegate.EndInvoke(ar)
+                    Catch ex As Exception
+                        failedCount += 1
+                        Me.logHandler.Log(ex.ToString())
+                        DotNetNuke.Services.Exceptions.Exceptions.LogException(ex)
+                    End Try
                 Next
 
                 ' update schedule status
-                Me.ScheduleHistoryItem.Succeeded = True
+                Me.ScheduleHistoryItem.Succeeded = (failedCount = 0)
                 Me.ScheduleHistoryItem.AddLogNote("tried to move " & objects.Count.ToString & " items to amazon s3")
+                If failedCount > 0 Then
+                    Me.ScheduleHistoryItem.AddLogNote(failedCount.ToString & " items failed")
+                End If
 
             Catch ex As Exception
 
-                ' Succeeded stays True here too. The failure shows only through the log note,
+                ' Succeeded stays True here. The failure shows only through the log note,
                 ' Errored and the DNN exception log.
                 Me.ScheduleHistoryItem.Succeeded = True
                 Me.ScheduleHistoryItem.AddLogNote("EXCEPTION: " & ex.Message)
@@ -251,18 +264,23 @@ Namespace Scheduling
         ''' instead of fetching it again.
         ''' </summary>
         Private previousAlbum As New AlbumInfo
+        Private ReadOnly previousAlbumLock As New Object
         Private Function GetPortalInfo(ByVal item As UploadItem) As DotNetNuke.Entities.Portals.PortalInfo
 
             If item.ItemType = UploadItemType.A Then
                 Return GetCachedPortalInfo(CType(item.Item, AlbumInfo).PortalId)
             Else
-                If Me.previousAlbum.ItemId <> CType(item.Item, PhotoInfo).AlbumId Then
-                    Me.previousAlbum = AlbumController.Get(CType(item.Item, PhotoInfo).AlbumId)
-                End If
+                Dim album As AlbumInfo
+                SyncLock Me.previousAlbumLock
+                    If Me.previousAlbum.ItemId <> CType(item.Item, PhotoInfo).AlbumId Then
+                        Me.previousAlbum = AlbumController.Get(CType(item.Item, PhotoInfo).AlbumId)
+                    End If
+                    album = Me.previousAlbum
+                End SyncLock
                 ' Side effect: the photo item takes its module id from the album. UploadUMGItem
                 ' later uses that id for the FileSystemController.
-                item.ModuleId = Me.previousAlbum.ModuleId
-                Return GetCachedPortalInfo(Me.previousAlbum.PortalId)
+                item.ModuleId = album.ModuleId
+                Return GetCachedPortalInfo(album.PortalId)
             End If
 
         End Function
@@ -484,6 +502,7 @@ Namespace Scheduling
                         PhotoController.Update(fc, photo)
                     Catch ex As Exception
                         Me.logHandler.Log(ex.ToString())
+                        Exit Sub
                     End Try
 
                     ' delete local file
@@ -524,7 +543,7 @@ Namespace Scheduling
                 ' Closed at once so the connection goes back to the shared limit of 20.
                 listResponse.DataStream.Close()
                 If listResponse.StatusCode = Net.HttpStatusCode.TemporaryRedirect Then
-                    redirectUrl = listResponse.Headers("Location").ToString + filename.Replace(" "c, "_"c)
+                    redirectUrl = listResponse.Headers("Location").ToString
                 End If
                 key = filename
                 ' Example: portalHome "Portals/0", file "Portals/0/UltraPhotoGallery/12/tn/a
@@ -548,7 +567,7 @@ Namespace Scheduling
                 awsRequest.Headers.Add("x-amz-acl", "public-read")
                 awsRequest.LoadStreamWithFile(basePath & filename.Replace("/", "\"))
                 If Not redirectUrl Is Nothing Then
-                    awsRequest.RedirectUrl = redirectUrl
+                    awsRequest.RedirectUrl = redirectUrl & key
                 End If
                 awsResponse = GetQuery().ObjectAdd(awsRequest)
                 awsResponse.DataStream.Close()
