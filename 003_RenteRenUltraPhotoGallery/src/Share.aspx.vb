@@ -131,6 +131,7 @@ Public Class Share
 				lblSendResult.Text = Localization.GetString("Failure", LocalResourceFile) & "<p class=NormalRed>" & strResult
 			End If
 		Catch ex As Exception
+			DotNetNuke.Services.Exceptions.Exceptions.LogException(ex)
 			lblSendResult.Text = Localization.GetString("Failure", LocalResourceFile)
 		End Try
 
@@ -188,11 +189,11 @@ Public Class Share
 			If strString.IndexOf("[PERSONALMESSAGE]") >= 0 Then
 				strString = strString.Replace("[PERSONALMESSAGE]", EncodeForMail(txtPersonalMessage.Text))
 			End If
-			If strString.IndexOf("[THUMBNAILURL]") >= 0 Then
+			If strString.IndexOf("[THUMBNAIL]") >= 0 Or strString.IndexOf("[THUMBNAILURL]") >= 0 Then
 				If imgThumbnail.Visible Then
-					strString = strString.Replace("[THUMBNAILURL]", "<img border='0' src='" & imgThumbnail.ImageUrl & "'>")
+					strString = strString.Replace("[THUMBNAILURL]", "<img border='0' src='" & imgThumbnail.ImageUrl & "'>").Replace("[THUMBNAIL]", "<img border='0' src='" & imgThumbnail.ImageUrl & "'>")
 				Else
-					strString = strString.Replace("[THUMBNAILURL]", "")
+					strString = strString.Replace("[THUMBNAILURL]", "").Replace("[THUMBNAIL]", "")
 				End If
 			End If
 			If strString.IndexOf("[PORTALLOGOURL]") >= 0 Then
