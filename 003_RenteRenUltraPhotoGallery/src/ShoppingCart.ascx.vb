@@ -175,7 +175,7 @@ Public MustInherit Class ShoppingCart
 
 			Try
 				Dim ItemPrice As Decimal = Utility.GetItemPrice(itmObj.PhotoId)
-				html &= "<tr><td class=" & cssClass & ">" & c & "</td><td class=" & cssClass & "><img src=""" & System.Web.HttpUtility.HtmlEncode(itmObj.Tn) & """></td><td class=" & cssClass & "><span class=CartItem_ItemHeader>" & itmObj.Title & "</span><br>" & itmObj.Description & "</td><td class=" & cssClass & " align=right>" & Utility.FormatMoney(ItemPrice, currency, False) & "</td></tr>"
+				html &= "<tr><td class=" & cssClass & ">" & c & "</td><td class=" & cssClass & "><img src=""" & System.Web.HttpUtility.HtmlEncode(itmObj.Tn) & """></td><td class=" & cssClass & "><span class=CartItem_ItemHeader>" & System.Web.HttpUtility.HtmlEncode(itmObj.Title) & "</span><br>" & System.Web.HttpUtility.HtmlEncode(itmObj.Description) & "</td><td class=" & cssClass & " align=right>" & Utility.FormatMoney(ItemPrice, currency, False) & "</td></tr>"
 				total += ItemPrice
 			Catch exc As Exception
 			End Try
