@@ -133,7 +133,7 @@ Public MustInherit Class ShoppingCartConfirm
                 ' The terms come HTML-decoded from the local resource, so markup saved by the
                 ' settings editor renders in the label.
                 Dim detail As String = Server.HtmlDecode(Localization.GetString("TermsDetail", Me.LocalResourceFile))
-                If detail.IndexOf("[PORTALNAME]") > 0 Then
+                If detail.IndexOf("[PORTALNAME]") >= 0 Then
                     detail = detail.Replace("[PORTALNAME]", PortalSettings.PortalName)
                 End If
                 If detail.IndexOf("[PORTALNAME]") > 0 Then
