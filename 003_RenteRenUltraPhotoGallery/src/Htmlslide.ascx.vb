@@ -62,8 +62,8 @@ Public MustInherit Class Htmlslide
                     Results.Append("<img class='image' " & imageSRC & "='" _
                                     & imagePath & "' alt='" & thumbImagePath & "' border='0' />")
                 End If
-                Results.Append("<div class='title'>" & photo.Title & "</div><div class='description'>" _
-                                & photo.Description & "</div>")
+                Results.Append("<div class='title'>" & System.Web.HttpUtility.HtmlEncode(photo.Title) & "</div><div class='description'>" _
+                                & System.Web.HttpUtility.HtmlEncode(photo.Description) & "</div>")
                 Results.Append("<div class='takendate'>" & takenDateText & "</div>")
 
 

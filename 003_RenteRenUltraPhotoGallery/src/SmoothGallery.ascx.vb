@@ -71,7 +71,7 @@ Public MustInherit Class SmoothGallery
                     sb.Append("<div id='gallery" & oAlbum.ItemId.ToString & "' class='galleryElement'>" & vbCrLf)
 
                     ' add title
-                    sb.Append("<h2>" & oAlbum.Title & "</h2>" & vbCrLf)
+                    sb.Append("<h2>" & HttpUtility.HtmlEncode(oAlbum.Title) & "</h2>" & vbCrLf)
 
                     ' loop and add photos
                     For c As Integer = 0 To photos.Count - 1
@@ -90,7 +90,7 @@ Public MustInherit Class SmoothGallery
 
                         ' photo title
                         Dim imgHeader As String
-                        imgHeader = "<h3>" & oPhoto.Title
+                        imgHeader = "<h3>" & HttpUtility.HtmlEncode(oPhoto.Title)
 
                         ' is there a link.
                         Dim Link As String
@@ -103,7 +103,7 @@ Public MustInherit Class SmoothGallery
                         sb.Append(imgHeader)
 
                         'add photo description
-                        sb.Append("<p>" & oPhoto.Description & "</p>" & vbCrLf)
+                        sb.Append("<p>" & HttpUtility.HtmlEncode(oPhoto.Description) & "</p>" & vbCrLf)
 
                         'onclickaction
                         Dim TargerUrl As String = ""
