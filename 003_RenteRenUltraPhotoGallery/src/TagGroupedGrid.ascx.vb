@@ -32,7 +32,7 @@ Public MustInherit Class TagGroupedGrid
 
     Public ReadOnly Property TagList() As ArrayList
         Get
-            Dim tagString As String = MyBase.ModuleUserSetting("TGG_Tags")
+            Dim tagString As String = Me("TGG_Tags")
             tagString = tagString.Trim
             If tagString = "" Then
                 Return New ArrayList()

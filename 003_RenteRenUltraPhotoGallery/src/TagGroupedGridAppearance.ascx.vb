@@ -55,11 +55,11 @@ Public MustInherit Class TagGroupedGridAppearance
             ' Controls are filled only on the first request, so the values a user posts back
             ' are not overwritten before btnSave_Click reads them.
             If Not Page.IsPostBack Then
-                ctlTagPicker.Tags = Me("TGG_Tags")
-                MakeSelection(cboNumberOfImages, Me("TGG_NumberOfImages"))
-                MakeSelection(cboNumberOfImages2, Me("TGG_NumberOfImages2"))
-                txtMediaWidth.Text = Me("TGG_MediaWidth")
-                txtMediaHeight.Text = Me("TGG_MediaHeight")
+                ctlTagPicker.Tags = ModuleUserSetting("TGG_Tags")
+                MakeSelection(cboNumberOfImages, ModuleUserSetting("TGG_NumberOfImages"))
+                MakeSelection(cboNumberOfImages2, ModuleUserSetting("TGG_NumberOfImages2"))
+                txtMediaWidth.Text = ModuleUserSetting("TGG_MediaWidth")
+                txtMediaHeight.Text = ModuleUserSetting("TGG_MediaHeight")
             End If
         Catch exc As Exception
             DotNetNuke.Services.Exceptions.Exceptions.ProcessModuleLoadException(Me, exc)
@@ -67,13 +67,13 @@ Public MustInherit Class TagGroupedGridAppearance
     End Sub
 
     Private Sub btnSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSave.Click
-        Me("TGG_Tags") = ctlTagPicker.Tags
-        Me("TGG_NumberOfImages") = cboNumberOfImages.SelectedValue
-        Me("TGG_NumberOfImages2") = cboNumberOfImages2.SelectedValue
+        ModuleUserSetting("TGG_Tags") = ctlTagPicker.Tags
+        ModuleUserSetting("TGG_NumberOfImages") = cboNumberOfImages.SelectedValue
+        ModuleUserSetting("TGG_NumberOfImages2") = cboNumberOfImages2.SelectedValue
         ' Width and height are stored as the text of the parsed number rather than the raw
         ' input.
-        Me("TGG_MediaWidth") = Utility.SafeParse(txtMediaWidth.Text).ToString
-        Me("TGG_MediaHeight") = Utility.SafeParse(txtMediaHeight.Text).ToString
+        ModuleUserSetting("TGG_MediaWidth") = Utility.SafeParse(txtMediaWidth.Text).ToString
+        ModuleUserSetting("TGG_MediaHeight") = Utility.SafeParse(txtMediaHeight.Text).ToString
         ' Settings are written before SimpleReturn is called.
         SimpleReturn()
     End Sub
