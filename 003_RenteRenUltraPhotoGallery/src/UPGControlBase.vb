@@ -183,7 +183,9 @@ Public Class UPGControlBase
                     End If
                     ' Every outcome, None included, is stored, so later reads skip the role and
                     ' album checks.
-                    userPermissionCenter.Add(UserInfo.UserID, _userPermission)
+                    SyncLock userPermissionCenter.SyncRoot
+                        userPermissionCenter(UserInfo.UserID) = _userPermission
+                    End SyncLock
                     DataCache.SetCache(key, userPermissionCenter)
                 End If
             End If
@@ -303,7 +305,7 @@ Public Class UPGControlBase
             Else
                 ' Per-user presentation keys append the user id. For example, user 42 reads
                 ' "PreferedPresentation42".
-                Dim picKey As String = UPGSettingKey_String.PreferedPresentation.ToString & Me.UserId.ToString
+                Dim picKey As String = UPGSettingKey_String.PreferedPresentation.ToString & Me.UserKeyId.ToString
                 Dim picName As String = Me.UPGSetting(picKey)
                 If picName = "" Then
                     Return Me.GalleryWidth
@@ -336,7 +338,7 @@ Public Class UPGControlBase
             If Me.GalleryMode <> RunMode.PersonalGallery Then
                 Return Me.GalleryHeight
             Else
-                Dim picKey As String = UPGSettingKey_String.PreferedPresentation.ToString & Me.UserId.ToString
+                Dim picKey As String = UPGSettingKey_String.PreferedPresentation.ToString & Me.UserKeyId.ToString
                 Dim picName As String = Me.UPGSetting(picKey)
                 If picName = "" Then
                     Return Me.GalleryHeight
@@ -539,7 +541,7 @@ Public Class UPGControlBase
             ' the user agent rules out Flash.
             Dim fallbackChoice As String = UPGSetting("FallbackChoice")
             If IsValidPresentation(fallbackChoice) Then
-                If IsClientSupportsFlash() = False And pi1.Category <> "Html" Then
+                If IsClientSupportsFlash() = False AndAlso (pi1 Is Nothing OrElse pi1.Category <> "Html") Then
                     For Each de As DictionaryEntry In Me.Presentations
                         Dim pi As PresentationInfo = CType(de.Value, PresentationInfo)
                         If pi.Name = fallbackChoice Then Return pi
@@ -570,6 +572,7 @@ Public Class UPGControlBase
 
             Dim agentList As ArrayList = Html5UserAgents
             Dim userAgent As String = Request.ServerVariables("HTTP_USER_AGENT")
+            If userAgent Is Nothing Then userAgent = ""
             ' A line holding only "*" turns on HTML5 for every browser.
             If agentList.Contains("*") Then
                 Return True
