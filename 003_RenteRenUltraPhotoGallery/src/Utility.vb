@@ -84,12 +84,15 @@ Public Class Utility
             homeDirectory = homeDirectory.Replace("\", "/")
             Dim objFileController As New Services.FileSystem.FileController
             Dim objFolderController As New Services.FileSystem.FolderController
-            Dim folder As Services.FileSystem.FolderInfo = objFolderController.GetFolder(portalSettings.PortalId, homeDirectory)
-            objFileController.DeleteFile(portalSettings.PortalId, strFileName, folder.FolderID, True)
-            ' Delete all files
-            If IO.File.Exists(homeDirectoryMapPath & homeDirectory & strFileName) Then
-                IO.File.Delete(homeDirectoryMapPath & homeDirectory & strFileName)
-            End If
+            Try
+                Dim folder As Services.FileSystem.FolderInfo = objFolderController.GetFolder(portalSettings.PortalId, homeDirectory)
+                If Not folder Is Nothing Then objFileController.DeleteFile(portalSettings.PortalId, strFileName, folder.FolderID, True)
+            Finally
+                ' Delete all files
+                If IO.File.Exists(homeDirectoryMapPath & homeDirectory & strFileName) Then
+                    IO.File.Delete(homeDirectoryMapPath & homeDirectory & strFileName)
+                End If
+            End Try
         Catch ex As Exception
         End Try
     End Sub
@@ -203,6 +206,7 @@ Public Class Utility
             sw = New StreamWriter(stmFile)
             sw.Write(strValue)
         Catch ex As Exception
+            Throw
         Finally
             If Not sw Is Nothing Then sw.Close()
             If Not stmFile Is Nothing Then stmFile.Close()
@@ -217,6 +221,7 @@ Public Class Utility
             sw = New StreamWriter(stmFile)
             sw.Write(xmlDoc.InnerXml)
         Catch ex As Exception
+            Throw
         Finally
             If Not sw Is Nothing Then sw.Close()
             If Not stmFile Is Nothing Then stmFile.Close()
@@ -225,10 +230,10 @@ Public Class Utility
 
     Public Shared Function GetUrlStream(ByVal strUrl As String) As Stream
         Dim retStream As Stream
-        Dim myReadStream As Stream
+        Dim myReadStream As Stream = Nothing
+        Dim httpResp As System.Net.HttpWebResponse = Nothing
         Try
             Dim httpReq As System.Net.HttpWebRequest
-            Dim httpResp As System.Net.HttpWebResponse
             httpReq = DirectCast(System.Net.WebRequest.Create(strUrl), System.Net.HttpWebRequest)
             httpResp = DirectCast(httpReq.GetResponse(), System.Net.HttpWebResponse)
             myReadStream = httpResp.GetResponseStream()
@@ -250,7 +255,11 @@ Public Class Utility
             msReturn.Position = 0
             retStream = msReturn
         Catch ex As Exception
+            If TypeOf ex Is WebException AndAlso Not DirectCast(ex, WebException).Response Is Nothing Then DirectCast(ex, WebException).Response.Close()
             retStream = Nothing
+        Finally
+            If Not myReadStream Is Nothing Then myReadStream.Close()
+            If Not httpResp Is Nothing Then httpResp.Close()
         End Try
         Return retStream
     End Function
@@ -476,13 +485,15 @@ Public Class Utility
         End If
         Dim key As String = userId.ToString
         Dim user As Entities.Users.UserInfo
-        If cachedUser.Contains(key) Then
-            user = DirectCast(cachedUser(key), Entities.Users.UserInfo)
-        Else
-            user = New Entities.Users.UserController().GetUser(portalId, userId)
-            cachedUser.Add(key, user)
-            DataCache.SetCache("CachedUser", cachedUser)
-        End If
+        SyncLock cachedUser
+            If cachedUser.Contains(key) Then
+                user = DirectCast(cachedUser(key), Entities.Users.UserInfo)
+            Else
+                user = New Entities.Users.UserController().GetUser(portalId, userId)
+                cachedUser.Add(key, user)
+                DataCache.SetCache("CachedUser", cachedUser)
+            End If
+        End SyncLock
         Return user
     End Function
 
