@@ -41,9 +41,15 @@ Public Class WebDotConfigController
         Dim objXMLElement As XmlElement
 
         Dim objXMLHandlersNode As XmlNode
-        ' The system.web/httpHandlers element must exist. If it is missing, AppendChild below
-        ' throws before anything is saved.
+        ' The system.web/httpHandlers element is created when it is missing.
         objXMLHandlersNode = objDoc.DocumentElement.SelectSingleNode("//system.web/httpHandlers")
+        If objXMLHandlersNode Is Nothing Then
+            Dim objSystemWebNode As XmlNode = objDoc.DocumentElement.SelectSingleNode("//system.web")
+            If objSystemWebNode Is Nothing Then
+                objSystemWebNode = objDoc.DocumentElement.AppendChild(objDoc.CreateElement("system.web"))
+            End If
+            objXMLHandlersNode = objSystemWebNode.AppendChild(objDoc.CreateElement("httpHandlers"))
+        End If
 
         ' There is no check for an existing entry, so each call appends another one.
         objXMLElement = objDoc.CreateElement("add")
