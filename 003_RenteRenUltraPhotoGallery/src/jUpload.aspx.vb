@@ -38,11 +38,14 @@ Public Class jUpload
         Dim objUser As DotNetNuke.Entities.Users.UserInfo = DotNetNuke.Entities.Users.UserController.GetUser(DotNetNuke.Entities.Portals.PortalController.GetCurrentPortalSettings.PortalId, intSessionKey, True)
         System.Web.HttpContext.Current.Items("UserInfo") = objUser
         Dim intAlbumId As Integer = Utility.SafeParse(Request.QueryString("AlbumId"))
-        If objUser.UserID < 0 Or intAlbumId < 0 Then
+        If objUser Is Nothing OrElse (objUser.UserID < 0 Or intAlbumId < 0) Then
             Exit Sub
         End If
 
         Dim objAlbumInfo As AlbumInfo = AlbumController.Get(intAlbumId)
+        If objAlbumInfo Is Nothing Then
+            Exit Sub
+        End If
         Dim objSettings As Hashtable = (New DotNetNuke.Entities.Modules.ModuleController).GetModuleSettings(Me.ModuleId)
         Dim objFileSystemController As New FileSystemController(Me.CurrentPortalSettings, objAlbumInfo.ModuleId)
         Dim strWaterMarkImage As String = CStr(objSettings(UPGSettingKey_String.WatermarkImage.ToString))
@@ -104,13 +107,16 @@ Public Class jUpload
                 oStream = File.OpenWrite(filename)
             End If
 
-            oStream.Position = oStream.Length 'Tack file on to existing file.
-            byBuffer = base64b(System.Text.Encoding.UTF8.GetString(uploadPackage.package))
-            oStream.Write(byBuffer, 0, byBuffer.Length) 'write it to the file
+            Try
+                oStream.Position = oStream.Length 'Tack file on to existing file.
+                byBuffer = base64b(System.Text.Encoding.UTF8.GetString(uploadPackage.package))
+                oStream.Write(byBuffer, 0, byBuffer.Length) 'write it to the file
 
 
-            oStream.Flush()
-            oStream.Close()
+                oStream.Flush()
+            Finally
+                oStream.Close()
+            End Try
 
             Me.Response.Write("OK")
             Me.Response.Flush()
