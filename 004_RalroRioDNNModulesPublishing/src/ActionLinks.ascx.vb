@@ -35,7 +35,7 @@ Public Class _ActionLinks
 
 #Region " Private Members "
 
-    Private _articleID As Integer ' article to show associated links for
+    Private _articleID As Integer = -1 ' article to show associated links for
     Private _printTemplate As String
 
     Private _showEmail As Boolean
