@@ -15,7 +15,7 @@ Namespace ArticleDetailControls
         End Sub
 
         Public Overrides Sub LoadData()
-            linkPrint.HRef = ResolveUrl("~/DesktopModules/RalroRioPublish/ArticleDetail/ArticleDetailPrint.aspx?") & "ArticleID=" & ArticleID.ToString & "&amp;Template=" & PrintTemplate & "&amp;siteID=" & PortalId.ToString
+            linkPrint.HRef = ResolveUrl("~/DesktopModules/RalroRioPublish/ArticleDetail/ArticleDetailPrint.aspx?") & "ArticleID=" & ArticleID.ToString & "&Template=" & PrintTemplate & "&siteID=" & PortalId.ToString
             imgPrint.Src = ResolveUrl("~/DesktopModules/RalroRioPublish/ArticleDetail/Controls/images/print_icon.gif")
             lbllinkPrint.Text = DotNetNuke.Services.Localization.Localization.GetString("linkPrint", LocalResourceFile)
         End Sub
