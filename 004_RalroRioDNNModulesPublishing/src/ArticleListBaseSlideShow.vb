@@ -208,15 +208,13 @@ Public MustInherit Class ArticleListBaseSlideshow
             Page.ClientScript.RegisterClientScriptBlock(GetType(Page), "jQueryNoConflictPFPu2", "if(typeof tempPFPu.jQ == 'undefined'){tempPFPu.jQ=jQuery.noConflict();} var PFPu = {}; PFPu.jQ =jQuery.noConflict(true); jQuery = tempPFPu.jQ;", True)
         End If
 
-        ' The slideshow script and the play/pause function are registered only on the first
-        ' request. A postback emits neither from this control.
-        If Not Page.IsPostBack Then
-            Try
-                BindJQuery()
-            Catch exc As Exception
-                Exceptions.Exceptions.ProcessModuleLoadException("Error Loading the Article List:", Me, exc, True)
-            End Try
-        End If
+        ' The slideshow script and the play/pause function are registered on every request,
+        ' including postbacks.
+        Try
+            BindJQuery()
+        Catch exc As Exception
+            Exceptions.Exceptions.ProcessModuleLoadException("Error Loading the Article List:", Me, exc, True)
+        End Try
     End Sub
 
     ''' <summary>
@@ -244,7 +242,7 @@ Public MustInherit Class ArticleListBaseSlideshow
             If (ArticlesLoaded > 0) Then
 
                 'scroll
-                ScrollableWidth = (ArticlesLoaded + 2 * SlideshowWidth) * SlideshowWidth
+                ScrollableWidth = (ArticlesLoaded + 2) * SlideshowWidth
 
                 'Bind Tabs
                 Dim divTabs As HtmlGenericControl = CType(FindControlInRepeaterOrForm("pf_slideshow_tabs"), HtmlGenericControl)
