@@ -306,7 +306,7 @@ Public MustInherit Class ArticleListBaseSlideshow1
 
 	Public Function GetArticleImage(ByVal articleIndex As Integer, ByVal width As Integer, ByVal height As Integer) As String
 		Dim imgURL As String = ""
-		imgURL = ResolveUrl("~/DesktopModules/RalroRioPublish/Resources/handlers/imageResizeAndCrop.ashx?image=" & Articles(articleIndex).ImageFile & "&amp;height=" & height.ToString & "&amp;width=" & width.ToString & "&amp;portalID=" & PortalId)
+		imgURL = ResolveUrl("~/DesktopModules/RalroRioPublish/Resources/handlers/imageResizeAndCrop.ashx?image=" & HttpUtility.UrlEncode(Articles(articleIndex).ImageFile) & "&amp;height=" & height.ToString & "&amp;width=" & width.ToString & "&amp;portalID=" & PortalId)
 		Return imgURL
 	End Function
 
