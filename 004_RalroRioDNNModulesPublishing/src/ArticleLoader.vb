@@ -294,16 +294,19 @@ Public Class ArticleLoader
             strSearchDateType = ""
         End If
         If Not HttpContext.Current.Request.QueryString("sBeginDate") Is Nothing Then
-            ' Date.Parse reads the value with the current thread culture.
-            sbDateTime = Date.Parse(Server.UrlDecode(HttpContext.Current.Request.QueryString("sBeginDate").ToString()))
+            ' Dates are read with the current thread culture; text that does not parse is ignored.
+            Dim dtBegin As DateTime
+            If Date.TryParse(Server.UrlDecode(HttpContext.Current.Request.QueryString("sBeginDate").ToString()), dtBegin) Then sbDateTime = dtBegin
             isSearch = True
         End If
         If Not HttpContext.Current.Request.QueryString("sEndDate") Is Nothing Then
-            seDateTime = Date.Parse(Server.UrlDecode(HttpContext.Current.Request.QueryString("sEndDate").ToString()))
+            Dim dtEnd As DateTime
+            If Date.TryParse(Server.UrlDecode(HttpContext.Current.Request.QueryString("sEndDate").ToString()), dtEnd) Then seDateTime = dtEnd
             isSearch = True
         End If
         If Not HttpContext.Current.Request.QueryString("sSMID") Is Nothing Then
-            SearchModuleID = Integer.Parse(Server.UrlDecode(HttpContext.Current.Request.QueryString("sSMID").ToString()))
+            Dim nSMID As Integer
+            If Integer.TryParse(Server.UrlDecode(HttpContext.Current.Request.QueryString("sSMID").ToString()), nSMID) Then SearchModuleID = nSMID
             isSearch = True
         End If
         ' Ignoring the query string turns search off, but the parameters above have already

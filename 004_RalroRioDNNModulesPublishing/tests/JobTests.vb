@@ -38,6 +38,8 @@ Public Class JobTests
         Dim tagLink As String = Regex.Match(html, "href=""([^""]*pftagid=\d+)"">city<").Groups(1).Value
         Dim tagged As List(Of String) = Titles(c.Get(System.Web.HttpUtility.HtmlDecode(tagLink)))
         Assert.Equal(New String() {"Harbour bridge reopens", "Council approves new park"}.OrderBy(Function(t) t), tagged.OrderBy(Function(t) t))
+        ' a search whose date fields were left empty
+        Assert.Equal(New String() {"Harbour bridge reopens"}, Titles(c.Get("/Default.aspx?tabid=" & page(0) & "&sKeywords=bridge&sBeginDate=&sEndDate=")).ToArray())
     End Sub
 
     <Fact>
