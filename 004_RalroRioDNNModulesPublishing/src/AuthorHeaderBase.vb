@@ -61,11 +61,10 @@ Public MustInherit Class AuthorHeaderBase
 #Region "Event Handlers"
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        ' Request.Params searches the query string, form, cookies and server variables. The value
-        ' must be an integer, because Int32.Parse throws otherwise, and this line runs before the
-        ' Try block below.
+        ' Request.Params searches the query string, form, cookies and server variables. A value
+        ' that is not an integer is treated as no author ID.
         If Not Request.Params("pfauthid") Is Nothing Then
-            AuthorID = Int32.Parse(Request.Params("pfauthid"))
+            If Not Int32.TryParse(Request.Params("pfauthid"), AuthorID) Then AuthorID = -1
         Else
             AuthorID = -1
         End If
@@ -82,7 +81,7 @@ Public MustInherit Class AuthorHeaderBase
             Try
 
                 ' Literals are filled only on the first request; on postback their Text comes back
-                ' from view state.
+                ' from view state. The resize literals and their scripts are built on every request.
                 If Not Page.IsPostBack Then
 
                     '* Bind Author data to literals
@@ -118,6 +117,7 @@ Public MustInherit Class AuthorHeaderBase
                         If authorImage.Visible Then litAuthorImage.Text = Common.RenderControl(authorImage)
 
                     End If
+                End If
 
                     '****************************************************
                     '* Bind Author Image Resize
@@ -146,17 +146,17 @@ Public MustInherit Class AuthorHeaderBase
                             ' not overwrite each other's functions. The computed width is capped
                             ' at the container's scrollWidth before the resize handler URL is
                             ' built.
-                            authorimageJSper = " function LoadImageper" & ModuleId.ToString & "(imageID,imageUrl,imageWidth){var Element_images_container;Element_images_container = document.getElementById('Author_Image_Container_per');FullImageContainerWidth = Element_images_container.scrollWidth; imageWidth = FullImageContainerWidth * imageWidth / 100;     imageWidth = parseInt(imageWidth) ;var CatImage = document.getElementById(imageID); var dimensionParams = ''; if(imageWidth > FullImageContainerWidth) {dimensionParams = ""&width="" + FullImageContainerWidth;}else{dimensionParams = ""&width="" + imageWidth; }  CatImage.src = '" & ResolveUrl("~/DesktopModules/Ralroriopublish/resources/handlers/imageResize.ashx") & "?image=' + imageUrl +""&amp;portalID=" & PortalId.ToString & """+ dimensionParams;}"
+                            authorimageJSper = " function LoadImageper" & ModuleId.ToString & "(imageID,imageUrl,imageWidth){var Element_images_container;Element_images_container = document.getElementById(imageID).parentNode;FullImageContainerWidth = Element_images_container.scrollWidth; imageWidth = FullImageContainerWidth * imageWidth / 100;     imageWidth = parseInt(imageWidth) ;var CatImage = document.getElementById(imageID); var dimensionParams = ''; if(imageWidth > FullImageContainerWidth) {dimensionParams = ""&width="" + FullImageContainerWidth;}else{dimensionParams = ""&width="" + imageWidth; }  CatImage.src = '" & ResolveUrl("~/DesktopModules/Ralroriopublish/resources/handlers/imageResize.ashx") & "?image=' + imageUrl +""&portalID=" & PortalId.ToString & """+ dimensionParams;}"
                             ' The call comes before the function declaration in the same script
                             ' block, which works because JavaScript hoists function declarations.
-                            ' The key equals the one used for the pixel script below, and
+                            ' The key differs from the one used for the pixel script below, because
                             ' ClientScriptManager keeps only the first registration with a given
                             ' type and key.
-                            Page.ClientScript.RegisterStartupScript(Page.GetType, "imageLoad" & ModuleId.ToString, "LoadImageper" & ModuleId.ToString & "('AuthorImageper" & ModuleId.ToString & "','" & HttpUtility.JavaScriptStringEncode(Author.Image) & "','" & UserImageshowper & "'); " & authorimageJSper, True)
+                            If Not String.IsNullOrEmpty(Author.Image) Then Page.ClientScript.RegisterStartupScript(Page.GetType, "imageLoad" & ModuleId.ToString, "LoadImageper" & ModuleId.ToString & "('AuthorImageper" & ModuleId.ToString & "','" & HttpUtility.JavaScriptStringEncode(Author.Image) & "','" & UserImageshowper & "'); " & authorimageJSper, True)
 
 
-                            ' The container div must be rendered, because the script looks it up
-                            ' by id to measure scrollWidth.
+                            ' The container div must be rendered, because the script takes it as
+                            ' the image's parent to measure scrollWidth.
                             If Not Author.Image Is Nothing Then
                                 If Author.Image.Length > 0 Then
                                     authorimagewidthper.Visible = True
@@ -193,11 +193,11 @@ Public MustInherit Class AuthorHeaderBase
                             authorImageWidth.ID = "AuthorImagepix" & ModuleId.ToString
 
                             Dim authorimageJS As String
-                            authorimageJS = " function LoadImagepix" & ModuleId.ToString & "(imageID,imageUrl,imageWidth){var Element_images_container;Element_images_container = document.getElementById('Author_Image_Container_pix');FullImageContainerWidth = Element_images_container.scrollWidth;var CatImage = document.getElementById(imageID); var dimensionParams = ''; if(imageWidth > FullImageContainerWidth) {dimensionParams = ""&width="" + FullImageContainerWidth;}else{dimensionParams = ""&width="" + imageWidth; }  CatImage.src = '" & ResolveUrl("~/DesktopModules/Ralroriopublish/resources/handlers/imageResize.ashx") & "?image=' + imageUrl +""&amp;portalID=" & PortalId.ToString & """+ dimensionParams;}"
+                            authorimageJS = " function LoadImagepix" & ModuleId.ToString & "(imageID,imageUrl,imageWidth){var Element_images_container;Element_images_container = document.getElementById(imageID).parentNode;FullImageContainerWidth = Element_images_container.scrollWidth;var CatImage = document.getElementById(imageID); var dimensionParams = ''; if(imageWidth > FullImageContainerWidth) {dimensionParams = ""&width="" + FullImageContainerWidth;}else{dimensionParams = ""&width="" + imageWidth; }  CatImage.src = '" & ResolveUrl("~/DesktopModules/Ralroriopublish/resources/handlers/imageResize.ashx") & "?image=' + imageUrl +""&portalID=" & PortalId.ToString & """+ dimensionParams;}"
 
-                            ' The same "imageLoad" + ModuleId key as the percent script is used,
-                            ' so this is ignored when that one was already registered.
-                            Page.ClientScript.RegisterStartupScript(Page.GetType, "imageLoad" & ModuleId.ToString, "LoadImagepix" & ModuleId.ToString & "('AuthorImagepix" & ModuleId.ToString & "','" & HttpUtility.JavaScriptStringEncode(Author.Image) & "','" & UserImageshow & "'); " & authorimageJS, True)
+                            ' A key distinct from the percent script's is used, so both scripts
+                            ' are kept when both literals are declared.
+                            If Not String.IsNullOrEmpty(Author.Image) Then Page.ClientScript.RegisterStartupScript(Page.GetType, "imageLoadpix" & ModuleId.ToString, "LoadImagepix" & ModuleId.ToString & "('AuthorImagepix" & ModuleId.ToString & "','" & HttpUtility.JavaScriptStringEncode(Author.Image) & "','" & UserImageshow & "'); " & authorimageJS, True)
 
 
                             If Not Author.Image Is Nothing Then
@@ -215,6 +215,7 @@ Public MustInherit Class AuthorHeaderBase
                         End If
                     End If
 
+                If Not Page.IsPostBack Then
                     '* Required to force Meta Language to be rendered on module
                     Me.DataBind()
 
