@@ -26,11 +26,13 @@ Namespace Caching
                     Try
                         objDetailsTabsCache = CType(HttpContext.Current.Cache("DetailsModuleLocations_" + PortalID.ToString), Dictionary(Of Integer, Boolean))
                         If Not objDetailsTabsCache Is Nothing Then
+                            SyncLock cacheSynchronize
                             If objDetailsTabsCache.ContainsKey(TabID) Then
                                 result = objDetailsTabsCache(TabID)
                             Else
                                 result = False
                             End If
+                            End SyncLock
                         Else
                             result = False
                         End If
@@ -60,6 +62,7 @@ Namespace Caching
                 Dim objDetailsTabsCache As Dictionary(Of Integer, Boolean)
 
                 Try
+                    SyncLock cacheSynchronize
                     If Not objCache("DetailsModuleLocations_" + PortalID.ToString) Is Nothing Then
                         objDetailsTabsCache = CType(objCache("DetailsModuleLocations_" + PortalID.ToString), Dictionary(Of Integer, Boolean))
                         If Not objDetailsTabsCache.ContainsKey(TabID) Then
@@ -72,6 +75,7 @@ Namespace Caching
                     ' NotRemovable keeps the entry from being evicted under memory pressure before
                     ' it expires.
                     objCache.Insert("DetailsModuleLocations_" + PortalID.ToString, objDetailsTabsCache, Nothing, DateTime.Now.AddMinutes(Common.DefaultSettingCachingTime * 10), System.Web.Caching.Cache.NoSlidingExpiration, System.Web.Caching.CacheItemPriority.NotRemovable, Nothing)
+                    End SyncLock
                 Catch ex As Exception
                     Common.RecordException(ex)
                 End Try
