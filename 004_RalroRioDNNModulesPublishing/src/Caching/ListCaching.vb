@@ -33,7 +33,7 @@ Namespace Caching
 			Dim oArticleList As List(Of DAL.InfoArticle)
 
 			Dim strCacheKey As String = cacheSynchronize & ModuleID
-			SyncLock strCacheKey
+			SyncLock String.Intern(strCacheKey)
 
 				Try
 					' Any failure, such as a stored value of another type or no current
@@ -63,7 +63,7 @@ Namespace Caching
 
 			Dim objCache As System.Web.Caching.Cache
 
-			SyncLock strCacheKey
+			SyncLock String.Intern(strCacheKey)
 				If Not (Common.GetSystemCachingTime(PortalID)) > 0 Then
 					Return
 				End If
@@ -105,7 +105,7 @@ Namespace Caching
 			' until they expire.
 			Dim strCacheKey As String = cacheSynchronize & ModuleID
 			Dim objCache As System.Web.Caching.Cache
-			SyncLock strCacheKey
+			SyncLock String.Intern(strCacheKey)
 				Try
 					objCache = HttpContext.Current.Cache
 					If (Not (objCache.Item(CacheVarName & ModuleID.ToString & "_" & CType(0, String)) Is Nothing)) Then
