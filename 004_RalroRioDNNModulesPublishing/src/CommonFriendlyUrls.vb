@@ -149,7 +149,7 @@ Public Class CommonFriendlyUrls
                             Dim gettabbyculture As System.Reflection.MethodInfo = tabtype.GetMethod("GetTabByCulture")
 
 
-                            If Not gettabbyculture Is Nothing Then
+                            If Not gettabbyculture Is Nothing AndAlso Not friendlyTab Is Nothing Then
 
                                 Dim thetab As DotNetNuke.Entities.Tabs.TabInfo = CType(gettabbyculture.Invoke(tabCon, New Object() {friendlyTab.TabID, PortalId, alang}), DotNetNuke.Entities.Tabs.TabInfo)
                                 ' Builds the link against the culture-specific copy of the
