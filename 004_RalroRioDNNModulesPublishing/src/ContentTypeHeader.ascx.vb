@@ -12,7 +12,7 @@ Public MustInherit Class ContentTypeHeaderBase
         ' Request.Params lookups ignore case, so this matches the "pfcontenttypeid=" links built
         ' by CommonFriendlyUrls.
         If Not Request.Params("pfContentTypeid") Is Nothing Then
-            ContentTypeID = Integer.Parse(Request.Params("pfContentTypeid"))
+            If Not Integer.TryParse(Request.Params("pfContentTypeid"), ContentTypeID) Then ContentTypeID = -1
 
         Else
             ContentTypeID = -1
@@ -30,7 +30,8 @@ Public MustInherit Class ContentTypeHeaderBase
             Try
 
                 ' Binding happens only on the first request; on postback the literals keep the
-                ' text restored from ViewState.
+                ' text restored from ViewState. The resize literals and their scripts are built on
+                ' every request.
                 If Not Page.IsPostBack Then
 
                     BindLiteral(litContentTypeName, ContentType.Name)
@@ -57,6 +58,7 @@ Public MustInherit Class ContentTypeHeaderBase
                         ' rendered.
                         If img.Visible Then litContentTypeImage.Text = Common.RenderControl(img)
                     End If
+                End If
 
                     If Not litContentTypeImageResizeper Is Nothing Then
                         Dim maxper As String = ""
@@ -80,11 +82,11 @@ Public MustInherit Class ContentTypeHeaderBase
                             ' Percent mode: with a configured width of 50 and a container
                             ' scrollWidth of 600, the handler is asked for width=300, never more
                             ' than the container width.
-                            scriptstring1 = " function LoadImageper" & ModuleId.ToString & "(imageID,imageUrl,imageWidth){" & "var Element_images_container;" & "Element_images_container = document.getElementById('ContentType_Image_Container_per');" & "FullImageContainerWidth = Element_images_container.scrollWidth; " & "imageWidth = FullImageContainerWidth * imageWidth / 100; " & "    imageWidth = parseInt(imageWidth) ;" & "var ContentTypeImage = document.getElementById(imageID); " & "var dimensionParams = ''; " & "if(imageWidth > FullImageContainerWidth) {" & "dimensionParams = ""&width="" + FullImageContainerWidth;" & "}else{" & "dimensionParams = ""&width="" + imageWidth; " & "} " & " ContentTypeImage.src = '" & ResolveUrl("~/DesktopModules/Ralroriopublish/resources/handlers/imageResize.ashx") & "?image=' + imageUrl +""&amp;portalID=" & PortalId.ToString & """+ dimensionParams;}"
+                            scriptstring1 = " function LoadImageper" & ModuleId.ToString & "(imageID,imageUrl,imageWidth){" & "var Element_images_container;" & "Element_images_container = document.getElementById(imageID).parentNode;" & "FullImageContainerWidth = Element_images_container.scrollWidth; " & "imageWidth = FullImageContainerWidth * imageWidth / 100; " & "    imageWidth = parseInt(imageWidth) ;" & "var ContentTypeImage = document.getElementById(imageID); " & "var dimensionParams = ''; " & "if(imageWidth > FullImageContainerWidth) {" & "dimensionParams = ""&width="" + FullImageContainerWidth;" & "}else{" & "dimensionParams = ""&width="" + imageWidth; " & "} " & " ContentTypeImage.src = '" & ResolveUrl("~/DesktopModules/Ralroriopublish/resources/handlers/imageResize.ashx") & "?image=' + imageUrl +""&portalID=" & PortalId.ToString & """+ dimensionParams;}"
 
                             ' The call comes before the function in the same script, which works
                             ' because JavaScript function declarations are hoisted.
-                            Page.ClientScript.RegisterStartupScript(Page.GetType(), "imageLoad" & ModuleId.ToString, "LoadImageper" & ModuleId.ToString & "('ContentTypeImageper" & ModuleId.ToString & "','" & ContentType.IconFile & "','" & maxper & "'); " & scriptstring1, True)
+                            If Not String.IsNullOrEmpty(ContentType.IconFile) Then Page.ClientScript.RegisterStartupScript(Page.GetType(), "imageLoad" & ModuleId.ToString, "LoadImageper" & ModuleId.ToString & "('ContentTypeImageper" & ModuleId.ToString & "','" & ContentType.IconFile & "','" & maxper & "'); " & scriptstring1, True)
 
                             If Not ContentType.IconFile Is Nothing Then
                                 If ContentType.IconFile.Length > 0 Then
@@ -95,8 +97,8 @@ Public MustInherit Class ContentTypeHeaderBase
                             Else
                                 imgnew.Visible = False
                             End If
-                            ' The script finds this container by its fixed ID, and the startup
-                            ' script runs after the markup is rendered.
+                            ' The script takes this container as the image's parent, and the
+                            ' startup script runs after the markup is rendered.
                             If imgnew.Visible Then litContentTypeImageResizeper.Text = "<div id=""ContentType_Image_Container_per"" style=""display:block;"">" & Common.RenderControl(imgnew) & "</div>"
 
                         End If
@@ -122,9 +124,9 @@ Public MustInherit Class ContentTypeHeaderBase
                             ' Pixel mode: the configured width is used as is but capped at the
                             ' container width, for example 800 against a 600 container requests
                             ' width=600.
-                            scriptstring1 = " function LoadImagepix" & ModuleId.ToString & "(imageID,imageUrl,imageWidth){var Element_images_container;Element_images_container = document.getElementById('ContentType_Image_Container_pix');FullImageContainerWidth = Element_images_container.scrollWidth;var ContentTypeImage = document.getElementById(imageID); var dimensionParams = ''; if(imageWidth > FullImageContainerWidth) {dimensionParams = ""&width="" + FullImageContainerWidth;}else{dimensionParams = ""&width="" + imageWidth; } " & " ContentTypeImage.src = '" & ResolveUrl("~/DesktopModules/Ralroriopublish/resources/handlers/imageResize.ashx") & "?image=' + imageUrl +""&amp;portalID=" & PortalId.ToString & """+ dimensionParams;}"
+                            scriptstring1 = " function LoadImagepix" & ModuleId.ToString & "(imageID,imageUrl,imageWidth){var Element_images_container;Element_images_container = document.getElementById(imageID).parentNode;FullImageContainerWidth = Element_images_container.scrollWidth;var ContentTypeImage = document.getElementById(imageID); var dimensionParams = ''; if(imageWidth > FullImageContainerWidth) {dimensionParams = ""&width="" + FullImageContainerWidth;}else{dimensionParams = ""&width="" + imageWidth; } " & " ContentTypeImage.src = '" & ResolveUrl("~/DesktopModules/Ralroriopublish/resources/handlers/imageResize.ashx") & "?image=' + imageUrl +""&portalID=" & PortalId.ToString & """+ dimensionParams;}"
 
-                            Page.ClientScript.RegisterStartupScript(Page.GetType(), "imageLoad" & ModuleId.ToString, "LoadImagepix" & ModuleId.ToString & "('ContentTypeImagepix" & ModuleId.ToString & "','" & ContentType.IconFile & "','" & maxpix & "'); " & scriptstring1, True)
+                            If Not String.IsNullOrEmpty(ContentType.IconFile) Then Page.ClientScript.RegisterStartupScript(Page.GetType(), "imageLoadpix" & ModuleId.ToString, "LoadImagepix" & ModuleId.ToString & "('ContentTypeImagepix" & ModuleId.ToString & "','" & ContentType.IconFile & "','" & maxpix & "'); " & scriptstring1, True)
                             If Not ContentType.IconFile Is Nothing Then
                                 If ContentType.IconFile.Length > 0 Then
                                     imgnew.Visible = True
@@ -139,6 +141,7 @@ Public MustInherit Class ContentTypeHeaderBase
                         End If
                     End If
 
+                If Not Page.IsPostBack Then
                     Me.DataBind()
 
                 End If

@@ -109,6 +109,8 @@ Public Class JobTests
         ' an address whose id is empty shows the page without the headers
         c.Get("/Default.aspx?tabid=" & SiteClient.PageOf("PF-AuthorHeader")(0) & "&pfauthid=")
         Assert.Equal(200, c.Status)
+        c.Get("/Default.aspx?tabid=" & SiteClient.PageOf("PF-ContentTypeHeader")(0) & "&pfContentTypeid=")
+        Assert.Equal(200, c.Status)
         ' a content type as the dashboard would add it (kept: the module caches the portal's content types)
         If Int("SELECT COUNT(*) FROM PF_Publish_ContentType WHERE Name = 'Feature'") = 0 Then
             SiteClient.Sql("CALL PF_Publish_ContentType_Insert('Feature', '', -1, 0, 0, -1, 'en-US', -1, 'feature', 'Longer stories', 'Stories told at length.', 'feature', -1, '', '', -1, '', -1)")
