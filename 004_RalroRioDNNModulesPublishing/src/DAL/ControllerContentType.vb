@@ -78,6 +78,7 @@ Namespace DAL
         Public Sub AddContentTypesForNewLocales(ByVal PortalID As Integer, ByVal NewLocaleString As String, ByVal DefaultLocale As String)
 
             DataProvider.Instance().AddContentTypesForNewLocales_(PortalID, NewLocaleString, DefaultLocale)
+            RemoveContentTypeCache(PortalID)
 
         End Sub
 
@@ -88,6 +89,7 @@ Namespace DAL
                 objContentType_.SiblingID, _
                 objContentType_.URLTitle, objContentType_.Title, objContentType_.Description, objContentType_.Keywords, objContentType_.HomepageTabID, _
                 objContentType_.HeaderTemplate, objContentType_.ListTemplate, objContentType_.DetailTabID, objContentType_.DetailTemplate, objContentType_.VideoModuleID)
+            RemoveContentTypeCache(objContentType_.PortalID)
         End Sub
 
         ''' <summary>
@@ -159,9 +161,10 @@ Namespace DAL
             Dim Cache As System.Web.Caching.Cache = System.Web.HttpContext.Current.Cache
 
             ' Both branches return a copy, never the cached list itself.
-            If Cache(PFContentTypeCacheName & "_" + PortalID.ToString()) IsNot Nothing Then
+            Dim Cached As Object = Cache(PFContentTypeCacheName & "_" + PortalID.ToString())
+            If Cached IsNot Nothing Then
 
-                ContentTypes = CType(Cache(PFContentTypeCacheName & "_" + PortalID.ToString()), Generic.List(Of InfoContentType))
+                ContentTypes = CType(Cached, Generic.List(Of InfoContentType))
                 Return getCopyContentTypes(ContentTypes)
             Else
 
@@ -282,6 +285,10 @@ Namespace DAL
         End Function
         Public Overrides Sub UpdateSeInfo(ByVal EntityID As Integer, ByVal infoObject As InfoObjectBase)
             DataProvider.Instance().UpdateContentTypeSeInfo_(EntityID, infoObject.SeDescription, infoObject.SeKeywords, infoObject.SeUrlTitle, infoObject.SeTitle, infoObject.HomepageTabID, infoObject.HeaderTemplate, infoObject.ListTemplate, infoObject.DetailTabID, infoObject.DetailTemplate, infoObject.VideoModuleID)
+            Dim ContentType As InfoContentType = TryCast(infoObject, InfoContentType)
+            If ContentType IsNot Nothing Then
+                RemoveContentTypeCache(ContentType.PortalID)
+            End If
         End Sub
     End Class
 
