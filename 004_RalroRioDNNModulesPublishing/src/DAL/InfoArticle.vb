@@ -1423,7 +1423,7 @@ End Property
       Return _SEOModified
     End Get
     Set(ByVal Value As Boolean)
-      _SEOModified = True
+      _SEOModified = Value
     End Set
   End Property
 
