@@ -276,7 +276,7 @@ Namespace DAL
                 Return _URLTitle
             End Get
             Set(value As String)
-                _URLTitle = ""
+                _URLTitle = value
             End Set
         End Property
 
