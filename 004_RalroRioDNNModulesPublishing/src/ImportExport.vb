@@ -26,7 +26,7 @@ Public Class ImportExport
         Dim sResponseMessage As String = ""
         Dim totals As New Dictionary(Of String, Integer)
         Dim w As New XmlDocument
-        SyncLock filepath
+        SyncLock String.Intern(filepath)
             Dim xid As New Xml.XmlTextWriter(filepath, System.Text.Encoding.UTF8)
             Try
                 xid.Formatting = Formatting.Indented
@@ -75,6 +75,7 @@ Public Class ImportExport
             Catch exc As Exception
                 xid.Close()
                 Exceptions.LogException(exc)
+                Return Localization.GetString("error_generic", LocalResourceFile)
             End Try
             xid.Close()
             sResponseMessage += Localization.GetString("message_XMLWriteOK", LocalResourceFile)
@@ -105,7 +106,7 @@ Public Class ImportExport
         Dim doc As New XmlDocument
         ' With no resolver, external resources such as DTDs are not fetched while the file loads.
         doc.XmlResolver = Nothing
-        SyncLock filepath
+        SyncLock String.Intern(filepath)
             doc.Load(filepath)
             Try
                 If portalID = -1 Then portalID = Common.GetCurrentPortalID()
