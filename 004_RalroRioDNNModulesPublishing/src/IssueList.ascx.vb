@@ -40,6 +40,7 @@ Public MustInherit Class IssueListBase
                 IssuePreview_Repeater.Visible = False
             End If
         Catch exc As Exception
+            DotNetNuke.Services.Exceptions.Exceptions.ProcessModuleLoadException(Me, exc)
         End Try
     End Sub
 
@@ -164,7 +165,7 @@ Public MustInherit Class IssueListBase
     ''' left unset.
     ''' </summary>
     Public Sub FillIssueObject()
-        If ViewState("IssuePreview_IssueList") Is Nothing Then
+        If ViewState("IssuePreview_IssueList" & ModuleId.ToString()) Is Nothing Then
             Dim OnlyLoadOne As Integer
             If Integer.TryParse(Me.Request.Params("IssueID"), OnlyLoadOne) Then
                 ' read in a specific issue
