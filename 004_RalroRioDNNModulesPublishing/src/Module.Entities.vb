@@ -255,7 +255,7 @@ Public Class ModuleDetailController
             sXML += "<" & objKey.Key.ToString.Trim & ">"
 
             'value xml node
-            sXML += objKey.Value.ToString
+            sXML += System.Security.SecurityElement.Escape(objKey.Value.ToString)
 
             'closing of the key
             sXML += "</" & objKey.Key.ToString.Trim & ">"
@@ -315,7 +315,7 @@ Public Class ModuleListController
             sXML += "<" & objKey.Key.ToString.Trim & ">"
 
             'value xml node
-            sXML += objKey.Value.ToString
+            sXML += System.Security.SecurityElement.Escape(objKey.Value.ToString)
 
             'closing of the key
             sXML += "</" & objKey.Key.ToString.Trim & ">"

@@ -203,6 +203,7 @@ Public Class JobTests
     Public Sub HostExportAndImport_CarryTheListSettingsOver()
         Dim landing As Integer = Int("SELECT tm.ModuleID FROM TabModules tm JOIN Tabs t ON t.TabID = tm.TabID WHERE t.TabName = 'Landing Page' ORDER BY tm.ModuleID LIMIT 1")
         Dim target As Integer = SiteClient.PageOf("PF-List")(1)
+        SiteClient.Sql("UPDATE ModuleSettings SET SettingValue = 'Read more & comment' WHERE ModuleID = @p0 AND SettingName = 'ReadFullArticleText'", landing)
         Try
             Dim c As SiteClient = HostPage()
             c.Submit("cmdExport", New Dictionary(Of String, String) From {{"ddlModules", landing.ToString()}})
@@ -211,7 +212,9 @@ Public Class JobTests
             Assert.Contains("Imported.", c.Html)
             Assert.Equal("PublishDate", SiteClient.Sql("SELECT SettingValue FROM ModuleSettings WHERE ModuleID = @p0 AND SettingName = 'OrderBy'", target))
             Assert.Equal(Int("SELECT COUNT(*) FROM ModuleSettings WHERE ModuleID = @p0", landing), Int("SELECT COUNT(*) FROM ModuleSettings WHERE ModuleID = @p0", target))
+            Assert.Equal("Read more & comment", SiteClient.Sql("SELECT SettingValue FROM ModuleSettings WHERE ModuleID = @p0 AND SettingName = 'ReadFullArticleText'", target))
         Finally
+            SiteClient.Sql("UPDATE ModuleSettings SET SettingValue = 'Read more' WHERE ModuleID = @p0 AND SettingName = 'ReadFullArticleText'", landing)
             SiteClient.Sql("DELETE FROM ModuleSettings WHERE ModuleID = @p0", target)
         End Try
     End Sub
