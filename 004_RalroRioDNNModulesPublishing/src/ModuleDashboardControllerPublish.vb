@@ -96,7 +96,7 @@ Public Class ModuleDashboardControllerPublish
                 log.AddProperty("PF_Publish_Install_MSG", "Finished  Creating RalroRioModules in " & portal.PortalID.ToString & " : ")
             Catch ex As System.Exception
                 log.AddProperty("PF_Publish_Install_MSG", "FAILED in Creating RalroRioModules in " & portal.PortalID.ToString & ": " & ex.ToString)
-                result = "Failed in in Creating RalroRioModules: " & ex.ToString
+                result &= " | Failed in in Creating RalroRioModules: " & ex.ToString
             End Try
 
         Next
@@ -105,7 +105,7 @@ Public Class ModuleDashboardControllerPublish
             ModuleDashboardController.CreateSchedules(log)
         Catch ex As System.Exception
             log.AddProperty("PF_Publish_Install_MSG", "FAILED creating schedule for social networking integration: " & ex.ToString)
-            result = "Failed creating schedules: " & ex.ToString
+            result &= " | Failed creating schedules: " & ex.ToString
         End Try
 
         Try
@@ -132,7 +132,7 @@ Public Class ModuleDashboardControllerPublish
                         log.AddProperty("PF_Publish_Install_MSG", "FAILED in Video Data Conversion from 2.x to 3.x: " & ex.ToString)
                         ' A failed video conversion is logged, and the locale update below
                         ' still runs.
-                        result = "Failed in Video Data Conversion from 2.x to 3.x: " & ex.ToString
+                        result &= " | Failed in Video Data Conversion from 2.x to 3.x: " & ex.ToString
                     End Try
                     current_locale = portal.DefaultLanguage
                     dal2.UpdateAllEntitiesLocale(portal.PortalID, current_locale)
@@ -286,7 +286,7 @@ Public Class ModuleDashboardControllerPublish
             dal54.StartTransfer_RelatedFiles_ToArticles(portalID)
         Catch ex As System.Exception
             log.AddProperty("PF_Publish_Install_MSG", "FAILED in Transfer related content files to article: " & ex.ToString)
-            result = "Failed in Transfer related content files to article: " & ex.ToString
+            result &= " | Failed in Transfer related content files to article: " & ex.ToString
         End Try
 
 
@@ -306,7 +306,7 @@ Public Class ModuleDashboardControllerPublish
                 End If
             Catch ex As System.Exception
                 log.AddProperty("PF_Publish_Install_MSG", "FAILED in upgrade ralrorio moduleid in Portal " & portal.PortalID.ToString & ": " & ex.ToString)
-                result = "Failed in upgrade ralrorio moduleid: " & ex.ToString
+                result &= " | Failed in upgrade ralrorio moduleid: " & ex.ToString
             End Try
 
         Next
