@@ -56,6 +56,7 @@ Public Class ModuleDashboardControllerVideo
         log.BypassBuffering = True
         log.AddProperty("PF_Publish_Install_MSG", "Begin RalroRio Publish initialization and config process.  This process will create a page, under the Admin menu, for managing the Publish content, and install the Publish Dashboard on that page.  Pages will also be created in order to demo the product.")
         log.AddProperty("PF_Publish_Install_MSG", "Version passed into the upgrade script was " & Version)
+        _log.AddLog(log)
 
         ' PID and pid below are this same variable, since Visual Basic names are not
         ' case-sensitive.
