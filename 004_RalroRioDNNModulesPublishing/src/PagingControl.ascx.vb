@@ -269,9 +269,9 @@ Public Class PagingControl
                 strong_PagingControl.Controls.Add(getSpanControl("|", "pipe"))
 
                 For Each ip As PagingInterval In pglist
-                    ' Intervals whose start equals their end are skipped, which hides the
-                    ' unused 0..0 middle window.
-                    If ip.startIndex <> ip.endIndex Then
+                    ' Intervals starting at 0 or ending before they start are skipped, which
+                    ' hides the unused 0..0 middle window.
+                    If ip.startIndex > 0 AndAlso ip.startIndex <= ip.endIndex Then
                         For i As Integer = ip.startIndex To ip.endIndex
                             If i = CurrentPage Then
                                 strong_PagingControl.Controls.Add(getSpanControl(i.ToString, CssClassCurrentPage))
@@ -341,7 +341,7 @@ Public Class PagingControl
                     If pagenum = 1 Then
                         lb.NavigateUrl = PageLink
                     Else
-                        lb.NavigateUrl = PageLink & "&amp;" & PagingQueryParameterName & "=" & pagenum
+                        lb.NavigateUrl = PageLink & "&" & PagingQueryParameterName & "=" & pagenum
                     End If
 
                 Else
