@@ -37,7 +37,7 @@ Namespace SocialNetworking
                 ' Given a URL, the reader fetches the response over the network. DTDs are
                 ' prohibited, so a response containing one raises an exception and the original
                 ' link is returned.
-                Dim reader As XmlTextReader = New XmlTextReader(BitLyURL)
+                Using reader As XmlTextReader = New XmlTextReader(BitLyURL)
                 reader.DtdProcessing = DtdProcessing.Prohibit
                 Dim resultBuilder As New StringBuilder
                 Dim resultWriter As StringWriter = New StringWriter(resultBuilder)
@@ -84,6 +84,7 @@ Namespace SocialNetworking
                     End If
 
                 End If
+                End Using
             Catch ex As Exception
             End Try
             Return ShortURL
@@ -117,13 +118,15 @@ Namespace SocialNetworking
         Public Shared Function CreateNonce() As String
 
             Dim nonceStr As New StringBuilder()
-            Dim nonceRandom As New Random()
+            Dim nonceRandom As New System.Security.Cryptography.RNGCryptoServiceProvider()
 
             ' The bounds are inclusive, so the nonce is 13 characters drawn from the 62-character
             ' alphabet.
             For i As Integer = 0 To 12
 
-                Dim index As Integer = nonceRandom.Next(ALPHANUMERIC.Length)
+                Dim buffer(3) As Byte
+                nonceRandom.GetBytes(buffer)
+                Dim index As Integer = CInt(BitConverter.ToUInt32(buffer, 0) Mod CUInt(ALPHANUMERIC.Length))
                 nonceStr.Append(ALPHANUMERIC(index))
 
             Next
@@ -143,7 +146,7 @@ Namespace SocialNetworking
 
                 If (parsedUri.Scheme.Equals("http") And parsedUri.Port <> 80) _
                 Or (parsedUri.Scheme.Equals("https") And parsedUri.Port <> 443) _
-                Or (parsedUri.Scheme.Equals("ftp") And parsedUri.Port <> 20) Then _
+                Or (parsedUri.Scheme.Equals("ftp") And parsedUri.Port <> 21) Then _
                     p = ":" & parsedUri.Port
 
                 ' Query and fragment are dropped because query parameters are signed separately as
@@ -180,7 +183,7 @@ Namespace SocialNetworking
 
             Next
 
-            ' String.CompareTo uses the current culture's rules rather than raw character codes,
+            ' String.CompareOrdinal uses raw character codes rather than the current culture's rules,
             ' and that is the order the signature base receives.
             p.Sort(New Comparison(Of NameValuePair)(AddressOf MySortFunction))
 
@@ -199,9 +202,9 @@ Namespace SocialNetworking
         Public Shared Function MySortFunction(left As NameValuePair, right As NameValuePair) As Integer
 
             If left.Name.Equals(right.Name) Then
-                Return left.Value.CompareTo(right.Value)
+                Return String.CompareOrdinal(left.Value, right.Value)
             Else
-                Return left.Name.CompareTo(right.Name)
+                Return String.CompareOrdinal(left.Name, right.Name)
             End If
 
         End Function
@@ -327,9 +330,13 @@ Namespace SocialNetworking
                 consumerKey, consumerSecret, Nothing, Nothing)
             Dim request As HttpWebRequest = BuildOAuthWebRequest(oauthParameters, url, Nothing)
 
-            Dim objResponseStream As Stream = request.GetResponse().GetResponseStream()
-            Dim objStreamReader As StreamReader = New StreamReader(objResponseStream)
-            Dim result As String = objStreamReader.ReadToEnd()
+            Dim result As String
+            Using objResponse As WebResponse = request.GetResponse()
+                Dim objResponseStream As Stream = objResponse.GetResponseStream()
+                Using objStreamReader As StreamReader = New StreamReader(objResponseStream)
+                    result = objStreamReader.ReadToEnd()
+                End Using
+            End Using
 
             Return result
 
@@ -346,9 +353,13 @@ Namespace SocialNetworking
                 consumerKey, consumerSecret, requestToken, requestTokenSecret)
             Dim request As HttpWebRequest = BuildOAuthWebRequest(oauthParameters, url, Nothing)
 
-            Dim objResponseStream As Stream = request.GetResponse().GetResponseStream()
-            Dim objStreamReader As StreamReader = New StreamReader(objResponseStream)
-            Dim result As String = objStreamReader.ReadToEnd()
+            Dim result As String
+            Using objResponse As WebResponse = request.GetResponse()
+                Dim objResponseStream As Stream = objResponse.GetResponseStream()
+                Using objStreamReader As StreamReader = New StreamReader(objResponseStream)
+                    result = objStreamReader.ReadToEnd()
+                End Using
+            End Using
 
             Return result
 
@@ -357,9 +368,11 @@ Namespace SocialNetworking
         'Execute a request to the protected resource
         Public Shared Function ExecuteRequest(ByVal data As String, url As String, httpMethod As String, consumerKey As String,
             consumerSecret As String, Token As String, TokenSecret As String) As String
-            ' These three characters would otherwise split the query or start a fragment.
+            ' These characters would otherwise split the query, start a fragment or be decoded.
             ' ParseQueryString decodes them again, so the signed value and the sent value are the
             ' same text.
+            data = data.Replace("%", "%25") ' Replace percent sign
+            data = data.Replace("+", "%2B") ' Replace plus sign
             data = data.Replace("=", "%3D") ' Replace equal sign
             data = data.Replace("&", "%26") ' Replace and sign
             data = data.Replace("#", "%23") ' Replace Hash sign
@@ -402,10 +415,12 @@ Namespace SocialNetworking
                 request.UserAgent = "Ralrorio"
 
                 Dim objResponseStream As Stream
-                objResponseStream = request.GetResponse().GetResponseStream()
-                Dim objStreamReader As New StreamReader(objResponseStream)
-                result = objStreamReader.ReadToEnd()
-                objStreamReader.Close()
+                Using objResponse As WebResponse = request.GetResponse()
+                    objResponseStream = objResponse.GetResponseStream()
+                    Using objStreamReader As New StreamReader(objResponseStream)
+                        result = objStreamReader.ReadToEnd()
+                    End Using
+                End Using
 
             Catch ex As Exception
 
