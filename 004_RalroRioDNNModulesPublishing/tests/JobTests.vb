@@ -227,7 +227,7 @@ Public Class JobTests
         ' what the settings screen (the accounts' tokens) and the article editor (pending posts) store
         SiteClient.Sql("INSERT INTO PF_Publish_GlobalSettings (PortalID, SettingName, SettingValue) VALUES (0, 'FacebookAccessToken', 'fb-token'), (0, 'FacebookUserID', '1001'), (0, 'TwitterAccessToken', 'tw-token'), (0, 'TwitterAccessTokenSecret', 'tw-secret'), (0, 'TwitterApplicationID', 'app'), (0, 'TwitterApplicationSecret', 'app-secret')")
         SiteClient.Sql("UPDATE PF_Publish_Article SET SNFacebookSubmitPending = 1, SNFacebookSubmittedTo = '1001|||fb-token|||PROFILE', SNFacebookSubmitByProfile = 1, SNHost = '127.0.0.1///article-1', SNFacebookText = 'Harbour bridge reopens', SNTwitterSubmitPending = 1, SNTwitterText = @p0 WHERE ArticleID <= 3", tweet)
-        SiteClient.Sql("UPDATE PF_Publish_Article SET SNTwitterText = 'Museum night + late tours' WHERE ArticleID = 3")
+        SiteClient.Sql("UPDATE PF_Publish_Article SET SNFacebookText = 'Museum night & late tours', SNTwitterText = 'Museum night + late tours' WHERE ArticleID = 3")
         Try
             Dim c As SiteClient = HostPage()
             Dim run As String = LinkAfter(c.Html, "SocialNetworking.ScheduleSocialNetworking")
@@ -236,7 +236,8 @@ Public Class JobTests
             Assert.Equal(6, lines.Length)
             Assert.Equal(New String() {"facebook", "1001", "Harbour bridge reopens", "article-1"}, lines(0).Split(ChrW(9)).Skip(1).ToArray())
             Assert.Equal(New String() {"twitter", "tw-token", tweet}, lines(1).Split(ChrW(9)).Skip(1).Take(3).ToArray())
-            ' the last article's tweet keeps its "+"
+            ' the last article's texts keep their "&" and "+"
+            Assert.Equal(New String() {"facebook", "1001", "Museum night & late tours", "article-1"}, lines(4).Split(ChrW(9)).Skip(1).ToArray())
             Assert.Equal(New String() {"twitter", "tw-token", "Museum night + late tours"}, lines(5).Split(ChrW(9)).Skip(1).Take(3).ToArray())
             Assert.Equal(0, Int("SELECT COUNT(*) FROM PF_Publish_Article WHERE ArticleID <= 3 AND (SNFacebookSubmitPending OR SNTwitterSubmitPending OR NOT SNFacebookSubmitted OR NOT SNTwitterSubmitted)"))
             c.Submit(run, asButton:=False)

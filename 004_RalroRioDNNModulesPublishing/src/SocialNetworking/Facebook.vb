@@ -85,6 +85,7 @@ Namespace SocialNetworking
 
             ' Pages are looked up only when the profile entry exists.
             If HasAccessToken = True AndAlso HasUserID = True Then
+                Dim objStreamFB As Stream = Nothing
                 Try
                     'OK this may be a bit slow (seems ok - tested on ralrorio client to 30 seconds)
                     'But if it is a problem it can be saved in the settings page as a drop down and select
@@ -93,7 +94,7 @@ Namespace SocialNetworking
                     FBPageURL = FBPageURL.Replace("{access_token}", FBAccessToken)
                     Dim FBPageRequest As WebRequest = WebRequest.Create(FBPageURL)
                     FBPageRequest.Method = "GET"
-                    Dim objStreamFB As Stream = FBPageRequest.GetResponse().GetResponseStream()
+                    objStreamFB = FBPageRequest.GetResponse().GetResponseStream()
                     Dim objStreamReaderFB As StreamReader = New StreamReader(objStreamFB)
                     Dim FBResults As String = objStreamReaderFB.ReadToEnd()
                     If FBResults.Length > 0 Then
@@ -141,6 +142,8 @@ Namespace SocialNetworking
                     objStreamFB.Close()
                 Catch ex As Exception
                     Common.RecordException(ex)
+                Finally
+                    If objStreamFB IsNot Nothing Then objStreamFB.Close()
                 End Try
             End If
 
@@ -150,15 +153,16 @@ Namespace SocialNetworking
 
         ''' <summary>
         ''' Returns True only when the response contains a compact {"id":"..."} with a non-empty id;
-        ''' every failure is recorded and returns False. The fields are appended as given, without
-        ''' URL encoding.
+        ''' every failure is recorded and returns False. Each field value is URL encoded before it
+        ''' is appended.
         ''' </summary>
         Public Shared Function PostToFacebook(message As String, relativeImage As String, relativeArticleLink As String, Host As String, FBUserID As String, _
         _FBAccessToken As String, PortalID As Integer, PostByProfile As Boolean, Description As String, Title As String) As Boolean
             'check the message has the message bit
-            If Not message.StartsWith("message=") Then
-                message = "message=" & message
+            If message.StartsWith("message=") Then
+                message = message.Substring("message=".Length)
             End If
+            message = "message=" & HttpUtility.UrlEncode(message)
             Dim FBImageURL As String = String.Format("http://{0}", Host)
             Description = Common.StripHtmlTags(Description)
             Title = Common.StripHtmlTags(Title)
@@ -172,11 +176,11 @@ Namespace SocialNetworking
                     End If
                     relativeImage = String.Format("http://{0}{1}", Host, relativeImage)
                 End If
-                message = message & "&picture=" & relativeImage
+                message = message & "&picture=" & HttpUtility.UrlEncode(relativeImage)
             End If
-            message = message & "&name=" & Title
-            message = message & "&link=" & relativeArticleLink
-            message = message & "&description=" & Description
+            message = message & "&name=" & HttpUtility.UrlEncode(Title)
+            message = message & "&link=" & HttpUtility.UrlEncode(relativeArticleLink)
+            message = message & "&description=" & HttpUtility.UrlEncode(Description)
             Dim Success As Boolean = False
 
             Dim gs As RalroRio.DNN.Modules.Publishing.DAL.ControllerGlobalSettings = New RalroRio.DNN.Modules.Publishing.DAL.ControllerGlobalSettings
@@ -192,6 +196,8 @@ Namespace SocialNetworking
 
             If HasAccessToken = True Then
                 Dim FBPostURL As String = ""
+                Dim postStream As Stream = Nothing
+                Dim objStream As Stream = Nothing
                 Try
                     ' Profile posts use the site-level token instead of the one passed in.
                     If PostByProfile = True Then
@@ -205,10 +211,10 @@ Namespace SocialNetworking
                     postWebRequest.Method = "POST"
                     Dim postEncoding As New UTF8Encoding
                     Dim postByteArray() As Byte = postEncoding.GetBytes(message)
-                    Dim postStream As Stream = postWebRequest.GetRequestStream()
+                    postStream = postWebRequest.GetRequestStream()
                     postStream.Write(postByteArray, 0, postByteArray.Length)
                     postStream.Close()
-                    Dim objStream As Stream = postWebRequest.GetResponse().GetResponseStream()
+                    objStream = postWebRequest.GetResponse().GetResponseStream()
                     Dim objStreamReader As StreamReader = New StreamReader(objStream)
                     Dim jResult As String = objStreamReader.ReadToEnd
                     If jResult.Length > 0 Then
@@ -228,6 +234,9 @@ Namespace SocialNetworking
                 Catch ex As Exception
                     Common.RecordException(ex)
                     Success = False
+                Finally
+                    If postStream IsNot Nothing Then postStream.Close()
+                    If objStream IsNot Nothing Then objStream.Close()
                 End Try
             End If
 
