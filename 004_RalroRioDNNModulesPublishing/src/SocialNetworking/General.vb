@@ -20,7 +20,7 @@ Public Class General
             ' The trailing slash is trimmed so that a root application path does not double the
             ' slash when joined with a link that starts with one.
             sslBaseUrl = sslBaseUrl.TrimEnd("/")
-            If shortpermalink.StartsWith(sslBaseUrl) Or shortpermalink.StartsWith("www.") Or shortpermalink.StartsWith("http://") Then
+            If shortpermalink.StartsWith(sslBaseUrl) Or shortpermalink.StartsWith("www.") Or shortpermalink.StartsWith("http://") Or shortpermalink.StartsWith("https://") Then
                 result = shortpermalink
             Else
                 ' add https and base url
