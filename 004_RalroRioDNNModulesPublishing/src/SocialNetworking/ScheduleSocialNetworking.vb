@@ -22,7 +22,7 @@ Namespace SocialNetworking
         End Sub
 
         ''' <summary>
-        ''' Succeeded is set per portal, so the last portal decides the reported result. An
+        ''' Succeeded is set per portal, and a failure in any portal keeps the run reported as failed. An
         ''' exception in one portal is logged and the loop moves on.
         ''' </summary>
         Public Overrides Sub DoWork()
@@ -32,6 +32,7 @@ Namespace SocialNetworking
             Dim sgs As New ControllerGlobalSettings
 
             Dim objController As New ControllerArticle
+            Dim anyPortalFailed As Boolean = False
             For Each portal As PortalInfo In Portals
                 Try
                     ' notification that the event is progressing
@@ -91,9 +92,10 @@ Namespace SocialNetworking
                         Next
                     End If
 
-                    ScheduleHistoryItem.Succeeded = True
+                    ScheduleHistoryItem.Succeeded = Not anyPortalFailed
 
                 Catch exc As Exception
+                    anyPortalFailed = True
                     ScheduleHistoryItem.Succeeded = False
                     ScheduleHistoryItem.AddLogNote("<br />Error in scheduler: " + exc.Message)
                     Errored(exc)
