@@ -632,6 +632,8 @@ Public MustInherit Class ArticleListBase
             End If
         End If
 
+        ' articles limited to roles are left out before the paging counts them
+        oArticles.RemoveAll(Function(article) article.RequiredAuthorizationForList AndAlso Not Common.UserCanViewArticle(ExternalUserInfo, ExternalPortalID, article.ArticleID))
         If oArticles.Count > settingArticlesPerPage And settingEnablePaging = True Then
             'add a common paging skin to the page
             Common.RegisterPagingTheme(Page, settingPagingTheme)

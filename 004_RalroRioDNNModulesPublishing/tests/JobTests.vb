@@ -54,6 +54,12 @@ Public Class JobTests
             Dim last As List(Of String) = Titles(c.Get("/Default.aspx?tabid=" & page(0) & "&CurrentPage=3"))
             Assert.Equal(1, last.Count)
             Assert.DoesNotContain(last(0), first)
+            ' an article limited to roles is paged for no visitor outside them
+            SiteClient.Sql("UPDATE PF_Publish_Article SET RequiredAuthorizationForList = 1 WHERE ArticleID = 3")
+            Dim shown As List(Of String) = Titles(c.Get("/Default.aspx?tabid=" & page(0))).Concat(Titles(c.Get("/Default.aspx?tabid=" & page(0) & "&CurrentPage=2"))).ToList()
+            SiteClient.Sql("UPDATE PF_Publish_Article SET RequiredAuthorizationForList = 0 WHERE ArticleID = 3")
+            Assert.Equal(4, shown.Count)
+            Assert.DoesNotContain("Museum night returns", shown)
             ' inside a category the page links carry the filter in DNN's path form (pfcatid/3)
             Assert.Equal(New String() {"Museum night returns", "Interview with the festival director"}, Titles(c.Get("/Default.aspx?tabid=" & page(0) & "&pfcatid=3")).ToArray())
             SiteClient.Sql("UPDATE ModuleSettings SET SettingValue = '1' WHERE ModuleID = @p0 AND SettingName = 'ArticlesPerPage'", page(1))
