@@ -75,10 +75,8 @@ Public MustInherit Class ArticleListBaseScrollable
 
 
         End If
-        ' BindData runs only on the first request.
-        If Not Page.IsPostBack Then
-            BindData()
-        End If
+        ' BindData runs on every request: the start script and the sizes are not kept over a postback.
+        BindData()
     End Sub
     Private Sub BindData()
         Dim sInitScipt As String

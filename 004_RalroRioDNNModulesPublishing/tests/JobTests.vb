@@ -83,8 +83,9 @@ Public Class JobTests
                 c.Submit("cmdUpdate", New Dictionary(Of String, String) From {{"ModuleSettings$ddlTemplate", choice(0)}, {"ModuleSettings$ddlListContent", choice(1)}}, asButton:=False)
                 If choice(0) = "Article.ascx" Then c.Get("/Default.aspx?tabid=" & page(0) & "&ArticleID=3")
                 Assert.Contains(choice(2), c.Html)
-                ' the slideshow keeps running after a postback of the page
+                ' the slideshow and the carousel keep running after a postback of the page
                 If choice(0) = "Slideshow.ascx" Then Assert.Contains(".tabs('#mainscroll" & page(1), c.Submit(Nothing))
+                If choice(0) = "Carousel.ascx" Then Assert.Contains("PFPu.jQ('#mainscroll" & page(1) & "').scrollable(", c.Submit(Nothing))
                 ' the carousel's and slideshows' scripts find the template's container by the module's id
                 Assert.Contains("<div id=""mainscroll" & page(1) & """>", c.Html)
             Next
