@@ -52,7 +52,7 @@ Partial Public MustInherit Class CategoryLanguageEdit
                 If Not (Null.IsNull(itemId)) Then
                     objCategoryLanguageInfo = objCategoryLanguageController.CategoryLanguageGet(itemId)
 
-                    If Not (objCategoryLanguageInfo Is Nothing) Then
+                    If Not (objCategoryLanguageInfo Is Nothing) AndAlso EntryBelongsHere() Then
                         txtDescription.Text = objCategoryLanguageInfo.Description
                         txtTitle.Text = objCategoryLanguageInfo.Title
                         cboLanguage.SelectedValue = objCategoryLanguageInfo.Language
@@ -108,7 +108,7 @@ Partial Public MustInherit Class CategoryLanguageEdit
                 If Null.IsNull(itemId) Then
                     'Add new entry
                     objCategoryLanguageController.CategoryLanguageAdd(objCategoryLanguageInfo)
-                Else
+                ElseIf EntryBelongsHere() Then
                     'Update existing entry
 
                     objCategoryLanguageController.CategoryLanguageUpdate(objCategoryLanguageInfo)
@@ -137,7 +137,7 @@ Partial Public MustInherit Class CategoryLanguageEdit
     Private Sub cmdDelete_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdDelete.Click
         Try
             ' Only Attempt to Delete an Item that is not New
-            If Not (Null.IsNull(itemId)) Then
+            If Not (Null.IsNull(itemId)) AndAlso EntryBelongsHere() Then
                 Dim objCategoryLanguageController As New CategoryLanguageController
                 objCategoryLanguageController.CategoryLanguageDelete(itemId)
             End If
@@ -146,6 +146,12 @@ Partial Public MustInherit Class CategoryLanguageEdit
             ProcessModuleLoadException(Me, exc)
         End Try
     End Sub
+
+    ' True when the entry is one of the category's, and the category one of this module's
+    Private Function EntryBelongsHere() As Boolean
+        Dim objCategoryLanguageInfo As CategoryLanguageInfo = (New CategoryLanguageController).CategoryLanguageGet(itemId)
+        Return Not objCategoryLanguageInfo Is Nothing AndAlso objCategoryLanguageInfo.CategoryID = cid AndAlso Not (New CategoryController).Get(cid, ModuleId) Is Nothing
+    End Function
 
     Private Sub GoBack()
         Response.Redirect(NavigateURL(TabId, "EditCategory", "ItemID=" + cid.ToString, "mid=" & ModuleId.ToString), True)

@@ -82,6 +82,13 @@ Public Class ManageTests
         Dim t As String = Prefix(List(1), "CategoryLanguageEdit")
         host.Submit(t & "cmdUpdate", New Dictionary(Of String, String) From {{t & "cboLanguage", "de-DE"}, {t & "txtTitle", "Unterkategorie"}}, False)
         Assert.Contains("de-DE: Unterkategorie", host.Html)
+        ' a delete posted with another category's entry in the address leaves that entry
+        Dim foreign As Integer = CInt(SiteClient.Sql("CALL RALRORA_DNNArticleCategoryLanguageAdd(@p0, 'Oberkategorie', '', 'de-DE')", parentId))
+        Dim own As Integer = CInt(SiteClient.Sql("SELECT ItemID FROM RALRORA_DNNArticleCategoryLanguage WHERE CategoryID = @p0", subAId))
+        host.Get(ControlUrl("CategoryLanguageEdit", "&ItemId=" & own & "&cid=" & subAId))
+        host.Html = host.Html.Replace("ItemId=" & own & "&", "ItemId=" & foreign & "&")
+        host.Submit(t & "cmdDelete")
+        Assert.Equal(1L, CLng(SiteClient.Sql("SELECT COUNT(*) FROM RALRORA_DNNArticleCategoryLanguage WHERE ItemID = @p0", foreign)))
         ' its article goes to the parent, then it is deleted
         Dim article As Integer = AddArticle(host, Unique("Moved"), {subA})
         host.Get(ControlUrl("EditCategory", "&ItemID=" & subAId))
