@@ -76,7 +76,7 @@ Public Class ThumbnailImage
                 intNewImgWidth = CType((intNewImgHeight * intOriginalWidth) / intOriginalHeight, Int32)
             End If
 
-            If intNewImgHeight = 0 And intNewImgWidth = 0 Then
+            If (intNewImgHeight = 0 And intNewImgWidth = 0) OrElse intNewImgWidth > intOriginalWidth OrElse intNewImgHeight > intOriginalHeight Then
                 intNewImgHeight = intOriginalHeight
                 intNewImgWidth = intOriginalWidth
             End If

@@ -160,5 +160,10 @@ Public Class WidgetTests
             Assert.Equal(20, img.Width)
             Assert.Equal(10, img.Height)
         End Using
+        ' never larger than its source
+        host.Get("/DesktopModules/DNNArticle/ThumbnailImage.aspx?FileName=" & HttpUtility.UrlEncode("~/Portals/0/thumbsource.png") & "&width=400")
+        Using img As Image = Image.FromStream(New MemoryStream(host.Body))
+            Assert.Equal(40, img.Width)
+        End Using
     End Sub
 End Class
