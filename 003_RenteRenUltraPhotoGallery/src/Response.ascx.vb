@@ -180,6 +180,7 @@ MustInherit Public Class Response
 
                 Return str
             Case "delete"
+                If Not Me.IsEditable Then Return ""
                 Dim IID As Integer = Utility.SafeParse(a(1))
                 CommentController.Delete(IID)
                 Return ""

@@ -165,6 +165,9 @@ Public Class SideModuleTests
             Assert.DoesNotContain("First!", first)
             Assert.Contains("1 to 1 of 2 comments", first)
             Assert.Contains("First!", Callback(c, address, "Response", "load|" & photo & "|1"))
+            ' only an editor deletes a comment
+            Callback(New SiteClient().Login("user", "user"), address, "Response", "delete|" & Int("SELECT ItemId FROM Renteren_upg_comment WHERE Comment = 'Second'"))
+            Assert.Equal(2, Int("SELECT COUNT(*) FROM Renteren_upg_comment WHERE PhotoId = @p0", photo))
             Callback(c, address, "Response", "delete|" & Int("SELECT ItemId FROM Renteren_upg_comment WHERE Comment = 'Second'"))
             Assert.Equal("First!", Str("SELECT GROUP_CONCAT(Comment) FROM Renteren_upg_comment WHERE PhotoId = @p0", photo))
         Finally
