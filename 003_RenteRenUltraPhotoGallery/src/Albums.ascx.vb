@@ -270,6 +270,7 @@ Public MustInherit Class Albums
             Case "save"
                 Dim intId As Integer = Utility.SafeParse(args(1))
                 Dim objAlbum As AlbumInfo = AlbumController.Get(intId)
+                If objAlbum.ModuleId <> ModuleId OrElse Not (UserPermission >= UPGPermission.Manage OrElse AlbumController.HasPermission(objAlbum, UserInfo, PermissionType.Manage)) Then Return ""
                 objAlbum.Title = args(2)
                 objAlbum.Description = args(3)
                 AlbumController.Update(FileSystemControllerInstance, objAlbum)

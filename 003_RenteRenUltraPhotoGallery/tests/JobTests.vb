@@ -37,6 +37,10 @@ Public Class JobTests
         Assert.True(c.Html.IndexOf(Str("SELECT Title FROM Renteren_upg_album WHERE ItemId = @p0", a)) < c.Html.IndexOf(Str("SELECT Title FROM Renteren_upg_album WHERE ItemId = @p0", b)))
         c.Submit(Nothing, New Dictionary(Of String, String) From {{P("Albums") & "txtApplyDrag", "0/1"}})
         Assert.True(Int("SELECT SortOrder FROM Renteren_upg_album WHERE ItemId = @p0", a) > Int("SELECT SortOrder FROM Renteren_upg_album WHERE ItemId = @p0", b))
+        ' the save callback changes an album only for one who may manage it
+        Callback(c, Url("Albums"), "Albums", "save|" & b & "|Kept|Mine")
+        Callback(New SiteClient().Login("user", "user"), Url("Albums"), "Albums", "save|" & b & "|Taken|Not mine")
+        Assert.Equal("Kept|Mine", Str("SELECT CONCAT(Title, '|', Description) FROM Renteren_upg_album WHERE ItemId = @p0", b))
 
         c.Get(Url("EditStdAlbum", "&AlbumId=" & a))
         c.PostMultipart(P("Edit_EditStdAlbum") & "btnUploadLogo", Nothing, P("Edit_EditStdAlbum") & "fileLogo", "logo.png", Png(200, 100, Color.Red))
