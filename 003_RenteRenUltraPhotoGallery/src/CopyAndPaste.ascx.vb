@@ -138,7 +138,7 @@ Partial Public MustInherit Class CopyAndPaste
         Dim j As Integer
         For j = 0 To alInfo.Count - 1
             objInfo = CType(alInfo(j), PhotoInfo)
-            If objInfo.Description = " " Then
+            If objInfo.Description = " " And objInfo.CreatedByUser = UserId Then
                 objInfo.Title = title1
                 objInfo.Description = description1
                 objInfo.TagString = tag1

@@ -106,6 +106,10 @@ Public Class JobTests
         Assert.Equal("2 images updated", Alert(c.Html))
         Assert.Equal(2, Int("SELECT COUNT(*) FROM Renteren_upg_photo WHERE Title = 'Pasted'"))
         Assert.Equal("sea,sun", Str("SELECT GROUP_CONCAT(DISTINCT t.Tag ORDER BY t.Tag) FROM Renteren_upg_tag t JOIN Renteren_upg_phototag pt ON pt.TagId = t.ItemId JOIN Renteren_upg_photo p ON p.ItemId = pt.PhotoId"))
+        ' another user's upload keeps its own details
+        SiteClient.Sql("UPDATE Renteren_upg_photo SET Description = ' ', CreatedByUser = 3")
+        c.Submit(P("CopyAndPaste") & "btnSave", New Dictionary(Of String, String) From {{"title1", "Again"}, {"description1", ""}, {"tag1", ""}})
+        Assert.Equal("0 images updated", Alert(c.Html))
         SiteClient.Sql("DELETE FROM ModuleSettings WHERE ModuleID = @p0", ModuleId)
         ClearItems()
     End Sub
