@@ -329,6 +329,8 @@ Partial Public MustInherit Class Manage
             Case "save"
                 Dim photoid As Integer = Utility.SafeParse(args(1))
                 Dim objPhoto As PhotoInfo = PhotoController.Get(photoid)
+                Dim objAlbum As AlbumInfo = AlbumController.Get(objPhoto.AlbumId)
+                If objAlbum.ModuleId <> ModuleId OrElse Not (UserPermission >= 4 OrElse AlbumController.HasPermission(objAlbum, UserInfo, PermissionType.Manage)) Then Return ""
                 objPhoto.Title = args(2)
                 objPhoto.Description = args(3)
                 objPhoto.TagString = args(4)

@@ -146,6 +146,9 @@ Public Class JobTests
                System.Text.Encoding.UTF8.GetBytes("__DNNCAPISCI=Manage&__DNNCAPISCP=" & Web.HttpUtility.UrlEncode("save|" & first & "|Harbour|At dawn|boats, sea")))
         Assert.Equal("Harbour|At dawn", Str("SELECT CONCAT(Title, '|', Description) FROM Renteren_upg_photo WHERE ItemId = @p0", first))
         Assert.Equal("boats,sea", Str("SELECT GROUP_CONCAT(t.Tag ORDER BY t.Tag) FROM Renteren_upg_tag t JOIN Renteren_upg_phototag pt ON pt.TagId = t.ItemId WHERE pt.PhotoId = @p0", first))
+        ' a user who may not manage the album leaves its photo as it is
+        Callback(New SiteClient().Login("user", "user"), Url("Manage", "&AlbumId=" & album), "Manage", "save|" & first & "|Taken|Not mine|")
+        Assert.Equal("Harbour|At dawn", Str("SELECT CONCAT(Title, '|', Description) FROM Renteren_upg_photo WHERE ItemId = @p0", first))
 
         c.Get(Url("Manage", "&AlbumId=" & album))
         c.Submit(Regex.Match(c.Html, "<input[^>]*name=""([^""]*imgDelete)""[^>]*title=""" & first & """").Groups(1).Value)
