@@ -218,6 +218,7 @@ Public MustInherit Class Albums
 
     Protected Sub imgDelete_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs)
         Dim intAlbumID As Integer = Integer.Parse(CType(sender, ImageButton).ToolTip)
+        If Not (Me.UserPermission > PermissionCode.Read Or AlbumController.Get(intAlbumID).Owner = Me.UserId) Then Return
         AlbumController.Delete(FileSystemControllerInstance, intAlbumID)
 
         BindData()

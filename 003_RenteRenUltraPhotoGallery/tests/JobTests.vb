@@ -50,6 +50,11 @@ Public Class JobTests
         Assert.Equal("Renamed", Str("SELECT Title FROM Renteren_upg_album WHERE ItemId = @p0", a))
         Assert.Equal(3, Int("SELECT Owner FROM Renteren_upg_album WHERE ItemId = @p0", a))
 
+        ' a user who may not manage the album cannot delete it
+        Dim member As SiteClient = New SiteClient().Login("user", "user")
+        member.Get(Url("Albums"))
+        member.Submit(Regex.Match(member.Html, "<input[^>]*name=""([^""]*imgDelete)""[^>]*title=""" & b & """").Groups(1).Value)
+        Assert.Equal(1, Int("SELECT COUNT(*) FROM Renteren_upg_album WHERE ItemId = @p0", b))
         c.Get(Url("Albums"))
         Dim delete As Match = Regex.Match(c.Html, "<input[^>]*name=""([^""]*imgDelete)""[^>]*title=""" & b & """")
         c.Submit(delete.Groups(1).Value)
