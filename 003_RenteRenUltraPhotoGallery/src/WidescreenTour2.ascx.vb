@@ -71,7 +71,7 @@ Public MustInherit Class WidescreenTour2
                     Dim photos As ArrayList = ListPhotos(album.ItemId, 3, True)
                     Dim logo As String = album.Logo
                     If Not Utility.IsURL(logo) Then logo = $"{albumPath}/tn/{album.Logo}"
-                    sb.Append($"<div class='album' umgid='{album.ItemId.ToString()}' title='{FormatHtmlString(album.Title)}' logo='{logo}'>")
+                    sb.Append($"<div class='album' umgid='{album.ItemId.ToString()}' title='{FormatHtmlString(album.Title)}' logo='{FormatHtmlString(logo)}'>")
                     For j As Integer = 0 To photos.Count - 1
                         If j > m Then Exit For
                         Dim photo As PhotoInfo = CType(photos(j), PhotoInfo)

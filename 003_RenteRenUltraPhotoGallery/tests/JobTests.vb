@@ -282,6 +282,10 @@ Public Class JobTests
             c.Get(Url("", "&Presentation=" & Uri.EscapeDataString(name)))
             Assert.True(c.Html.Contains("1.harbour.png") AndAlso c.Html.Contains("1.meadow.png"), name)
         Next
+        ' an album logo whose file name has a quote stays inside its attribute
+        SiteClient.Sql("UPDATE Renteren_upg_album SET Logo = 'o''brien.png' WHERE ItemId = @p0", album)
+        c.Get(Url("", "&Presentation=WidescreenTour2"))
+        Assert.Contains("/tn/o&#39;brien.png'>", c.Html)
         ' an item whose link names a file that is gone still shows
         SiteClient.Sql("UPDATE Renteren_upg_photo SET Link = 'FileID=999999' WHERE AlbumId = @p0", album)
         c.Get(Url("", "&Presentation=SmoothGallery"))
