@@ -81,10 +81,10 @@ Public MustInherit Class WidescreenTour2
                         Dim iconFilePath As String = ""
                         FormatedFilePaths(photo, imageFilePath, thumbnailFilePath, iconFilePath)
                         If i + j = 0 Then
-                            _preview = $"<img src='{imageFilePath}' />"
+                            _preview = $"<img src='{FormatHtmlString(imageFilePath)}' />"
                         End If
 
-                        sb.Append($"<div class='photo' umgid='{photo.ItemId.ToString()}' title='{FormatHtmlString(photo.Title)}' link='{photo.SafeLink}' image='{imageFilePath}' thumb='{thumbnailFilePath}' ")
+                        sb.Append($"<div class='photo' umgid='{photo.ItemId.ToString()}' title='{FormatHtmlString(photo.Title)}' link='{FormatHtmlString(photo.SafeLink)}' image='{FormatHtmlString(imageFilePath)}' thumb='{FormatHtmlString(thumbnailFilePath)}' ")
                         If photo.Description.IndexOf("<") >= 0 Then
                             sb.Append(">")
                             sb.Append($"<div class='description'>{New PortalSecurity().InputFilter(photo.Description, PortalSecurity.FilterFlag.NoScripting)}</div")

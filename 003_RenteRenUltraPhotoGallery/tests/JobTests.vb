@@ -282,10 +282,12 @@ Public Class JobTests
             c.Get(Url("", "&Presentation=" & Uri.EscapeDataString(name)))
             Assert.True(c.Html.Contains("1.harbour.png") AndAlso c.Html.Contains("1.meadow.png"), name)
         Next
-        ' an album logo whose file name has a quote stays inside its attribute
+        ' an album logo or a photo link with a quote stays inside its attribute
         SiteClient.Sql("UPDATE Renteren_upg_album SET Logo = 'o''brien.png' WHERE ItemId = @p0", album)
+        SiteClient.Sql("UPDATE Renteren_upg_photo SET Link = 'o''brien.html' WHERE AlbumId = @p0", album)
         c.Get(Url("", "&Presentation=WidescreenTour2"))
         Assert.Contains("/tn/o&#39;brien.png'>", c.Html)
+        Assert.Contains("link='o&#39;brien.html'", c.Html)
         ' an item whose link names a file that is gone still shows
         SiteClient.Sql("UPDATE Renteren_upg_photo SET Link = 'FileID=999999' WHERE AlbumId = @p0", album)
         c.Get(Url("", "&Presentation=SmoothGallery"))
