@@ -47,8 +47,9 @@ Public MustInherit Class WidescreenTour2
             Dim list As ArrayList = ListAlbums(0)
             If list.Count = 0 Then Return ""
 
-            Do While True
+            Do While list.Count > 0
                 For i As Integer = 0 To list.Count - 1
+                    If i >= list.Count Then Exit For
                     Dim a As AlbumInfo = CType(list(i), AlbumInfo)
                     If a.SubAlbums > 0 Then
                         list.RemoveAt(i)

@@ -347,6 +347,13 @@ Public Class JobTests
         Assert.Contains("bgcolor=""ffffff"" transition=""slide""", File.ReadAllText(SitePath("Portals/0/UltraPhotoGallery/" & ModuleId & "/SideNavCfg.xml")))
         c.Get(Url("", "&Presentation=SideNav"))
         Assert.Contains("configuration=/Portals/0/UltraPhotoGallery/" & ModuleId & "/SideNavCfg.xml", c.Html)
+        ' an album whose only sub-album the visitor may not view leaves the tour showing the others
+        Dim parent As Integer = NewAlbum(c, Unique("Parent"))
+        NewAlbum(c, Unique("Private"), New Dictionary(Of String, String) From {{P("AddStdAlbum") & "lstParentAlbums", parent.ToString()}}, "&Presentation=MediaLibrary")
+        NewAlbum(c, Unique("Last"))
+        SiteClient.Sql("UPDATE Renteren_upg_album SET ViewRoles = IF(ParentId = @p0, 'Administrators', 'All Users')", parent)
+        SiteClient.Sql("INSERT INTO ModuleSettings (ModuleID, SettingName, SettingValue) VALUES (@p0, 'ViewPermission', 'True')", ModuleId)
+        Assert.Contains("1.meadow.png", New SiteClient().Get(Url("", "&Presentation=WidescreenTour2")))
         SiteClient.Sql("DELETE FROM ModuleSettings WHERE ModuleID = @p0", ModuleId)
         ClearItems()
     End Sub
