@@ -51,7 +51,13 @@ Public Class PhotoExif
         Dim hash As New Hashtable
         Dim exif As New ExifReader
         If strSrcPath.ToLower.StartsWith("http://") OrElse strSrcPath.ToLower.StartsWith("https://") Then
-            exif.Read(strSrcPath)
+            Dim photoUri As Uri = Nothing
+            Dim photo As PhotoInfo = PhotoController.Get(Utility.SafeParse(Request.QueryString("Id")))
+            If photo IsNot Nothing AndAlso photo.Src = strSrcPath Then
+                exif.Read(strSrcPath)
+            ElseIf Uri.TryCreate(strSrcPath, UriKind.Absolute, photoUri) AndAlso String.Equals(photoUri.Host, Request.Url.Host, StringComparison.OrdinalIgnoreCase) Then
+                exif.Read(Server.MapPath(photoUri.LocalPath))
+            End If
         Else
             strServerPath = Server.MapPath(strSrcPath)
             exif.Read(strServerPath)
