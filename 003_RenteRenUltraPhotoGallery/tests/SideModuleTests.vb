@@ -291,6 +291,7 @@ Public Class SideModuleTests
         Assert.Equal("Failure", member.Get(Pages & "Comment.aspx?PhotoId=" & photo & "&Command=post&Comment="))
         Dim xml As String = member.Get(Pages & "Comment.aspx?PhotoId=" & photo & "&Command=load")
         Assert.Matches("<photo averagerating=""4[.0]*"" totalcomments=""1"" totalratings=""1""><review itemid=""\d+"" user=""Test User"" [^>]*Comment=""From the player"" />", xml)
+        Assert.Contains(" ip=""127.0.0.*"" ", xml)
         ClearItems()
     End Sub
 
