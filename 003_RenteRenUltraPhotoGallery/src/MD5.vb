@@ -5,7 +5,12 @@ Imports System.Globalization
 
 Public Class MD5
 
-   Public Shared key As String = "SIMPLEKE"
+   ' Each site has its own key, taken from its host GUID.
+   Public Shared ReadOnly Property key() As Byte()
+      Get
+         Return SHA256.Create().ComputeHash(Encoding.UTF8.GetBytes(DotNetNuke.Entities.Host.HostSettings.GetHostSetting("GUID"))).Take(8).ToArray()
+      End Get
+   End Property
 
    Public Shared Function EncryptString(ByVal sInputString As String) As String
 
@@ -13,8 +18,8 @@ Public Class MD5
 
       Dim objDESCryptoServiceProvider As New DESCryptoServiceProvider()
 
-      objDESCryptoServiceProvider.Key = Encoding.ASCII.GetBytes(key)
-      objDESCryptoServiceProvider.IV = Encoding.ASCII.GetBytes(key)
+      objDESCryptoServiceProvider.Key = key
+      objDESCryptoServiceProvider.IV = objDESCryptoServiceProvider.Key
 
       Dim objICryptoTransform As ICryptoTransform = objDESCryptoServiceProvider.CreateEncryptor()
 
@@ -35,8 +40,8 @@ Public Class MD5
 
       Dim objDESCryptoServiceProvider As New DESCryptoServiceProvider()
 
-      objDESCryptoServiceProvider.Key = Encoding.ASCII.GetBytes(key)
-      objDESCryptoServiceProvider.IV = Encoding.ASCII.GetBytes(key)
+      objDESCryptoServiceProvider.Key = key
+      objDESCryptoServiceProvider.IV = objDESCryptoServiceProvider.Key
 
       Dim objICryptoTransform As ICryptoTransform = objDESCryptoServiceProvider.CreateDecryptor()
 

@@ -125,6 +125,15 @@ Public Module Gallery
         Return c.Post(address, "application/x-www-form-urlencoded", System.Text.Encoding.UTF8.GetBytes("__DNNCAPISCI=" & Uri.EscapeDataString(control) & "&__DNNCAPISCP=" & Uri.EscapeDataString(argument)))
     End Function
 
+    ''' <summary>A value encrypted as the gallery's links carry it, under the given key or else the site's own (from its host GUID).</summary>
+    Public Function Encrypted(value As String, Optional key As Byte() = Nothing) As String
+        Dim des As New System.Security.Cryptography.DESCryptoServiceProvider()
+        des.Key = If(key, System.Security.Cryptography.SHA256.Create().ComputeHash(System.Text.Encoding.UTF8.GetBytes(Str("SELECT SettingValue FROM HostSettings WHERE SettingName = 'GUID'"))).Take(8).ToArray())
+        des.IV = des.Key
+        Dim data As Byte() = System.Text.Encoding.UTF8.GetBytes(value)
+        Return BitConverter.ToString(des.CreateEncryptor().TransformFinalBlock(data, 0, data.Length))
+    End Function
+
     Public Sub SetSetting(moduleId As Integer, name As String, value As String)
         SiteClient.Sql("REPLACE INTO ModuleSettings (ModuleID, SettingName, SettingValue) VALUES (@p0, @p1, @p2)", moduleId, name, value)
     End Sub

@@ -422,6 +422,10 @@ Public Class SideModuleTests
         c.Post(target, "application/octet-stream", fields.Concat(New Byte() {0, 0, 0, 0}).ToArray())
         Assert.Equal("clipboard| ", Str("SELECT CONCAT(Title, '|', Description) FROM Renteren_upg_photo WHERE AlbumId = @p0", album))
         Assert.Equal(image, File.ReadAllBytes(Path.Combine(AlbumFolder(album), "1." & name)))
+        Dim chunk As Func(Of String, Byte()) = Function(fileName) header("x.png", 261).Concat(header(fileName, 42)).Concat(System.Text.Encoding.ASCII.GetBytes(Convert.ToBase64String(image))).ToArray()
+        ' an upload identity made with a key that is not the site's own is refused
+        Assert.NotEqual("OK", c.Post(Regex.Replace(target, "Session=[^&]*", "Session=" & Encrypted("1", System.Text.Encoding.ASCII.GetBytes("SIMPLEKE"))), "application/octet-stream", chunk("pasted_picture_from_the_clipboard_0002.png")))
+        Assert.False(File.Exists(Path.Combine(AlbumFolder(album), "1.pasted_picture_from_the_clipboard_0002.png")))
         ClearItems()
     End Sub
 
@@ -433,7 +437,7 @@ Public Class SideModuleTests
         Dim photo As Integer = NewItem(c, album, "edit.png", Png(20, 20, Color.Red))
         Dim edited As Byte() = Png(20, 20, Color.Blue)
         Dim form As Tuple(Of String, Byte()) = Multipart("photo", "photo.png", edited)
-        Call New SiteClient().Post(Pages & "Snipshot.aspx?PortalId=0&PhotoId=" & RenteRen.UltraPhotoGallery.MD5.EncryptString(photo.ToString()), form.Item1, form.Item2)
+        Call New SiteClient().Post(Pages & "Snipshot.aspx?PortalId=0&PhotoId=" & Encrypted(photo.ToString()), form.Item1, form.Item2)
         Assert.Equal(edited, File.ReadAllBytes(Path.Combine(AlbumFolder(album), "1.edit.png")))
         ClearItems()
     End Sub
