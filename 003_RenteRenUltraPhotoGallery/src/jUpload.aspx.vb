@@ -43,7 +43,7 @@ Public Class jUpload
         End If
 
         Dim objAlbumInfo As AlbumInfo = AlbumController.Get(intAlbumId)
-        If objAlbumInfo Is Nothing Then
+        If objAlbumInfo Is Nothing OrElse Not AlbumController.HasPermission(objAlbumInfo, objUser, PermissionType.Composing) Then
             Exit Sub
         End If
         Dim objSettings As Hashtable = (New DotNetNuke.Entities.Modules.ModuleController).GetModuleSettings(Me.ModuleId)

@@ -426,6 +426,10 @@ Public Class SideModuleTests
         ' an upload identity made with a key that is not the site's own is refused
         Assert.NotEqual("OK", c.Post(Regex.Replace(target, "Session=[^&]*", "Session=" & Encrypted("1", System.Text.Encoding.ASCII.GetBytes("SIMPLEKE"))), "application/octet-stream", chunk("pasted_picture_from_the_clipboard_0002.png")))
         Assert.False(File.Exists(Path.Combine(AlbumFolder(album), "1.pasted_picture_from_the_clipboard_0002.png")))
+        ' a member may not upload into an album that is not open to them
+        Dim memberId As Integer = Int("SELECT UserID FROM Users WHERE Username = 'user'")
+        c.Post(Regex.Replace(target, "Session=[^&]*", "Session=" & Encrypted(memberId.ToString())), "application/octet-stream", chunk("pasted_picture_from_the_clipboard_0003.png"))
+        Assert.False(File.Exists(Path.Combine(AlbumFolder(album), memberId & ".pasted_picture_from_the_clipboard_0003.png")))
         ClearItems()
     End Sub
 
