@@ -100,6 +100,7 @@ Public Class jUpload
 
             Dim oStream As FileStream = Nothing
             filename = System.IO.Path.Combine(strServerPath_Left, objUser.UserID.ToString & "." & System.IO.Path.GetFileName(filename))
+            If Not PhotoController.IsSupportedMedia(Utility.GetMediaType(filename), objAlbumInfo.ModuleId) Then Exit Sub
 
             If Not File.Exists(filename) Then
                 oStream = File.Create(filename)

@@ -430,6 +430,9 @@ Public Class SideModuleTests
         Dim memberId As Integer = Int("SELECT UserID FROM Users WHERE Username = 'user'")
         c.Post(Regex.Replace(target, "Session=[^&]*", "Session=" & Encrypted(memberId.ToString())), "application/octet-stream", chunk("pasted_picture_from_the_clipboard_0003.png"))
         Assert.False(File.Exists(Path.Combine(AlbumFolder(album), memberId & ".pasted_picture_from_the_clipboard_0003.png")))
+        ' nor may a file that is no media item of the gallery be stored
+        c.Post(target, "application/octet-stream", chunk("pasted_picture_from_the_clipboard_004.aspx"))
+        Assert.False(File.Exists(Path.Combine(AlbumFolder(album), "1.pasted_picture_from_the_clipboard_004.aspx")))
         ClearItems()
     End Sub
 
