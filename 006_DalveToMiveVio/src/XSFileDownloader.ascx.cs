@@ -415,7 +415,7 @@ namespace DalveTo.MiveVio
             }
             else if (Page.Request.UserAgent != null && Page.Request.QueryString["xsun"] != null && Page.Request.QueryString["xsfn"] != null && XSSecurity.IsMultimedia(Page.Request.QueryString["xsfn"]))
             {
-                string xsun = XSSecurity.URLDecode(Page.Request.QueryString["xsun"]);
+                string xsun = Page.User.Identity.Name;
 
                 objUserInfo = UserController.GetUserByName(this.PortalID, xsun, false);
                 if (objUserInfo != null)
