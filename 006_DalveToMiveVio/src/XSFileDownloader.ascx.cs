@@ -344,11 +344,11 @@ namespace DalveTo.MiveVio
         {
             get
             {
-                if (_sPortalRootFolder == "" && Page.Request.QueryString["xshfp"] != null)
+                if (_sPortalRootFolder == "")
                 {
                     try
                     {
-                        _sPortalRootFolder = System.Text.Encoding.UTF8.GetString(System.Convert.FromBase64String(Page.Request.QueryString["xshfp"]));
+                        _sPortalRootFolder = new DotNetNuke.Entities.Portals.PortalController().GetPortal(this.PortalID).HomeDirectoryMapPath.TrimEnd('\\', '/');
                     }
                     catch
                     {

@@ -205,11 +205,11 @@ namespace DalveTo.MiveVio
 		{
 			get
 			{
-				if( _sPortalRootFolder == "" && this.Page.Request.QueryString[ "xshfp" ] != null )
+				if( _sPortalRootFolder == "" )
 				{
 					try
 					{
-						_sPortalRootFolder = System.Text.Encoding.UTF8.GetString( Convert.FromBase64String( this.Page.Request.QueryString[ "xshfp" ] ) );
+						_sPortalRootFolder = new PortalController().GetPortal( this.PortalID ).HomeDirectoryMapPath.TrimEnd( '\\', '/' );
 					}
 					catch
 					{

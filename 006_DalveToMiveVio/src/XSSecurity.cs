@@ -13,7 +13,7 @@ namespace DalveTo
 	/// <summary>
 	/// Rights, paths and stored file names of the document library for the current user.
 	/// The pages set the user and the portal root folder at the start of each request (the
-	/// pop-up pages from their query string); the values are kept for that request (for a
+	/// pop-up pages from their address and login); the values are kept for that request (for a
 	/// scheduled task, for its thread).
 	/// </summary>
 	public class XSSecurity
