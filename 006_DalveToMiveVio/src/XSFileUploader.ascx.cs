@@ -225,11 +225,11 @@ namespace DalveTo.MiveVio
 		{
 			get
 			{
-				if( _iUserId == -1 && this.Page.Request.QueryString[ "xsuid" ] != null )
+				if( _iUserId == -1 && this.Page.User.Identity.IsAuthenticated )
 				{
 					try
 					{
-						_iUserId = Int32.Parse( this.Page.Request.QueryString[ "xsuid" ] );
+						_iUserId = UserController.GetUserByName( this.PortalID, this.Page.User.Identity.Name, false ).UserID;
 					}
 					catch
 					{
@@ -245,11 +245,11 @@ namespace DalveTo.MiveVio
 		{
 			get
 			{
-				if( _sUserName == "" && this.Page.Request.QueryString[ "xsun" ] != null )
+				if( _sUserName == "" && this.Page.User.Identity.IsAuthenticated )
 				{
 					try
 					{
-						_sUserName = Server.UrlDecode( this.Page.Request.QueryString[ "xsun" ] );
+						_sUserName = UserController.GetUserByName( this.PortalID, this.Page.User.Identity.Name, false ).Username;
 					}
 					catch
 					{
@@ -265,11 +265,11 @@ namespace DalveTo.MiveVio
 		{
 			get
 			{
-				if( _sUserFullName == "" && this.Page.Request.QueryString[ "xsufn" ] != null )
+				if( _sUserFullName == "" && this.Page.User.Identity.IsAuthenticated )
 				{
 					try
 					{
-						_sUserFullName = Server.UrlDecode( this.Page.Request.QueryString[ "xsufn" ] );
+						_sUserFullName = UserController.GetUserByName( this.PortalID, this.Page.User.Identity.Name, false ).Profile.FullName;
 					}
 					catch
 					{
@@ -426,6 +426,9 @@ namespace DalveTo.MiveVio
 		{
 			XSSecurity.SecureFiles = this.SecureFiles;
 			XSSecurity.PortalRootFolder = this.PortalRootFolder;
+			XSSecurity.UserId = this.UserID;
+			XSSecurity.UserRoles = new DotNetNuke.Security.Roles.RoleController().GetRolesByUser( this.UserID, this.PortalID );
+			XSSecurity.UserAdministratorRoleName = new PortalController().GetPortal( this.PortalID ).AdministratorRoleName;
 
 			SetupUI();
 		}
@@ -542,6 +545,12 @@ namespace DalveTo.MiveVio
 
 				MiveVioController objMiveVioController = new MiveVioController();
 				bool bIsFolderModerate = false;
+
+				Hashtable htSecurity = XSSecurity.GetUserFolderSecurity( this.FolderID );
+				if( htSecurity == null || !(bool)htSecurity[ "adddoc" ] )
+				{
+					throw ( new Exception( Localization.GetString( "errorAddSecurity", this.LocalResourceFile ) ) );
+				}
 
 				bIsFolderModerate = objMiveVioController.SelectFolderModerate( this.FolderID, this.PortalID );
 
