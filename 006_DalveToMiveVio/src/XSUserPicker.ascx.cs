@@ -1,6 +1,8 @@
 using System;
 using System.Data;
 using System.Collections;
+using System.Collections.Generic;
+using System.Linq;
 using System.Text;
 using System.Web;
 using System.Web.Security;
@@ -703,17 +705,29 @@ namespace DalveTo.MiveVio
 
             ArrayList alUsers = null;
 
+            // A sorted list needs all the users; the page shown is taken from them once sorted.
+            bool bSorted = !string.IsNullOrEmpty(SortFieldName);
+            int iPageIndex = bSorted ? 0 : dgDocument.CurrentPageIndex, iPageSize = bSorted ? int.MaxValue : dgDocument.PageSize;
+
             if (UserLetterFilter == "")
             {
-                alUsers = DotNetNuke.Entities.Users.UserController.GetUsers(PortalID, false, dgDocument.CurrentPageIndex,
-                                                                                          dgDocument.PageSize, ref totalRecords);
+                alUsers = DotNetNuke.Entities.Users.UserController.GetUsers(PortalID, false, iPageIndex,
+                                                                                          iPageSize, ref totalRecords);
             }
             else
             { 
                 alUsers = DotNetNuke.Entities.Users.UserController.GetUsersByUserName(PortalID, false, UserLetterFilter + "%",
-                                                                                          dgDocument.CurrentPageIndex, dgDocument.PageSize, ref totalRecords);
+                                                                                          iPageIndex, iPageSize, ref totalRecords);
  
 
+            }
+
+            if (bSorted)
+            {
+                System.Reflection.PropertyInfo oSortProperty = typeof(UserInfo).GetProperty(SortFieldName);
+                Func<UserInfo, string> fSortKey = u => Convert.ToString(oSortProperty.GetValue(u, null));
+                IEnumerable<UserInfo> oSorted = SortFieldDirection == "DESC" ? alUsers.Cast<UserInfo>().OrderByDescending(fSortKey, StringComparer.CurrentCultureIgnoreCase) : alUsers.Cast<UserInfo>().OrderBy(fSortKey, StringComparer.CurrentCultureIgnoreCase);
+                alUsers = new ArrayList(oSorted.Skip(dgDocument.CurrentPageIndex * dgDocument.PageSize).Take(dgDocument.PageSize).ToList());
             }
 
 
