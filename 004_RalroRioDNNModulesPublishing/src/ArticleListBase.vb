@@ -633,7 +633,17 @@ Public MustInherit Class ArticleListBase
         End If
 
         ' articles limited to roles are left out before the paging counts them
-        oArticles.RemoveAll(Function(article) article.RequiredAuthorizationForList AndAlso Not Common.UserCanViewArticle(ExternalUserInfo, ExternalPortalID, article.ArticleID))
+        Dim oNonAuthenticationViewableArticles As New List(Of InfoArticle)
+        For Each objArticle In oArticles
+            If objArticle.RequiredAuthorizationForList Then
+                If Not Common.UserCanViewArticle(ExternalUserInfo, ExternalPortalID, objArticle.ArticleID) Then
+                    oNonAuthenticationViewableArticles.Add(objArticle)
+                End If
+            End If
+        Next
+        For Each objArticle In oNonAuthenticationViewableArticles
+            oArticles.Remove(objArticle)
+        Next
         If oArticles.Count > settingArticlesPerPage And settingEnablePaging = True Then
             'add a common paging skin to the page
             Common.RegisterPagingTheme(Page, settingPagingTheme)
@@ -706,17 +716,6 @@ Public MustInherit Class ArticleListBase
             If oArticles IsNot Nothing Then
                 If oArticles.Count > 0 Then
                     'render the artilces on the current page
-                    Dim oNonAuthenticationViewableArticles As New List(Of InfoArticle)
-                    For Each objArticle In oArticles
-                        If objArticle.RequiredAuthorizationForList Then
-                            If Not Common.UserCanViewArticle(ExternalUserInfo, ExternalPortalID, objArticle.ArticleID) Then
-                                oNonAuthenticationViewableArticles.Add(objArticle)
-                            End If
-                        End If
-                    Next
-                    For Each objArticle In oNonAuthenticationViewableArticles
-                        oArticles.Remove(objArticle)
-                    Next
                     rptrArticles.DataSource = oArticles
                     rptrArticles.DataBind()
                 Else
