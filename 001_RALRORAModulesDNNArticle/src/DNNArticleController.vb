@@ -1172,6 +1172,7 @@ Public Class DNNArticleController
         Dim xmllanguagepages As String = pubModule.GetXMLPiece(Content, "languagepages")
         Dim node As Xml.XmlNode
         'Import categories
+        If xmlCategories <> "" Then
         Dim nodes As Xml.XmlNode = Globals.GetContent(xmlCategories, "categories")
 
         For Each node In nodes
@@ -1213,6 +1214,7 @@ Public Class DNNArticleController
             'update parentid
             objCategoryController.Update(objInfo)
         Next
+        End If
 
         If xmlCategorylanguages <> "" Then
 

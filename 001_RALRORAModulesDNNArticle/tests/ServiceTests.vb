@@ -148,5 +148,14 @@ Public Class ServiceTests
         Assert.Equal(1L, CLng(SiteClient.Sql("SELECT COUNT(*) FROM RALRORA_ExtraField WHERE ModuleID = @p0 AND Content LIKE CONCAT('%', @p1, '%')", target, field)))
         ' each article once
         Assert.Equal(CLng(SiteClient.Sql("SELECT COUNT(*) FROM RALRORA_DNNArticle WHERE ModuleID = @p0", List(1))), CLng(SiteClient.Sql("SELECT COUNT(*) FROM RALRORA_DNNArticle WHERE ModuleID = @p0", target)))
+        ' a module without categories exports no categories, and that export imports too
+        SiteClient.Sql("DELETE FROM RALRORA_DNNArticleAssignedCategories WHERE ArticleID = @p0; DELETE FROM RALRORA_DNNArticleCategory WHERE ModuleID = @p1", newId, target)
+        Dim empty As Integer = CInt(SiteClient.Sql("INSERT INTO Modules (ModuleDefID, PortalID) SELECT ModuleDefID, 0 FROM ModuleDefinitions WHERE FriendlyName = 'DNNArticle'; SELECT LAST_INSERT_ID()"))
+        SiteClient.Sql("INSERT INTO TabModules (TabID, ModuleID, ModuleTitle, PaneName, ModuleOrder) VALUES (@p0, @p1, 'No categories', 'ContentPane', 2)", tabId, empty)
+        host.Get("/Host.aspx")
+        host.Submit("cmdExport", New Dictionary(Of String, String) From {{"ddlModules", target.ToString}})
+        host.Submit("cmdImport", New Dictionary(Of String, String) From {{"ddlModules", empty.ToString}})
+        Assert.Contains("Imported.", host.Html)
+        Assert.Equal(1L, CLng(SiteClient.Sql("SELECT COUNT(*) FROM RALRORA_DNNArticle WHERE ModuleID = @p0 AND Title = @p1", empty, title)))
     End Sub
 End Class
