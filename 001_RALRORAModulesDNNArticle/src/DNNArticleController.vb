@@ -194,7 +194,9 @@ Public Class DNNArticleController
             End If
 
             sql = sql & "    order by " & strnewOrder
-            If (Not Null.IsNull(condition.BeginDate)) And (Not Null.IsNull(condition.EndDate)) Then
+            If (Not Null.IsNull(condition.BeginDate)) Or (Not Null.IsNull(condition.EndDate)) Then
+                If Null.IsNull(condition.BeginDate) Then condition.BeginDate = New Date(1800, 1, 1)
+                If Null.IsNull(condition.EndDate) Then condition.EndDate = New Date(3500, 1, 1)
                 Return CBO.FillCollection(Of DNNArticleInfo)(DataProvider.Instance().GetDNNArticlesBySQL(sql.ToString(), condition.BeginDate, condition.EndDate))
             Else
                 Return CBO.FillCollection(Of DNNArticleInfo)(DataProvider.Instance().GetDNNArticlesBySQL(sql.ToString()))
@@ -224,7 +226,9 @@ Public Class DNNArticleController
 
         sql = sql & "    order by " & strnewOrder
         Dim ls As List(Of DNNArticleInfo)
-        If (Not Null.IsNull(condition.BeginDate)) And (Not Null.IsNull(condition.EndDate)) Then
+        If (Not Null.IsNull(condition.BeginDate)) Or (Not Null.IsNull(condition.EndDate)) Then
+            If Null.IsNull(condition.BeginDate) Then condition.BeginDate = New Date(1800, 1, 1)
+            If Null.IsNull(condition.EndDate) Then condition.EndDate = New Date(3500, 1, 1)
             ls = CBO.FillCollection(Of DNNArticleInfo)(DataProvider.Instance().GetDNNArticlesBySQL(sql.ToString(), condition.BeginDate, condition.EndDate))
         Else
             ls = CBO.FillCollection(Of DNNArticleInfo)(DataProvider.Instance().GetDNNArticlesBySQL(sql.ToString()))
