@@ -489,6 +489,14 @@ Public MustInherit Class ArticleListBase
         Next
         ArticleIds = ArticleIds.Trim(", ".ToCharArray)
 
+        ' a page change binds again after Page_Load, so the lists of the first bind go
+        oArticleTags.Clear()
+        oArticleCategories.Clear()
+        oArticleIssues.Clear()
+        oRelatedArticles.Clear()
+        oArticleAuthors.Clear()
+        oArticleContributors.Clear()
+        oEventLocations.Clear()
 
         If TemplateHasTags Then
             Dim objArtilceTagController As New ControllerArticleTag()

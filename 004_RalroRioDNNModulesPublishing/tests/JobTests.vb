@@ -66,8 +66,16 @@ Public Class JobTests
             c.Get("/Default.aspx?tabid=" & page(0) & "&pfcatid=3")
             Dim nextPage As String = Regex.Match(c.Html, "href=""([^""]*pfcatid/3[^""]*CurrentPage=2)""").Groups(1).Value
             Assert.Equal(New String() {"Interview with the festival director"}, Titles(c.Get(System.Web.HttpUtility.HtmlDecode(nextPage))).ToArray())
+            ' with link buttons a page change binds again after Page_Load, and each tag still shows once
+            Dim second As List(Of String) = Titles(c.Get("/Default.aspx?tabid=" & page(0) & "&CurrentPage=2"))
+            Dim tags As Integer = Regex.Matches(c.Html, "pftagid=").Count
+            SiteClient.Sql("REPLACE INTO ModuleSettings (ModuleID, SettingName, SettingValue) VALUES (@p0, 'PagingType', 'Other')", page(1))
+            c.Get("/Default.aspx?tabid=" & page(0))
+            Dim paged As String = c.Submit(Regex.Match(c.Html, "__doPostBack\(&#39;([^&]*lbPagingControl_2_2)&#39;").Groups(1).Value, Nothing, False)
+            Assert.Equal(second, Titles(paged))
+            Assert.Equal(tags, Regex.Matches(paged, "pftagid=").Count)
         Finally
-            SiteClient.Sql("DELETE FROM ModuleSettings WHERE ModuleID = @p0 AND SettingName = 'ArticlesPerPage'", page(1))
+            SiteClient.Sql("DELETE FROM ModuleSettings WHERE ModuleID = @p0 AND SettingName IN ('ArticlesPerPage', 'PagingType')", page(1))
         End Try
     End Sub
 
