@@ -391,6 +391,10 @@ Public Class JobTests
             ' TagGroupedGrid's large list ("See more") plays an HTML item's own code
             c.Submit(Regex.Match(c.Html, "__doPostBack\(&#39;([^&]*lnkSeeMore)&#39;").Groups(1).Value, Nothing, False)
             Assert.Contains("<video src=""clip.webm""></video>", c.Html)
+            ' its players wait for the viewer to start them
+            Assert.Contains("mp4' type='video/mp4'", c.Html)
+            Assert.Contains("mp3' type='audio/mp3'", c.Html)
+            Assert.DoesNotContain("autoplay", c.Html)
         Finally
             SiteClient.Sql("DELETE FROM ModuleSettings WHERE ModuleID = @p0", ModuleId)
             ClearItems()
