@@ -353,13 +353,13 @@ Public MustInherit Class TagGroupedGrid
         If objPhotoInfo.Src <> "" Then
             If objPhotoInfo.MediaType = MediaType.Video Then
                 If Me.UseHtml5 Then
-                    Return "<video src='" & strMediaUrl & "' type='video/mp4' width='" & MediaWidth.ToString & "px' height='" & MediaHeight.ToString & "px' controls='controls' />"
+                    Return "<video src='" & strMediaUrl & "' type='video/mp4' width='" & MediaWidth.ToString & "px' height='" & MediaHeight.ToString & "px' controls='controls'></video>"
                 Else
                     Return "<object allowFullScreen='True' allowScriptAccess='always' allowNetworking='all' width='" & MediaWidth.ToString & "' height='" & MediaHeight.ToString & "'><param name='movie' value='" & ModulePath & "SimpleVideo.swf' /><param name='allowFullScreen' value='true' /><param name='flashvars' value='video=" & strMediaUrl & "&autoStart=False&showControlBar=True&screenshot=" & strThumbnail & "' /><embed src='" & ModulePath & "SimpleVideo.swf' type='application/x-shockwave-flash' allowFullScreen='True' allowScriptAccess='always' allowNetworking='all' width='" & MediaWidth.ToString & "' height='" & MediaHeight.ToString & "' flashvars='video=" & strMediaUrl & "&autoStart=False&showControlBar=True&screenshot=" & strThumbnail & "'></embed></object>"
                 End If
             ElseIf objPhotoInfo.MediaType = MediaType.Audio Then
                 If Me.UseHtml5 Then
-                    Return "<audio src='" & strMediaUrl & "' type='audio/mp3' width='" & MediaWidth.ToString & "px' height='" & MediaHeight.ToString & "px' controls='controls' />"
+                    Return "<audio src='" & strMediaUrl & "' type='audio/mp3' width='" & MediaWidth.ToString & "px' height='" & MediaHeight.ToString & "px' controls='controls'></audio>"
                 Else
                     Return "<object allowFullScreen='True' allowScriptAccess='always' allowNetworking='all' width='" & MediaWidth.ToString & "' height='" & MediaHeight.ToString & "'><param name='movie' value='" & ModulePath & "SimpleAudio.swf' /><param name='allowFullScreen' value='true' /><param name='flashvars' value='video=" & strMediaUrl & "&autoStart=False' /><embed src='" & ModulePath & "SimpleAudio.swf' type='application/x-shockwave-flash' allowFullScreen='True' allowScriptAccess='always' allowNetworking='all' width='" & MediaWidth.ToString & "' height='" & MediaHeight.ToString & "' flashvars='audioUrl=" & strMediaUrl & "&autoStart=False'></embed></object>"
                 End If

@@ -395,6 +395,8 @@ Public Class JobTests
             Assert.Contains("mp4' type='video/mp4'", c.Html)
             Assert.Contains("mp3' type='audio/mp3'", c.Html)
             Assert.DoesNotContain("autoplay", c.Html)
+            ' each player is closed, so the item's title and description show below it
+            Assert.Equal(2, Regex.Matches(c.Html, "controls='controls'></(video|audio)>").Count)
         Finally
             SiteClient.Sql("DELETE FROM ModuleSettings WHERE ModuleID = @p0", ModuleId)
             ClearItems()
