@@ -484,7 +484,7 @@ Public MustInherit Class TagGroupedGrid
                 Dim strThumbnail As String = ""
                 Dim strLinkManageUrl As String = ""
                 Dim strBigPicture As String = ""
-                FormatedFilePaths(photo, strThumbnail, strBigPicture, strLinkManageUrl)
+                FormatedFilePaths(photo, strBigPicture, strThumbnail, strLinkManageUrl)
 
                 sb.Append(strBigPicture & ",")
                 sb.Append(strThumbnail & ",")

@@ -282,6 +282,8 @@ Public Class JobTests
             c.Get(Url("", "&Presentation=" & Uri.EscapeDataString(name)))
             Assert.True(c.Html.Contains("1.harbour.png") AndAlso c.Html.Contains("1.meadow.png"), name)
         Next
+        ' TagGroupedGrid's callback lists each item's large picture, then its thumbnail
+        Assert.Matches(",[^,\[]*/1\.harbour\.png,[^,]*/thumbs/[^,]*,\]", Callback(c, Url("", "&Presentation=TagGroupedGrid"), "TagGroupedGrid", "ALL|"))
         ' an album logo or a photo link with a quote stays inside its attribute
         SiteClient.Sql("UPDATE Renteren_upg_album SET Logo = 'o''brien.png' WHERE ItemId = @p0", album)
         SiteClient.Sql("UPDATE Renteren_upg_photo SET Link = 'o''brien.html' WHERE AlbumId = @p0", album)
