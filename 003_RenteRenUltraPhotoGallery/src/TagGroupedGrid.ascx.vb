@@ -285,7 +285,7 @@ Public MustInherit Class TagGroupedGrid
         Dim provider As ProfileProvider = PreferedProfileProvider
         Dim avatarUrl As String = ""
         If provider IsNot Nothing Then
-            If UserId > 0 Then avatarUrl = provider.GetAvatar(PortalId, UserId)
+            If objPhotoInfo.CreatedByUser > 0 Then avatarUrl = provider.GetAvatar(PortalId, objPhotoInfo.CreatedByUser)
         End If
         If avatarUrl = "" Then avatarUrl = ResolveUrl(ModulePath & "Images/Avatar.jpg")
 
