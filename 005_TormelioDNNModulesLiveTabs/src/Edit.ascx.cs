@@ -321,6 +321,12 @@ namespace Tormelio.DNN.Modules.LiveTabs
         {
             bool unique = true;
 
+            if (lbModules.SelectedIndex == -1)
+            {
+                SetTabIndex(2);
+                return;
+            }
+
             LiveTabs livetabs = GetModule();
 
             Tab tab = livetabs.GetTab(Int32.Parse(lbTabs.SelectedItem.Value));

@@ -63,6 +63,9 @@ namespace Tormelio.DNN.Modules.LiveTabs.Tests
             host.Get("/Default.aspx?tabid=" + page[0] + "&ctl=Edit&mid=" + page[1]);
 
             host.Submit(p + "ddlLocalePreview", new Dictionary<string, string> { { p + "ddlLocalePreview", "en-US" } }, false);
+            host.Submit(p + "bUpdateTagName", new Dictionary<string, string> { { p + "tbTagName", "English Tag" } }, false);
+            Assert.Equal(200, host.Status);
+            Assert.DoesNotContain("Tag Name updated...", host.Html);
             host.Submit(p + "lbModules", new Dictionary<string, string> { { p + "lbModules", "2" } }, false);
             host.Submit(p + "ibRemoveModule");
 
