@@ -276,7 +276,8 @@ namespace Tormelio.DNN.Modules.LiveTabs
             else if (Request.Cookies["LiveTabsWrapper" + this.ModuleId.ToString()] != null && livetabs.Persistence)
             {
                 //Check if a tab needs to be selected from Cookie
-                CookieSelect = int.Parse(Request.Cookies["LiveTabsWrapper" + this.ModuleId.ToString()].Value);
+                if (!int.TryParse(Request.Cookies["LiveTabsWrapper" + this.ModuleId.ToString()].Value, out CookieSelect) || CookieSelect < 0 || CookieSelect >= livetabs.GetVisibleTabs().Count)
+                    CookieSelect = -1;
             }
 
             //Check for postback

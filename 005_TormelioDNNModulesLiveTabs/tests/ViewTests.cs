@@ -113,6 +113,7 @@ namespace Tormelio.DNN.Modules.LiveTabs.Tests
             LiveTabs livetabs = new LiveTabs();
             livetabs.Tabs.Add(LiveTabsSite.HtmlTab(0, "First", "<p>one</p>"));
             livetabs.Tabs.Add(LiveTabsSite.HtmlTab(page[1], "Linked", "<p>two</p>"));
+            livetabs.Persistence = true;
             LiveTabsSite.Store(page[1], livetabs);
 
             SiteClient client = new SiteClient();
@@ -132,6 +133,16 @@ namespace Tormelio.DNN.Modules.LiveTabs.Tests
             Assert.NotEqual("", jquery);
             Assert.DoesNotContain("webkit", scrollTo);
             Assert.True(jquery.Contains("Tween") || !scrollTo.Contains("Tween"), "scrollTo needs a newer jQuery than the one embedded");
+
+            // a remembered tab the module no longer has, or a cookie that is no number, opens the first tab
+            foreach (string remembered in new[] { "1", "2", "x" })
+            {
+                System.Net.WebClient browser = new System.Net.WebClient();
+                browser.Headers.Add(System.Net.HttpRequestHeader.Cookie, "LiveTabsWrapper" + page[1] + "=" + remembered);
+                html = browser.DownloadString(SiteClient.BaseUrl + PageUrl(page));
+                Assert.Equal(new[] { "First", "Linked" }, LiveTabsSite.TabNames(html, page[1]));
+                Assert.Equal(remembered == "1", html.Contains("tabs({selected:1"));
+            }
         }
     }
 }
