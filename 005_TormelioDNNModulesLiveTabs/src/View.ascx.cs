@@ -289,7 +289,7 @@ namespace Tormelio.DNN.Modules.LiveTabs
             }
 
             //Set LoadOnDemand if tab is selected
-            if (SelectedTabId != -1)
+            if (SelectedTabId != -1 && livetabs.GetTab(SelectedTabId) != null)
             {
                 CookieSelect = livetabs.GetVisibleTabIndex(SelectedTabId);
                 livetabs.GetTab(SelectedTabId).LoadOnDemand = false;

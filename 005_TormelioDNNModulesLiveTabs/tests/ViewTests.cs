@@ -143,6 +143,11 @@ namespace Tormelio.DNN.Modules.LiveTabs.Tests
                 Assert.Equal(new[] { "First", "Linked" }, LiveTabsSite.TabNames(html, page[1]));
                 Assert.Equal(remembered == "1", html.Contains("tabs({selected:1"));
             }
+
+            // a link to a tab the module no longer has opens the first tab
+            html = client.Get(PageUrl(page, "&LiveTabId=" + page[1] + "7"));
+            Assert.Equal(200, client.Status);
+            Assert.Equal(new[] { "First", "Linked" }, LiveTabsSite.TabNames(html, page[1]));
         }
     }
 }
