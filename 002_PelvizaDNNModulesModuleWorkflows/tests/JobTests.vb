@@ -264,10 +264,21 @@ Public Class JobTests
         host.Submit("ctr" & main(1) & "$ModuleWrapper$ctlWrapperFooter$ctlViewRelatedContent$cmdRelatedContent", Nothing, False)
         Assert.Contains("ctl=EditRelatedContents", host.Url)
         Assert.Contains("RelatedMid=" & main(1), host.Url)
+        Dim picker As String = host.Url
         PickRelated(host, host.Url, main(1), first(1), second(1))
 
         Dim html As String = New SiteClient().Get(PageUrl(main(0)))
         Dim related As String = html.Substring(html.IndexOf("mwRelated"))
+        Assert.Equal(New String() {"First", "Second", "Same category"}, Regex.Matches(related.Substring(0, related.IndexOf("</ul>")), ">([^<]+)</a>").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToArray())
+
+        ' A text beside the first one on its page has the same link; picked too, the link is listed once.
+        Dim besideFirst As Integer() = NewHtmlModule("Beside first", "<p>4</p>")
+        SiteClient.Sql("UPDATE TabModules SET TabID = @p0, ModuleOrder = 2 WHERE ModuleID = @p1", first(0), besideFirst(1))
+        Wrap(host, besideFirst(1))
+        PickRelated(host, picker, main(1), besideFirst(1))
+        Assert.Matches("lstAssigned""[^>]*>(\s*<option[^>]*>[^<]*</option>)*\s*<option[^>]*>Beside first<", host.Get(picker))
+        html = New SiteClient().Get(PageUrl(main(0)))
+        related = html.Substring(html.IndexOf("mwRelated"))
         Assert.Equal(New String() {"First", "Second", "Same category"}, Regex.Matches(related.Substring(0, related.IndexOf("</ul>")), ">([^<]+)</a>").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToArray())
     End Sub
 

@@ -144,7 +144,9 @@ Namespace UI.Controls
                         End If
 
                         'Ajout de la ligne
-                        dt.Rows.Add(Dr)
+                        If dt.Rows.Find(Dr.Item("Lien")) Is Nothing Then
+                            dt.Rows.Add(Dr)
+                        End If
                     Next
                 End If
 
