@@ -89,6 +89,7 @@ Namespace Business
         ''' either the definition or its desktop module is missing.
         ''' </summary>
         Public Function GetDesktopModuleByModuleDefId(moduleDefid As Integer) As DesktopModuleInfo
+            SyncLock _DesktopModulesByModuleDefId
             If Not _DesktopModulesByModuleDefId.ContainsKey(moduleDefid) Then
                 Dim mdc = New ModuleDefinitionController()
                 Dim dmc = New DesktopModuleController()
@@ -105,6 +106,7 @@ Namespace Business
             Else
                 Return Nothing
             End If
+            End SyncLock
         End Function
 
         Public Function IsSupportedDesktopModule(dmid As Integer) As Boolean
