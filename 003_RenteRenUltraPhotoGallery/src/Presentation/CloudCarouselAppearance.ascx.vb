@@ -25,19 +25,19 @@ Public Class CloudCarouselAppearance
     Protected WithEvents cmdUpdate As LinkButton
     Protected WithEvents cmdCancel As LinkButton
 
-    Private Property ModuleUserSetting(ByVal key As String) As String
+    Default Public Overloads Property ModuleUserSetting(ByVal key As String) As String
         Get
             If GalleryMode = RunMode.PersonalGallery Then
-                Return Me(key & UserId.ToString)
+                Return UPGSetting(key & UserId.ToString)
             Else
-                Return Me(key)
+                Return UPGSetting(key)
             End If
         End Get
         Set(ByVal Value As String)
             If GalleryMode = RunMode.PersonalGallery Then
-                Me(key & UserId.ToString) = Value
+                UPGSetting(key & UserId.ToString) = Value
             Else
-                Me(key) = Value
+                UPGSetting(key) = Value
             End If
         End Set
     End Property
