@@ -505,14 +505,14 @@ Public Class FileSystemController
         End If
         If objPhotoInfo.AWS_ResKey <> "" Then
             DeleteFromAWS(objPhotoInfo.AWS_Bucket, objPhotoInfo.AWS_ResKey)
-            Return
-        End If
+        Else
 
         Dim objAlbumInfo As AlbumInfo = AlbumController.Get(objPhotoInfo.AlbumId)
 
 
         Dim strPath As String = PortalRoot + objAlbumInfo.ServerPath.ToString + "\Downloads\"
         Utility.DeleteFile(strPath, objPhotoInfo.ResName)
+        End If
         objPhotoInfo.ResName = Nothing
         objPhotoInfo.ResOriginalName = Nothing
         objPhotoInfo.ResPrice = 0D

@@ -188,6 +188,20 @@ Public Class JobTests
         c.Submit(P("EditPhoto") & "btnMove", New Dictionary(Of String, String) From {{P("EditPhoto") & "cboParentAlbum", other.ToString()}})
         Assert.Equal(other, Int("SELECT AlbumId FROM Renteren_upg_photo WHERE ItemId = @p0", photo))
         Assert.True(File.Exists(Path.Combine(AlbumFolder(other), "1.wide.png")))
+        ' a download kept in the cloud is deleted there and the photo no longer names it
+        Dim bucket As String = Unique("dl")
+        Directory.CreateDirectory(SitePath("s3/" & bucket))
+        File.WriteAllBytes(SitePath("s3/" & bucket & "/raw.png"), Png(20, 20, Color.Red))
+        SiteClient.Sql("REPLACE INTO HostSettings (SettingName, SettingValue) VALUES ('AWS_AccessKeyId_UMG', 'local-s3-access-key'), ('AWS_SecretAccessKey_UMG', 'local-s3-secret-key')")
+        SiteClient.Sql("UPDATE Renteren_upg_photo SET ResName = @p1, ResOriginalName = 'raw.png', AWS_ResKey = 'raw.png', AWS_Bucket = @p2 WHERE ItemId = @p0", photo, SiteClient.BaseUrl & "/s3/" & bucket & "/raw.png", bucket)
+        Try
+            c.Get(Url("EditPhoto", "&PhotoId=" & photo))
+            c.Submit(P("EditPhoto") & "lnkDetach", Nothing, False)
+        Finally
+            SiteClient.Sql("DELETE FROM HostSettings WHERE SettingName LIKE 'AWS\_%'")
+        End Try
+        Assert.False(File.Exists(SitePath("s3/" & bucket & "/raw.png")))
+        Assert.Equal("|", Str("SELECT CONCAT(IFNULL(ResName, ''), '|', IFNULL(AWS_ResKey, '')) FROM Renteren_upg_photo WHERE ItemId = @p0", photo))
         ClearItems()
     End Sub
 
