@@ -251,7 +251,7 @@ MustInherit Public Class Response
             If str.IndexOf("[AUTHOR_USERNAME]") >= 0 Then
                 If (objComment.UserId > 0) Then
                     Dim objUser As Users.UserInfo = (New Users.UserController).GetUser(PortalId, objComment.UserId)
-                    str = str.Replace("[AUTHOR_USERNAME]", Server.HtmlEncode(objUser.Username))
+                    str = str.Replace("[AUTHOR_USERNAME]", If(objUser Is Nothing, GUEST, Server.HtmlEncode(objUser.Username)))
                 Else
                     str = str.Replace("[AUTHOR_USERNAME]", GUEST)
                 End If

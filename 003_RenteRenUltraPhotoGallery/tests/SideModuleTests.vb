@@ -165,6 +165,16 @@ Public Class SideModuleTests
             Assert.DoesNotContain("First!", first)
             Assert.Contains("1 to 1 of 2 comments", first)
             Assert.Contains("First!", Callback(c, address, "Response", "load|" & photo & "|1"))
+            ' a comment whose author's account is gone still loads in a template that names the author's user name
+            Dim template As String = SitePath("DesktopModules/UltraMediaGallery/Texts/Comment.Normal.txt")
+            Dim shipped As String = File.ReadAllText(template)
+            File.WriteAllText(template, shipped.Replace("[AUTHOR]", "[AUTHOR_USERNAME]"))
+            SiteClient.Sql("UPDATE Renteren_upg_comment SET UserId = 999 WHERE PhotoId = @p0 AND Comment = 'First!'", photo)
+            Try
+                Assert.Contains("First!", Callback(New SiteClient(), address, "Response", "load|" & photo & "|1"))
+            Finally
+                File.WriteAllText(template, shipped)
+            End Try
             ' only an editor deletes a comment
             Callback(New SiteClient().Login("user", "user"), address, "Response", "delete|" & Int("SELECT ItemId FROM Renteren_upg_comment WHERE Comment = 'Second'"))
             Assert.Equal(2, Int("SELECT COUNT(*) FROM Renteren_upg_comment WHERE PhotoId = @p0", photo))
