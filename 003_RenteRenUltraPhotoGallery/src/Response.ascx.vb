@@ -128,7 +128,7 @@ MustInherit Public Class Response
                 Dim objPhoto = PhotoController.Get(objComment.PhotoId)
                 Dim emailTo As String
                 Dim u = DotNetNuke.Entities.Users.UserController.GetUser(PortalSettings.PortalId, objPhoto.CreatedByUser, False)
-                emailTo = u.Email
+                If u IsNot Nothing Then emailTo = u.Email
 
                 Dim settings As Hashtable = PortalSettings.HostSettings
                 Dim SMTPServer = Convert.ToString(settings("SMTPServer"))

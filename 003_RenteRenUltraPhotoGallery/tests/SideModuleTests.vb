@@ -175,6 +175,10 @@ Public Class SideModuleTests
             Finally
                 File.WriteAllText(template, shipped)
             End Try
+            ' a comment on a photo whose uploader's account is gone is posted without an error
+            SiteClient.Sql("UPDATE Renteren_upg_photo SET CreatedByUser = 999 WHERE ItemId = @p0", photo)
+            Assert.Equal("", Callback(New SiteClient().Login("user", "user"), address, "Response", "post|" & photo & "|Third||"))
+            SiteClient.Sql("DELETE FROM Renteren_upg_comment WHERE Comment = 'Third'")
             ' only an editor deletes a comment
             Callback(New SiteClient().Login("user", "user"), address, "Response", "delete|" & Int("SELECT ItemId FROM Renteren_upg_comment WHERE Comment = 'Second'"))
             Assert.Equal(2, Int("SELECT COUNT(*) FROM Renteren_upg_comment WHERE PhotoId = @p0", photo))
