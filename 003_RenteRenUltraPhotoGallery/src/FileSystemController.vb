@@ -177,7 +177,9 @@ Public Class FileSystemController
         Dim strLogoPath As String = PortalRoot + objAlbumInfo.ServerPath.ToString + "\tn\"
         Utility.EnsureDirectory(strLogoPath)
 
-        Utility.SafeUpload(objAlbumInfo.PortalId, strLogoPath, file, False)
+        Dim retValue As String = Utility.SafeUpload(objAlbumInfo.PortalId, strLogoPath, file, False)
+        ' A refused upload is passed back, as AttachAudio does, and no logo is recorded.
+        If retValue <> "" Then Return retValue
 
         ' The uploaded file is resized in place inside tn. With a zero or negative size it stays
         ' as uploaded.
