@@ -381,12 +381,12 @@ Public Class FileSystemController
         ElseIf objPhotoInfo.TnSrc = "" Then
 
             ' The Enum round trip yields the MediaType name. That name selects the icon
-            ' "<name>.png" and, when there is no Src, the flag image as well.
+            ' "<name>.png" and, when Src has no extension, the flag image as well.
             Dim strMediaType As String = CType([Enum].Parse(GetType(MediaType), objPhotoInfo.MediaType.ToString()), MediaType).ToString()
             Dim strTnFileName As String
             Dim strLogoPath As String = System.Web.HttpContext.Current.Server.MapPath("~/Desktopmodules/UltraMediaGallery/images/")
             Dim strWatermarkPath As String = ""
-            If objPhotoInfo.Src <> "" Then
+            If Path.GetExtension(objPhotoInfo.Src) <> "" Then
                 ' The flag is picked by the source extension without its dot, so clip.mp4 uses
                 ' fileflag\mp4.png.
                 strWatermarkPath = strLogoPath + "fileflag\" + Path.GetExtension(objPhotoInfo.Src).Substring(1) + ".png"
