@@ -832,7 +832,7 @@ Public Class FileSystemController
     ''' The output is always exactly intThumbnailWidth by intThumbnailHeight on white. An icon
     ''' smaller than the box in either dimension is centered at its own size. A larger one is
     ''' center-cropped to the box's shape and scaled. For example, a 64x64 icon in a 120x90 box is
-    ''' drawn at (28, 13). An existing output file is kept.
+    ''' drawn at (28, 13). An existing output file is kept, and a flag image that is missing is left out.
     ''' </summary>
     Public Sub GenerateMediaThumbnail(ByVal strFilePath As String, ByVal strThumbnailPath As String, ByVal waterMark As String, ByRef intThumbnailWidth As Integer, ByRef intThumbnailHeight As Integer)
 
@@ -885,7 +885,7 @@ Public Class FileSystemController
         grPhoto.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
         grPhoto.DrawImage(imgOutput, New Rectangle(rectTargetDest.X, rectTargetDest.Y, rectTargetDest.Width, rectTargetDest.Height), rectTargetSrc.X, rectTargetSrc.Y, rectTargetSrc.Width, rectTargetSrc.Height, unit, attributes)
 
-        If Not waterMark = "" Then
+        If Not waterMark = "" AndAlso File.Exists(waterMark.Replace("\", "/")) Then
             Dim imgWatermark As Image = Image.FromFile(waterMark.Replace("\", "/"))
 
             ' The flag image is drawn unscaled at the top-left corner, over the icon.

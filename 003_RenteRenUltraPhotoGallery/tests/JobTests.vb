@@ -421,6 +421,10 @@ Public Class JobTests
             Assert.DoesNotContain("autoplay", c.Html)
             ' each player is closed, so the item's title and description show below it
             Assert.Equal(2, Regex.Matches(c.Html, "controls='controls'></(video|audio)>").Count)
+            ' a video of a kind without a flag image of its own is added too (in the room of the embed: the site takes three items)
+            SiteClient.Sql("DELETE FROM Renteren_upg_photo WHERE ItemId = @p0", embed)
+            NewItem(c, album, "clip.mov", New Byte(99) {})
+            Assert.Equal(1, Int("SELECT COUNT(*) FROM Renteren_upg_photo WHERE AlbumId = @p0 AND Title = 'clip'", album))
         Finally
             SiteClient.Sql("DELETE FROM ModuleSettings WHERE ModuleID = @p0", ModuleId)
             ClearItems()
