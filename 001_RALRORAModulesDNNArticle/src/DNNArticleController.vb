@@ -1008,8 +1008,8 @@ Public Class DNNArticleController
                 sb.Append("<seotitle>" & DotNetNuke.Common.Utilities.XmlUtils.XMLEncode(objDNNArticle.SEOTitle) & "</seotitle>")
                 sb.Append("<seodescription>" & DotNetNuke.Common.Utilities.XmlUtils.XMLEncode(objDNNArticle.SEODescription) & "</seodescription>")
                 sb.Append("<seotags>" & DotNetNuke.Common.Utilities.XmlUtils.XMLEncode(objDNNArticle.SEOTags) & "</seotags>")
-                sb.Append("<publishdate>" & DotNetNuke.Common.Utilities.XmlUtils.XMLEncode(objDNNArticle.PublishDate.ToShortDateString) & "</publishdate>")
-                sb.Append("<expiredate>" & DotNetNuke.Common.Utilities.XmlUtils.XMLEncode(objDNNArticle.ExpireDate.ToShortDateString) & "</expiredate>")
+                sb.Append("<publishdate>" & DotNetNuke.Common.Utilities.XmlUtils.XMLEncode(objDNNArticle.PublishDate.ToString("s")) & "</publishdate>")
+                sb.Append("<expiredate>" & DotNetNuke.Common.Utilities.XmlUtils.XMLEncode(objDNNArticle.ExpireDate.ToString("s")) & "</expiredate>")
                 sb.Append("<extrafield>" & DotNetNuke.Common.Utilities.XmlUtils.XMLEncode(objDNNArticle.ExtraFields) & "</extrafield>")
                 sb.Append("</DNNArticle>")
 

@@ -129,6 +129,7 @@ Public Class ServiceTests
         Dim id As Integer = AddArticle(host, title, {cat}, New Dictionary(Of String, String) From {{"ats$inputtxt", tag}})
         RestoreSettings(List(1), saved)
         SiteClient.Sql("CALL RALRORA_AddDNNArticlePage(@p0, '<p>Second page</p>', 1, @p1)", id, title & " page")
+        SiteClient.Sql("UPDATE RALRORA_DNNArticle SET PublishDate = TIMESTAMP(CURDATE(), '10:30:00') WHERE ItemID = @p0", id)
         Dim field As String = Unique("Field")
         SiteClient.Sql("CALL RALRORA_ExtraFieldAdd(@p0, @p1, 'TextBox', 9)", List(1), "<MyTextBoxType><Tag>" & field & "</Tag><Title>" & field & "</Title></MyTextBoxType>")
         Dim tabId As Integer = CInt(SiteClient.Sql("INSERT INTO Tabs (PortalID, TabName, TabOrder) VALUES (0, @p0, 60); SELECT LAST_INSERT_ID()", Unique("Imported")))
@@ -145,6 +146,8 @@ Public Class ServiceTests
         Assert.Equal(cat, CStr(SiteClient.Sql("SELECT c.Title FROM RALRORA_DNNArticleAssignedCategories a JOIN RALRORA_DNNArticleCategory c ON c.ItemID = a.CategoryID WHERE a.ArticleID = @p0 AND c.ModuleID = @p1", newId, target)))
         Assert.Equal(tag, CStr(SiteClient.Sql("SELECT t.Tag FROM RALRORA_DNNArticleTagInArticle a JOIN RALRORA_DNNArticleTag t ON t.ItemId = a.TagID WHERE a.ArticleID = @p0 AND t.ModuleId = @p1", newId, target)))
         Assert.Equal(title & " page", CStr(SiteClient.Sql("SELECT Title FROM RALRORA_DNNArticlePage WHERE ArticleID = @p0", newId)))
+        ' the publish date keeps its time of day
+        Assert.Equal(Today.AddMinutes(630), CDate(SiteClient.Sql("SELECT PublishDate FROM RALRORA_DNNArticle WHERE ItemID = @p0", newId)))
         Assert.Equal(1L, CLng(SiteClient.Sql("SELECT COUNT(*) FROM RALRORA_ExtraField WHERE ModuleID = @p0 AND Content LIKE CONCAT('%', @p1, '%')", target, field)))
         ' each article once
         Assert.Equal(CLng(SiteClient.Sql("SELECT COUNT(*) FROM RALRORA_DNNArticle WHERE ModuleID = @p0", List(1))), CLng(SiteClient.Sql("SELECT COUNT(*) FROM RALRORA_DNNArticle WHERE ModuleID = @p0", target)))
