@@ -22,6 +22,8 @@ Public Class ViewTests
         Dim hidden As String = Unique("Hidden"), other As String = Unique("Elsewhere")
         Dim hiddenId As Integer = AddArticle(host, hidden, {catA})
         SiteClient.Sql("UPDATE RALRORA_DNNArticle SET ViewRoles = 'Administrators;' WHERE ItemID = @p0", hiddenId)
+        ' articles of the same minute tie on the list's order; distinct view orders split them into the same pages on every request
+        SiteClient.Sql("UPDATE RALRORA_DNNArticle SET ViewOrder = ItemID WHERE ItemID IN (SELECT ArticleID FROM RALRORA_DNNArticleAssignedCategories WHERE CategoryID = @p0)", a)
         AddArticle(host, other, {catB})
         Dim saved As List(Of String()) = SaveSettings(List(1))
         Setting(List(1), "template", "<div class=""item"">ITEM[[TITLE]]</div>")
